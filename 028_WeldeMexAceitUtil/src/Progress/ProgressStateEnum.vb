@@ -1,0 +1,11 @@
+Namespace Progress
+  ''' <summary>
+  ''' The default value 0 is Initiating.
+  ''' </summary>
+  Public Enum ProgressStateEnum
+    Initiating = 0
+    Status = 1
+    Progression = 2
+    Finished = 3
+  End Enum
+End Namespace

@@ -1,0 +1,10 @@
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' True is -1 to match VB's integer value of True.
+''' </summary>
+<ComVisible(True)> Public Enum TriState
+  [True] = -1
+  [False] = 0
+  [Default] = 1
+End Enum

@@ -1,0 +1,4 @@
+Public Enum CompressionSchemeEnum
+    NoCompression
+    Standard
+End Enum

@@ -1,0 +1,5 @@
+Public Enum EncryptionSchemeEnum
+    NoEncryption
+    DES
+    RIJNDAEL
+End Enum

@@ -1,0 +1,6 @@
+Public Enum FileStatusEnum
+    NewFile
+    Modified
+    Deleted
+    Original
+End Enum
