@@ -1,0 +1,1 @@
+' The Visual Basic parts' tests come in with their issues.
