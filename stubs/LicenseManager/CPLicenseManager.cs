@@ -30,7 +30,7 @@ namespace LicenseManager
         // Checks out the licence of the entity: the stand-in refuses it every time.
         public CPLicenseManager(int entityType, uint languageCode)
         {
-            m_errorMessage = "No licence granted for entity type " + entityType + ": the licence library is a stand-in that grants no licence.";
+            m_errorMessage = "Not licensed: this licence library is a stand-in that grants no licence.";
         }
 
         public string GetErrorMessage()
