@@ -17,6 +17,7 @@ namespace SpreadsheetGear.Data
 
 namespace SpreadsheetGear
 {
+    public enum DeleteShiftDirection { Left, Up }
     public enum ValidationType { InputOnly, WholeNumber, Decimal, List, Date, Time, TextLength, Custom }
     public enum ValidationAlertStyle { Stop, Warning, Information }
     public enum ValidationOperator { Default, Between, NotBetween, Equal, NotEqual, Greater, Less, GreaterOrEqual, LessOrEqual }
@@ -95,6 +96,7 @@ namespace SpreadsheetGear
         void Clear();
         void ClearContents();
         void Delete();
+        void Delete(DeleteShiftDirection shiftDirection);
         void Insert();
         void Copy(IRange destination);
         void Copy(IRange destination, PasteType pasteType, PasteOperation pasteOperation, bool skipBlanks, bool transpose);
@@ -371,20 +373,25 @@ namespace SpreadsheetGear
         public void Clear() { foreach (var k in Keys().ToList()) _sheet.CellMap.Remove(k); }
         public void ClearContents() { foreach (var k in Keys()) { var c = _sheet.GetCell(k.Row, k.Col, false); if (c != null) c.Value = null; } }
 
-        /// <summary>Deletes whole rows or columns, shifting the rest up or left; a block of cells is cleared and the cells below shift up.</summary>
-        public void Delete()
+        /// <summary>Deletes whole rows or columns, shifting the rest up or left; a block of cells is removed and the cells below shift up.</summary>
+        public void Delete() { Delete(WholeColumns ? DeleteShiftDirection.Left : DeleteShiftDirection.Up); }
+
+        public void Delete(DeleteShiftDirection shiftDirection)
         {
             if (WholeColumns) _sheet.Shift(false, _c1, -ColumnCount);
             else if (WholeRows) _sheet.Shift(true, _r1, -RowCount);
             else
             {
+                bool left = shiftDirection == DeleteShiftDirection.Left;
                 var moved = new Dictionary<CellKey, Cell>();
                 foreach (var p in _sheet.CellMap)
                 {
                     var k = p.Key;
-                    bool inColumns = k.Col >= _c1 && k.Col <= _c2;
-                    if (inColumns && k.Row >= _r1 && k.Row <= _r2) continue;
-                    moved[inColumns && k.Row > _r2 ? new CellKey(k.Row - RowCount, k.Col) : k] = p.Value;
+                    bool inBand = left ? k.Row >= _r1 && k.Row <= _r2 : k.Col >= _c1 && k.Col <= _c2;
+                    if (inBand && k.Row >= _r1 && k.Row <= _r2 && k.Col >= _c1 && k.Col <= _c2) continue;
+                    if (inBand && left && k.Col > _c2) k = new CellKey(k.Row, k.Col - ColumnCount);
+                    else if (inBand && !left && k.Row > _r2) k = new CellKey(k.Row - RowCount, k.Col);
+                    moved[k] = p.Value;
                 }
                 _sheet.CellMap = moved;
             }
