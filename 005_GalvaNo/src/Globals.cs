@@ -501,7 +501,13 @@ namespace GalvaNo
         }
         public static bool DetectInternetConnection()
         {            
-            string url = "http://www.google.com";
+            // Where the cloud drive is an S3-compatible service of the setting, that service is the
+            // one to reach.
+            string url = Environment.GetEnvironmentVariable("ALDAVIO_CLOUD_SERVICE_URL");
+            if (String.IsNullOrEmpty(url))
+            {
+                url = "http://www.google.com";
+            }
             WebResponse myResponse = null;
             try
             {

@@ -69,6 +69,7 @@ namespace GalvaNo
             SetControlValues();
             FillTemplates();
             FillFlowLayoutPanelTemplates();
+            FillSuggestSeachButtons();
             EnableDisableControls();
         }
 

@@ -22,6 +22,11 @@ namespace AldaVio.Cloud
 	public class AmazonCloudDrive : BaseCloudDrive
 	{
 		private IAmazonS3 client;
+		/// <summary>
+		/// An S3-compatible service to use instead of Amazon's endpoint, from the setting
+		/// ALDAVIO_CLOUD_SERVICE_URL (e.g. "http://127.0.0.1:9000"); empty keeps Amazon's endpoint.
+		/// </summary>
+		private string serviceUrl;
 
 		/// <summary>
 		/// The base constructor has already run FillInvalidCharactors and CreateMetaDataDefinition
@@ -33,6 +38,22 @@ namespace AldaVio.Cloud
 			AccessKey = accessKey;
 			Region = GetRegionEndPoint(regionName);
 			BucketName = bucketName;
+			serviceUrl = Environment.GetEnvironmentVariable("ALDAVIO_CLOUD_SERVICE_URL");
+		}
+
+		/// <summary>
+		/// Points a client's settings at the service of the setting, if any, by path-style
+		/// addresses (the acceleration endpoint is Amazon's own).
+		/// </summary>
+		private AmazonS3Config Configure(AmazonS3Config config)
+		{
+			if (!string.IsNullOrEmpty(serviceUrl))
+			{
+				config.UseAccelerateEndpoint = false;
+				config.ServiceURL = serviceUrl;
+				config.ForcePathStyle = true;
+			}
+			return config;
 		}
 
 		/// <summary>
@@ -103,7 +124,7 @@ namespace AldaVio.Cloud
 					UseAccelerateEndpoint = true
 				};
 
-				using(client = new AmazonS3Client(AccessKeyId, AccessKey, config))
+				using(client = new AmazonS3Client(AccessKeyId, AccessKey, Configure(config)))
 				{
 					GetObjectRequest request = new GetObjectRequest()
 					{
@@ -145,7 +166,7 @@ namespace AldaVio.Cloud
 					UseAccelerateEndpoint = true
 				};
 
-				using(client = new AmazonS3Client(AccessKeyId, AccessKey, config))
+				using(client = new AmazonS3Client(AccessKeyId, AccessKey, Configure(config)))
 				{
 					foreach(KeyValuePair<string, string> kvp in keyDestnationDict)
 					{
@@ -215,7 +236,7 @@ namespace AldaVio.Cloud
 				UseAccelerateEndpoint = true
 			};
 
-			using (client = new AmazonS3Client(AccessKeyId, AccessKey, config))
+			using (client = new AmazonS3Client(AccessKeyId, AccessKey, Configure(config)))
 			{
 				try
 				{
@@ -318,7 +339,7 @@ namespace AldaVio.Cloud
 				UseAccelerateEndpoint = true
 			};
 
-			using (client = new AmazonS3Client(AccessKeyId, AccessKey, config))
+			using (client = new AmazonS3Client(AccessKeyId, AccessKey, Configure(config)))
 			{
 				try
 				{
@@ -372,7 +393,7 @@ namespace AldaVio.Cloud
 				UseAccelerateEndpoint = true
 			};
 
-			using (client = new AmazonS3Client(AccessKeyId, AccessKey, config))
+			using (client = new AmazonS3Client(AccessKeyId, AccessKey, Configure(config)))
 			{
 				try
 				{
@@ -425,7 +446,7 @@ namespace AldaVio.Cloud
 				UseAccelerateEndpoint = true
 			};
 
-			using (client = new AmazonS3Client(AccessKeyId, AccessKey, config))
+			using (client = new AmazonS3Client(AccessKeyId, AccessKey, Configure(config)))
 			{
 				try
 				{
@@ -472,7 +493,7 @@ namespace AldaVio.Cloud
 				UseAccelerateEndpoint = true
 			};
 
-			using (client = new AmazonS3Client(AccessKeyId, AccessKey, config))
+			using (client = new AmazonS3Client(AccessKeyId, AccessKey, Configure(config)))
 			{
 				try
 				{
