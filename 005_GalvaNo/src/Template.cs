@@ -66,10 +66,15 @@ namespace GalvaNo
             using (XmlReader element = reader.ReadSubtree())
             {
                 element.MoveToContent();
-                while (element.Read())
+                element.Read();
+                while (!element.EOF)
                 {
-                    if (element.NodeType != XmlNodeType.Element || element.Depth != 1)
+                    // Reading an element's content moves on to the next node by itself.
+                    if (element.NodeType != XmlNodeType.Element)
+                    {
+                        element.Read();
                         continue;
+                    }
                     switch (element.Name)
                     {
                         case "Name": Name = element.ReadElementContentAsString().Trim(); break;
@@ -84,6 +89,7 @@ namespace GalvaNo
                         case "Version": Version = element.ReadElementContentAsInt(); break;
                         case "AppVersion": AppVersion = element.ReadElementContentAsString().Trim(); break;
                         case "Size": Size = element.ReadElementContentAsLong(); break;
+                        default: element.Skip(); break;
                     }
                 }
             }
