@@ -20,6 +20,7 @@ namespace Program.Tests.GalvaNo
     /// files on disk, the cloud templates and update list on the S3 stand-in, the control in a
     /// shown window, and the messages it sends back caught by the host's callback.
     /// </summary>
+    [Collection("TruePlanning registry")]
     public class GalvaNoTests
     {
         private static readonly string Folder = Path.Combine(Path.GetTempPath(), "galvano-" + Guid.NewGuid().ToString("N"));
