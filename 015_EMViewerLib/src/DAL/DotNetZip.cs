@@ -4,6 +4,8 @@ using System.IO;
 using System.Linq;
 using Ionic.Zip;
 
+using LaunchPadUtility;
+
 namespace EMViewerLib.DAL
 {
     /// <summary>

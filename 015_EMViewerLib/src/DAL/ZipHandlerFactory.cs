@@ -1,3 +1,5 @@
+using LaunchPadUtility;
+
 namespace EMViewerLib.DAL
 {
 	/// <summary>
