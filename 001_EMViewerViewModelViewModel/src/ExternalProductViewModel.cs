@@ -3,7 +3,6 @@ using System.Linq;
 using MvvmFoundation.Wpf;
 using LaunchPadUtility;
 using EMViewerLib.Domain;
-using TrueMapperLib.Domain;
 
 namespace EMViewerViewModel.ViewModel
 {

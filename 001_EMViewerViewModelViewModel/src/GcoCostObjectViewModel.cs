@@ -19,7 +19,7 @@ namespace EMViewerViewModel.ViewModel
         /// <summary>
         /// Static, so the image file list is fetched once and shared by every cost-object node.
         /// </summary>
-        private static List<string> _fileNames = Utility.GetImageFileList();
+        private static List<string> _fileNames = LaunchPadUtility.Utility.GetImageFileList();
 
         #endregion Class Members
 

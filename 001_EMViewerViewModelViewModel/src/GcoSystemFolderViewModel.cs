@@ -51,7 +51,7 @@ namespace EMViewerViewModel.ViewModel
         /// <summary>
         /// Read once, when the type is first used. Image files added after that are not seen.
         /// </summary>
-        private static List<String> _fileNames = Utility.GetImageFileList();
+        private static List<String> _fileNames = LaunchPadUtility.Utility.GetImageFileList();
         public string ImageName
         {
             get

@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using CommandControl;
+using static EMViewerViewModel.ViewModel.CommandControl;
 using LaunchPadUtility;
 using System.Data;
 

@@ -4,6 +4,7 @@ using System.Linq;
 using EMViewerLib.Domain;
 using EMViewerLib.DAL;
 using MvvmFoundation.Wpf;
+using LaunchPadUtility;
 
 namespace EMViewerViewModel.ViewModel
 {

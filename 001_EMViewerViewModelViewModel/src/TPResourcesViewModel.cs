@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using MvvmFoundation.Wpf;
+using LaunchPadUtility;
 using EMViewerLib.Domain;
 using EMViewerLib.DAL;
 

@@ -1,6 +1,7 @@
 using EMViewerLib.Domain;
 using EMViewerLib.DAL;
 using MvvmFoundation.Wpf;
+using LaunchPadUtility;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

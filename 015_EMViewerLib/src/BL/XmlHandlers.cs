@@ -185,7 +185,7 @@ namespace EMViewerLib.BL
             WbsTreeList list = new WbsTreeList();
             list.FillList(data);
             WbsTreeNode node = new WbsTreeNode(list.eleList.First());
-            node.BuildTree(list);
+            if (node.IsElementParnet()) node.BuildTree(list);
             return node;
         }
 

@@ -57,6 +57,23 @@ namespace EMViewerLib.Domain
 
         public void ClearAssignments() { foreach (var r in myRes) r.ClearAssignments(); }
 
+        /// <summary>The assignments of all the activity's resources.</summary>
+        public System.Data.DataTable GetUsageInfo()
+        {
+            System.Data.DataTable dt = PBSTreeResource.NewUsageTable();
+            foreach (var r in myRes) r.AddUsageRows(dt);
+            return dt;
+        }
+
+        /// <summary>One line a resource: its name, cost and the percentage of it mapped.</summary>
+        public List<List<string>> GetResourceContextMenuData()
+        {
+            List<List<string>> ret = new List<List<string>>();
+            foreach (var r in myRes)
+                ret.Add(new List<string> { r.Name, r.EstimatedCost.ToString("N0"), r.PercentUsed().ToString("0.##") + "%" });
+            return ret;
+        }
+
         /// <summary>
         /// Maps every resource of the activity onto the WBS element.
         /// </summary>

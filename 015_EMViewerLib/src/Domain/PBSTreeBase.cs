@@ -62,6 +62,8 @@ namespace EMViewerLib.Domain
             return AllActs().SelectMany(a => a.myRes).FirstOrDefault(r => r.Id == resId);
         }
 
+        public List<PBSTreeAct> GetPbsActivities() { return OwnActs(); }
+
         public List<PBSTreeAct> GetActivitiesForBase(Guid coId)
         {
             PBSTreeBase b = GetCObyId(coId);

@@ -61,6 +61,40 @@ namespace EMViewerLib.Domain
 
         public void ClearAssignments() { AssignmentElements.Clear(); }
 
+        /// <summary>The resource's assignments for its context menu: WBS element, percentages, hours.</summary>
+        public System.Data.DataTable GetUsageInfo()
+        {
+            System.Data.DataTable dt = NewUsageTable();
+            AddUsageRows(dt);
+            return dt;
+        }
+
+        internal static System.Data.DataTable NewUsageTable()
+        {
+            System.Data.DataTable dt = new System.Data.DataTable("Usage");
+            dt.Columns.Add("Resource", typeof(string));
+            dt.Columns.Add("WBS", typeof(string));
+            dt.Columns.Add("Labor %", typeof(double));
+            dt.Columns.Add("Non-Labor %", typeof(double));
+            dt.Columns.Add("Hours", typeof(double));
+            return dt;
+        }
+
+        internal void AddUsageRows(System.Data.DataTable dt)
+        {
+            foreach (var a in AssignmentElements.Values)
+                dt.Rows.Add(Name, a.WbsElementName, a.PercentLabor, a.PercentNonLabor, a.HoursSpecified ? a.Hours : LaborRequirement * a.PercentLabor / 100.0);
+        }
+
+        /// <summary>One line a WBS element the resource is mapped to: its name and percentage.</summary>
+        public List<List<string>> GetResourceContextMenuData()
+        {
+            List<List<string>> ret = new List<List<string>>();
+            foreach (var a in AssignmentElements.Values)
+                ret.Add(new List<string> { a.WbsElementName, (IsLabor ? a.PercentLabor : a.PercentNonLabor).ToString("0.##") + "%" });
+            return ret;
+        }
+
         /// <summary>
         /// A second assignment to the same WBS element replaces the first.
         /// </summary>
