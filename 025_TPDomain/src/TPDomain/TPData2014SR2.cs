@@ -1200,8 +1200,8 @@ namespace TPDomain
                                     resource.Add(string.Empty); // Distribution
 
                                     // 2014-06-30: added country based off worksheet's country
-                                    string wsCountryName = ws.Country.Name;
-                                    resource.Add(wsCountryName);
+                                    string firstPassCountryName = ws.Country.Name;
+                                    resource.Add(firstPassCountryName);
 
                                     retList.Add(resource);
                                     firstPass = true;

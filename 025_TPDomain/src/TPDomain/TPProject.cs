@@ -70,7 +70,7 @@ namespace TPDomain
             TPCostObjectNode root = new TPCostObjectNode(cost.coList.First(), null);
             // Subscribed before BuildTree so the handler is attached for the whole build.
             root.SendMessage += GetMsgFromNodes;
-            root.BuildTree(cost);
+            root.BuildTree(cost, false);
 
             return root;
         }

@@ -9,7 +9,6 @@ namespace TruePlanningApi_14_2
     /// Read-only description of one input. TypeIdentifier with this Guid lets the type match the
     /// same COM interface declared elsewhere, so the Guid must stay unchanged.
     /// </summary>
-    [TypeIdentifier()]
     [CompilerGenerated()]
     [Guid("2CC94B29-3A70-440A-82E3-5175E2F14270")]
     [ComImport()]

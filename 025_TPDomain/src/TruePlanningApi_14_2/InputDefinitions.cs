@@ -9,7 +9,6 @@ namespace TruePlanningApi_14_2
     using System.Runtime.CompilerServices;
     
     
-    [TypeIdentifier()]
     [CompilerGenerated()]
     [Guid("8531572A-67CA-4110-BC23-CC268D038BEB")]
     [ComImport()]

@@ -9,7 +9,6 @@ namespace TruePlanningApi_14_2
     using System.Runtime.CompilerServices;
     
     
-    [TypeIdentifier()]
     [CompilerGenerated()]
     [Guid("8EAB611E-3D52-4A24-954A-54F663FD8E6E")]
     [ComImport()]

@@ -7,7 +7,6 @@ namespace TruePlanningApi_14_2
     /// <summary>
     /// The following enumerations specify the placement of new nodes or new cost objects in their respective collections.
     /// </summary>
-    [TypeIdentifier("b1723c7e-dcb7-4e07-9a6c-8a4b0c505ddd", "TruePlanningApi_14_2.InsertAs")]
     public enum InsertAs
     {
         

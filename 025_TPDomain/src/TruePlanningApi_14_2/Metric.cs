@@ -5,7 +5,6 @@ namespace TruePlanningApi_14_2
     using System.Runtime.CompilerServices;
     
     
-    [TypeIdentifier()]
     [CompilerGenerated()]
     [Guid("ECF48FD0-691D-4161-999C-0186F5030AF5")]
     [ComImport()]
@@ -17,7 +16,7 @@ namespace TruePlanningApi_14_2
         /// before casting.
         /// </summary>
         [DispId(4)]
-        object Value
+        dynamic Value
         {
             [DispId(4)]
             [return: MarshalAs(UnmanagedType.Struct)]

@@ -8,7 +8,6 @@ namespace TruePlanningApi_14_2
     /// <summary>
     /// Read-only. A null BSTR from the server comes back as a null Name.
     /// </summary>
-    [TypeIdentifier()]
     [CompilerGenerated()]
     [Guid("1AB54832-E46B-431E-9DBA-F803D0CA8934")]
     [ComImport()]

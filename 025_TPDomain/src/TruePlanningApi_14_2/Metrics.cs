@@ -9,7 +9,6 @@ namespace TruePlanningApi_14_2
     using System.Runtime.CompilerServices;
     
     
-    [TypeIdentifier()]
     [ComImport()]
     [DefaultMember("Item")]
     [CompilerGenerated()]

@@ -8,7 +8,6 @@ namespace TruePlanningApi_14_2
     /// <summary>
     ///An object that represents the Project data structure. This will contain all the required information to calculate a Project.
     ///</summary>
-    [TypeIdentifier()]
     [CompilerGenerated()]
     [Guid("8895ca90-0cc8-466e-8fff-987e841143c3")]
     [ComImport()]

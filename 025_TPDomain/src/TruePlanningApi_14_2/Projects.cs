@@ -12,7 +12,6 @@ namespace TruePlanningApi_14_2
     /// <summary>
     /// A collection of Project objects.
     /// </summary>
-    [TypeIdentifier()]
     [DefaultMember("Item")]
     [ComImport()]
     [CompilerGenerated()]

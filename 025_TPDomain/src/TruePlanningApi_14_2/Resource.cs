@@ -8,7 +8,6 @@ namespace TruePlanningApi_14_2
     /// <summary>
     /// Read-only cost and labour figures for one resource. Only Name can be set.
     /// </summary>
-    [TypeIdentifier()]
     [CompilerGenerated()]
     [Guid("70FC69F8-B498-4A0B-B74F-6D0FD9727721")]
     [ComImport()]
@@ -66,7 +65,7 @@ namespace TruePlanningApi_14_2
         /// because nothing here fixes either.
         /// </summary>
         [DispId(6)]
-        object EstimatedCostVector
+        dynamic EstimatedCostVector
         {
             [DispId(6)]
             [return: MarshalAs(UnmanagedType.Struct)]
@@ -75,7 +74,7 @@ namespace TruePlanningApi_14_2
         }
         
         [DispId(7)]
-        object LaborRequirementVector
+        dynamic LaborRequirementVector
         {
             [DispId(7)]
             [return: MarshalAs(UnmanagedType.Struct)]

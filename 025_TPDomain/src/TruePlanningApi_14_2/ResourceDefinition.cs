@@ -5,7 +5,6 @@ namespace TruePlanningApi_14_2
     using System.Runtime.CompilerServices;
     
     
-    [TypeIdentifier()]
     [CompilerGenerated()]
     [Guid("1DA13D65-D1A2-4BF9-94D3-E143FBAE5F0C")]
     [ComImport()]

@@ -7,7 +7,6 @@ namespace TruePlanningApi_14_2
     /// <summary>
     /// The following enumerations that support the ResourceDefinition.ResourceType property.
     /// </summary>
-    [TypeIdentifier("b1723c7e-dcb7-4e07-9a6c-8a4b0c505ddd", "TruePlanningApi_14_2.ResourceTypes")]
     public enum ResourceTypes
     {
         

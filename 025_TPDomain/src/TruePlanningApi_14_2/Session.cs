@@ -9,7 +9,6 @@ namespace TruePlanningApi_14_2
     /// Projects, escalations, cost object definitions and countries are all reached through this
     /// object.
     /// </summary>
-    [TypeIdentifier()]
     [CompilerGenerated()]
     [Guid("c74c7dd4-b3c8-4e70-898a-3bbf28304ba9")]
     [ComImport()]

@@ -7,7 +7,6 @@ namespace TruePlanningApi_14_2
     /// <summary>
     /// The following enumeration specifies how input data is to be interpreted and spread over time during project duration.
     /// </summary>
-    [TypeIdentifier("b1723c7e-dcb7-4e07-9a6c-8a4b0c505ddd", "TruePlanningApi_14_2.SpreadTypes")]
     public enum SpreadTypes
     {
         

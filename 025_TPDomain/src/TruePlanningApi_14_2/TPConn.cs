@@ -17,7 +17,6 @@ namespace TruePlanningApi_14_2
     [ComImport()]
     [DefaultMember("Item")]
     [Guid("8B93DBFD-DB24-4EF4-85F9-0EC5662597B3")]
-    [TypeIdentifier()]
     public interface Activities : IEnumerable
     {
         /// <summary>
@@ -49,7 +48,6 @@ namespace TruePlanningApi_14_2
     /// </summary>
     [Guid("9F4E4349-5FE0-43AA-B6B4-98FCA9AB3A3D")]
     [ComImport()]
-    [TypeIdentifier()]
     public interface Activity
     {
         [DispId(2)]
@@ -125,7 +123,6 @@ namespace TruePlanningApi_14_2
 
     [ComImport()]
     [Guid("8A55C425-7620-48D0-9EAF-6FC1AD374868")]
-    [TypeIdentifier()]
     public interface ActivityDefinition
     {
         [DispId(1)]
@@ -152,7 +149,6 @@ namespace TruePlanningApi_14_2
     [Guid("9432BA60-0793-4275-BB41-16B33573B929")]
     [ComImport()]
     [DefaultMember("Item")]
-    [TypeIdentifier()]
     public interface ActivityDefinitions : IEnumerable
     {
         [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType="System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
@@ -165,7 +161,6 @@ namespace TruePlanningApi_14_2
     /// The numbers are what the server sends as integers. Renumbering would map received values to
     /// the wrong member.
     /// </summary>
-    [TypeIdentifier("b1723c7e-dcb7-4e07-9a6c-8a4b0c505ddd", "TruePlanningApi_14_2.ActivityTypes")]
     public enum ActivityTypes
     {
         Development = 0,
@@ -175,7 +170,6 @@ namespace TruePlanningApi_14_2
 
     [Guid("44E5199B-E6E5-4211-9D5E-22793DDC4B60")]
     [ComImport()]
-    [TypeIdentifier()]
     public interface Calculator
     {
         [DispId(2)]
@@ -204,7 +198,6 @@ namespace TruePlanningApi_14_2
 
     [ComImport()]
     [Guid("F92DAC74-8385-4C2C-A4C2-083290E7788D")]
-    [TypeIdentifier()]
     public interface CalculatorDefinition
     {
         [DispId(1)]
@@ -234,7 +227,6 @@ namespace TruePlanningApi_14_2
 
     [Guid("7894207E-6E3F-4620-B16D-C9156E540592")]
     [ComImport()]
-    [TypeIdentifier()]
     public interface CalculatorDefinitions : IEnumerable
     {
         /// <summary>
@@ -265,7 +257,6 @@ namespace TruePlanningApi_14_2
 
     [Guid("DF18E218-FB0F-49CE-9EE3-44E5C790C211")]
     [ComImport()]
-    [TypeIdentifier()]
     public interface CalculatorInput
     {
         [DispId(2)]
@@ -280,7 +271,7 @@ namespace TruePlanningApi_14_2
         /// follows the variant type the server returns.
         /// </summary>
         [DispId(7)]
-        object Value
+        dynamic Value
         {
             [DispId(7)]
             [return: MarshalAs(UnmanagedType.Struct)]
@@ -298,7 +289,6 @@ namespace TruePlanningApi_14_2
 
     [ComImport()]
     [Guid("29C66E1C-23E5-435E-A2BF-4105F0BF1BFE")]
-    [TypeIdentifier()]
     public interface CalculatorInputDefinition
     {
         [DispId(1)]
@@ -312,7 +302,6 @@ namespace TruePlanningApi_14_2
     [Guid("1FDA10DA-339E-40FA-A174-5CECC8821EC6")]
     [ComImport()]
     [DefaultMember("Item")]
-    [TypeIdentifier()]
     public interface CalculatorInputDefinitions : IEnumerable
     {
         [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
@@ -324,7 +313,6 @@ namespace TruePlanningApi_14_2
     [Guid("70C54DC6-FE1D-47E5-A038-A1BADD5394BF")]
     [ComImport()]
     [DefaultMember("Item")]
-    [TypeIdentifier()]
     public interface CalculatorInputs : IEnumerable
     {
         [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType="System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
@@ -336,7 +324,6 @@ namespace TruePlanningApi_14_2
     [Guid("ECE1C52E-BAA2-42A7-B1AF-E83AD2AC1EDC")]
     [ComImport()]
     [DefaultMember("Item")]
-    [TypeIdentifier()]
     public interface Connections : IEnumerable
     {
         [DispId(-531)]
@@ -359,7 +346,6 @@ namespace TruePlanningApi_14_2
 
     [Guid("47E93669-4CB3-4CA4-AC2F-70F59E87BC2D")]
     [ComImport()]
-    [TypeIdentifier()]
     public interface CostObject
     {
         [DispId(2)]

@@ -7,7 +7,6 @@ namespace TruePlanningApi_14_2
     /// <summary>
     /// The following enumeration specifies how the time units for labor cost is interpreted.
     /// </summary>
-    [TypeIdentifier("b1723c7e-dcb7-4e07-9a6c-8a4b0c505ddd", "TruePlanningApi_14_2.TimeWorkedUnits")]
     public enum TimeWorkedUnits
     {
         

@@ -11,7 +11,7 @@ namespace TruePlanningApi_14_2
     /// Collection of a cost object's worksheet activities. The Guid must equal the COM interface
     /// ID, and TypeIdentifier lets matching embedded copies count as one type.
     /// </summary>
-    [ComImport, Guid("C22E00DC-2269-4588-8F46-E120838A8842"), DefaultMember("Item"), TypeIdentifier]
+    [ComImport, Guid("C22E00DC-2269-4588-8F46-E120838A8842"), DefaultMember("Item")]
     public interface WorksheetActivities : IEnumerable
     {
         /// <summary>

@@ -8,7 +8,7 @@ namespace TruePlanningApi_14_2
     /// One activity under a worksheet cost object. Members are declared in the order COM calls them
     /// through, so they should not be reordered.
     /// </summary>
-    [ComImport, Guid("034A9D8E-3973-4A96-8797-3CA34BB31B0C"), TypeIdentifier]
+    [ComImport, Guid("034A9D8E-3973-4A96-8797-3CA34BB31B0C")]
     public interface WorksheetActivity
     {
         [DispId(2)]

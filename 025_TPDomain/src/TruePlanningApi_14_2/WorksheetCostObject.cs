@@ -8,7 +8,7 @@ namespace TruePlanningApi_14_2
     /// A worksheet cost object. Only getters are declared here, so it can be read but not renamed
     /// through this interface.
     /// </summary>
-    [ComImport, Guid("37F2883F-E056-4CA4-8266-CF9347977415"), TypeIdentifier]
+    [ComImport, Guid("37F2883F-E056-4CA4-8266-CF9347977415")]
     public interface WorksheetCostObject
     {
         [DispId(2)]

@@ -11,7 +11,7 @@ namespace TruePlanningApi_14_2
     /// Collection of worksheet cost objects. The Guid must equal the COM interface ID for the cast
     /// to succeed.
     /// </summary>
-    [ComImport, Guid("BD16ECF7-CF74-45B3-AE32-0A735EE64768"), DefaultMember("Item"), TypeIdentifier]
+    [ComImport, Guid("BD16ECF7-CF74-45B3-AE32-0A735EE64768"), DefaultMember("Item")]
     public interface WorksheetCostObjects : IEnumerable
     {
         /// <summary>

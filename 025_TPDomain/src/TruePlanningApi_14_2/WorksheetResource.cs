@@ -9,7 +9,7 @@ namespace TruePlanningApi_14_2
     /// access is a separate COM call, so a value used repeatedly is best read once into a local.
     /// Member order matches the order COM calls them through, so it should not be changed.
     /// </summary>
-    [ComImport, Guid("A8321B34-2D85-40D4-A6DC-C98E38D1C916"), TypeIdentifier]
+    [ComImport, Guid("A8321B34-2D85-40D4-A6DC-C98E38D1C916")]
     public interface WorksheetResource
     {
         [DispId(2)]

@@ -10,7 +10,7 @@ namespace TruePlanningApi_14_2
     /// <summary>
     /// Collection of a worksheet activity's resources. The Guid must equal the COM interface ID.
     /// </summary>
-    [ComImport, Guid("60A7A3EC-5A24-4563-A5D4-7CAA4C90F2DE"), DefaultMember("Item"), TypeIdentifier]
+    [ComImport, Guid("60A7A3EC-5A24-4563-A5D4-7CAA4C90F2DE"), DefaultMember("Item")]
     public interface WorksheetResources : IEnumerable
     {
         /// <summary>

@@ -8,7 +8,7 @@ namespace TruePlanningApi_14_2
     /// A worksheet set. Only Name can be written here, and the other members are reachable through
     /// getters only.
     /// </summary>
-    [ComImport, Guid("6AD50905-D257-48E3-B301-BE46CB58CDBC"), TypeIdentifier]
+    [ComImport, Guid("6AD50905-D257-48E3-B301-BE46CB58CDBC")]
     public interface WorksheetSet
     {
         [DispId(2)]

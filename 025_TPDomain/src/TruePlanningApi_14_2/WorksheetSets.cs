@@ -11,7 +11,7 @@ namespace TruePlanningApi_14_2
     /// Collection of worksheet sets. Attribute order does not matter, but the Guid must equal the
     /// COM interface ID.
     /// </summary>
-    [ComImport, DefaultMember("Item"), TypeIdentifier, Guid("D09DA7CB-F929-4084-86ED-806FD5BAE06B")]
+    [ComImport, DefaultMember("Item"), Guid("D09DA7CB-F929-4084-86ED-806FD5BAE06B")]
     public interface WorksheetSets : IEnumerable
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(-4)]

@@ -10,7 +10,7 @@ namespace TruePlanningApi_14_2
     /// Collection of calculators with indexed access and a count, unlike the name-lookup
     /// collections.
     /// </summary>
-    [ComImport, Guid("5AD90943-2D05-44C3-AD13-CB73BF74521F"), TypeIdentifier]
+    [ComImport, Guid("5AD90943-2D05-44C3-AD13-CB73BF74521F")]
     public interface calculators : IEnumerable
     {
         /// <summary>

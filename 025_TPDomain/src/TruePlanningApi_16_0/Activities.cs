@@ -12,7 +12,7 @@ namespace TruePlanningApi_16_0
     /// Activity collection that can be searched by Id or by name. The Guid must equal the COM
     /// interface ID.
     /// </summary>
-    [ComImport, Guid("695FA4D2-2A7E-4946-9381-75B4AF0FE9F7"), DefaultMember("Item"), TypeIdentifier]
+    [ComImport, Guid("695FA4D2-2A7E-4946-9381-75B4AF0FE9F7"), DefaultMember("Item")]
     public interface Activities : IEnumerable
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(-4)]

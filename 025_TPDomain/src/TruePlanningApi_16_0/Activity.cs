@@ -8,7 +8,7 @@ namespace TruePlanningApi_16_0
     /// One activity with its dates, resources and definition. Members are declared in the order COM
     /// calls them through.
     /// </summary>
-    [ComImport, TypeIdentifier, Guid("E33F42B4-6E75-4BE5-8628-5BF2721599E0")]
+    [ComImport, Guid("E33F42B4-6E75-4BE5-8628-5BF2721599E0")]
     public interface Activity
     {
         [DispId(2)]

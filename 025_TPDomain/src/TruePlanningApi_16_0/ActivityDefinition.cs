@@ -7,7 +7,7 @@ namespace TruePlanningApi_16_0
     /// <summary>
     /// Describes an activity. Every member is read-only here.
     /// </summary>
-    [ComImport, Guid("3FF7F0C8-69C3-48B6-9494-835C7F8937F8"), TypeIdentifier]
+    [ComImport, Guid("3FF7F0C8-69C3-48B6-9494-835C7F8937F8")]
     public interface ActivityDefinition
     {
         [DispId(1)]

@@ -10,7 +10,7 @@ namespace TruePlanningApi_16_0
     /// <summary>
     /// Collection of activity definitions. The Guid must equal the COM interface ID.
     /// </summary>
-    [ComImport, Guid("B709AEF7-FFAF-4A92-8E1A-5F3D7A1A6430"), TypeIdentifier, DefaultMember("Item")]
+    [ComImport, Guid("B709AEF7-FFAF-4A92-8E1A-5F3D7A1A6430"), DefaultMember("Item")]
     public interface ActivityDefinitions : IEnumerable
     {
         /// <summary>

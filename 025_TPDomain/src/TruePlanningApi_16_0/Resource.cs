@@ -57,7 +57,7 @@ namespace TruePlanningApi_16_0 {
         /// Returned as a VARIANT; check its runtime type before casting.
         /// </summary>
         [DispId(6)]
-        object EstimatedCostVector {
+        dynamic EstimatedCostVector {
             [DispId(6)]
             [return: MarshalAs(UnmanagedType.Struct)]
             [TypeLibFunc(((short)64))]
@@ -65,7 +65,7 @@ namespace TruePlanningApi_16_0 {
         }
         
         [DispId(7)]
-        object LaborRequirementVector {
+        dynamic LaborRequirementVector {
             [DispId(7)]
             [return: MarshalAs(UnmanagedType.Struct)]
             [TypeLibFunc(((short)64))]

@@ -15,7 +15,6 @@ namespace TruePlanningApi_16_1
     /// equivalence, so both must stay exactly as written. Renaming the enum or moving it to another
     /// namespace does not change which COM type it matches.
     /// </summary>
-    [TypeIdentifierAttribute("00f1cfd1-b76f-40aa-925c-383ccceebbb5", "TruePlanningApi_16_1.ActivityTypeEnum")]
     public enum ActivityTypeEnum
     {
         /// <summary>
@@ -29,13 +28,12 @@ namespace TruePlanningApi_16_1
     }
 
     /// <summary>
-    /// With ComImport and TypeIdentifier, the runtime treats this interface as the same type as any
+    /// With ComImport and the runtime treats this interface as the same type as any
     /// other interface carrying this GUID, so the GUID must match the tool's interface exactly. The
     /// same holds for every interface below. Members are called through slots in declaration order,
     /// so reordering, inserting or removing members shifts later calls onto different slots.
     /// </summary>
     [Guid("25123A3C-C25D-4B3F-AC35-EAD10F7BACB1")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface Attribute
     {
@@ -44,7 +42,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("060E4F4F-42F8-465D-9966-130EA239A15E")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     [DefaultMemberAttribute("Item")]
     public interface Attributes : IEnumerable
@@ -69,7 +66,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("E1ED4FDB-2CAE-49BD-AD17-6ED00B6398D0")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface Calculator
     {
@@ -86,7 +82,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("91DD2E9B-B582-487B-AEF9-DD9F25D603BE")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface CalculatorDefinition
     {
@@ -99,7 +94,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("4C993154-B1E9-4496-B6CD-60FF11CBCB36")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface CalculatorDefinitions : IEnumerable
     {
@@ -118,7 +112,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("6D852A5F-6C9B-41E9-B0CE-4120A70F133F")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface CalculatorInput
     {
@@ -130,11 +123,10 @@ namespace TruePlanningApi_16_1
         /// Pass the CLR type the input expects, not a formatted string.
         /// </summary>
         [DispId(7)]
-        object Value { [return: MarshalAs(UnmanagedType.Struct)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(7)] get; [MethodImpl(MethodImplOptions.InternalCall)] [DispId(7)][param: MarshalAs(UnmanagedType.Struct)][param: In] set; }
+        dynamic Value { [return: MarshalAs(UnmanagedType.Struct)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(7)] get; [MethodImpl(MethodImplOptions.InternalCall)] [DispId(7)][param: MarshalAs(UnmanagedType.Struct)][param: In] set; }
     }
 
     [Guid("3757E49B-94BF-44B3-B93E-B7B8FDD74951")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface CalculatorInputDefinition
     {
@@ -143,7 +135,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("29C40ACC-09DA-453B-B19D-8C265A53A6E3")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     [DefaultMemberAttribute("Item")]
     public interface CalculatorInputDefinitions : IEnumerable
@@ -155,7 +146,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("56A19CD3-CDD4-438A-8A76-064711207A51")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     [DefaultMemberAttribute("Item")]
     public interface CalculatorInputs : IEnumerable
@@ -167,7 +157,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("6209E8E3-3845-40CA-900E-3DE4A66103F3")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     [DefaultMemberAttribute("Item")]
     public interface Connections : IEnumerable
@@ -177,7 +166,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("77C64DF0-7D11-48B8-B862-06064FAA06C9")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface CostObject
     {
@@ -218,7 +206,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("A3F9BDC1-6DE1-4A72-8756-C669E281E0B8")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface CostObjectDefinition
     {
@@ -233,7 +220,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("D08F7C52-2A89-485C-AAA4-BD35FD5ABBC0")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface Activity
     {
@@ -261,7 +247,7 @@ namespace TruePlanningApi_16_1
         /// raw 10000 read as 1m.
         /// </summary>
         [DispId(14)]
-        decimal EstimatedCost { [return: MarshalAs(UnmanagedType.Currency)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(14)] get; }
+        double EstimatedCost { [MethodImpl(MethodImplOptions.InternalCall)] [DispId(14)] get; }
         [DispId(16)]
         Resources Resources { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(16)] get; }
         [DispId(17)]
@@ -269,7 +255,6 @@ namespace TruePlanningApi_16_1
     }
 
     [Guid("6A516587-9844-472A-A84E-54B1E35D58DF")]
-    [TypeIdentifierAttribute()]
     [ComImportAttribute()]
     public interface ActivityDefinition
     {
@@ -285,7 +270,6 @@ namespace TruePlanningApi_16_1
 
     [Guid("D9F168DA-4C63-4D11-BCAE-721CABDC4EA7")]
     [ComImportAttribute()]
-    [TypeIdentifierAttribute()]
     [DefaultMemberAttribute("Item")]
     public interface Activities : IEnumerable
     {
@@ -309,7 +293,6 @@ namespace TruePlanningApi_16_1
 
     [Guid("EE9ABCBF-7520-4D81-B518-6BB78A6199D3")]
     [ComImportAttribute()]
-    [TypeIdentifierAttribute()]
     [DefaultMemberAttribute("Item")]
     public interface ActivityDefinitions : IEnumerable
     {

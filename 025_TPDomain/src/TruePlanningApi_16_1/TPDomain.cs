@@ -6,7 +6,6 @@ namespace TruePlanningApi_16_1 {
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("EE9993DC-CB9E-4083-BD66-3D08D04DABFF")]
     [System.Reflection.DefaultMemberAttribute("Item")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface CostObjectDefinitions : System.Collections.IEnumerable  
     {
@@ -45,7 +44,6 @@ namespace TruePlanningApi_16_1 {
     /// CostObjects interface for TruePlanning API 16.2.0.0
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("ABC04EF3-356C-43F1-94A6-50BF21FC987F")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface CostObjects : System.Collections.IEnumerable  
     {
@@ -94,7 +92,6 @@ namespace TruePlanningApi_16_1 {
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("AC2E98C5-2D19-456C-849A-6BC69A6DE7C8")]
     [System.Reflection.DefaultMemberAttribute("Item")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface Countries : System.Collections.IEnumerable  
     {
@@ -119,7 +116,6 @@ namespace TruePlanningApi_16_1 {
     /// Country interface for TruePlanning API 16.2.0.0
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("23262582-9A34-47F7-842B-C4E7E15801E4")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface Country
     {
@@ -137,7 +133,6 @@ namespace TruePlanningApi_16_1 {
     /// DataSet interface for TruePlanning API 16.2.0.0
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("947670FF-755A-4F24-8A2C-4F753B6A8AE3")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface DataSet
     {
@@ -172,7 +167,6 @@ namespace TruePlanningApi_16_1 {
     /// <summary>
     /// DataTypes interface for TruePlanning API 16.2.0.0
     /// </summary>
-    [System.Runtime.InteropServices.TypeIdentifierAttribute("00f1cfd1-b76f-40aa-925c-383ccceebbb5", "TruePlanningApi_16_1.DataTypes")]
     public enum DataTypes
     {
         
@@ -268,7 +262,6 @@ namespace TruePlanningApi_16_1 {
     /// Escalation interface for TruePlanning API 16.2.0.0
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("6696D1BF-0AA4-4C89-B20B-44F22ED340A6")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface Escalation
     {
@@ -363,7 +356,6 @@ namespace TruePlanningApi_16_1 {
     /// Escalations interface for TruePlanning API 16.2.0.0
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("C1C4F138-A9BA-4139-995E-10C2F89F64C3")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface Escalations : System.Collections.IEnumerable  
     {
@@ -406,7 +398,6 @@ namespace TruePlanningApi_16_1 {
     /// GlobalEscalation interface for TruePlanning API 16.2.0.0
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("CD88153F-597C-45F0-9258-ED15A9629598")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface GlobalEscalation
     {
@@ -431,7 +422,6 @@ namespace TruePlanningApi_16_1 {
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("A62F756C-1708-4EE8-BCFE-4ACF93607E89")]
     [System.Reflection.DefaultMemberAttribute("Item")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface GlobalEscalations : System.Collections.IEnumerable  
     {
@@ -451,7 +441,6 @@ namespace TruePlanningApi_16_1 {
     /// GridOptions interface for TruePlanning API 16.2.0.0
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("51C08E87-5A2D-478E-9856-846FDDDC1576")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface GridOptions
     {
@@ -469,7 +458,6 @@ namespace TruePlanningApi_16_1 {
     /// IApplication interface for TruePlanning API 16.2.0.0
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("0C1BC4FC-02B6-4BB9-87C0-B1C2124E8FC7")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface IApplication
     {
@@ -569,7 +557,6 @@ namespace TruePlanningApi_16_1 {
     /// </summary>
     [System.Reflection.DefaultMemberAttribute("Item")]
     [System.Runtime.InteropServices.GuidAttribute("52094909-8302-4F7B-AB98-3B84D104015E")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface IWords : System.Collections.IEnumerable  
     {
@@ -589,7 +576,6 @@ namespace TruePlanningApi_16_1 {
     /// Input interface for TruePlanning API 016.2.0.0
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("8F5C752D-ABA2-4594-A8A8-062AE2F3F90F")]
-    [System.Runtime.InteropServices.TypeIdentifierAttribute()]
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface Input
     {
@@ -626,7 +612,7 @@ namespace TruePlanningApi_16_1 {
         /// Gets and sets the value for the input.
         /// </summary>
         [System.Runtime.InteropServices.DispIdAttribute(7)]
-        object Value {
+        dynamic Value {
             // Value is a VARIANT, so its CLR type is set by what the server returns. Test it with
             // 'is' or Convert rather than casting to a single type.
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
@@ -755,7 +741,7 @@ namespace TruePlanningApi_16_1 {
         /// Gets the input's default value.
         /// </summary>
         [System.Runtime.InteropServices.DispIdAttribute(26)]
-        object DefaultValue {
+        dynamic DefaultValue {
             // DefaultValue also comes back as a VARIANT, so its type is decided by the server, not
             // by this declaration.
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]

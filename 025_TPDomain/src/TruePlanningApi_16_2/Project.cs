@@ -4,10 +4,10 @@ namespace TruePlanningApi_16_2
     using System.Runtime.InteropServices;
     
     /// <summary>
-    /// The GUID is the COM interface ID. With TypeIdentifier, this type is treated as the same type
+    /// The GUID is the COM interface ID. With this type is treated as the same type
     /// as any other declaration with this GUID, so the GUID must not change.
     /// </summary>
-    [ComImport, TypeIdentifier, Guid("C3C4C9C7-3A4A-4B3D-8328-CB7F44800FDA")]
+    [ComImport, Guid("C3C4C9C7-3A4A-4B3D-8328-CB7F44800FDA")]
     public interface Project
     {
         // Properties

@@ -3,7 +3,7 @@ namespace TruePlanningApi_16_2
     using System;
     using System.Runtime.InteropServices;
     
-    [ComImport, Guid("89FBBCB8-5B2C-4287-9169-A257A38CAF82"), TypeIdentifier]
+    [ComImport, Guid("89FBBCB8-5B2C-4287-9169-A257A38CAF82")]
     public interface Resource
     {
         // Properties
@@ -32,10 +32,10 @@ namespace TruePlanningApi_16_2
         /// real type.
         /// </summary>
         [DispId(6)]
-        object EstimatedCostVector { [DispId(6)] [return: MarshalAs(UnmanagedType.Struct)] get; }
+        dynamic EstimatedCostVector { [DispId(6)] [return: MarshalAs(UnmanagedType.Struct)] get; }
 
         [DispId(7)]
-        object LaborRequirementVector { [DispId(7)] [return: MarshalAs(UnmanagedType.Struct)] get; }
+        dynamic LaborRequirementVector { [DispId(7)] [return: MarshalAs(UnmanagedType.Struct)] get; }
 
         [DispId(8)]
         ResourceDefinition Definition { [DispId(8)] [return: MarshalAs(UnmanagedType.Interface)] get; }

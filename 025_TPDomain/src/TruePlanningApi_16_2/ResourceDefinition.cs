@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
  
 namespace TruePlanningApi_16_2
 {
-	[ComImport, Guid("0E4C6721-EFE7-4A7C-8D85-E56CD3BF40D7"), TypeIdentifier]
+	[ComImport, Guid("0E4C6721-EFE7-4A7C-8D85-E56CD3BF40D7")]
 	public interface ResourceDefinition
 	{
 

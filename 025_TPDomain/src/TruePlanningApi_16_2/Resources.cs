@@ -9,7 +9,7 @@ namespace TruePlanningApi_16_2
     /// DISPID -4 is the COM new-enum member. The marshaler exposes IEnumVARIANT as an IEnumerator
     /// for foreach.
     /// </summary>
-    [ComImport, DefaultMember("Item"), TypeIdentifier, Guid("5526C50C-0663-4773-B7F7-42305D7F6791")]
+    [ComImport, DefaultMember("Item"), Guid("5526C50C-0663-4773-B7F7-42305D7F6791")]
     public interface Resources : IEnumerable
     {
         // Methods

@@ -2,7 +2,6 @@ namespace TruePlanningApi_16_2
 {
 	using System.Runtime.InteropServices;
 
-	[TypeIdentifier("35093ccf-b0b4-4c76-bc9d-19d31a9d9211", "TruePlanningApi_16_2.SpreadTypes")]
 	public enum SpreadTypes
 	{
 		/// <summary>

@@ -9,7 +9,7 @@ namespace TruePlanningApi_16_2
     /// DISPID -4 is the COM new-enum member. The marshaler adapts IEnumVARIANT so foreach can walk
     /// the activities.
     /// </summary>
-    [ComImport, DefaultMember("Item"), Guid("CD3F3581-541A-49E7-8E2B-D496B90B406F"), TypeIdentifier]
+    [ComImport, DefaultMember("Item"), Guid("CD3F3581-541A-49E7-8E2B-D496B90B406F")]
     public interface WorksheetActivities : IEnumerable
     {
         // Methods

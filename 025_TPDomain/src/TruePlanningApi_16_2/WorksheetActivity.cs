@@ -3,7 +3,7 @@ namespace TruePlanningApi_16_2
     using System;
     using System.Runtime.InteropServices;
     
-    [ComImport, Guid("961A3FB8-4B6A-4E81-9E8F-1FF1EAF7FA82"), TypeIdentifier]
+    [ComImport, Guid("961A3FB8-4B6A-4E81-9E8F-1FF1EAF7FA82")]
     public interface WorksheetActivity
     {
         // Properties

@@ -3,7 +3,7 @@ namespace TruePlanningApi_16_2
     using System;
     using System.Runtime.InteropServices;
     
-    [ComImport, TypeIdentifier, Guid("B961FA0B-FE3C-4F67-BB28-1C256168963C")]
+    [ComImport, Guid("B961FA0B-FE3C-4F67-BB28-1C256168963C")]
     public interface WorksheetCostObject
     {
         // Properties

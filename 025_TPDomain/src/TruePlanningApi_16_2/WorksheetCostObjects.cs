@@ -9,7 +9,7 @@ namespace TruePlanningApi_16_2
     /// DISPID -4 is the COM new-enum member. The custom marshaler wraps the returned IEnumVARIANT
     /// as an IEnumerator, so foreach works here.
     /// </summary>
-    [ComImport, TypeIdentifier, Guid("9BD70B6E-8727-45DC-BF8B-8E21786760F2")]
+    [ComImport, Guid("9BD70B6E-8727-45DC-BF8B-8E21786760F2")]
     [DefaultMember("Item")]
     public interface WorksheetCostObjects : IEnumerable
     {

@@ -3,7 +3,7 @@ namespace TruePlanningApi_16_2
     using System;
     using System.Runtime.InteropServices;
     
-    [ComImport, Guid("CA494FC3-9658-47EA-BD86-CDA4A2DB9D15"), TypeIdentifier]
+    [ComImport, Guid("CA494FC3-9658-47EA-BD86-CDA4A2DB9D15")]
     public interface WorksheetResource
     {
         // Properties

@@ -10,7 +10,6 @@ namespace TruePlanningApi_14_2
     /// used here are declared.
     /// </summary>
     [ComImport]
-    [TypeIdentifier]
     [DefaultMember("Item")]
     [Guid("8B93DBFD-DB24-4EF4-85F9-0EC5662597B3")]
     public interface Activities : IEnumerable
@@ -26,7 +25,7 @@ namespace TruePlanningApi_14_2
         new IEnumerator GetEnumerator();
     }
 
-    [Guid("9F4E4349-5FE0-43AA-B6B4-98FCA9AB3A3D"), ComImport, TypeIdentifier]
+    [Guid("9F4E4349-5FE0-43AA-B6B4-98FCA9AB3A3D"), ComImport]
     public interface Activity
     {
         /// <summary>
@@ -36,14 +35,14 @@ namespace TruePlanningApi_14_2
         double LaborRequirement { [DispId(13)] [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)] get; }
     }
 
-    [ComImport, Guid("8A55C425-7620-48D0-9EAF-6FC1AD374868"), TypeIdentifier]
+    [ComImport, Guid("8A55C425-7620-48D0-9EAF-6FC1AD374868")]
     public interface ActivityDefinition
     {
         [DispId(1)]
         string Name { [DispId(1)] [return: MarshalAs(UnmanagedType.BStr)] [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)] get; }
     }
 
-    [ComImport, DefaultMember("Item"), TypeIdentifier, Guid("9432BA60-0793-4275-BB41-16B33573B929")]
+    [ComImport, DefaultMember("Item"), Guid("9432BA60-0793-4275-BB41-16B33573B929")]
     public interface ActivityDefinitions : IEnumerable
     {
         /// <summary>

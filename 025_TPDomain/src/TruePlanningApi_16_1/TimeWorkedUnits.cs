@@ -1,0 +1,23 @@
+namespace TruePlanningApi_16_1
+{
+    using System;
+    using System.Collections;
+    using System.Reflection;
+    using System.Runtime.CompilerServices;
+    using System.Runtime.InteropServices;
+    using System.Runtime.InteropServices.CustomMarshalers;
+
+    /// <summary>
+    /// The following enumeration specifies how the time units for labor cost is interpreted.
+    /// </summary>
+    public enum TimeWorkedUnits
+    {
+
+        /// <summary>
+        /// These values cross as integers, so renumbering reverses weekly and yearly hours.
+        /// </summary>
+        HoursPerWeek = 0,
+
+        HoursPerYear = 1,
+    }
+}

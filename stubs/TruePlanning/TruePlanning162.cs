@@ -1,0 +1,1 @@
+namespace TruePlanningStandIn { public class TruePlanning162 {} }
