@@ -211,6 +211,37 @@ namespace Program.Tests.GalvaNo
         }
 
         [Fact]
+        public void WithoutAnIndexTheSearchReadsTheDrivesTemplatesAndTheirMetadata()
+        {
+            string index = Path.Combine(S3StandIn.Bucket("ustemplates"), "templatesIndexFile.xml");
+            string saved = index + ".saved";
+            File.Move(index, saved);
+            try
+            {
+                using (Form form = Host("FileMasterControl"))
+                {
+                    string file = Path.Combine(Folder, "Weather Satellite.tpprt");
+                    MakeTemplate(file, "Weather Satellite", "Space", "", 1);
+                    AldaVio.Cloud.UploadFile upload = new AldaVio.Cloud.UploadFile() { Key = "Weather Satellite.tpprt", Path = file };
+                    upload.MetaData.Add(Globals.CloudDrive.MetaDataDefinition.Title, "Weather Satellite");
+                    upload.MetaData.Add(Globals.CloudDrive.MetaDataDefinition.Category, "Satellites;Space");
+                    Assert.True(Globals.CloudDrive.UploadFile(upload));
+
+                    SearchControl search = Search(form, new Selection("Satellites", ""));
+                    TemplateSummaryControl found = Find<TemplateSummaryControl>(search).Single();
+                    Assert.Equal("Weather Satellite", found.Template.Title);
+                    Assert.Equal("Weather Satellite.tpprt", found.Template.Value);
+                    Assert.Equal(Globals.TEMPLATE_TYPE.DOWNLOADED, found.Template.Type);
+                    Assert.True(Globals.CloudDrive.DeleteFile("Weather Satellite.tpprt"));
+                }
+            }
+            finally
+            {
+                File.Move(saved, index);
+            }
+        }
+
+        [Fact]
         public void StoppingALoadEndsItAsCancelled()
         {
             AbortableBackgroundWorker worker = new AbortableBackgroundWorker();
