@@ -6,7 +6,7 @@ using Xunit;
 namespace Program.Tests.GalvaNo
 {
     [Collection("TruePlanning registry")]
-    public class ApplicationInfoTests
+    public class AldaVioTests
     {
         [Fact]
         public void VersionsComeInTheFormsTheirReadersParse()
@@ -30,6 +30,16 @@ namespace Program.Tests.GalvaNo
                 key.DeleteValue("InstallDir");
                 key.DeleteValue("CountryCode");
             }
+        }
+
+        [Fact]
+        public void ALicenceTheLibraryRefusesLeavesTheProductUnlicensedAndSaysWhy()
+        {
+            LicenseInfo license = new LicenseInfo(LicenseManager.CPLicenseManager.FRAMEWORK_ENTITY_TYPE_EVRORIX_M, 1033);
+            Assert.False(license.IsLicensed);
+            Assert.NotEmpty(license.ErrorMessage);
+            Assert.Equal(license.ErrorMessage, license.WarningMessage);
+            Assert.StartsWith("Not licensed", license.DetailInformation);
         }
     }
 }
