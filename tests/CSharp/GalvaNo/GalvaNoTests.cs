@@ -205,7 +205,7 @@ namespace Program.Tests.GalvaNo
                 Assert.Equal(new[] { "Small UAV" }, Shown(search));
 
                 search = Search(form, new Selection("All Categories", "no such template"));
-                Assert.Empty(Shown(search).Where(t => Find<TemplateSummaryControl>(search).First(c => c.Template.Title == t).Visible));
+                Assert.Empty(Shown(search));
                 Assert.Contains("couldn't find", Find<RichTextBox>(search).Single().Text);
             }
         }
