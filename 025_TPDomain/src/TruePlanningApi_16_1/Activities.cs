@@ -163,6 +163,8 @@ namespace TruePlanningApi_16_1
     {
         [DispId(-531)]
         int Count { [MethodImpl(MethodImplOptions.InternalCall)] [DispId(-531)] get; }
+
+        object ItemByName(string name);
     }
 
     [Guid("77C64DF0-7D11-48B8-B862-06064FAA06C9")]

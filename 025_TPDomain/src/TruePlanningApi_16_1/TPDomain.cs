@@ -162,6 +162,12 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.InteropServices.DispIdAttribute(13)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         System.Array GetColumnDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
+
+        int GetDataGridCount();
+
+        void SetGrid(int gridIndex, GridOptions options, object grid);
+
+        void ClearData();
     }
     
     /// <summary>
@@ -452,6 +458,8 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.InteropServices.DispIdAttribute(4)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void SetFeatureValue([System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)] string featureName, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)] string Value);
+
+        void SetFeatureList(string featureName, string Value);
     }
     
     /// <summary>
@@ -550,6 +558,8 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.InteropServices.DispIdAttribute(28)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void CloseApplication();
+
+        Session Login(object connection);
     }
     
     /// <summary>

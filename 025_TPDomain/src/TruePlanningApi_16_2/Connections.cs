@@ -14,5 +14,7 @@ namespace TruePlanningApi_16_2
     {
         [DispId(-531)]
         int Count { [MethodImpl(MethodImplOptions.InternalCall)] [DispId(-531)] get; }
+
+        object ItemByName(string name);
     }
 }

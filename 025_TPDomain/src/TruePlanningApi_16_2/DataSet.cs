@@ -21,7 +21,7 @@ namespace TruePlanningApi_16_2
         /// <returns>Returns the grid from the data set</returns>
         [System.Runtime.InteropServices.DispIdAttribute(10)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        System.Array GetGrid([System.Runtime.InteropServices.In()] int gridIndex);
+        object[,] GetGrid([System.Runtime.InteropServices.In()] int gridIndex);
 
         /// <summary>
         /// Gets the row descriptor of the grid specified.
@@ -30,7 +30,7 @@ namespace TruePlanningApi_16_2
         /// <returns>Returns the row descriptors of the specified grid in data set</returns>
         [System.Runtime.InteropServices.DispIdAttribute(12)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        System.Array GetRowDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
+        object[,] GetRowDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
 
         /// <summary>
         /// Gets the column descriptor of the grid specified.
@@ -39,6 +39,12 @@ namespace TruePlanningApi_16_2
         /// <returns>Returns the column descriptor of the specified grid</returns>
         [System.Runtime.InteropServices.DispIdAttribute(13)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        System.Array GetColumnDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
+        object[,] GetColumnDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
+
+        int GetDataGridCount();
+
+        void SetGrid(int gridIndex, GridOptions options, object grid);
+
+        void ClearData();
     }
 }

@@ -103,5 +103,7 @@ namespace TruePlanningApi_16_2
         [System.Runtime.InteropServices.DispIdAttribute(28)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void CloseApplication();
+
+        Session Login(object connection);
     }
 }

@@ -70,6 +70,8 @@ namespace TruePlanningApi_16_2
         void Save();
         [DispId(18)]
         void Calculate();
+        [DispId(19)]
+        void Open();
         [DispId(20)]
         void Close();
         /// <summary>
