@@ -7,6 +7,7 @@ using Xunit;
 
 namespace Program.Tests.TrueViewerDomain
 {
+    [Collection("TrueViewer")]
     public class TPProjectTests
     {
         const string ProjectXml =
