@@ -116,6 +116,8 @@ namespace SpreadsheetGear
             _sheet = sheet;
             _r1 = Math.Min(row1, row2); _r2 = Math.Max(row1, row2);
             _c1 = Math.Min(col1, col2); _c2 = Math.Max(col1, col2);
+            _r2 = Math.Min(_r2, SpreadsheetGear.Worksheet.MaxRows - 1);
+            _c2 = Math.Min(_c2, SpreadsheetGear.Worksheet.MaxColumns - 1);
         }
 
         public IRange this[int row, int column] { get { return new CellRange(_sheet, _r1 + row, _c1 + column, _r1 + row, _c1 + column); } }
@@ -224,11 +226,27 @@ namespace SpreadsheetGear
             return value.ToString();
         }
 
+        /// <summary>One cell's value; for a block of cells an object[rows, columns] array of the values.</summary>
         public object Value
         {
-            get { var cell = First(false); return cell == null ? null : cell.Value; }
+            get
+            {
+                if (RowCount == 1 && ColumnCount == 1) { var cell = First(false); return cell == null ? null : cell.Value; }
+                var keys = Keys().ToList();
+                var values = new object[keys.Max(k => k.Row) - _r1 + 1, keys.Max(k => k.Col) - _c1 + 1];
+                foreach (var k in keys) values[k.Row - _r1, k.Col - _c1] = _sheet.GetValue(k.Row, k.Col);
+                return values;
+            }
             set
             {
+                var values = value as object[,];
+                if (values != null)
+                {
+                    for (int r = 0; r < values.GetLength(0); r++)
+                        for (int c = 0; c < values.GetLength(1); c++)
+                            this[r, c].Value = values[r, c];
+                    return;
+                }
                 object v = Normalize(value);
                 Set(c => { c.Value = v; if (value is DateTime && string.IsNullOrEmpty(c.NumberFormat)) c.NumberFormat = "m/d/yyyy"; });
             }
@@ -370,8 +388,8 @@ namespace SpreadsheetGear
         public void Activate() { Select(); }
         internal static CellRange Selected;
 
-        public void Clear() { foreach (var k in Keys().ToList()) _sheet.CellMap.Remove(k); }
-        public void ClearContents() { foreach (var k in Keys()) { var c = _sheet.GetCell(k.Row, k.Col, false); if (c != null) c.Value = null; } }
+        public void Clear() { foreach (var k in Keys().ToList()) _sheet.CellMap.Remove(k); _sheet.Version++; }
+        public void ClearContents() { foreach (var k in Keys()) { var c = _sheet.GetCell(k.Row, k.Col, false); if (c != null) c.Value = null; } _sheet.Version++; }
 
         /// <summary>Deletes whole rows or columns, shifting the rest up or left; a block of cells is removed and the cells below shift up.</summary>
         public void Delete() { Delete(WholeColumns ? DeleteShiftDirection.Left : DeleteShiftDirection.Up); }

@@ -257,7 +257,12 @@ namespace SpreadsheetGear
     internal sealed class Worksheet : IWorksheet, IAutoFilter
     {
         internal const int MaxRows = 1048576, MaxColumns = 16384;
-        internal Dictionary<CellKey, Cell> CellMap = new Dictionary<CellKey, Cell>();
+        private Dictionary<CellKey, Cell> _cells = new Dictionary<CellKey, Cell>();
+        /// <summary>Counts the changes that may move the used range, so it is found again only after one.</summary>
+        internal int Version;
+        private int _usedVersion = -1;
+        private IRange _used;
+        internal Dictionary<CellKey, Cell> CellMap { get { return _cells; } set { _cells = value; Version++; } }
         internal Dictionary<int, double> ColumnWidths = new Dictionary<int, double>();
         internal HashSet<int> HiddenColumns = new HashSet<int>(), HiddenRows = new HashSet<int>();
         private readonly Workbook _book;
@@ -282,15 +287,19 @@ namespace SpreadsheetGear
         {
             get
             {
+                if (_usedVersion == Version) return _used;
                 var used = CellMap.Where(p => p.Value.Value != null).Select(p => p.Key).ToList();
-                if (used.Count == 0) return new CellRange(this, 0, 0, 0, 0);
-                return new CellRange(this, used.Min(k => k.Row), used.Min(k => k.Col), used.Max(k => k.Row), used.Max(k => k.Col));
+                _used = used.Count == 0 ? new CellRange(this, 0, 0, 0, 0)
+                    : new CellRange(this, used.Min(k => k.Row), used.Min(k => k.Col), used.Max(k => k.Row), used.Max(k => k.Col));
+                _usedVersion = Version;
+                return _used;
             }
         }
 
         internal Cell GetCell(int row, int col, bool create)
         {
             Cell cell;
+            if (create) Version++;
             if (!CellMap.TryGetValue(new CellKey(row, col), out cell) && create)
                 CellMap[new CellKey(row, col)] = cell = new Cell();
             return cell;
