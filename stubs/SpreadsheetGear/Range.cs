@@ -231,7 +231,7 @@ namespace SpreadsheetGear
         {
             get
             {
-                if (RowCount == 1 && ColumnCount == 1) { var cell = First(false); return cell == null ? null : cell.Value; }
+                if (RowCount == 1 && ColumnCount == 1) return _sheet.GetValue(_r1, _c1);
                 var keys = Keys().ToList();
                 var values = new object[keys.Max(k => k.Row) - _r1 + 1, keys.Max(k => k.Col) - _c1 + 1];
                 foreach (var k in keys) values[k.Row - _r1, k.Col - _c1] = _sheet.GetValue(k.Row, k.Col);
@@ -248,7 +248,13 @@ namespace SpreadsheetGear
                     return;
                 }
                 object v = Normalize(value);
-                Set(c => { c.Value = v; if (value is DateTime && string.IsNullOrEmpty(c.NumberFormat)) c.NumberFormat = "m/d/yyyy"; });
+                string formula = v is string && ((string)v).Length > 1 && ((string)v)[0] == '=' ? (string)v : null;
+                Set(c =>
+                {
+                    c.Formula = formula;
+                    c.Value = formula == null ? v : null;
+                    if (value is DateTime && string.IsNullOrEmpty(c.NumberFormat)) c.NumberFormat = "m/d/yyyy";
+                });
             }
         }
 
@@ -271,10 +277,11 @@ namespace SpreadsheetGear
             get
             {
                 var cell = First(false);
-                if (cell == null || cell.Value == null) return "";
-                if (cell.Value is double) return FormatNumber((double)cell.Value, cell.NumberFormat, Culture);
-                if (cell.Value is bool) return (bool)cell.Value ? "TRUE" : "FALSE";
-                return cell.Value.ToString();
+                object v = _sheet.GetValue(_r1, _c1);
+                if (v == null) return "";
+                if (v is double) return FormatNumber((double)v, cell.NumberFormat, Culture);
+                if (v is bool) return (bool)v ? "TRUE" : "FALSE";
+                return v.ToString();
             }
         }
 
@@ -284,6 +291,7 @@ namespace SpreadsheetGear
             get
             {
                 var cell = First(false);
+                if (cell != null && cell.Formula != null) return cell.Formula;
                 if (cell == null || cell.Value == null) return "";
                 if (cell.Value is double)
                 {
@@ -296,6 +304,7 @@ namespace SpreadsheetGear
             {
                 double d; bool b; DateTime dt;
                 if (string.IsNullOrEmpty(value)) Value = null;
+                else if (value[0] == '=') Value = value;
                 else if (double.TryParse(value, NumberStyles.Float | NumberStyles.AllowThousands, Culture, out d)) Value = d;
                 else if (bool.TryParse(value, out b)) Value = b;
                 else if (value.Any(char.IsDigit) && DateTime.TryParse(value, Culture, DateTimeStyles.None, out dt)) Value = dt;
@@ -303,6 +312,7 @@ namespace SpreadsheetGear
             }
         }
 
+        /// <summary>The formula of a formula cell ("=..."), else its entry; a text starting with "=" sets a formula.</summary>
         public string Formula { get { return Entry; } set { Entry = value; } }
 
         public string NumberFormat
@@ -389,7 +399,7 @@ namespace SpreadsheetGear
         internal static CellRange Selected;
 
         public void Clear() { foreach (var k in Keys().ToList()) _sheet.CellMap.Remove(k); _sheet.Version++; }
-        public void ClearContents() { foreach (var k in Keys()) { var c = _sheet.GetCell(k.Row, k.Col, false); if (c != null) c.Value = null; } _sheet.Version++; }
+        public void ClearContents() { foreach (var k in Keys()) { var c = _sheet.GetCell(k.Row, k.Col, false); if (c != null) { c.Value = null; c.Formula = null; } } _sheet.Version++; }
 
         /// <summary>Deletes whole rows or columns, shifting the rest up or left; a block of cells is removed and the cells below shift up.</summary>
         public void Delete() { Delete(WholeColumns ? DeleteShiftDirection.Left : DeleteShiftDirection.Up); }
@@ -436,6 +446,7 @@ namespace SpreadsheetGear
 
         public void Copy(IRange destination, PasteType pasteType, PasteOperation pasteOperation, bool skipBlanks, bool transpose)
         {
+            ((Workbook)_sheet.Workbook).Calculate();
             var dest = (CellRange)destination;
             var copies = Keys().Select(k => new { k, cell = _sheet.GetCell(k.Row, k.Col, false) }).ToList();
             foreach (var item in copies)
@@ -486,6 +497,7 @@ namespace SpreadsheetGear
                 {
                     object v = dataRow[c];
                     var cell = _sheet.GetCell(row, _c1 + c, true);
+                    cell.Formula = null;
                     if ((flags & SetDataFlags.AllText) != 0) { cell.Value = v == null || v is DBNull || v.ToString() == "" ? null : Convert.ToString(v, Culture); cell.NumberFormat = "@"; continue; }
                     cell.Value = Normalize(v);
                     if (v is DateTime && string.IsNullOrEmpty(cell.NumberFormat)) cell.NumberFormat = "m/d/yyyy";
@@ -498,6 +510,7 @@ namespace SpreadsheetGear
         /// Columns of numbers only become double (DateTime where all are dates), else text; FormattedText gives each cell's shown text.</summary>
         public DataTable GetDataTable(GetDataFlags flags)
         {
+            ((Workbook)_sheet.Workbook).Calculate();
             var table = new DataTable(_sheet.Name);
             bool headers = (flags & GetDataFlags.NoColumnHeaders) == 0;
             bool formatted = (flags & GetDataFlags.FormattedText) != 0;

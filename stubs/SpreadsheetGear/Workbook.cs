@@ -69,13 +69,14 @@ namespace SpreadsheetGear
                     foreach (var xc in xs.CellsUsed(XLCellsUsedOptions.Contents))
                     {
                         var cell = sheet.GetCell(xc.Address.RowNumber - 1, xc.Address.ColumnNumber - 1, true);
-                        var v = xc.Value;
-                        if (v.IsNumber) cell.Value = v.GetNumber();
-                        else if (v.IsDateTime) { cell.Value = v.GetDateTime().ToOADate(); cell.NumberFormat = "m/d/yyyy"; }
-                        else if (v.IsTimeSpan) cell.Value = v.GetTimeSpan().TotalDays;
-                        else if (v.IsBoolean) cell.Value = v.GetBoolean();
-                        else if (v.IsText) cell.Value = v.GetText();
-                        if (!v.IsDateTime && xc.Style.NumberFormat.Format != "" && xc.Style.NumberFormat.Format != "General") cell.NumberFormat = xc.Style.NumberFormat.Format;
+                        if (xc.HasFormula) cell.Formula = "=" + xc.FormulaA1;
+                        else
+                        {
+                            cell.Value = Workbook.FromXL(xc.Value);
+                            if (xc.Value.IsDateTime) cell.NumberFormat = "m/d/yyyy";
+                        }
+                        string format = xc.Style.NumberFormat.Format;
+                        if (format != "" && format != "General") cell.NumberFormat = format;
                         cell.Bold = xc.Style.Font.Bold;
                     }
                     foreach (var xn in xs.DefinedNames) book.AddName(xn.Name, xn.RefersTo, sheet);
@@ -124,32 +125,91 @@ namespace SpreadsheetGear
             if (!_names.Contains(name)) _names.Add(name, refersTo.StartsWith("=") ? refersTo : "=" + refersTo);
         }
 
-        /// <summary>Writes the workbook as .xlsx content, whichever format is asked for, since ClosedXML writes no .xls.</summary>
-        public void SaveAs(string fileName, FileFormat fileFormat)
+        internal static object FromXL(XLCellValue v)
+        {
+            if (v.IsNumber) return v.GetNumber();
+            if (v.IsDateTime) return v.GetDateTime().ToOADate();
+            if (v.IsTimeSpan) return v.GetTimeSpan().TotalDays;
+            if (v.IsBoolean) return v.GetBoolean();
+            if (v.IsText) return v.GetText() == "" ? null : v.GetText();
+            return v.IsError ? v.GetError().ToString() : null;
+        }
+
+        /// <summary>The workbook as a ClosedXML workbook: sheets, values, formulas, formats, widths and names.
+        /// Formulas that the calculation could not read are written as #VALUE! when skipBad says so.</summary>
+        private XLWorkbook ToXL(ICollection<string> skipBad = null)
+        {
+            var xl = new XLWorkbook();
+            foreach (Worksheet sheet in _sheets)
+            {
+                var xs = xl.Worksheets.Add(sheet.Name);
+                if (sheet.Visible != SheetVisibility.Visible) xs.Visibility = XLWorksheetVisibility.Hidden;
+                foreach (var pair in sheet.CellMap)
+                {
+                    var cell = pair.Value;
+                    var xc = xs.Cell(pair.Key.Row + 1, pair.Key.Col + 1);
+                    if (cell.Formula != null && skipBad != null && skipBad.Contains(cell.Formula)) xc.Value = "#VALUE!";
+                    else if (cell.Formula != null) xc.FormulaA1 = cell.Formula.Substring(1);
+                    else if (cell.Value is double) xc.Value = (double)cell.Value;
+                    else if (cell.Value is bool) xc.Value = (bool)cell.Value;
+                    else if (cell.Value != null) xc.Value = cell.Value.ToString();
+                    if (!string.IsNullOrEmpty(cell.NumberFormat)) xc.Style.NumberFormat.Format = cell.NumberFormat;
+                    if (cell.Bold) xc.Style.Font.Bold = true;
+                    if (cell.Italic) xc.Style.Font.Italic = true;
+                }
+                foreach (var width in sheet.ColumnWidths) xs.Column(width.Key + 1).Width = width.Value;
+            }
+            foreach (IName name in _names)
+                xl.DefinedNames.Add(name.Name, name.RefersTo.TrimStart('='));
+            return xl;
+        }
+
+        private int _calculatedAt = -1;
+
+        private static bool Parses(string formula)
         {
             using (var xl = new XLWorkbook())
             {
-                foreach (Worksheet sheet in _sheets)
-                {
-                    var xs = xl.Worksheets.Add(sheet.Name);
-                    if (sheet.Visible != SheetVisibility.Visible) xs.Visibility = XLWorksheetVisibility.Hidden;
-                    foreach (var pair in sheet.CellMap)
-                    {
-                        var cell = pair.Value;
-                        var xc = xs.Cell(pair.Key.Row + 1, pair.Key.Col + 1);
-                        if (cell.Value is double) xc.Value = (double)cell.Value;
-                        else if (cell.Value is bool) xc.Value = (bool)cell.Value;
-                        else if (cell.Value != null) xc.Value = cell.Value.ToString();
-                        if (!string.IsNullOrEmpty(cell.NumberFormat)) xc.Style.NumberFormat.Format = cell.NumberFormat;
-                        if (cell.Bold) xc.Style.Font.Bold = true;
-                        if (cell.Italic) xc.Style.Font.Italic = true;
-                    }
-                    foreach (var width in sheet.ColumnWidths) xs.Column(width.Key + 1).Width = width.Value;
-                }
-                foreach (IName name in _names)
-                    xl.DefinedNames.Add(name.Name, name.RefersTo.TrimStart('='));
-                using (var stream = File.Create(fileName)) xl.SaveAs(stream);
+                var xc = xl.Worksheets.Add("Check").Cell(1, 1);
+                xc.FormulaA1 = formula.Substring(1);
+                try { xl.RecalculateAllFormulas(); } catch (ClosedXML.Excel.CalcEngine.ExpressionParseException) { return false; } catch (Exception) { }
+                return true;
             }
+        }
+
+        /// <summary>Works out the values of the formula cells through ClosedXML, once after each change. A formula that
+        /// cannot be read gives #VALUE!, as in a spreadsheet, and leaves the others to be worked out.</summary>
+        internal void Calculate()
+        {
+            var sheets = ((Worksheets)Worksheets).List;
+            int stamp = sheets.Sum(sheet => sheet.Version) + 7919 * sheets.Count;
+            if (stamp == _calculatedAt) return;
+            _calculatedAt = stamp;
+            var formulas = sheets.SelectMany(sheet => sheet.CellMap.Values).Where(c => c.Formula != null).ToList();
+            if (formulas.Count == 0) return;
+            var xl = ToXL();
+            try { xl.RecalculateAllFormulas(); }
+            catch (Exception)
+            {
+                xl.Dispose();
+                xl = ToXL(new HashSet<string>(formulas.Select(c => c.Formula).Distinct().Where(f => !Parses(f))));
+            }
+            using (xl)
+                foreach (Worksheet sheet in _sheets)
+                    foreach (var pair in sheet.CellMap.Where(p => p.Value.Formula != null))
+                    {
+                        // A formula in a cycle has no value.
+                        try { pair.Value.Value = FromXL(xl.Worksheet(sheet.Name).Cell(pair.Key.Row + 1, pair.Key.Col + 1).Value); }
+                        catch (InvalidOperationException) { pair.Value.Value = "#VALUE!"; }
+                    }
+        }
+
+        /// <summary>Writes the workbook as .xlsx content, whichever format is asked for, since ClosedXML writes no .xls.</summary>
+        public void SaveAs(string fileName, FileFormat fileFormat)
+        {
+            using (var xl = ToXL())
+            using (var stream = File.Create(fileName))
+                xl.SaveAs(stream);
             FullName = Path.GetFullPath(fileName);
         }
 
@@ -244,6 +304,8 @@ namespace SpreadsheetGear
     internal sealed class Cell
     {
         public object Value;
+        /// <summary>The formula ("=..."), whose worked-out value Value then caches.</summary>
+        public string Formula;
         public string NumberFormat;
         public bool Bold, Italic, Locked = true, WrapText;
         public Color FontColor = Colors.Black;
@@ -288,7 +350,7 @@ namespace SpreadsheetGear
             get
             {
                 if (_usedVersion == Version) return _used;
-                var used = CellMap.Where(p => p.Value.Value != null).Select(p => p.Key).ToList();
+                var used = CellMap.Where(p => p.Value.Value != null || p.Value.Formula != null).Select(p => p.Key).ToList();
                 _used = used.Count == 0 ? new CellRange(this, 0, 0, 0, 0)
                     : new CellRange(this, used.Min(k => k.Row), used.Min(k => k.Col), used.Max(k => k.Row), used.Max(k => k.Col));
                 _usedVersion = Version;
@@ -308,6 +370,7 @@ namespace SpreadsheetGear
         internal object GetValue(int row, int col)
         {
             var cell = GetCell(row, col, false);
+            if (cell != null && cell.Formula != null) _book.Calculate();
             return cell == null ? null : cell.Value;
         }
 
