@@ -195,7 +195,7 @@ namespace SpreadsheetGear
             }
         }
 
-        /// <summary>The cells of this range that hold something; for whole rows or columns only those in the used area.</summary>
+        /// <summary>The cells of this range; of a range of over a million cells only those up to the last row and column in use.</summary>
         private IEnumerable<CellKey> Keys()
         {
             int r2 = _r2, c2 = _c2;
@@ -393,10 +393,9 @@ namespace SpreadsheetGear
 
         public void AutoFilter() { _sheet.AutoFilterMode = !_sheet.AutoFilterMode; }
         public void Group() { }
-        public void Merge() { }
-        public void Select() { _sheet.Select(); Selected = this; }
+        public void Merge() { if (!_sheet.Merged.Contains(this)) _sheet.Merged.Add(this); }
+        public void Select() { _sheet.Select(); }
         public void Activate() { Select(); }
-        internal static CellRange Selected;
 
         public void Clear() { foreach (var k in Keys().ToList()) _sheet.CellMap.Remove(k); _sheet.Version++; }
         public void ClearContents() { foreach (var k in Keys()) { var c = _sheet.GetCell(k.Row, k.Col, false); if (c != null) { c.Value = null; c.Formula = null; } } _sheet.Version++; }

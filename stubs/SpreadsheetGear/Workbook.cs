@@ -158,6 +158,9 @@ namespace SpreadsheetGear
                     if (cell.Italic) xc.Style.Font.Italic = true;
                 }
                 foreach (var width in sheet.ColumnWidths) xs.Column(width.Key + 1).Width = width.Value;
+                foreach (int column in sheet.HiddenColumns) xs.Column(column + 1).Hide();
+                foreach (int row in sheet.HiddenRows) xs.Row(row + 1).Hide();
+                foreach (var merged in sheet.Merged) xs.Range(merged.Row + 1, merged.Column + 1, merged.Row + merged.RowCount, merged.Column + merged.ColumnCount).Merge();
             }
             foreach (IName name in _names)
                 xl.DefinedNames.Add(name.Name, name.RefersTo.TrimStart('='));
@@ -327,6 +330,7 @@ namespace SpreadsheetGear
         internal Dictionary<CellKey, Cell> CellMap { get { return _cells; } set { _cells = value; Version++; } }
         internal Dictionary<int, double> ColumnWidths = new Dictionary<int, double>();
         internal HashSet<int> HiddenColumns = new HashSet<int>(), HiddenRows = new HashSet<int>();
+        internal readonly List<IRange> Merged = new List<IRange>();
         private readonly Workbook _book;
         private readonly WindowInfo _window = new WindowInfo();
         internal Worksheet(Workbook book, string name) { _book = book; Name = name; }
