@@ -18,7 +18,9 @@ namespace ComponentFactory.Krypton.Ribbon
     {
         /// <summary>The WinForms control that shows the item on the strip.</summary>
         internal abstract Control Control { get; }
-        public bool Visible { get { return Control.Visible; } set { Control.Visible = value; } }
+        private bool _visible = true;
+        /// <summary>What was last set, whether or not the strip is on screen.</summary>
+        public bool Visible { get { return _visible; } set { _visible = value; Control.Visible = value; } }
         public bool Enabled { get { return Control.Enabled; } set { Control.Enabled = value; } }
         public string KeyTip { get; set; }
         public object Tag { get; set; }
@@ -157,7 +159,8 @@ namespace ComponentFactory.Krypton.Ribbon
         public string KeyTipGroup { get; set; }
         public bool DialogBoxLauncher { get; set; }
         public int MinimumWidth { get { return Box.MinimumSize.Width; } set { Box.MinimumSize = new Size(value, 0); } }
-        public bool Visible { get { return Box.Visible; } set { Box.Visible = value; } }
+        private bool _visible = true;
+        public bool Visible { get { return _visible; } set { _visible = value; Box.Visible = value; } }
         public void PerformDialogBoxLauncherClick() { if (DialogBoxLauncherClick != null) DialogBoxLauncherClick(this, EventArgs.Empty); }
     }
 
@@ -208,7 +211,8 @@ namespace ComponentFactory.Krypton.Ribbon
         public string ToolTipTitle { get; set; }
         public string ToolTipBody { get; set; }
         public bool Enabled { get { return Button.Enabled; } set { Button.Enabled = value; } }
-        public bool Visible { get { return Button.Visible; } set { Button.Visible = value; } }
+        private bool _visible = true;
+        public bool Visible { get { return _visible; } set { _visible = value; Button.Visible = value; } }
         public void PerformClick() { if (Click != null) Click(this, EventArgs.Empty); }
     }
 

@@ -2,6 +2,7 @@
 // worksheet of its workbook and raises CellBeginEdit and CellEndEdit as the user edits a cell.
 using System;
 using System.ComponentModel;
+using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 
@@ -36,6 +37,9 @@ namespace SpreadsheetGear.Windows.Forms
             _grid.AllowUserToResizeRows = false;
             _grid.RowHeadersWidth = 60;
             _grid.CellValueNeeded += (s, e) => e.Value = CellAt(e.RowIndex, e.ColumnIndex).Text;
+            _grid.CellFormatting += OnGridCellFormatting;
+            _grid.RowPostPaint += (s, e) => TextRenderer.DrawText(e.Graphics, (e.RowIndex + 1).ToString(), _grid.Font,
+                new Rectangle(e.RowBounds.Left, e.RowBounds.Top, _grid.RowHeadersWidth, e.RowBounds.Height), SystemColors.ControlText);
             _grid.CellBeginEdit += OnGridCellBeginEdit;
             _grid.CellValuePushed += OnGridCellValuePushed;
             Controls.Add(_grid);
@@ -78,7 +82,6 @@ namespace SpreadsheetGear.Windows.Forms
             var used = ActiveWorksheet.UsedRange;
             var sheet = (Worksheet)ActiveWorksheet;
             int cols = used.Column + used.ColumnCount + 5, rows = used.Row + used.RowCount + 20;
-            _grid.ReadOnly = sheet.ProtectContents;
             _grid.ColumnCount = cols;
             for (int c = 0; c < cols; c++)
             {
@@ -88,10 +91,22 @@ namespace SpreadsheetGear.Windows.Forms
                 column.Visible = !sheet.HiddenColumns.Contains(c);
                 column.Width = (int)(CellAt(0, c).ColumnWidth * 7 + 5);
             }
+            _grid.RowCount = 0;
             _grid.RowCount = rows;
-            for (int r = 0; r < rows; r++) _grid.Rows[r].HeaderCell.Value = (r + 1).ToString();
+            foreach (int r in sheet.HiddenRows.Where(r => r < rows)) _grid.Rows[r].Visible = false;
             _grid.Invalidate();
             base.Refresh();
+        }
+
+        /// <summary>Shows each cell's font style, font colour and fill.</summary>
+        private void OnGridCellFormatting(object sender, DataGridViewCellFormattingEventArgs e)
+        {
+            var cell = ((Worksheet)ActiveWorksheet).GetCell(e.RowIndex, e.ColumnIndex, false);
+            if (cell == null) return;
+            var style = (cell.Bold ? FontStyle.Bold : FontStyle.Regular) | (cell.Italic ? FontStyle.Italic : FontStyle.Regular);
+            if (style != FontStyle.Regular) e.CellStyle.Font = new Font(_grid.Font, style);
+            e.CellStyle.ForeColor = System.Drawing.Color.FromArgb(cell.FontColor.ToArgb());
+            if (cell.InteriorColor.A > 0) e.CellStyle.BackColor = System.Drawing.Color.FromArgb(cell.InteriorColor.ToArgb());
         }
 
         private void OnGridCellBeginEdit(object sender, DataGridViewCellCancelEventArgs e)
