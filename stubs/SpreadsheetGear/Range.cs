@@ -90,6 +90,7 @@ namespace SpreadsheetGear
         void AutoFit();
         void AutoFilter();
         void Group();
+        void ClearOutline();
         void Merge();
         void Select();
         void Activate();
@@ -304,7 +305,7 @@ namespace SpreadsheetGear
             {
                 double d; bool b; DateTime dt;
                 if (string.IsNullOrEmpty(value)) Value = null;
-                else if (value[0] == '=') Value = value;
+                else if (value[0] == '=' || NumberFormat == "@") Value = value;
                 else if (double.TryParse(value, NumberStyles.Float | NumberStyles.AllowThousands, Culture, out d)) Value = d;
                 else if (bool.TryParse(value, out b)) Value = b;
                 else if (value.Any(char.IsDigit) && DateTime.TryParse(value, Culture, DateTimeStyles.None, out dt)) Value = dt;
@@ -393,6 +394,7 @@ namespace SpreadsheetGear
 
         public void AutoFilter() { _sheet.AutoFilterMode = !_sheet.AutoFilterMode; }
         public void Group() { }
+        public void ClearOutline() { }
         public void Merge() { if (!_sheet.Merged.Contains(this)) _sheet.Merged.Add(this); }
         public void Select() { _sheet.Select(); }
         public void Activate() { Select(); }

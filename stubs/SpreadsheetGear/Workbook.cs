@@ -180,24 +180,33 @@ namespace SpreadsheetGear
             }
         }
 
-        /// <summary>Works out the values of the formula cells through ClosedXML, once after each change. A formula that
-        /// cannot be read gives #VALUE!, as in a spreadsheet, and leaves the others to be worked out.</summary>
+        /// <summary>A ClosedXML copy of the workbook with its formulas worked out. A formula that cannot be read shows
+        /// #VALUE!, as in a spreadsheet, and leaves the others to be worked out.</summary>
+        private XLWorkbook CalculatedCopy(List<Cell> formulas)
+        {
+            var xl = ToXL();
+            try { xl.RecalculateAllFormulas(); }
+            catch (ClosedXML.Excel.CalcEngine.ExpressionParseException)
+            {
+                xl.Dispose();
+                xl = ToXL(new HashSet<string>(formulas.Select(c => c.Formula).Distinct().Where(f => !Parses(f))));
+            }
+            catch (InvalidOperationException) { }
+            return xl;
+        }
+
+        private List<Cell> Formulas() { return ((Worksheets)Worksheets).List.SelectMany(sheet => sheet.CellMap.Values).Where(c => c.Formula != null).ToList(); }
+
+        /// <summary>Works out the values of the formula cells, once after each change.</summary>
         internal void Calculate()
         {
             var sheets = ((Worksheets)Worksheets).List;
             int stamp = sheets.Sum(sheet => sheet.Version) + 7919 * sheets.Count;
             if (stamp == _calculatedAt) return;
             _calculatedAt = stamp;
-            var formulas = sheets.SelectMany(sheet => sheet.CellMap.Values).Where(c => c.Formula != null).ToList();
+            var formulas = Formulas();
             if (formulas.Count == 0) return;
-            var xl = ToXL();
-            try { xl.RecalculateAllFormulas(); }
-            catch (Exception)
-            {
-                xl.Dispose();
-                xl = ToXL(new HashSet<string>(formulas.Select(c => c.Formula).Distinct().Where(f => !Parses(f))));
-            }
-            using (xl)
+            using (var xl = CalculatedCopy(formulas))
                 foreach (Worksheet sheet in _sheets)
                     foreach (var pair in sheet.CellMap.Where(p => p.Value.Formula != null))
                     {
@@ -205,6 +214,11 @@ namespace SpreadsheetGear
                         try { pair.Value.Value = FromXL(xl.Worksheet(sheet.Name).Cell(pair.Key.Row + 1, pair.Key.Col + 1).Value); }
                         catch (InvalidOperationException) { pair.Value.Value = "#VALUE!"; }
                     }
+        }
+
+        internal object Evaluate(Worksheet sheet, string formula)
+        {
+            using (var xl = CalculatedCopy(Formulas())) return FromXL(xl.Worksheet(sheet.Name).Evaluate(formula));
         }
 
         /// <summary>Writes the workbook as .xlsx content, whichever format is asked for, since ClosedXML writes no .xls.</summary>
@@ -277,6 +291,9 @@ namespace SpreadsheetGear
 
     public interface IAutoFilter { void ShowAllData(); }
 
+    public enum SummaryRow { Above, Below }
+    public interface IOutline { SummaryRow SummaryRow { get; set; } }
+
     public interface IWorksheet
     {
         string Name { get; set; }
@@ -290,6 +307,8 @@ namespace SpreadsheetGear
         bool AutoFilterMode { get; set; }
         IWindowInfo WindowInfo { get; }
         IAutoFilter AutoFilter { get; }
+        IOutline Outline { get; }
+        object EvaluateValue(string formula);
         void Delete();
         void Select();
     }
@@ -319,7 +338,7 @@ namespace SpreadsheetGear
         public Cell Clone() { var c = (Cell)MemberwiseClone(); c.Validation = Validation == null ? null : Validation.Clone(); return c; }
     }
 
-    internal sealed class Worksheet : IWorksheet, IAutoFilter
+    internal sealed class Worksheet : IWorksheet, IAutoFilter, IOutline
     {
         internal const int MaxRows = 1048576, MaxColumns = 16384;
         private Dictionary<CellKey, Cell> _cells = new Dictionary<CellKey, Cell>();
@@ -345,6 +364,10 @@ namespace SpreadsheetGear
         public IWindowInfo WindowInfo { get { return _window; } }
         public IAutoFilter AutoFilter { get { return this; } }
         void IAutoFilter.ShowAllData() { HiddenRows.Clear(); }
+        public IOutline Outline { get { return this; } }
+        /// <summary>The value of a formula (with or without its "=") worked out on this sheet.</summary>
+        public object EvaluateValue(string formula) { return _book.Evaluate(this, formula.TrimStart('=')); }
+        SummaryRow IOutline.SummaryRow { get; set; }
         public void Delete() { ((Worksheets)_book.Worksheets).List.Remove(this); if (_book.ActiveWorksheet == this) _book.ActiveWorksheet = null; }
         public void Select() { _book.ActiveWorksheet = this; }
 
