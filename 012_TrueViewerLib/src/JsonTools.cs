@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 
 namespace TrueViewerLib
@@ -32,7 +33,7 @@ namespace TrueViewerLib
 
         public static string GenerateSimpleJsonCmdString(string cmd, string cmdData)
         {
-            return Message(cmd, cmdData).ToString();
+            return Message(cmd, cmdData).ToString(Formatting.None);
         }
 
         /// <summary>
@@ -44,7 +45,7 @@ namespace TrueViewerLib
             msg["RowCnt"] = rowCnt;
             msg["TupleCnt"] = tupleCnt;
             msg["Grid"] = new JArray(Enumerable.Range(0, tupleCnt).Select(i => new JArray(values[i, 0], values[i, 1], values[i, 2])));
-            return msg.ToString();
+            return msg.ToString(Formatting.None);
         }
 
         /// <summary>
@@ -54,14 +55,14 @@ namespace TrueViewerLib
         {
             JObject msg = JObject.Parse(GetJsonForSparseGrid(cmd, cmdData, values, tupleCnt, rowCnt));
             msg["Headers"] = Headers(columnHeaders, columnHeaders.GetLength(0));
-            return msg.ToString();
+            return msg.ToString(Formatting.None);
         }
 
         public static string GetJsonForHeaders(string cmd, string cmdData, object[,] columnHeaders, int headerCnt)
         {
             JObject msg = Message(cmd, cmdData);
             msg["Headers"] = Headers(columnHeaders, headerCnt);
-            return msg.ToString();
+            return msg.ToString(Formatting.None);
         }
 
         public static int GetTupleCntFromJson(string data)
