@@ -13,8 +13,9 @@ using Tool = LicenseClientTool.LicenseClientTool;
 namespace Program.Tests.LicenseClientTool
 {
     // The jobs of LicenseClientTool.exe, run through the form's own handlers. Dialogs that a handler opens
-    // are answered by a timer on the same thread (their modal loops keep it ticking).
-    [Collection("WinForms")]
+    // are answered by a timer on the same thread (their modal loops keep it ticking). The collection is the one of
+    // the other WinForms tests: Mono posts every form's async completions to the first thread that used WinForms.
+    [Collection("TruePlanning registry")]
     public class LicenseClientToolTests : IDisposable
     {
         public LicenseClientToolTests()
