@@ -1,1 +1,0 @@
-' The Visual Basic parts' tests come in with their issues.
