@@ -273,11 +273,11 @@ Public Class ComComponent
     ''' <summary>
     ''' PreserveSig False turns a failing HRESULT into an exception, which the callers catch.
     ''' </summary>
-    <Runtime.InteropServices.DllImport("ole32.dll", PreserveSig:=False)>
+    <System.Runtime.InteropServices.DllImport("ole32.dll", PreserveSig:=False)>
     Private Shared Function GetRunningObjectTable(ByVal reserved As Integer) As IRunningObjectTable
     End Function
 
-    <Runtime.InteropServices.DllImport("ole32.dll", PreserveSig:=False)>
+    <System.Runtime.InteropServices.DllImport("ole32.dll", PreserveSig:=False)>
     Private Shared Function CreateBindCtx(ByVal reserved As Integer) As IBindCtx
     End Function
 #End Region

@@ -292,8 +292,8 @@ Public Class [Enum]
 
         ' GetValues returns a new array, so sorting it in place is local. An enum with no
         ' members makes the upper bound -1, and GetValue then throws.
-        Dim sortedValues As Array = System.Enum.GetValues(enumType)
-        Array.Sort(sortedValues)
+        Dim sortedValues As System.Array = System.Enum.GetValues(enumType)
+        System.Array.Sort(sortedValues)
         Return CInt(sortedValues.GetValue(sortedValues.GetUpperBound(0)))
     End Function
 

@@ -33,7 +33,7 @@ Public Class Files
       ' constructor, leaving the whole class unusable.
       ReDim sIllegalCharacterArray(sIllegalCharacterMap.Count - 1)
       For i As Int32 = 0 To sIllegalCharacterMap.Count - 1
-         sIllegalCharacterArray(i) = Convert.ToChar(sIllegalCharacterMap.AllKeys(i))
+         sIllegalCharacterArray(i) = System.Convert.ToChar(sIllegalCharacterMap.AllKeys(i))
       Next
    End Sub
 
@@ -478,7 +478,7 @@ Public Class Files
    Public Shared Function FileToBase64(ByVal fullName As String) As String
       ' Reads the whole file into memory.
       Dim bytes As Byte() = My.Computer.FileSystem.ReadAllBytes(fullName)
-      Return Convert.ToBase64String(bytes)
+      Return System.Convert.ToBase64String(bytes)
    End Function
 
 
@@ -486,7 +486,7 @@ Public Class Files
       Dim bytes As Byte()
       ' The random name has no meaningful extension, and the caller owns deleting the file.
       Dim fileName As String = Path.Combine(tempPath, Path.GetRandomFileName())
-      bytes = Convert.FromBase64String(b64)
+      bytes = System.Convert.FromBase64String(b64)
       My.Computer.FileSystem.WriteAllBytes(fileName, bytes, False)
       Return fileName
    End Function

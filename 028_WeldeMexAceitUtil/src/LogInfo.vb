@@ -128,7 +128,7 @@ Public Class LogInfo
     Set(ByVal value As StateEnum)
       ' Setting State performs an action. Read loads the file, NotFound deletes it, and Exists
       ' discards the cached text. The stored state is the outcome, not the value asked for.
-      If value = StateEnum.Unknown OrElse Not [Enum].IsDefined(GetType(StateEnum), value) Then
+      If value = StateEnum.Unknown OrElse Not System.Enum.IsDefined(GetType(StateEnum), value) Then
         mState = StateEnum.Unknown
       ElseIf value = StateEnum.Read Then
         mState = Generics.IIf(Me.Read(), StateEnum.Read, Generics.IIf(Me.Exists, StateEnum.Exists, StateEnum.NotFound))

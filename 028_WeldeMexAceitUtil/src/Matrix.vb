@@ -42,7 +42,7 @@ Public Class Matrix(Of T)
             Me.mRowCount = source.RowCount
             If Me.mRowCount > 0 AndAlso Me.mColumnCount > 0 Then
                 Me.mValues = New T(Me.mColumnCount - 1, Me.mRowCount - 1) {}
-                Array.Copy(source.mValues, Me.mValues, source.mValues.Length)
+                System.Array.Copy(source.mValues, Me.mValues, source.mValues.Length)
             End If
         End If
     End Sub 'New
@@ -284,7 +284,7 @@ Public Class Matrix(Of T)
 
 #Region " -- Loading/Saving ---------------------------------------------------------------------"
 
-    Public Sub LoadData(ByVal source As XmlDatabaseElement)
+    Public Sub LoadData(ByVal source As XmlDatabaseElement) Implements IDbNode.LoadData
         If source Is Nothing Then
             Throw New ArgumentNullException("source")
         End If

@@ -59,11 +59,11 @@ Public MustInherit Class OfficeApplication
         ElseIf TypeOf item Is String Then
             ' Strings are matched against the enum names, so "Project" is not the same as
             ' MSProject.
-            Return [Enum].ParseEnum(Of InternalName)(CStr(item), Nothing)
+            Return [Enum].ParseEnum(Of InternalName)(CStr(item), CType(Nothing, InternalName))
         ElseIf TypeOf item Is OfficeApplication Then
-            Return [Enum].ParseEnum(Of InternalName)(CType(item, OfficeApplication).Name, Nothing)
+            Return [Enum].ParseEnum(Of InternalName)(CType(item, OfficeApplication).Name, CType(Nothing, InternalName))
         ElseIf TypeOf item Is System.Type Then
-            Return [Enum].ParseEnum(Of InternalName)(GetNamespace(CType(item, System.Type), OfficeNamespace), Nothing)
+            Return [Enum].ParseEnum(Of InternalName)(GetNamespace(CType(item, System.Type), OfficeNamespace), CType(Nothing, InternalName))
         Else
             ' Nothing converts to 0 here, which is not a defined member.
             Return Nothing

@@ -904,7 +904,7 @@ Public Class Strings
             Dim roman_1() As Char = New Char() {"I"c, "X"c, "C"c, "M"c, "x"c, "c"c, "m"c}
             Dim roman_5() As Char = New Char() {"V"c, "L"c, "D"c, "v"c, "l"c, "d"c}
 
-            Dim exponent As Integer = CInt(Fix(Log(number)) / Log(10))
+            Dim exponent As Integer = CInt(Fix(System.Math.Log(number)) / System.Math.Log(10))
             Do While exponent >= 0
                 Dim partitioner As Integer = System.Math.Pow(10, exponent)
                 Dim coefficient As Integer = number \ partitioner

@@ -18,12 +18,12 @@ Public Class GenericCollection(Of T)
     Private mEvents As Boolean = True
 #End Region
 #Region " Constructors "
-    Public Sub New()
-        MyBase.New()
-    End Sub
     Public Sub New(ByVal owner As Object)
         MyBase.New(owner)
     End Sub
+    ''' <summary>
+    ''' Also the constructor without arguments (no items), so subclasses have one to call.
+    ''' </summary>
     Public Sub New(ByVal ParamArray items As T())
         MyBase.New(items)
     End Sub
@@ -77,7 +77,7 @@ Public Class GenericCollection(Of T)
     End Sub
 #End Region
 #Region " Protected Methods "
-    Protected Sub OnModified(ByVal sender As Object, ByVal e As Events.ModifiedEventArgs) Implements IModificationEvents.OnModified
+    Protected Sub OnModified(ByVal sender As Object, ByVal e As Events.ModifiedEventArgs)
         If Me.mEvents Then
             RaiseEvent Modified(sender, e)
         End If

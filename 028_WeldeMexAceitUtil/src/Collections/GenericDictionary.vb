@@ -206,7 +206,7 @@ Public Class GenericDictionary(Of K, T)
     End Sub
 #End Region
 #Region " Enumeration "
-    Public Sub CopyTo(ByVal array As Array, ByVal index As Integer) Implements ICollection.CopyTo
+    Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) Implements ICollection.CopyTo
         mInnerList.CopyTo(array, index)
     End Sub
     Public Function Contains(ByVal key As Object) As Boolean Implements IDictionary.Contains
@@ -228,7 +228,7 @@ Public Class GenericDictionary(Of K, T)
     End Function
 #End Region
 #Region " Protected Methods "
-    Protected Sub OnModified(ByVal sender As Object, ByVal e As Events.ModifiedEventArgs) Implements IModificationEvents.OnModified
+    Protected Sub OnModified(ByVal sender As Object, ByVal e As Events.ModifiedEventArgs)
         If Me.mEvents Then
             RaiseEvent Modified(sender, e)
         End If

@@ -25,17 +25,14 @@ Namespace Collections
 
 #Region " Create "
 
-		''' <summary>
-		''' Create some stuff
-		''' </summary>
-		Public Sub New()
-            MyBase.New()
-        End Sub
-
         Public Sub New(ByVal owner As Object)
             MyBase.New(owner)
         End Sub
 
+		''' <summary>
+		''' Create some stuff; also the constructor without arguments (no items), so subclasses
+		''' have one to call.
+		''' </summary>
         Public Sub New(ByVal ParamArray items() As T)
             MyBase.New(items)
         End Sub

@@ -383,7 +383,7 @@ Namespace Collections
                         Dim index As Integer
                         For i = 0 To .Keys.Count - 1
                             key = .Keys.Item(i)
-                            index = Array.IndexOf(existingKeys, key)
+                            index = System.Array.IndexOf(existingKeys, key)
                             If index < 0 Then MyBase.Add(key, .Item(i))
                         Next
                     End If

@@ -11,6 +11,8 @@ Namespace Cryptography
     Implements ISigningKey
 
 #Region " Instance Fields "
+    ' XML dsig algorithm standard for DSA with SHA1 digest.
+    Private Const W3cDsaSha1 As String = "http://www.w3.org/2000/09/xmldsig#dsa-sha1"
     Private mDsaAlgorithm As DSACryptoServiceProvider
     Private mHasPrivateParameters As Boolean
 #End Region
@@ -81,7 +83,7 @@ Namespace Cryptography
       End Get
     End Property
 
-    Public ReadOnly Property CanSign() As Boolean
+    Public ReadOnly Property CanSign() As Boolean Implements ISigningKey.CanSign
       Get
         Return Me.mHasPrivateParameters
       End Get
@@ -109,14 +111,14 @@ Namespace Cryptography
       ' Only SHA1 maps to the DSA-SHA1 XML signature method.
       If hashAlgorithm <> HashAlgorithmEnum.SHA1 Then Throw New ArgumentException("algorithm must be SHA1")
 
-      Return SigningKey.W3cDsaSha1
+      Return W3cDsaSha1
     End Function
 
     Public Function GetXmlSignatureMethod(ByVal hashAlgorithm As HashAlgorithm) As String Implements ISigningKey.GetXmlSignatureMethod
       ' The TypeOf check accepts any SHA1 subclass, such as SHA1Managed.
       If TypeOf hashAlgorithm IsNot SHA1 Then Throw New ArgumentException("algorithm must be SHA1")
 
-      Return SigningKey.W3cDsaSha1
+      Return W3cDsaSha1
     End Function
 
     ''' <summary>

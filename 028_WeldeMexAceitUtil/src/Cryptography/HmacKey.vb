@@ -18,13 +18,20 @@ Public Class HmacKey
 
     Implements ISigningKey
 
+    ' XML dsig algorithm standard for HMAC with SHA1 digest.
+    Private Const W3cHmacSha1 As String = "http://www.w3.org/2000/09/xmldsig#hmac-sha1"
+    Private Const XmlElement As String = "HMACKeyValue"
+    Private Const Xmlns As String = "http://www.aleksey.com/xmlsec/2002#HMACKeyValue"
+
+    Private mHmacAlgorithm As HMAC
+
 #Region " Public Constructors "
 
     ''' <summary>
     ''' HMACSHA1() with no arguments generates a random 64-byte key, so Size reports 512 (64 * 8).
     ''' </summary>
     Public Sub New()
-        MyBase.New(Environment.UserName, DateTime.Now)
+        MyBase.New(System.Environment.UserName, DateTime.Now)
 
         Me.mHmacAlgorithm = New HMACSHA1()
     End Sub

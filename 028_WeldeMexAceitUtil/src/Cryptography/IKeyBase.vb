@@ -24,5 +24,11 @@ Namespace Cryptography
 
     Function Decrypt(ByVal EncryptedData() As Byte) As Byte()
 
+    ReadOnly Property Id() As String
+
+    ReadOnly Property CanDecrypt() As Boolean
+
+    Function ToXmlString() As String
+
   End Interface
 End Namespace

@@ -9,6 +9,8 @@ Namespace Cryptography
   Public Interface ISigningKey
 
 #Region " Digital Signatures "
+    ReadOnly Property CanSign() As Boolean
+
     Function GetXmlSignatureMethod(ByVal hashAlgorithm As HashAlgorithm) As String
 
     Function GetXmlSignatureMethod(ByVal hashAlgorithm As HashAlgorithmEnum) As String

@@ -106,7 +106,9 @@ Namespace Cryptography
 
 #End Region
 
-        Public MustOverride ReadOnly Property AlgorithmCategory() As String
+        Public MustOverride ReadOnly Property AlgorithmCategory() As String Implements IKeyBase.AlgorithmCategory
+
+        Public MustOverride ReadOnly Property AlgorithmName(ByVal acronym As Boolean) As String
 
 #Region "IKeyBase"
 

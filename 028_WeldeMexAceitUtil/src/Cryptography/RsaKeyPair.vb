@@ -101,6 +101,14 @@ Public Class RsaKeyPair
     End Property
 
 
+    Public ReadOnly Property CanSign() As Boolean Implements ISigningKey.CanSign
+        Get
+            ' Signing needs the private part.
+            Return mHasPrivateParameters
+        End Get
+    End Property
+
+
     Public Overrides ReadOnly Property CanEncrypt() As Boolean
         Get
             ' Encryption needs only the public part, which every key built here has.

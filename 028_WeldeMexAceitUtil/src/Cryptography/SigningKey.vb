@@ -53,12 +53,12 @@ Namespace Cryptography
     <System.Runtime.InteropServices.Guid("6AD75548-8366-469E-B7B6-0F29ADCFDE74"), _
      System.Runtime.InteropServices.ComVisibleAttribute(True)> _
     Public Class PasswordKey : Inherits AuthenticationKey
-        Implements IPasswordKey
+        Implements IPasswordKey, IAuthenticationPrimitive
 
         Private mPassword As String
 
         Public Sub New()
-            MyBase.New(Environment.UserName, DateTime.Now)
+            MyBase.New(System.Environment.UserName, DateTime.Now)
         End Sub
 
         Public Sub New(ByVal name As String)
@@ -76,7 +76,7 @@ Namespace Cryptography
             End Get
         End Property
 
-        Public Overloads ReadOnly Property AlgorithmName(ByVal acronym As Boolean) As String Implements IAuthenticationPrimitive.AlgorithmName
+        Public Overrides ReadOnly Property AlgorithmName(ByVal acronym As Boolean) As String Implements IAuthenticationPrimitive.AlgorithmName
             Get
                 Return "Password"
             End Get
@@ -105,7 +105,7 @@ Namespace Cryptography
         Private mRijndaelAlgorithm As Rijndael
 
         Public Sub New()
-            MyBase.New(Environment.UserName, DateTime.Now)
+            MyBase.New(System.Environment.UserName, DateTime.Now)
             mRijndaelAlgorithm = New RijndaelManaged
 
             Select Case Size
@@ -161,7 +161,7 @@ Namespace Cryptography
             End Get
         End Property
 
-        Public Overloads ReadOnly Property AlgorithmName(ByVal acronym As Boolean) As String
+        Public Overrides ReadOnly Property AlgorithmName(ByVal acronym As Boolean) As String
             Get
                 Return IIf(acronym, "AES", "Advanced Encryption Standard (Rijndael)")
             End Get

@@ -53,7 +53,7 @@ Public MustInherit Class SymmetricKey
             Dim xmlWriter As XmlTextWriter = New XmlTextWriter(writer)
             xmlWriter.Formatting = Formatting.Indented
             xmlWriter.WriteStartElement(element, xmlns)
-            xmlWriter.WriteString(Convert.ToBase64String(keyBytes))
+            xmlWriter.WriteString(System.Convert.ToBase64String(keyBytes))
             xmlWriter.WriteEndElement()
             Return writer.ToString
         End If
@@ -70,14 +70,14 @@ Public MustInherit Class SymmetricKey
             ByVal xmlns As String) As Byte()
         Dim reader As ElementReader = New ElementReader(xmlString)
         Try
+            Dim inKeyElement As Boolean = False
             Do While reader.Read
-                If reader.NodeType = XmlNodeType.Text Then
-                    ' Because of Option Compare Text, these string comparisons ignore case.
-                    If reader.CurrentElement = element Then
-                        If reader.Namespace = xmlns Then
-                            Return Convert.FromBase64String(reader.Text)
-                        End If
-                    End If
+                If reader.NodeType = XmlNodeType.Element Then
+                    ' Because of Option Compare Text, these string comparisons ignore case. The
+                    ' namespace is the element's: its text node carries none.
+                    inKeyElement = reader.CurrentElement = element AndAlso reader.Namespace = xmlns
+                ElseIf reader.NodeType = XmlNodeType.Text AndAlso inKeyElement Then
+                    Return System.Convert.FromBase64String(reader.Text)
                 End If
             Loop
         Catch ex As Exception

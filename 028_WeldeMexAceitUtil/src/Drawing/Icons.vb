@@ -305,7 +305,7 @@ Public Class Icons
 		End If
 
 		Mask = orib
-		info = Mask.LockBits(New Rectangle(0, 0, orib.Width, orib.Height), ImageLockMode.ReadOnly, orib.PixelFormat)
+		info = Mask.LockBits(New System.Drawing.Rectangle(0, 0, orib.Width, orib.Height), ImageLockMode.ReadOnly, orib.PixelFormat)
 		' Wraps the locked pixels as 32bpp ARGB so that alpha is read as stored.
 		Dim bm As New Bitmap(info.Width, info.Height, info.Stride, PixelFormat.Format32bppArgb, info.Scan0)
 		Dim i As Integer, j As Integer

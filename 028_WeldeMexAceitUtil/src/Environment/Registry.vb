@@ -12,7 +12,7 @@ Namespace Environment
         Public Shared Log As New Util.Log(Util.Log.ModeEnum.None)
 
         Public Shared Function GetSoftwarePath() As String
-            Return GetSoftwarePath(Util.Application.Use64BitResources)
+            Return GetSoftwarePath(Environment.Application.Use64BitResources)
 
         End Function
 
@@ -49,7 +49,7 @@ Namespace Environment
         Public Shared Function GetGroupName() As String
             ' The group name selects the key below WeldeMex, so ACEEL and ACEIT settings are kept
             ' apart.
-            Return Strings.IIf(Util.Application.LicenseGroup = Licenser.LicenseGroupEnum.Aceel, "ACEEL", "ACEIT")
+            Return Strings.IIf(Environment.Application.LicenseGroup = Licenser.LicenseGroupEnum.Aceel, "ACEEL", "ACEIT")
 
         End Function
 

@@ -19,7 +19,7 @@ Namespace Events
 
 #End Region
 
-        Public MustOverride ReadOnly Property IsModified() As Boolean Implements IModificationEvents.IsModified
+        Public MustOverride ReadOnly Property IsModified() As Boolean Implements IModificationSemantics.IsModified
 
 #Region "Properties"
 

@@ -13,7 +13,7 @@ Public MustInherit Class ComparativeFilterNodeBase
 
    '######################################################################################################################################
    Protected Shared Function IsComparativeRelationship(ByVal relationship As Int32) As Boolean
-      Return [Enum].IsDefined(GetType(ComparativeRelationshipEnum), relationship)
+      Return System.Enum.IsDefined(GetType(ComparativeRelationshipEnum), relationship)
    End Function
 
 

@@ -107,7 +107,7 @@ Public Class DateTimeFilterNode
 
 
    '######################################################################################################################################
-   Public Property DateTime() As DateTime
+   Public Property DateTime() As DateTime Implements IDateTimeFilterNode.DateTime
       Get
          Return mDateTime
       End Get
@@ -116,7 +116,7 @@ Public Class DateTimeFilterNode
       End Set
    End Property
 
-   Public Property Relationship() As TemporalRelationshipEnum
+   Public Property Relationship() As TemporalRelationshipEnum Implements IDateTimeFilterNode.Relationship
       Get
          Return mTemporalRelationship
       End Get
@@ -143,7 +143,7 @@ Public Class DateTimeFilterNode
    ''' Passes only if this node (or a derived one) implements one of the item value provider
    ''' interfaces.
    ''' </summary>
-   Public Overrides Function Validate(ByVal item As Object) As Boolean
+   Public Overrides Function Validate(ByVal item As Object) As Boolean Implements IDateTimeFilterNode.Validate
       Return ValidateItem(item)
    End Function
 

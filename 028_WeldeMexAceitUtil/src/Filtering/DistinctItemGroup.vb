@@ -106,7 +106,7 @@ Public Class DistinctItemGroup
     ''' A null collection throws ArgumentNullException. Items are appended in the collection's
     ''' enumeration order.
     ''' </summary>
-    Public Sub AddRange(ByVal items As ICollection)
+    Public Sub AddRange(ByVal items As ICollection) Implements IDistinctItemGroup.AddRange
         Me.mInnerList.AddRange(items)
     End Sub
 
@@ -147,7 +147,7 @@ Public Class DistinctItemGroup
         Return Me.mInnerList.BinarySearch(value, comparer)
     End Function
 
-    Public Function BinarySearch(ByVal index As Integer, ByVal count As Integer, ByVal value As Object, ByVal comparer As IComparer) As Integer
+    Public Function BinarySearch(ByVal index As Integer, ByVal count As Integer, ByVal value As Object, ByVal comparer As IComparer) As Integer Implements IDistinctItemGroup.BinarySearch
         Return Me.mInnerList.BinarySearch(index, count, value, comparer)
     End Function
 
@@ -155,7 +155,7 @@ Public Class DistinctItemGroup
 
 #Region " ICollection "
 
-    Public Sub CopyTo(ByVal array As Array, ByVal index As Integer) Implements ICollection.CopyTo
+    Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) Implements ICollection.CopyTo
         Me.mInnerList.CopyTo(array, index)
     End Sub
 

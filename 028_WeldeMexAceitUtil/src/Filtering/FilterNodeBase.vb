@@ -47,7 +47,7 @@ Public MustInherit Class FilterNodeBase
     ''' <summary>
     ''' Filter never reads Invert itself, so each override must apply Invert to its own result.
     ''' </summary>
-    Public MustOverride Function Validate(ByVal item As Object) As Boolean
+    Public MustOverride Function Validate(ByVal item As Object) As Boolean Implements IFilterNodeBase.Validate
 
 #End Region
 

@@ -24,7 +24,7 @@ Public Class FilterNodeCollection
     ''' These members only narrow the base collection's members to FilterNodeBase. Every call passes
     ''' straight to GenericCollection with no extra checks of its own.
     ''' </summary>
-    Public Overloads Overrides ReadOnly Property Item(ByVal index As Integer) As FilterNodeBase
+    Public Overloads Overrides ReadOnly Property Item(ByVal index As Integer) As FilterNodeBase Implements IFilterNodeCollection.Item
         Get
             Return MyBase.Item(index)
         End Get
@@ -40,35 +40,35 @@ Public Class FilterNodeCollection
     ''' Add and IndexOf are declared Overloads without Overrides, unlike the members around them.
     ''' They are matched by signature, not through the base's override chain.
     ''' </summary>
-    Public Overloads Function Add(ByVal node As FilterNodeBase) As Integer
+    Public Overloads Function Add(ByVal node As FilterNodeBase) As Integer Implements IFilterNodeCollection.Add
         Return MyBase.Add(node)
     End Function
 
-    Public Overloads Overrides Sub AddRange(ByVal items As IEnumerable)
+    Public Overloads Overrides Sub AddRange(ByVal items As IEnumerable) Implements IFilterNodeCollection.AddRange
         MyBase.AddRange(items)
     End Sub
 
-    Public Overloads Overrides Function Insert(ByVal index As Integer, ByVal node As FilterNodeBase) As Boolean
+    Public Overloads Overrides Function Insert(ByVal index As Integer, ByVal node As FilterNodeBase) As Boolean Implements IFilterNodeCollection.Insert
         Return MyBase.Insert(index, node)
     End Function
 
-    Public Overloads Overrides Sub Move(ByVal index As Integer, ByVal node As FilterNodeBase)
+    Public Overloads Overrides Sub Move(ByVal index As Integer, ByVal node As FilterNodeBase) Implements IFilterNodeCollection.Move
         MyBase.Move(index, node)
     End Sub
 
-    Public Overloads Overrides Function Remove(ByVal node As FilterNodeBase) As Integer
+    Public Overloads Overrides Function Remove(ByVal node As FilterNodeBase) As Integer Implements IFilterNodeCollection.Remove
         Return MyBase.Remove(node)
     End Function
 
-    Public Overloads Overrides Function RemoveAt(ByVal index As Integer) As FilterNodeBase
+    Public Overloads Overrides Function RemoveAt(ByVal index As Integer) As FilterNodeBase Implements IFilterNodeCollection.RemoveAt
         Return MyBase.RemoveAt(index)
     End Function
 
-    Public Overloads Overrides Sub Clear()
+    Public Overloads Overrides Sub Clear() Implements IFilterNodeCollection.Clear
         MyBase.Clear()
     End Sub
 
-    Public Overloads Function IndexOf(ByVal node As FilterNodeBase) As Integer
+    Public Overloads Function IndexOf(ByVal node As FilterNodeBase) As Integer Implements IFilterNodeCollection.IndexOf
         Return MyBase.IndexOf(node)
     End Function
 End Class

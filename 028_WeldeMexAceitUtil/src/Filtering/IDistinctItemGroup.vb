@@ -8,6 +8,8 @@ Namespace Filtering
   <ComVisible(True), InterfaceType(ComInterfaceType.InterfaceIsDual), Guid("D28F7B46-999A-4402-B8C0-2318602AE52B")> Public Interface IDistinctItemGroup
     Inherits ICollection
 
+    ReadOnly Property Item(ByVal Index As Integer) As Object
+
     Property DistinctValue() As Object
 
     Property DistinctValueProvider() As IItemValueProvider

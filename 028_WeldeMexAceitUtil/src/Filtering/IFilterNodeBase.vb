@@ -10,5 +10,7 @@ Namespace Filtering
 
     Function Filter(ByVal items As IEnumerable) As IList
 
+    Property Invert() As Boolean
+
   End Interface
 End Namespace

@@ -10,7 +10,7 @@ Namespace Filtering
 
     Property Operation() As LogicOperationsEnum
 
-    Property Invert() As Boolean
+    ReadOnly Property Invert() As Boolean
 
     Function Validate(ByVal Item As Object) As Boolean
 

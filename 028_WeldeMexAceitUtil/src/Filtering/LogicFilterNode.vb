@@ -34,7 +34,7 @@ Public NotInheritable Class LogicFilterNode
 
 #End Region
 
-    Public ReadOnly Property Nodes As FilterNodeCollection
+    Public ReadOnly Property Nodes As FilterNodeCollection Implements ILogicFilterNode.Nodes
         Get
             Return mNodes
         End Get
@@ -62,7 +62,7 @@ Public NotInheritable Class LogicFilterNode
     ''' <summary>
     ''' Overrides the base validation method adding logic to compute the boolean logic of the contained nodes.
     ''' </summary>
-    Public Overrides Function Validate(ByVal item As Object) As Boolean
+    Public Overrides Function Validate(ByVal item As Object) As Boolean Implements ILogicFilterNode.Validate
         ' An empty node list counts as a match for every operation, or as a non-match when
         ' inverted.
         If (mNodes.Count = 0) Then

@@ -127,7 +127,7 @@ Public Class NumericFilterNode
     ''' <summary>
     ''' ValidateItem comes from ComparativeFilterNodeBase and works from the two overrides below.
     ''' </summary>
-    Public Overrides Function Validate(ByVal item As Object) As Boolean
+    Public Overrides Function Validate(ByVal item As Object) As Boolean Implements INumericFilterNode.Validate
         Return ValidateItem(item)
     End Function
 

@@ -103,7 +103,7 @@ Public Class TextFilterNode
 
 #Region " Public Methods "
 
-    Public Overrides Function Validate(ByVal item As Object) As Boolean
+    Public Overrides Function Validate(ByVal item As Object) As Boolean Implements ITextFilterNode.Validate
         Return ValidateItem(item)
     End Function
 #End Region

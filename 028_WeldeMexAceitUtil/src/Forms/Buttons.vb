@@ -14,7 +14,7 @@ Public Class Buttons
     End Function
 
     ''' <returns>An icon image of size 16x16</returns>
-    Public Shared Function LoadIconImage(ByVal [enum] As [Enum]) As Image
+    Public Shared Function LoadIconImage(ByVal [enum] As System.Enum) As Image
         Return Buttons.GetImage(Icons.LoadIcon(16, [enum]), True)
     End Function
 

@@ -114,7 +114,7 @@ Public Class ListViewComparer
             Dim z_order_difference = y_serial_index - x_serial_index
 
             If z_order_difference <> 0 Then
-                Return Math.Sign(z_order_difference)
+                Return System.Math.Sign(z_order_difference)
             End If
 
         End If

@@ -522,21 +522,21 @@ Private Structure RECT
     ''' changes. For example, RECT(10, 20, 110, 70) has Width 100, and after Location = (0, 0) it
     ''' has Width 110.
     ''' </summary>
-    Public Property Location As Drawing.Point
+    Public Property Location As System.Drawing.Point
         Get
-            Return New Drawing.Point(Left, Top)
+            Return New System.Drawing.Point(Left, Top)
         End Get
-        Set(ByVal value As Drawing.Point)
+        Set(ByVal value As System.Drawing.Point)
             _Left = value.X
             _Top = value.Y
         End Set
     End Property
 
-    Public Property Size As Drawing.Size
+    Public Property Size As System.Drawing.Size
         Get
-            Return New Drawing.Size(Width, Height)
+            Return New System.Drawing.Size(Width, Height)
         End Get
-        Set(ByVal value As Drawing.Size)
+        Set(ByVal value As System.Drawing.Size)
             _Right = value.Width + _Left
             _Bottom = value.Height + _Top
         End Set

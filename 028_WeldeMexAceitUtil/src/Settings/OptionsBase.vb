@@ -15,8 +15,8 @@ Namespace Settings
         Inherits IndexedObjectBase
         Implements Xml.IDbNode
 
-        Public MustOverride ReadOnly Property Category() As String Implements WeldeMex.Aceit.Util.Xml.IDbNode.Category
-        Public MustOverride ReadOnly Property Group() As String Implements WeldeMex.Aceit.Util.Xml.IDbNode.Group
+        Public MustOverride ReadOnly Property Category() As String
+        Public MustOverride ReadOnly Property Group() As String
 
         ''' <summary>
         ''' NotOverridable so every key keeps the "Category.Group" form that FormOptions.Bind looks

@@ -262,6 +262,19 @@ Namespace Forms.Views
     Protected Overridable Sub OnValueSelected()
     End Sub
 
+    ''' <summary>
+    ''' The rendered radio button or check box whose Tag is item, as T; Nothing before Render or
+    ''' when there is none.
+    ''' </summary>
+    Private Function GetItemControl(Of T As Control)(ByVal item As E) As T
+      If Me.mItemControls IsNot Nothing Then
+        For Each cntrl As Control In Me.mItemControls
+          If cntrl IsNot Nothing AndAlso item.Equals(cntrl.Tag) Then Return TryCast(cntrl, T)
+        Next
+      End If
+      Return Nothing
+    End Function
+
     Private Function ToEnum(ByVal value As Object) As E
       Return DirectCast(value, E)
     End Function
@@ -286,7 +299,7 @@ Namespace Forms.Views
       Dim text As String
       If Me.mTextDelegate IsNot Nothing Then
         text = Me.mTextDelegate.Invoke(o)
-      ElseIf [Enum].IsDefined(GetType(E), o) Then
+      ElseIf System.Enum.IsDefined(GetType(E), o) Then
         text = o.ToString
       End If
       ' A text of Nothing compares equal to String.Empty in VB, so it also takes the fallback.

@@ -189,7 +189,7 @@ Namespace Forms.Views
             ' or ViewChange.
             Me.mToggleCheckBox.Checked = False
             AddHandler Me.mToggleCheckBox.CheckedChanged, AddressOf Me.OnToggled
-            If Me.mToolTip <> String.Empty Then View.SetToolTip(Me.mToggleCheckBox, Me.mToolTip)
+            If Me.mToolTip <> String.Empty Then Me.SetToolTip(Me.mToggleCheckBox, Me.mToolTip)
             ' A new Container toggle starts unchecked, so the group's other controls start
             ' disabled to match.
             If Me.mMode = View.ModeEnum.Container Then Me.Enabled = False

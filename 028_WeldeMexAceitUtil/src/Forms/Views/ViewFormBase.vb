@@ -84,10 +84,16 @@ Public Class ViewFormBase
 #End Region
 
 #Region " Client Container "
-    Protected ReadOnly Property ClientContainer() As System.Windows.Forms.Control
+    Protected Property ClientContainer() As System.Windows.Forms.Control
         Get
             Return mClientContainer
         End Get
+        Set(ByVal Value As System.Windows.Forms.Control)
+            ' The form keeps the gap it has now around the container as the container grows.
+            mClientContainer = Value
+            mClientAreaGap = New System.Drawing.Size(Width - Value.Width, Height - Value.Height)
+            AddHandler Value.Resize, AddressOf OnClientContainerResize
+        End Set
     End Property
 #End Region
 

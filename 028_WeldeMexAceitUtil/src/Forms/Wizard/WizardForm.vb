@@ -77,7 +77,7 @@ Public Class WizardForm
         End Set
     End Property
 
-    Protected ReadOnly Property HelpKeyword() As String
+    Protected ReadOnly Property HelpKeyword() As String Implements IHelpConsumer.HelpKeyword
         Get
             Return mHelpKeyword
         End Get

@@ -1,0 +1,176 @@
+Imports System.Text
+Imports WeldeMex.Aceit.Util
+Imports WeldeMex.Aceit.Util.Cryptography
+Imports WeldeMex.Aceit.Util.Environment
+Imports WeldeMex.Aceit.Util.Filtering
+Imports WeldeMex.Aceit.Util.Rtf
+Imports WeldeMex.Aceit.Util.Settings
+Imports WeldeMex.Aceit.Util.Xml
+
+Namespace UtilSuite
+
+    ' XML signing and the keys of Util.Cryptography.
+    Public Class SigningTests
+
+        Private Const Estimate As String = "<Estimate Name=""Radar""><Cost Year=""2024"">125.5</Cost></Estimate>"
+
+        <Fact>
+        Public Sub SignsAnXmlDocumentAndVerifiesItWithThePublicKeyOnly()
+            Dim key As New RsaKeyPair("signer")
+            Dim signed As String = EnvelopedSignature.Sign(Estimate, key)
+
+            Dim publicKey = DirectCast(KeyBase.KeyFactory("signer", key.Timestamp, key.ToXmlString(True)), RsaKeyPair)
+            Assert.False(publicKey.CanSign)
+            Assert.True(New EnvelopedSignature(signed).Verify(publicKey))
+            Assert.False(New EnvelopedSignature(signed).Verify(New RsaKeyPair("stranger")))
+        End Sub
+
+        <Fact>
+        Public Sub AChangedDocumentFailsVerification()
+            Dim key As New RsaKeyPair("signer")
+            Dim tampered As String = EnvelopedSignature.Sign(Estimate, key).Replace("125.5", "99.5")
+            Dim signature As New EnvelopedSignature(tampered)
+            Assert.False(signature.IsValid)
+            Assert.False(signature.Verify(key))
+        End Sub
+
+        <Fact>
+        Public Sub RefusesToSignTwiceOrWithAPublicKey()
+            Dim key As New RsaKeyPair("signer")
+            Dim publicKey = KeyBase.KeyFactory("signer", key.Timestamp, key.ToXmlString(True))
+            Assert.Throws(Of InvalidOperationException)(Function() EnvelopedSignature.Sign(Estimate, DirectCast(publicKey, ISigningKey)))
+            Assert.Throws(Of InvalidOperationException)(Function() EnvelopedSignature.Sign(EnvelopedSignature.Sign(Estimate, key), key))
+        End Sub
+
+        <Fact>
+        Public Sub HmacSignsAndSymmetricKeysRoundTripThroughTheirXml()
+            Dim hmac As New HmacKey("shared", Date.Now, Encoding.ASCII.GetBytes("0123456789abcdef0123"))
+            Dim signed As String = EnvelopedSignature.Sign(Estimate, hmac)
+            Dim restored = DirectCast(KeyBase.KeyFactory("shared", hmac.Timestamp, hmac.ToXmlString()), HmacKey)
+            Assert.Equal(160, restored.Size)
+            Assert.True(New EnvelopedSignature(signed).Verify(restored))
+
+            Dim aes As New RijndaelKey("vault", Date.Now, New Byte(15) {})
+            Assert.Equal("cost data", Encoding.UTF8.GetString(aes.Decrypt(aes.Encrypt(Encoding.UTF8.GetBytes("cost data")))))
+            Dim aesAgain = KeyBase.KeyFactory("vault", aes.Timestamp, aes.ToXmlString())
+            Assert.Equal(aes.ToXmlString(), aesAgain.ToXmlString())
+            Assert.Equal("E, D", KeyBase.GetCapabilitiesDescription(aesAgain, False, ", "))
+        End Sub
+
+        <Fact>
+        Public Sub RsaEncryptsForTheHolderOfThePrivateKey()
+            Dim key As New RsaKeyPair("reader")
+            Dim secret As Byte() = KeyBase.KeyFactory("reader", key.Timestamp, key.ToXmlString(True)).Encrypt(Encoding.UTF8.GetBytes("rates"))
+            Assert.Equal("rates", Encoding.UTF8.GetString(key.Decrypt(secret)))
+        End Sub
+    End Class
+
+    ' Settings kept through the XML database, an RTF report and the filter trees.
+    Public Class DataTests
+        Implements IDisposable
+
+        Private ReadOnly mFolder As String = Path.Combine(Path.GetTempPath(), "util-tests-" & Guid.NewGuid().ToString("N"))
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If Directory.Exists(mFolder) Then Directory.Delete(mFolder, True)
+        End Sub
+
+        <Fact>
+        Public Sub SettingsAreSavedAndReadBackThroughTheXmlDatabase()
+            Dim saved As New OptionsCollection(mFolder) With {.ElementName = "User", .CurrentVersion = "1"}
+            Dim form As New FormOptions("Main Form") With {.Location = New System.Drawing.Point(40, 60)}
+            form.Data("Zoom") = "150"
+            saved.Add(form)
+            saved.Save()
+
+            Dim loaded As New OptionsCollection(mFolder) With {.ElementName = "User"}
+            loaded.Load()
+            Dim restored = DirectCast(loaded("Forms.MainForm"), FormOptions)
+            Assert.Equal(New System.Drawing.Point(40, 60), restored.Location)
+            Assert.Equal("150", restored.Data("Zoom"))
+        End Sub
+
+        <Fact>
+        Public Sub WritesAnRtfDocumentWithTextAndATable()
+            Dim document As New RtfDocument()
+            document.AddText("Cost Summary", Bold:=ValueSettingEnum.rtfValueOn, FontName:="Arial")
+            Dim table As New RtfTable()
+            table.ColumnCount = 2
+            table.RowCount = 1
+            table(0, 0).Section = New RtfSection() With {.Text = "Radar"}
+            table(0, 1).Section = New RtfSection() With {.Text = "125.5"}
+            document.AddTable(table)
+
+            Dim rtf As String = document.RichText
+            Assert.StartsWith("{\rtf1", rtf)
+            Assert.Contains("Arial", rtf)
+            Assert.Contains("\b ", rtf)
+            Assert.True(rtf.IndexOf("Cost Summary") < rtf.IndexOf("Radar"))
+            Assert.Contains("\cell", rtf)
+            Assert.Contains("\row", rtf)
+        End Sub
+
+        Private Class Item
+            Public Name As String
+            Public Cost As Double
+        End Class
+
+        Private Class CostFilter
+            Inherits NumericFilterNode
+            Implements IItemValueProvider
+            Public Sub New(ByVal number As Double, ByVal relationship As NumericRelationshipEnum)
+                MyBase.New(number, relationship)
+            End Sub
+            Public Function GetValue(ByVal item As Object) As Object Implements IItemValueProvider.GetValue
+                Return DirectCast(item, Item).Cost
+            End Function
+        End Class
+
+        Private Class NameFilter
+            Inherits TextFilterNode
+            Implements IItemValueProvider
+            Public Sub New(ByVal text As String, ByVal relationship As TextualRelationshipEnum)
+                MyBase.New(text, relationship, True)
+            End Sub
+            Public Function GetValue(ByVal item As Object) As Object Implements IItemValueProvider.GetValue
+                Return DirectCast(item, Item).Name
+            End Function
+        End Class
+
+        <Fact>
+        Public Sub FilterTreesCombineTheirNodes()
+            Dim items As Item() = {New Item With {.Name = "Radar", .Cost = 120}, New Item With {.Name = "Radio", .Cost = 40},
+                                   New Item With {.Name = "Sonar", .Cost = 300}}
+            Dim tree As New LogicFilterNode(LogicOperationsEnum.And)
+            tree.Nodes.Add(New NameFilter("ra", TextualRelationshipEnum.StartsWith))
+            tree.Nodes.Add(New CostFilter(100, NumericRelationshipEnum.GreaterThan))
+            Assert.Equal(New String() {"Radar"}, tree.Filter(items).Cast(Of Item).Select(Function(i) i.Name).ToArray())
+
+            tree.Operation = LogicOperationsEnum.Xor
+            Assert.Equal(New String() {"Radio", "Sonar"}, tree.Filter(items).Cast(Of Item).Select(Function(i) i.Name).ToArray())
+
+            tree.Operation = LogicOperationsEnum.Or
+            tree.Invert = True
+            Assert.Empty(tree.Filter(items))
+        End Sub
+    End Class
+
+    ' Where the program's files are, from keystones kept in the registry.
+    Public Class FileLocationTests
+
+        <Fact>
+        Public Sub ALocationFollowsItsKeystoneAndFallsBackToItsDefault()
+            Dim defaultPath As String = FileLocations.Path(FileLocationEnum.UserLibraries)
+            Try
+                FileLocations.Keystone(FileLocationEnum.UserLibraries) = New KeystonePath("<User Data Root>\Shared Libs", Runtime.GetAssemblyVersion)
+                Assert.Equal(KeystonePath.ExpandKeystones("<My Documents>\ACEIT Data\Shared Libs", Runtime.GetAssemblyVersion),
+                             FileLocations.Path(FileLocationEnum.UserLibraries))
+            Finally
+                FileLocations.Keystone(FileLocationEnum.UserLibraries) = Nothing
+            End Try
+            Assert.Equal(defaultPath, FileLocations.Path(FileLocationEnum.UserLibraries))
+            Assert.Throws(Of EnvironmentException)(Sub() KeystonePath.KeystonePath(KeystoneEnum.MyDocuments) = "elsewhere")
+        End Sub
+    End Class
+
+End Namespace
