@@ -225,7 +225,7 @@ Public Class Packager
 #End Region
 
 #Region "Members"
-	Private Const PROTOCOL As ProtocolEnum = ProtocolEnum.DotNetTcp
+	Private Const PROTOCOL As ProtocolEnum = ProtocolEnum.Tcp
 	Private Const CLASS_NAME As String = "Packager"
 	Private Const CHANNEL_PORT As Integer = 5266
 	Private Const EXECUTABLE_NAME As String = "Aceit.PackageServer.exe"

@@ -761,7 +761,7 @@ Partial Public Class FileSource
     End Sub
 
     Public Sub CopyData(ByVal source As SourceBase)
-        SetData(source.GetBytes())
+        SetData(source.GetData())
     End Sub
 
     ''' <summary>

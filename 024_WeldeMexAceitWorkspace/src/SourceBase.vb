@@ -30,9 +30,9 @@ Public MustInherit Class SourceBase
 	Public Function GetData(encoding As Encoding) As String
 		If encoding Is Nothing Then Throw New ArgumentException("invalid encoding")
 		' A null byte array gives Nothing, while an empty array gives an empty string.
-		Dim data As Byte() = Me.GetBytes()
+		Dim data As Byte() = Me.GetData()
 		If data IsNot Nothing Then
-			Return encoding.GetString(Me.GetBytes())
+			Return encoding.GetString(Me.GetData())
 		End If
 		Return Nothing
 	End Function
@@ -41,9 +41,9 @@ Public MustInherit Class SourceBase
 		If encoding Is Nothing Then Throw New ArgumentException("invalid encoding")
 		' Nothing and the empty string both store an empty byte array, never Nothing.
 		If data IsNot Nothing AndAlso data.Length > 0 Then
-			Me.SetBytes(encoding.GetBytes(data))
+			Me.SetData(encoding.GetBytes(data))
 		Else
-			Me.SetBytes(New Byte() {})
+			Me.SetData(New Byte() {})
 		End If
 	End Sub
 
@@ -100,15 +100,15 @@ Public MustInherit Class SourceBase
 
 	Public MustOverride Property IsModified As Boolean Implements ISourceBase.IsModified
 
-	Public MustOverride Function GetBytes() As Byte() Implements ISourceBase.GetBytes
+	Public MustOverride Function GetData() As Byte() Implements ISourceBase.GetBytes
 
 	'''<exclude/>
-	Public MustOverride Sub SetBytes(data As Byte()) Implements ISourceBase.SetBytes
+	Public MustOverride Sub SetData(data As Byte()) Implements ISourceBase.SetBytes
 
-	Public MustOverride Function GetText(encoding As TextEncodingEnum) As String Implements ISourceBase.GetText
+	Public MustOverride Function GetData(encoding As TextEncodingEnum) As String Implements ISourceBase.GetText
 
 	'''<exclude/>
-	Public MustOverride Sub SetText(data As String, encoding As TextEncodingEnum) Implements ISourceBase.SetText
+	Public MustOverride Sub SetData(data As String, encoding As TextEncodingEnum) Implements ISourceBase.SetText
 
 #End Region
 

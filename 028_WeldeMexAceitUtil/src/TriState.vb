@@ -7,4 +7,6 @@ Imports System.Runtime.InteropServices
   [True] = -1
   [False] = 0
   [Default] = 1
+  ''' <summary>The name Workspace and Librarian use for Default.</summary>
+  UseDefault = [Default]
 End Enum

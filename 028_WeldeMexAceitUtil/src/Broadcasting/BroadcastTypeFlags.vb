@@ -8,6 +8,9 @@ Namespace Broadcasting
     Heartbeat = 1
     Message = 2
     Modify = 4
+    ''' <summary>The names sources use for Modify: a source's data changed.</summary>
+    Modification = Modify
+    SourceModified = Modify
     Progress = 8
   End Enum
 End Namespace

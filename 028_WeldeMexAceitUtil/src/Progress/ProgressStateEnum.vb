@@ -6,6 +6,8 @@ Namespace Progress
     Initiating = 0
     Status = 1
     Progression = 2
+    ''' <summary>The name file sources use for Progression.</summary>
+    Progressing = Progression
     Finished = 3
   End Enum
 End Namespace
