@@ -16,6 +16,8 @@ namespace Microsoft.Office.Interop.Excel
         Workbooks Workbooks { get; }
         Workbook ActiveWorkbook { get; }
         dynamic ActiveSheet { get; }
+        Range ActiveCell { get; }
+        dynamic Selection { get; }
         int SheetsInNewWorkbook { get; set; }
         bool Visible { get; set; }
         bool DisplayAlerts { get; set; }
@@ -55,6 +57,10 @@ namespace Microsoft.Office.Interop.Excel
         public Workbooks Workbooks => workbooks;
         public Workbook ActiveWorkbook { get; internal set; }
         public dynamic ActiveSheet => ActiveWorkbook?.ActiveSheet;
+
+        /// <summary>The active sheet's selection (A1 until a range is selected), and its top-left cell.</summary>
+        public dynamic Selection => ((WorksheetClass)(object)ActiveSheet)?.SelectionOrA1();
+        public Range ActiveCell => ((WorksheetClass)(object)ActiveSheet)?.SelectionOrA1().TopLeft;
         public int SheetsInNewWorkbook { get; set; } = 1;
         public bool Visible { get; set; }
         public bool DisplayAlerts { get; set; } = true;

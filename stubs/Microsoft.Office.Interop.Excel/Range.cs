@@ -184,11 +184,15 @@ namespace Microsoft.Office.Interop.Excel
             return true;
         }
 
+        /// <summary>Makes the range the sheet's selection, its top-left cell the active cell, and the sheet active.</summary>
         public dynamic Select()
         {
             Sheet.Activate();
+            Sheet.Selection = this;
             return true;
         }
+
+        public dynamic Activate() => Select();
 
         public IEnumerator GetEnumerator()
         {
@@ -203,14 +207,15 @@ namespace Microsoft.Office.Interop.Excel
         public override bool TryGetMember(GetMemberBinder binder, out object result)
         {
             var p = GetType().GetProperty(binder.Name, BindingFlags.Public | BindingFlags.Instance | BindingFlags.IgnoreCase);
-            result = p?.GetValue(this);
-            return p != null && p.GetIndexParameters().Length == 0;
+            bool found = p != null && p.GetIndexParameters().Length == 0;
+            result = found ? p.GetValue(this) : null;
+            return found;
         }
 
         public override bool TrySetMember(SetMemberBinder binder, object value)
         {
             var p = GetType().GetProperty(binder.Name, BindingFlags.Public | BindingFlags.Instance | BindingFlags.IgnoreCase);
-            if (p == null || !p.CanWrite)
+            if (p == null || !p.CanWrite || p.GetIndexParameters().Length > 0)
             {
                 return false;
             }
@@ -221,6 +226,8 @@ namespace Microsoft.Office.Interop.Excel
 
         internal Range Union(Range other) =>
             new Range(Sheet, Math.Min(Row1, other.Row1), Math.Min(Col1, other.Col1), Math.Max(Row2, other.Row2), Math.Max(Col2, other.Col2));
+
+        internal Range TopLeft => Cell(Row1, Col1);
 
         private Range Cell(int row, int col) => new Range(Sheet, row, col, row, col);
 

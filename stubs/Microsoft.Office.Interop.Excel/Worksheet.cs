@@ -63,6 +63,7 @@ namespace Microsoft.Office.Interop.Excel
 
         internal WorkbookClass Book { get; }
         internal IXLWorksheet Xl { get; }
+        internal Range Selection { get; set; }
 
         public string Name { get => Xl.Name; set => Xl.Name = value; }
         public Application Application => Book.App;
@@ -108,6 +109,7 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public void Select(object Replace = null) => Activate();
+        internal Range SelectionOrA1() => Selection ?? new Range(this, 1, 1, 1, 1);
         public void Activate() => Book.SetActive(this);
 
         /// <summary>Copies the sheet, also into another workbook, before Before or after After; the copy becomes active.</summary>

@@ -45,12 +45,13 @@ namespace Microsoft.Office.Tools.Excel
             return Application.Workbooks.Count < before;
         }
 
-        /// <summary>Puts value (one value, or a 2-D array) into the cells at address of the active sheet, then raises SheetChange.</summary>
+        /// <summary>Puts value (one value, or a 2-D array) into the cells at address of the active sheet, selects them and raises SheetChange.</summary>
         public Range ChangeCells(string address, object value)
         {
             object active = Application.ActiveSheet;
             var sheet = (Worksheet)active;
             Range target = sheet.Range[address];
+            target.Select();
             target.Value2 = value;
             ((ApplicationClass)Application).OnSheetChange(sheet, target);
             return target;
