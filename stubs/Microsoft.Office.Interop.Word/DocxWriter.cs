@@ -75,7 +75,9 @@ namespace Microsoft.Office.Interop.Word
                 LineRule = LineSpacingRuleValues.Auto,
             });
             var styles = new Styles(new DocDefaults(
-                new RunPropertiesDefault(new RunPropertiesBaseStyle(new FontSize { Val = "22" })),
+                new RunPropertiesDefault(new RunPropertiesBaseStyle(
+                    new RunFonts { Ascii = d.FontName ?? "Calibri", HighAnsi = d.FontName ?? "Calibri" },
+                    new FontSize { Val = ((int)Math.Round((d.Size ?? 11) * 2)).ToString() })),
                 new ParagraphPropertiesDefault(paraDefaults)));
             styles.Append(new Style(new StyleName { Val = "Normal" }, new PrimaryStyle()) { Type = StyleValues.Paragraph, StyleId = "Normal", Default = true });
             for (int level = 1; level <= 4; level++)

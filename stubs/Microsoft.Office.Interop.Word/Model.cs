@@ -138,8 +138,26 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
-        public Font Font { get => new FontClass(this); set { } }
-        public ParagraphFormat ParagraphFormat { get => new ParagraphFormatClass(Covered); set { } }
+        /// <summary>Setting a font or format copies its settings onto the range.</summary>
+        public Font Font
+        {
+            get => new FontClass(this);
+            set
+            {
+                var f = new FontClass(this);
+                f.Size = value.Size;
+                f.Bold = value.Bold;
+                f.Italic = value.Italic;
+                f.Name = value.Name;
+                f.Color = value.Color;
+            }
+        }
+
+        public ParagraphFormat ParagraphFormat
+        {
+            get => new ParagraphFormatClass(Covered);
+            set => ParagraphFormatClass.Copy(value, Covered);
+        }
         public Paragraphs Paragraphs => new ParagraphsClass(doc, story, para ?? (table == null ? null : table.Rows[0][0].Para), para != null ? new[] { para } : null);
         public InlineShapes InlineShapes => new InlineShapesClass(this);
         public Tables Tables => new TablesClass(doc, story);
@@ -195,7 +213,7 @@ namespace Microsoft.Office.Interop.Word
 
         internal Para Para { get; }
         public Range Range => new RangeClass(doc, story, Para);
-        public ParagraphFormat Format { get => new ParagraphFormatClass(new[] { Para }); set { } }
+        public ParagraphFormat Format { get => new ParagraphFormatClass(new[] { Para }); set => ParagraphFormatClass.Copy(value, new[] { Para }); }
         public WdParagraphAlignment Alignment { get => Para.Alignment ?? WdParagraphAlignment.wdAlignParagraphLeft; set => Para.Alignment = value; }
         public object Style { get => Para.Style; set => Para.Style = Convert.ToString(value); }
     }
@@ -233,7 +251,7 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
-        public ParagraphFormat Format { get => new ParagraphFormatClass(List); set { } }
+        public ParagraphFormat Format { get => new ParagraphFormatClass(List); set => ParagraphFormatClass.Copy(value, List); }
 
         /// <summary>Adds a blank paragraph at the end, or takes the blank one already there.</summary>
         public Paragraph Add([Optional] ref object Range)
@@ -300,6 +318,15 @@ namespace Microsoft.Office.Interop.Word
             {
                 set(p);
             }
+        }
+
+        internal static void Copy(ParagraphFormat from, IEnumerable<Para> to)
+        {
+            var f = new ParagraphFormatClass(to.ToList());
+            f.Alignment = from.Alignment;
+            f.SpaceAfter = from.SpaceAfter;
+            f.SpaceBefore = from.SpaceBefore;
+            f.LineSpacingRule = from.LineSpacingRule;
         }
 
         public WdParagraphAlignment Alignment { get => First.Alignment ?? WdParagraphAlignment.wdAlignParagraphLeft; set => Each(p => p.Alignment = value); }
@@ -411,7 +438,17 @@ namespace Microsoft.Office.Interop.Word
         public Range Range => new RangeClass(doc, story, null, Model);
         public Columns Columns => new ColumnsClass(this);
         public Rows Rows => new RowsClass(this);
-        public Borders Borders { get => Model.Borders; set { } }
+        public Borders Borders
+        {
+            get => Model.Borders;
+            set
+            {
+                Model.Borders.InsideLineStyle = value.InsideLineStyle;
+                Model.Borders.OutsideLineStyle = value.OutsideLineStyle;
+                Model.Borders.InsideLineWidth = value.InsideLineWidth;
+                Model.Borders.OutsideLineWidth = value.OutsideLineWidth;
+            }
+        }
         public Cell Cell(int Row, int Column) => new CellClass(doc, story, Model, Model.Rows[Row - 1][Column - 1], Column);
         public object Style { get => Model.Style; set => Model.Style = Convert.ToString(value); }
         public bool ApplyStyleHeadingRows { get; set; } = true;
@@ -727,8 +764,15 @@ namespace Microsoft.Office.Interop.Word
         public Range Range => new RangeClass(doc, Story, Story.LastPara());
         public Fields Fields => new FieldsClass(this);
         public Paragraphs Paragraphs => new ParagraphsClass(doc, Story, null, new[] { Story.LastPara() });
-        public ParagraphFormat ParagraphFormat { get => new ParagraphFormatClass(new[] { doc.InFooter ? Story.LastPara() : doc.Defaults }); set { } }
-        public Font Font { get => new FontClass(new RangeClass(doc, Story, doc.InFooter ? Story.LastPara() : doc.Defaults)); set { } }
+        /// <summary>In the body, the selection's paragraph and font settings are the document's defaults.</summary>
+        public ParagraphFormat ParagraphFormat
+        {
+            get => new ParagraphFormatClass(new[] { Target });
+            set => ParagraphFormatClass.Copy(value, new[] { Target });
+        }
+
+        public Font Font { get => new RangeClass(doc, Story, Target).Font; set => new RangeClass(doc, Story, Target).Font = value; }
+        private Para Target => doc.InFooter ? Story.LastPara() : doc.Defaults;
         public void TypeText(string Text) => Story.LastPara().Runs.Add(new Run { Text = Text });
         public void TypeParagraph() => Story.Blocks.Add(new Para());
     }
