@@ -70,6 +70,11 @@ namespace Microsoft.Office.Interop.Excel
                 return;
             }
 
+            if (ReadOnly)
+            {
+                throw new IOException(Name + " was opened read-only; save it under another name.");
+            }
+
             Xl.SaveAs(FullName);
             Saved = true;
         }
@@ -92,6 +97,7 @@ namespace Microsoft.Office.Interop.Excel
             FullName = System.IO.Path.GetFullPath(file);
             Xl.SaveAs(FullName);
             Saved = true;
+            ReadOnly = false;
         }
 
         /// <summary>SaveChanges true saves (to Filename when given) before the book leaves the application.</summary>
