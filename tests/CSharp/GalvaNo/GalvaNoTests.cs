@@ -205,8 +205,39 @@ namespace Program.Tests.GalvaNo
                 Assert.Equal(new[] { "Small UAV" }, Shown(search));
 
                 search = Search(form, new Selection("All Categories", "no such template"));
-                Assert.Empty(Shown(search).Where(t => Find<TemplateSummaryControl>(search).First(c => c.Template.Title == t).Visible));
+                Assert.Empty(Shown(search));
                 Assert.Contains("couldn't find", Find<RichTextBox>(search).Single().Text);
+            }
+        }
+
+        [Fact]
+        public void WithoutAnIndexTheSearchReadsTheDrivesTemplatesAndTheirMetadata()
+        {
+            string index = Path.Combine(S3StandIn.Bucket("ustemplates"), "templatesIndexFile.xml");
+            string saved = index + ".saved";
+            File.Move(index, saved);
+            try
+            {
+                using (Form form = Host("FileMasterControl"))
+                {
+                    string file = Path.Combine(Folder, "Weather Satellite.tpprt");
+                    MakeTemplate(file, "Weather Satellite", "Space", "", 1);
+                    AldaVio.Cloud.UploadFile upload = new AldaVio.Cloud.UploadFile() { Key = "Weather Satellite.tpprt", Path = file };
+                    upload.MetaData.Add(Globals.CloudDrive.MetaDataDefinition.Title, "Weather Satellite");
+                    upload.MetaData.Add(Globals.CloudDrive.MetaDataDefinition.Category, "Satellites;Space");
+                    Assert.True(Globals.CloudDrive.UploadFile(upload));
+
+                    SearchControl search = Search(form, new Selection("Satellites", ""));
+                    TemplateSummaryControl found = Find<TemplateSummaryControl>(search).Single();
+                    Assert.Equal("Weather Satellite", found.Template.Title);
+                    Assert.Equal("Weather Satellite.tpprt", found.Template.Value);
+                    Assert.Equal(Globals.TEMPLATE_TYPE.DOWNLOADED, found.Template.Type);
+                    Assert.True(Globals.CloudDrive.DeleteFile("Weather Satellite.tpprt"));
+                }
+            }
+            finally
+            {
+                File.Move(saved, index);
             }
         }
 
