@@ -338,5 +338,28 @@ namespace CalmeBexApiBL
             return val.ToString();
         }
         #endregion
+        /// <summary>
+        /// Imports the file into a 14.2 session, calculates it and reads the worksheet view:
+        /// rows, columns and grid, in the order the other bridges return them.
+        /// </summary>
+        public Tuple<object[,], object[,], object[,]> GetWorksheetData(string fileName)
+        {
+            var tpApp = (TpAPI.Application)Activator.CreateInstance(
+                Marshal.GetTypeFromCLSID(new Guid(@"2B763B2C-9F4C-4A65-8F47-338CB685D759")));
+            var ses = tpApp.Login(tpApp.Connections[0]);
+            var project = ses.Projects.Import(fileName);
+            project.Calculate();
+
+            var gridOptions = tpApp.NewGridOptions("CWorksheetDataViewLogic");
+            tpApp.GetGridOptions(gridOptions);
+            var data = tpApp.GetDataSet(gridOptions);
+            object[,] columns = (object[,])data.GetColumnDescriptor(0);
+            object[,] rows = (object[,])data.GetRowDescriptor(0);
+            object[,] grid = (object[,])data.GetGrid(0);
+
+            project.Close();
+            ses.Logout();
+            return new Tuple<object[,], object[,], object[,]>(rows, columns, grid);
+        }
     }
 }

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using TruePlanningApi_16_1;
-using SrrUtilities;
 
 namespace CalmeBexApiBL
 {

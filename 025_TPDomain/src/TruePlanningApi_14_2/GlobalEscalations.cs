@@ -25,5 +25,7 @@ namespace TruePlanningApi_14_2
             "ers, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         new System.Collections.IEnumerator GetEnumerator();
+
+        GlobalEscalation ItemByName(string name);
     }
 }

@@ -119,6 +119,8 @@ namespace TruePlanningApi_14_2
                 [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime), DispId(17)][return: MarshalAs(UnmanagedType.Interface)]
             get;
         }
+
+        double LaborRequirement { get; }
     }
 
     [ComImport()]
@@ -323,7 +325,6 @@ namespace TruePlanningApi_14_2
 
     [Guid("ECE1C52E-BAA2-42A7-B1AF-E83AD2AC1EDC")]
     [ComImport()]
-    [DefaultMember("Item")]
     public interface Connections : IEnumerable
     {
         [DispId(-531)]
@@ -342,6 +343,8 @@ namespace TruePlanningApi_14_2
             [return: MarshalAs(UnmanagedType.Interface)]
             get;
         }
+
+        Connection this[int index] { get; }
     }
 
     [Guid("47E93669-4CB3-4CA4-AC2F-70F59E87BC2D")]
@@ -450,5 +453,7 @@ namespace TruePlanningApi_14_2
             [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
             get;
         }
+
+        double LaborRequirement { get; }
     }
 }

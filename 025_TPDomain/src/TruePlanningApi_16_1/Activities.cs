@@ -203,6 +203,8 @@ namespace TruePlanningApi_16_1
         CostObjectDefinition Definition { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(18)] get; }
         [DispId(20)]
         Attributes Attributes { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(20)] get; }
+
+        double LaborRequirement { get; }
     }
 
     [Guid("A3F9BDC1-6DE1-4A72-8756-C669E281E0B8")]
@@ -252,6 +254,8 @@ namespace TruePlanningApi_16_1
         Resources Resources { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(16)] get; }
         [DispId(17)]
         ActivityDefinition Definition { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(17)] get; }
+
+        double LaborRequirement { get; }
     }
 
     [Guid("6A516587-9844-472A-A84E-54B1E35D58DF")]

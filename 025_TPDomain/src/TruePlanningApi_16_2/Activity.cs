@@ -40,5 +40,7 @@ namespace TruePlanningApi_16_2
         Resources Resources { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(16)] get; }
         [DispId(17)]
         ActivityDefinition Definition { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(17)] get; }
+
+        double LaborRequirement { get; }
     }
 }

@@ -22,3 +22,28 @@ namespace TruePlanningApi_16_2
     {
     }
 }
+
+namespace TruePlanningApi_16_2
+{
+    using System.Collections;
+    using System.Runtime.InteropServices;
+
+    /// <summary>
+    /// The choices of a list input, as Input.Selections hands them out.
+    /// </summary>
+    [ComImport]
+    [Guid("AA0B2342-7973-4511-AE4A-87C29C63879B")]
+    public interface Selections : IEnumerable
+    {
+    }
+
+    /// <summary>
+    /// One choice of a list input.
+    /// </summary>
+    [ComImport]
+    [Guid("BD171F16-82A1-4093-B477-5EB50E72AB6D")]
+    public interface Selection
+    {
+        string Name { get; }
+    }
+}

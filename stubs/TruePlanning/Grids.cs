@@ -1,0 +1,76 @@
+// Stand-in for the TruePlanning application's grid views ("data engines"), answered by name
+// from the open project's data.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+
+namespace TruePlanningStandIn
+{
+    public static class Grids
+    {
+        public static DataSet Make(StandInApplication app, GridOptions options)
+        {
+            Project p = app.Projects.ItemById(options.Feature("ProjectToken")) ?? app.Projects.List.LastOrDefault();
+            if (p == null)
+            {
+                throw new InvalidOperationException("No project is open for the grid " + options.GridType);
+            }
+            List<CostObject> cos = p.CostObjects.List;
+            DataSet d = new DataSet();
+            switch (options.GridType)
+            {
+                case "CWorksheetDataViewLogic":
+                    d.Columns = new[] { "Worksheet Set", "Cost Object", "Activity", "Resource", "Resource Type", "Unit Cost", "Activity Multiplier", "Resource Multiplier", "Country" };
+                    foreach (WorksheetSet s in p.WorksheetSets.List)
+                        foreach (WorksheetCostObject c in s.WorksheetCostObjects.List)
+                            foreach (WorksheetActivity a in c.WorksheetActivities.List)
+                                foreach (WorksheetResource r in a.WorksheetResources.List)
+                                    d.Rows.Add(new object[] { s.Name, c.Name, a.Name, r.Name, r.ResourceType == 0 ? "Labor" : "Material", r.UnitCost, a.Multiplier, r.Multiplier, s.Country.Name });
+                    break;
+                case "CProjectElementActResDetailDataEngine":
+                case "CProjectResourceMonthlyDataEngine":
+                    bool monthly = options.GridType == "CProjectResourceMonthlyDataEngine";
+                    int months = cos.SelectMany(c => c.Activities.List).SelectMany(a => a.Resources.List).Select(r => r.EstimatedCostVector == null ? 0 : r.EstimatedCostVector.Length).DefaultIfEmpty(0).Max();
+                    d.Columns = new[] { "Element", "Id", "Cost Object Type", "Activity", "Resource", "Resource Type", "Labor Hours", "Cost" }
+                        .Concat(monthly ? Enumerable.Range(0, months).Select(m => p.StartDate.AddMonths(m).ToString("yyyy-MM")) : new string[0]).ToArray();
+                    foreach (CostObject c in cos)
+                        foreach (Activity a in c.Activities.List)
+                            foreach (Resource r in a.Resources.List)
+                                d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name, a.Name, r.Name, r.Definition.ResourceType == 0 ? "Labor" : "Material", r.LaborRequirement, r.EstimatedCost }
+                                    .Concat(monthly ? (r.EstimatedCostVector ?? new double[months]).Cast<object>() : new object[0]).ToArray());
+                    break;
+                case "CProjectElementAttributeDataEngine":
+                    string[] attributes = cos.SelectMany(c => c.Attributes.List.Select(a => a.Name)).Distinct().ToArray();
+                    d.Columns = new[] { "Element", "Id", "Cost Object Type" }.Concat(attributes).ToArray();
+                    foreach (CostObject c in cos)
+                        d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name }.Concat(attributes.Select(n => (object)c.Attributes.ItemByName(n)?.Value)).ToArray());
+                    d.Setter = (row, column, value) => cos[row].Attributes.Add(column).Value = Convert.ToString(value);
+                    break;
+                case "CProjectEscalationDataEngine":
+                    d.Columns = new[] { "Name", "Country", "Year Of Economics", "Start Of Fiscal Year" };
+                    foreach (Escalation e in p.Escalations.List)
+                        d.Rows.Add(new object[] { e.Name, e.Country.Name, e.YearOfEconomics, e.StartOfFiscalYear });
+                    break;
+                case "CProjectNoteDataEngine":
+                case "CProjectElementNotesViewEngine":
+                    d.Columns = new[] { "Element", "Id", "Notes" };
+                    foreach (CostObject c in cos)
+                        d.Rows.Add(new object[] { c.Name, c.Id, c.Note });
+                    d.Setter = (row, column, value) => { if (column == "Notes") cos[row].Note = Convert.ToString(value); };
+                    break;
+                case "CProjectElementInputDataEngine":
+                case "CProjectElementMetricDataEngine":
+                    bool inputs = options.GridType == "CProjectElementInputDataEngine";
+                    string[] names = inputs ? cos.SelectMany(c => c.Inputs.List.Where(i => !i.Definition.IsTemporal).Select(i => i.Name)).Distinct().ToArray() : Catalog.MetricNames;
+                    d.Columns = new[] { "Element", "Id", "Cost Object Type" }.Concat(names).ToArray();
+                    foreach (CostObject c in cos)
+                        d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name }.Concat(names.Select(n => inputs ? c.Inputs.ItemByName(n)?.Value : (object)c.Metrics.ItemByName(n).Value)).ToArray());
+                    d.Setter = (row, column, value) => { Input i = inputs ? cos[row].Inputs.ItemByName(column) : null; if (i != null) i.Value = value; };
+                    break;
+                default:
+                    throw new NotSupportedException("The TruePlanning stand-in has no grid view " + options.GridType);
+            }
+            return d;
+        }
+    }
+}

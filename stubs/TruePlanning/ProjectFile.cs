@@ -1,0 +1,160 @@
+// Stand-in for the TruePlanning application's project file: a .tpprj zip holding XmlProject.xml
+// (project, escalations, worksheet sets, and the cost object tree with its inputs, notes and
+// attributes, nested as the tree is).
+using System;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Xml.Linq;
+using Ionic.Zip;
+
+namespace TruePlanningStandIn
+{
+    public static class ProjectFile
+    {
+        private const string XmlName = "XmlProject.xml";
+
+        public static void Write(Project p, string path)
+        {
+            XElement root = new XElement("Project",
+                new XAttribute("Name", p.Name), new XAttribute("Id", p.Id), new XAttribute("ProductVersionNum", p.ProductVersion),
+                new XAttribute("Country", p.Country.Name), new XAttribute("StartDate", Date(p.StartDate)), new XAttribute("EndDate", Date(p.EndDate)),
+                new XAttribute("FiscalYear", p.FiscalYear), new XAttribute("IsApplyEscalation", p.IsApplyEscalation),
+                new XAttribute("OutputYear", Date(p.OutputYear)), new XAttribute("ExchangeRateYear", Date(p.ExchangeRateYear)), new XAttribute("OwnerName", p.OwnerName),
+                p.Escalations.List.Select(e => new XElement("Escalation", new XAttribute("Name", e.Name), new XAttribute("Country", e.Country.Name),
+                    new XAttribute("YearOfEconomics", e.YearOfEconomics), new XAttribute("StartOfFiscalYear", e.StartOfFiscalYear))),
+                p.WorksheetSets.List.Select(WorksheetSet),
+                CostObject(p.CostObjects.List[0]));
+            string dir = Path.GetDirectoryName(Path.GetFullPath(path));
+            Directory.CreateDirectory(dir);
+            using (ZipFile zip = new ZipFile())
+            {
+                zip.AddEntry(XmlName, new XDocument(root).ToString());
+                zip.Save(path);
+            }
+        }
+
+        private static XElement WorksheetSet(WorksheetSet s)
+        {
+            return new XElement("WorksheetSet", new XAttribute("Name", s.Name), new XAttribute("Country", s.Country.Name),
+                s.WorksheetCostObjects.List.Select(c => new XElement("WorksheetCostObject", new XAttribute("Name", c.Name),
+                    c.WorksheetActivities.List.Select(a => new XElement("WorksheetActivity", new XAttribute("Name", a.Name), new XAttribute("Multiplier", a.Multiplier),
+                        a.WorksheetResources.List.Select(r => new XElement("WorksheetResource", new XAttribute("Name", r.Name),
+                            new XAttribute("UnitCost", r.UnitCost), new XAttribute("Multiplier", r.Multiplier))))))));
+        }
+
+        private static XElement CostObject(CostObject co)
+        {
+            return new XElement("CostObject", new XAttribute("Id", co.Id),
+                co.OwnSet == null ? null : new XAttribute("WorksheetSet", co.OwnSet.Name),
+                new XElement("DefinitionName", co.Definition.Name),
+                new XElement("Name", co.Name),
+                string.IsNullOrEmpty(co.Note) ? null : new XElement("Notes", co.Note),
+                co.Inputs.List.Select(i => new XElement("Input", new XAttribute("Name", i.Name), new XAttribute("Value", Text(i.Value)),
+                    new XAttribute("IsInherited", i.IsInherited), string.IsNullOrEmpty(i.Note) ? null : new XAttribute("Note", i.Note))),
+                co.Attributes.List.Select(a => new XElement("Attribute", new XElement("InternalName", a.Name), new XElement("Total", a.Value ?? string.Empty))),
+                co.Children.Select(CostObject));
+        }
+
+        public static Project Read(string path)
+        {
+            XElement root;
+            using (ZipFile zip = ZipFile.Read(path))
+            using (MemoryStream stream = new MemoryStream())
+            {
+                zip[XmlName].Extract(stream);
+                stream.Position = 0;
+                root = XDocument.Load(stream).Root;
+            }
+            Country country = CountryOf((string)root.Attribute("Country"));
+            XElement[] escalations = root.Elements("Escalation").ToArray();
+            XElement firstCo = root.Element("CostObject");
+            Project p = new Project((string)firstCo.Element("Name"), country, null)
+            {
+                Id = (string)root.Attribute("Id"),
+                ProductVersion = (string)root.Attribute("ProductVersionNum"),
+                StartDate = ParseDate(root.Attribute("StartDate")),
+                EndDate = ParseDate(root.Attribute("EndDate")),
+                FiscalYear = (int)root.Attribute("FiscalYear"),
+                IsApplyEscalation = (bool)root.Attribute("IsApplyEscalation"),
+                OutputYear = ParseDate(root.Attribute("OutputYear")),
+                ExchangeRateYear = ParseDate(root.Attribute("ExchangeRateYear")),
+                OwnerName = (string)root.Attribute("OwnerName"),
+                FilePath = path,
+            };
+            p.Name = (string)root.Attribute("Name");
+            p.Escalations.List.Clear();
+            foreach (XElement e in escalations)
+            {
+                p.Escalations.New((string)e.Attribute("Name"), CountryOf((string)e.Attribute("Country")), (int)e.Attribute("YearOfEconomics"), (int)e.Attribute("StartOfFiscalYear"));
+            }
+            foreach (XElement s in root.Elements("WorksheetSet"))
+            {
+                WorksheetSet set = p.WorksheetSets.New((string)s.Attribute("Name"), CountryOf((string)s.Attribute("Country")), p.Escalations.Default);
+                foreach (XElement r in s.Descendants("WorksheetResource"))
+                {
+                    XElement a = r.Parent, c = a.Parent;
+                    WorksheetActivity wa = set.WorksheetCostObjects.ItemByName((string)c.Attribute("Name"))?.WorksheetActivities.ItemByName((string)a.Attribute("Name"));
+                    WorksheetResource wr = wa?.WorksheetResources.ItemByName((string)r.Attribute("Name"));
+                    if (wr == null) continue;
+                    wa.Multiplier = (double)a.Attribute("Multiplier");
+                    wr.UnitCost = (double)r.Attribute("UnitCost");
+                    wr.Multiplier = (double)r.Attribute("Multiplier");
+                }
+            }
+            p.CostObjects.List.Clear();
+            ReadCostObject(p, firstCo, null);
+            return p;
+        }
+
+        private static void ReadCostObject(Project p, XElement e, CostObject parent)
+        {
+            CostObjectDefinition definition = Catalog.Definitions.ItemByName((string)e.Element("DefinitionName"));
+            CostObject co = p.NewCostObject(definition, (string)e.Element("Name"), parent, (string)e.Attribute("Id"));
+            co.Note = (string)e.Element("Notes");
+            if (e.Attribute("WorksheetSet") != null)
+            {
+                co.OwnSet = p.WorksheetSets.ItemByName((string)e.Attribute("WorksheetSet"));
+            }
+            foreach (XElement i in e.Elements("Input"))
+            {
+                Input input = co.Inputs.ItemByName((string)i.Attribute("Name"));
+                if (input == null) continue;
+                string value = (string)i.Attribute("Value");
+                input.Value = input.Definition.IsTemporal ? value.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).Select(v => double.Parse(v, CultureInfo.InvariantCulture)).ToArray()
+                    : input.Definition.DataType == Catalog.Number ? (object)double.Parse(value, CultureInfo.InvariantCulture) : value;
+                input.IsInherited = (bool)i.Attribute("IsInherited");
+                input.Note = (string)i.Attribute("Note");
+            }
+            foreach (XElement a in e.Elements("Attribute"))
+            {
+                co.Attributes.Add((string)a.Element("InternalName")).Value = (string)a.Element("Total");
+            }
+            foreach (XElement child in e.Elements("CostObject"))
+            {
+                ReadCostObject(p, child, co);
+            }
+        }
+
+        private static Country CountryOf(string name)
+        {
+            return Catalog.Countries.FirstOrDefault(c => c.Name == name) ?? new Country { Name = name, CurrencySymbol = "$" };
+        }
+
+        private static string Text(object value)
+        {
+            if (value is double[]) return string.Join(" ", ((double[])value).Select(d => d.ToString("R", CultureInfo.InvariantCulture)));
+            return Convert.ToString(value, CultureInfo.InvariantCulture);
+        }
+
+        private static string Date(DateTime d)
+        {
+            return d.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture);
+        }
+
+        private static DateTime ParseDate(XAttribute a)
+        {
+            return DateTime.ParseExact((string)a, "yyyy-MM-dd", CultureInfo.InvariantCulture);
+        }
+    }
+}

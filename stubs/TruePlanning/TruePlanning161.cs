@@ -1,1 +1,0 @@
-namespace TruePlanningStandIn { public class TruePlanning161 {} }
