@@ -86,6 +86,13 @@ namespace TruePlanningStandIn
         public static readonly List<Escalation> GlobalEscalations = Enumerable.Range(2013, 4).Select(y =>
             new Escalation { Name = "United States Escalation Table (" + y + ")", Country = Countries[0], YearOfEconomics = y, StartOfFiscalYear = 10 }).ToList();
 
+        private static readonly Dictionary<string, ActivityDefinition> Activities = new Dictionary<string, ActivityDefinition>
+        {
+            { "Development", new ActivityDefinition { Name = "Development", ActivityType = 0, Share = 0.6 } },
+            { "Production", new ActivityDefinition { Name = "Production", ActivityType = 1, Share = 0.3 } },
+            { "Operation and Support", new ActivityDefinition { Name = "Operation and Support", ActivityType = 2, Share = 0.1 } },
+        };
+
         public static readonly Items<CostObjectDefinition> Definitions = new Items<CostObjectDefinition>(new[]
         {
             Definition("System Folder", "SystemFolder", new[] { "Development", "Production" },
@@ -101,13 +108,6 @@ namespace TruePlanningStandIn
                 Numeric("Size", 1000, 0, 10000000, "Size Calculator", "Function Points", "Lines Per Point"), Numeric("Functional Complexity", 5, 0.5, 50),
                 Choice("Language", "C#", "C#", "C++", "Java")),
         });
-
-        private static readonly Dictionary<string, ActivityDefinition> Activities = new Dictionary<string, ActivityDefinition>
-        {
-            { "Development", new ActivityDefinition { Name = "Development", ActivityType = 0, Share = 0.6 } },
-            { "Production", new ActivityDefinition { Name = "Production", ActivityType = 1, Share = 0.3 } },
-            { "Operation and Support", new ActivityDefinition { Name = "Operation and Support", ActivityType = 2, Share = 0.1 } },
-        };
 
         private static CostObjectDefinition Definition(string name, string internalName, string[] activities, params InputDefinition[] inputs)
         {

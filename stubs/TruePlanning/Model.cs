@@ -93,6 +93,7 @@ namespace TruePlanningStandIn
     public class Metric
     {
         public MetricDefinition Definition { get; set; }
+        public string Name { get { return Definition.Name; } }
         public double Value { get; set; }
     }
 

@@ -88,6 +88,7 @@ namespace TruePlanningStandIn
             {
                 p.Escalations.New((string)e.Attribute("Name"), CountryOf((string)e.Attribute("Country")), (int)e.Attribute("YearOfEconomics"), (int)e.Attribute("StartOfFiscalYear"));
             }
+            p.WorksheetSets.List.Clear();
             foreach (XElement s in root.Elements("WorksheetSet"))
             {
                 WorksheetSet set = p.WorksheetSets.New((string)s.Attribute("Name"), CountryOf((string)s.Attribute("Country")), p.Escalations.Default);

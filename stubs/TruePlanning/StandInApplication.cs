@@ -12,11 +12,11 @@ namespace TruePlanningStandIn
         public Items<Escalation> GlobalEscalations { get; } = new Items<Escalation>(Catalog.GlobalEscalations);
         public Items<Country> Countries { get; } = new Items<Country>(Catalog.Countries);
         public Items<CostObjectDefinition> CostObjectDefinitions { get { return Catalog.Definitions; } }
-        public Items<Project> Projects { get; }
+        public ProjectList Projects { get; }
 
         public StandInApplication()
         {
-            Projects = new Items<Project>(null, (name, a) => NewProject(name, a[0], a[1]));
+            Projects = new ProjectList(this);
         }
 
         /// <summary>
@@ -39,13 +39,31 @@ namespace TruePlanningStandIn
             return p;
         }
 
-        public Project Import(string filePath) { return OpenProject(filePath); }
-
         public GridOptions NewGridOptions(string gridType) { return new GridOptions { GridType = gridType }; }
         public void GetGridOptions(GridOptions options) { }
         public DataSet GetDataSet(GridOptions options) { return Grids.Make(this, options); }
         public void CreateDataSet(GridOptions options, object grid) { Grids.Make(this, options).SetGrid(0, options, grid); }
         public void CloseApplication() { Projects.List.Clear(); }
+    }
+
+    /// <summary>
+    /// The open projects; New makes one, Import opens a file.
+    /// </summary>
+    public class ProjectList : Items<Project>
+    {
+        private readonly StandInApplication app;
+
+        public ProjectList(StandInApplication app) : base(null, null)
+        {
+            this.app = app;
+        }
+
+        public new Project New(string name, object country = null, object globalEscalation = null, object unused = null)
+        {
+            return app.NewProject(name, country, globalEscalation);
+        }
+
+        public Project Import(string filePath) { return app.OpenProject(filePath); }
     }
 
     public class GridOptions

@@ -92,7 +92,7 @@ namespace TruePlanningStandIn
                 object result = Call(target, call.MethodName, args, method.DeclaringType);
                 if (method.ReturnType == typeof(IEnumerator))
                 {
-                    result = WrapItems((IEnumerable)result, ItemType(method.DeclaringType));
+                    result = WrapItems((IEnumerator)result, ItemType(method.DeclaringType));
                 }
                 else
                 {
@@ -181,11 +181,11 @@ namespace TruePlanningStandIn
             return type ?? typeof(object);
         }
 
-        private static IEnumerator WrapItems(IEnumerable items, Type type)
+        private static IEnumerator WrapItems(IEnumerator items, Type type)
         {
-            foreach (object item in items)
+            while (items.MoveNext())
             {
-                yield return Wrap(item, type);
+                yield return Wrap(items.Current, type);
             }
         }
     }
