@@ -455,5 +455,7 @@ namespace TruePlanningApi_14_2
         }
 
         double LaborRequirement { get; }
+
+        bool IsWorksheetSetInherited { get; set; }
     }
 }

@@ -205,6 +205,8 @@ namespace TruePlanningApi_16_1
         Attributes Attributes { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(20)] get; }
 
         double LaborRequirement { get; }
+
+        bool IsWorksheetSetInherited { get; set; }
     }
 
     [Guid("A3F9BDC1-6DE1-4A72-8756-C669E281E0B8")]

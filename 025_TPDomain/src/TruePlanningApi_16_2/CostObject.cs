@@ -47,5 +47,7 @@ namespace TruePlanningApi_16_2
         Attributes Attributes { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(20)] get; }
 
         double LaborRequirement { get; }
+
+        bool IsWorksheetSetInherited { get; set; }
     }
 }
