@@ -22,7 +22,7 @@ namespace TruePlanningStandIn
     public class InputDefinition
     {
         public string Name { get; set; }
-        public string InternalName { get { return Name.Replace(" ", ""); } }
+        public string InternalName { get { return Name.Replace(" ", "_"); } }
         public string Id { get; set; }
         public string Description { get { return "The " + Name.ToLowerInvariant() + " of the cost object."; } }
         public int DataType { get; set; }
@@ -95,7 +95,7 @@ namespace TruePlanningStandIn
 
         public static readonly Items<CostObjectDefinition> Definitions = new Items<CostObjectDefinition>(new[]
         {
-            Definition("System Folder", "SystemFolder", new[] { "Development", "Production" },
+            Definition("System Folder", "System Folder", new[] { "Development", "Production" },
                 Numeric("Labor Rate Factor", 1, 0.1, 10)),
             Definition("Folder", "Folder", new string[0]),
             Definition("Assembly", "Assembly", new[] { "Development", "Production" },
@@ -105,7 +105,8 @@ namespace TruePlanningStandIn
                 Numeric("Quantity", 1, 1, 10000), Choice("Equipment Type", "Electronic", "Electronic", "Mechanical"),
                 Temporal("Production Quantity")),
             Definition("Software Component", "SoftwareComponent", new[] { "Development", "Operation and Support" },
-                Numeric("Size", 1000, 0, 10000000, "Size Calculator", "Function Points", "Lines Per Point"), Numeric("Functional Complexity", 5, 0.5, 50),
+                Numeric("New Code Size", 1000, 0, 10000000, "Size Calculator", "Function Points", "Lines Per Point"), Numeric("Adapted Code Size", 0, 0, 10000000),
+                Numeric("Reused Code Size", 0, 0, 10000000), Numeric("Deleted Code Size", 0, 0, 10000000), Numeric("Functional Complexity", 5, 0.5, 50),
                 Choice("Language", "C#", "C#", "C++", "Java")),
         });
 

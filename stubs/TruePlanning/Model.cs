@@ -75,6 +75,14 @@ namespace TruePlanningStandIn
         public Country Country { get; set; }
         public int YearOfEconomics { get; set; }
         public int StartOfFiscalYear { get; set; }
+
+        /// <summary>
+        /// The escalation index of a year: 1 in the year of economics, 2.5 % more each year after.
+        /// </summary>
+        public double Value(int year)
+        {
+            return Math.Pow(1.025, year - YearOfEconomics);
+        }
     }
 
     public class Attribute

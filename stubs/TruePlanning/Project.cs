@@ -56,6 +56,8 @@ namespace TruePlanningStandIn
             {
                 Definition = a,
                 Id = Guid.NewGuid().ToString().ToUpperInvariant(),
+                StartDate = StartDate,
+                EndDate = EndDate,
                 Resources = new Items<Resource>(Catalog.Resources.Select(r => new Resource { Definition = r, Id = Guid.NewGuid().ToString().ToUpperInvariant() })),
             }));
             co.Attributes = new Items<Attribute>(null, (n, a) => new Attribute { Name = n, Type = a[0] as string, Units = a[1] as string });

@@ -132,7 +132,7 @@ namespace TruePlanningStandIn
                     return null;
                 }
             }
-            if (name == "get_Item") name = "Item";
+            if (name == "get_Item" || (name.StartsWith("get_") && args.Length > 0)) name = name.Substring(4);
             MethodInfo[] candidates = type.GetMethods().Where(m => m.Name == name).OrderByDescending(m => m.GetParameters().Length == args.Length).ToArray();
             if (candidates.Length == 0)
             {

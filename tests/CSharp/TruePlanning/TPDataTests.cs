@@ -13,10 +13,17 @@ namespace Program.Tests.TruePlanning
     /// </summary>
     public class TPDataTests
     {
-        static ITPData Data(string version)
+        /// <summary>
+        /// The finalizers of the ITPData classes release their application with
+        /// Marshal.ReleaseComObject, which throws (and ends the process) on the stand-in, a
+        /// managed object: the tests keep them from running.
+        /// </summary>
+        internal static ITPData Data(string version)
         {
             TPDataFactory.Setup(TPDataFactory.DataFactoryType.Prod);
-            return TPDataFactory.GetTPData(version);
+            ITPData data = TPDataFactory.GetTPData(version);
+            GC.SuppressFinalize(data);
+            return data;
         }
 
         /// <summary>
@@ -71,6 +78,65 @@ namespace Program.Tests.TruePlanning
             Assert.Equal("Radar", root.COCustName);
             var array = (TPCostObjectNode)root.GetChildren().Single();
             Assert.Equal(new[] { "Antenna", "Tracker" }, array.GetChildren().Select(c => c.COCustName));
+        }
+    
+
+        [Fact]
+        public void AttributeAddedToTheFileShowsInTheAttributeAndWorksheetGrids()
+        {
+            string file = MakeProject(TPUtility.TP2016SR1Name, TempDir());
+            Data(TPUtility.TP2016SR1Name).CreateAttribute(file, "CLIN", "Text", "", "");
+
+            ITPData data = Data(TPUtility.TP2016SR1Name);
+            data.LoadAndCalcProjectFromFile(file);
+            object[,] attributes = data.GetAttributeData();
+            Assert.Contains("CLIN", Enumerable.Range(0, attributes.GetLength(1)).Select(c => attributes[0, c]));
+            Assert.Equal(5, attributes.GetLength(0)); // header and four cost objects
+            object[,] worksheet = data.GetWorksheetDataDumpFast();
+            Assert.Equal("Default", worksheet[0, 0]);
+        }
+
+        [Theory]
+        [InlineData(TPUtility.TP2016SR1Name)]
+        [InlineData(TPUtility.TP2014SR2Name)]
+        public void WorksheetSetResourcesAndCalculatorsComeFromTheOpenProject(string version)
+        {
+            string file = MakeProject(version, TempDir());
+            ITPData data = Data(version);
+            data.LoadAndCalcProjectFromFile(file);
+
+            List<TPWorksheetSetResource> resources = data.GetWorksheetSetResources();
+            Assert.NotEmpty(resources);
+            Assert.All(resources, r => Assert.Equal("Default", r.WorksheetSetName));
+            var calculators = data.ListCalculators();
+            Assert.Equal(new[] { "Weight Calculator" }, calculators["Hardware Component"]["Weight"]);
+        }
+
+        /// <summary>
+        /// An input changed from its default, with a note, goes into the BOE data of the cost
+        /// object's activities; a complexity input also gets its sensitivity chart.
+        /// </summary>
+        [Fact]
+        public void BoeDataTakesChangedInputsDatesAndSensitivityCharts()
+        {
+            string file = MakeProject(TPUtility.TP2016SR1Name, TempDir());
+            TruePlanningApi_16_1.IApplication app = new TruePlanningApi_16_1.Application();
+            TruePlanningApi_16_1.Project proj = app.OpenProject(file, Type.Missing, Type.Missing);
+            TruePlanningApi_16_1.Input complexity = proj.CostObjects[1].Inputs.ItemByName("Functional Complexity");
+            complexity.Value = 8.0;
+            complexity.Note = "two radars";
+            proj.Save();
+
+            var act = new TPBOEAct { COName = "Array", COOrder = "1", Name = "Development", myRes = new List<TPBOERes> { new TPBOERes { Name = "Engineer" } } };
+            var acts = new List<TPBOEAct> { act };
+            Data(TPUtility.TP2016SR1Name).GetInputNoteDescriptionData(file, ref acts, new GenStatus());
+
+            TPBOEInput input = act.inputs.Single();
+            Assert.Equal("Functional Complexity", input.Name);
+            Assert.Equal("8", input.Value);
+            Assert.Equal("two radars", input.Note);
+            Assert.Equal("1/1/2016", act.myRes[0].StartDate);
+            Assert.NotEmpty(act.ChartInfoList);
         }
     }
 }
