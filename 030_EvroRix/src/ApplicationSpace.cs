@@ -1204,7 +1204,7 @@ namespace EvroRix
             // Standalone and PowerBI owners stop here after disposing the main form. Their other
             // shared objects are neither reset nor released. Only other owners reach the reset
             // steps below.
-            if ((m_owner == GlobalDefinitions.ApplicationOwner.Standalone) || (m_owner == GlobalDefinitions.ApplicationOwner.PowerBI))
+            if ((m_owner == GlobalDefinitions.ApplicationOwner.EvroRix) || (m_owner == GlobalDefinitions.ApplicationOwner.PowerBI))
             {
                 
                 if (m_mainForm != null && !m_mainForm.IsDisposed)

@@ -267,9 +267,9 @@ namespace EvroRix
             kryptonButtonOK.Enabled = ValidateFormData();
             // The modal window opens only under all three conditions; otherwise the fields are
             // still prepared and the workspace map below is still replaced.
-            if ((ApplicationSpace.Owner == GlobalDefinitions.ApplicationControls.MainDataGrid)
+            if ((ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
                 && ApplicationSpace.Workspace.RibbonBarHomeTabCalibrationGroupOptions.CalibrateFindingsButtonClicked
-                && (ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.None))
+                && (ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.Search))
             {
                 DialogResult = base.ShowDialog();
             }

@@ -222,7 +222,7 @@ namespace EvroRix
                 kryptonDataGridViewStatistics.Visible = true;
             }
 
-            if (ApplicationSpace.Workspace.RibbonBarHomeTabOptions.DataGridViewOption == GlobalDefinitions.DataGridViewOption.Normal ||
+            if (ApplicationSpace.Workspace.RibbonBarHomeTabOptions.DataGridViewOption == GlobalDefinitions.DataGridViewOption.All ||
                 ApplicationSpace.Workspace.RibbonBarHomeTabOptions.DataGridViewOption == GlobalDefinitions.DataGridViewOption.NonText)
             {
                 // The list and combo box are usable only for Normal or NonText views on a licensed
@@ -554,7 +554,7 @@ namespace EvroRix
                 mnuItemWithHeader.Click += mnuCopyWithHeader_Click;
                 ApplicationSpace.EvroRixMenuStrip.Items.AddRange(new ToolStripItem[] { mnuItemWithHeader });
 
-                if (ApplicationSpace.Owner == OwnerType.TruePrice)
+                if (ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
                 {
                     // Show expects client coordinates of the grid, so the screen cursor position
                     // is converted.

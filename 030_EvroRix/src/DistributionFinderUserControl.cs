@@ -453,7 +453,7 @@ namespace EvroRix
                 mnuCopyWithHeader.Click += new EventHandler(mnuCopyWithHeader_Click);
                 ApplicationSpace.EvroRixMenuStrip.Items.AddRange(new ToolStripItem[] { mnuCopyWithHeader });
 
-                if (ApplicationSpace.Owner == GlobalDefinitions.MessageBoxType.EvroRix)
+                if (ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
                 {
                     System.Drawing.Point point = kdgv.PointToClient(System.Windows.Forms.Cursor.Position);
                     ApplicationSpace.EvroRixMenuStrip.Show(kdgv, point);
@@ -601,7 +601,7 @@ namespace EvroRix
 
             // Handle controls enable or disable (licensed or not)
             // If NOT Licensed, disable the control 
-            if (ApplicationSpace.Workspace.RibbonBarHomeTabOptions.DataGridViewOption == GlobalDefinitions.DataGridViewOption.Data ||
+            if (ApplicationSpace.Workspace.RibbonBarHomeTabOptions.DataGridViewOption == GlobalDefinitions.DataGridViewOption.All ||
                 ApplicationSpace.Workspace.RibbonBarHomeTabOptions.DataGridViewOption == GlobalDefinitions.DataGridViewOption.NonText)
             {
                 if (ApplicationSpace.IsLicensed)

@@ -5,9 +5,8 @@ using System.Collections.Specialized;
 using System.Data;
 using SpreadsheetGear;
 using SpreadsheetGear.Data;
-using static ApplicationSpace;
-using static GlobalDefinitions;
-using static MetricsOperatorParameters;
+using static EvroRix.ApplicationSpace;
+using static EvroRix.GlobalDefinitions;
 
 namespace EvroRix
 {
@@ -151,7 +150,7 @@ namespace EvroRix
                 }
                 foreach (DataColumn col in tempDataGridTable.Columns)
                 {
-                    string colNewName = Workspace.GetAdjustedColumnNameWithUNCInfo(col.ColumnName, true);
+                    string colNewName = ApplicationSpace.Workspace.GetAdjustedColumnNameWithUNCInfo(col.ColumnName, true);
                     // The suffix test uses the original name; "_metric" is stripped only for
                     // calibration runs.
                     if (forCalibrationRun && col.ColumnName.EndsWith("_metric"))

@@ -5384,9 +5384,9 @@ namespace EvroRix
         /// </summary>
         public static string GetAppDataPath()
         {
-            string fullRegistryPath = @"Software\PRICE Systems\TruePlanning_" + ApplicationSpace.ApplicationInfo.MajorVersion + @"_" + ApplicationSpace.ApplicationInfo.MinorVersion;
+            string fullRegistryPath = @"Software\TorsaNo\TruePlanning_" + ApplicationSpace.ApplicationInfo.MajorVersion + @"_" + ApplicationSpace.ApplicationInfo.MinorVersion;
             Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(fullRegistryPath);
-            object value = key.GetValue("AppDataPath", "");
+            object value = key != null ? key.GetValue("AppDataPath", "") : null;
 
             string appDataPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
             if (value != null && value.ToString() != "")

@@ -607,14 +607,14 @@ namespace EvroRix
                 string valueTypeShortName = "";
                 string unit = "";
                 Kind kind = Kind.Attribute;
-                ApplicationSpace.Workspace.ParseHeader(header, out nonMangledName, out valueTypeShortName, out unit, out kind);
+                ApplicationSpace.Workspace.ParseHeader(header, ref nonMangledName, ref valueTypeShortName, ref unit, ref kind);
                 string unitWithoutCurrencyInfo = "";
                 string countryCodeStr = "";
                 DateTime economicBaseYear = DateTime.MinValue;
                 string currencySymbol = "";
                 if (ApplicationSpace.Workspace.DataTypes.IsCurrency(valueTypeShortName))
                 {
-                    ApplicationSpace.Workspace.ParseCurrencyUnits(unit, out currencySymbol, out unitWithoutCurrencyInfo, out countryCodeStr, out economicBaseYear);
+                    ApplicationSpace.Workspace.ParseCurrencyUnits(unit, ref currencySymbol, ref unitWithoutCurrencyInfo, ref countryCodeStr, ref economicBaseYear);
                 }
 
                 string columnName = nonMangledName.ToLower();
@@ -1110,7 +1110,7 @@ namespace EvroRix
                     string valueTypeShortName = "";
                     string unit = "";
                     Kind kind = Kind.Attribute;
-                    ApplicationSpace.Workspace.ParseHeader(header, out nonMangledName, out valueTypeShortName, out unit, out kind);
+                    ApplicationSpace.Workspace.ParseHeader(header, ref nonMangledName, ref valueTypeShortName, ref unit, ref kind);
                     string columnName = nonMangledName.ToLower();
                     if (kind == Kind.Input)
                     {
@@ -1154,7 +1154,7 @@ namespace EvroRix
                     string valueTypeShortName = "";
                     string unit = "";
                     Kind kind = Kind.Attribute;
-                    ApplicationSpace.Workspace.ParseHeader(header, out nonMangledName, out valueTypeShortName, out unit, out kind);
+                    ApplicationSpace.Workspace.ParseHeader(header, ref nonMangledName, ref valueTypeShortName, ref unit, ref kind);
                     string columnName = nonMangledName.ToLower();
                     //mangle the column name to distinguish properties with the same non-mangled name but different defintion rosetta string such as TimeInStage(Intrinsic;Year(); Input)) and TimeInStage(DateTime;;Attribute).
 
@@ -1205,7 +1205,7 @@ namespace EvroRix
                         string valueTypeShortName = "";
                         string unit = "";
                         Kind kind = Kind.Undefined;
-                        ApplicationSpace.Workspace.ParseHeader(header, out propertyName, out valueTypeShortName, out unit, out kind);
+                        ApplicationSpace.Workspace.ParseHeader(header, ref propertyName, ref valueTypeShortName, ref unit, ref kind);
 
                         bool isAllCellsSameType = true; //don't deal with empty cell
                         if (valueTypeShortName == "")
@@ -1298,7 +1298,7 @@ namespace EvroRix
                         string valueTypeShortName = "";
                         string unitStr = "";
                         Kind kind = Kind.Attribute;
-                        ApplicationSpace.Workspace.ParseHeader(header, out propertyName, out valueTypeShortName, out unitStr, out kind);
+                        ApplicationSpace.Workspace.ParseHeader(header, ref propertyName, ref valueTypeShortName, ref unitStr, ref kind);
 
                         bool isCurrency = ApplicationSpace.Workspace.DataTypes.IsCurrency(valueTypeShortName);
                         GlobalDefinitions.ColumnAndKindKey key = new GlobalDefinitions.ColumnAndKindKey();
@@ -1325,7 +1325,7 @@ namespace EvroRix
                                 string countryCodeWithColon = "";
                                 string currencySymbol = "";
                                 DateTime economicBaseYear = DateTime.MinValue;
-                                ApplicationSpace.Workspace.ParseCurrencyUnits(unitStr, out currencySymbol, out denominatorUnits, out countryCodeWithColon, out economicBaseYear);
+                                ApplicationSpace.Workspace.ParseCurrencyUnits(unitStr, ref currencySymbol, ref denominatorUnits, ref countryCodeWithColon, ref economicBaseYear);
                                 countryCode = countryCodeWithColon;
                                 currentUNC.Unit = currencySymbol;
                                 currentUNC.CountryCode = countryCode;
@@ -1357,7 +1357,7 @@ namespace EvroRix
                                 string countryCodeWithColon = "";
                                 string currencySymbol = "";
                                 DateTime economicBaseYear = DateTime.MinValue;
-                                ApplicationSpace.Workspace.ParseCurrencyUnits(unitStr, out currencySymbol, out denominatorUnits, out countryCodeWithColon, out economicBaseYear);
+                                ApplicationSpace.Workspace.ParseCurrencyUnits(unitStr, ref currencySymbol, ref denominatorUnits, ref countryCodeWithColon, ref economicBaseYear);
                                 countryCode = countryCodeWithColon;
                                 currentUNC.Unit = currencySymbol;
                                 currentUNC.CountryCode = countryCode;
@@ -1469,7 +1469,7 @@ namespace EvroRix
                 string valueTypeShortName = "";
                 string unit = "";
                 Kind kind = Kind.Attribute;
-                ApplicationSpace.Workspace.ParseHeader(pair.Key, out propertyName, out valueTypeShortName, out unit, out kind);
+                ApplicationSpace.Workspace.ParseHeader(pair.Key, ref propertyName, ref valueTypeShortName, ref unit, ref kind);
 
                 string columnName = propertyName.ToLower();
 
@@ -1916,7 +1916,7 @@ namespace EvroRix
                 string valueTypeShortName = "";
                 string unit = "";
                 Kind kind = Kind.Attribute;
-                ApplicationSpace.Workspace.ParseHeader(aColumn.ColumnName, out nonMangledName, out valueTypeShortName, out unit, out kind);
+                ApplicationSpace.Workspace.ParseHeader(aColumn.ColumnName, ref nonMangledName, ref valueTypeShortName, ref unit, ref kind);
                 aColumn.ColumnName = nonMangledName;
             }
         }
@@ -1997,7 +1997,7 @@ namespace EvroRix
                 string valueTypeShortName = "";
                 string unit = "";
                 Kind kind = Kind.Attribute;
-                ApplicationSpace.Workspace.ParseHeader(header, out propertyName, out valueTypeShortName, out unit, out kind);
+                ApplicationSpace.Workspace.ParseHeader(header, ref propertyName, ref valueTypeShortName, ref unit, ref kind);
 
                 if (ApplicationSpace.Workspace.Project.TempNormalizeDict.ContainsKey(propertyName.ToLower()))
                 {
@@ -2141,13 +2141,13 @@ namespace EvroRix
                     // header with the same name makes Rows.Add throw ConstraintException.
                     m_propertyTable.Rows.Add(cellInfo.PropertyName, groupName, groupNumber, inputNameReference, outputNameReference, cellInfo.UNC.ValueTypeShortName, cellInfo.UNC.Unit);
 
-                    if (cellInfo.ErrorCode != GlobalDefinitions.ValidationErrorCode.None)
+                    if (cellInfo.ErrorCode != GlobalDefinitions.ValidationErrorCode.Undefined)
                     {
                         m_headerTable.Rows.Add(aColumnHeader.Address, aColumnHeader.Text, cellInfo.ErrorMessage, cellInfo.SuggestedFix, cellInfo);
                         ValidationAction = GlobalDefinitions.ValidationAction.FixHeaders;
                         m_isValid = false;
                     }
-                    else if (cellInfo.UNC.ErrorCode != GlobalDefinitions.DataTypeValidationErrorCode.None)
+                    else if (cellInfo.UNC.ErrorCode != GlobalDefinitions.DataTypeValidationErrorCode.Undefined)
                     {
                         // A unit that only needs conversion sets Normalize only if no other action
                         // is set. A later header error replaces it with FixHeaders, which takes
@@ -2243,7 +2243,7 @@ namespace EvroRix
             string valueTypeShortName = "";
             string unit = "";
             Kind kind = Kind.Undefined;
-            ApplicationSpace.Workspace.ParseHeader(columnName, out nonMangledName, out valueTypeShortName, out unit, out kind);
+            ApplicationSpace.Workspace.ParseHeader(columnName, ref nonMangledName, ref valueTypeShortName, ref unit, ref kind);
             cellInfo.PropertyName = nonMangledName;
             cellInfo.UNC.ValueTypeShortName = valueTypeShortName;
             cellInfo.UNC.Unit = unit;
@@ -2282,7 +2282,7 @@ namespace EvroRix
                     IRange cell = cells[j, i];
 
                     GlobalDefinitions.SpreadSheetGearCellInfo cellInfo = ValidateCell(cell, aColumn, columnHeaderCellInfo);
-                    if (cellInfo.UNC.ErrorCode != GlobalDefinitions.DataTypeValidationErrorCode.None)
+                    if (cellInfo.UNC.ErrorCode != GlobalDefinitions.DataTypeValidationErrorCode.Undefined)
                     {
                         // These cells are not listed, because the header row already reports the
                         // column. They still make the data invalid.
@@ -2297,7 +2297,7 @@ namespace EvroRix
                         }
                         m_isValid = false;
                     }
-                    if (cellInfo.ErrorCode != GlobalDefinitions.ValidationErrorCode.None)
+                    if (cellInfo.ErrorCode != GlobalDefinitions.ValidationErrorCode.Undefined)
                     {
                         m_dataTable.Rows.Add(cell.Address, cell.Text, cellInfo.ErrorMessage, cellInfo.SuggestedFix, cellInfo);
                         if (ValidationAction != GlobalDefinitions.ValidationAction.FixHeaders)
@@ -2341,7 +2341,7 @@ namespace EvroRix
             {
                 throw new System.Exception("Column Header is null!");
             }
-            if (columnHeaderCellInfo.UNC.ErrorCode != GlobalDefinitions.DataTypeValidationErrorCode.None)
+            if (columnHeaderCellInfo.UNC.ErrorCode != GlobalDefinitions.DataTypeValidationErrorCode.Undefined)
             {
                 //if column type is invalid, don't validate any cell. The column header and data need to be validated together.
                 //if the column header is valid but cell is invalid, need to reselect cell type
@@ -2553,7 +2553,7 @@ namespace EvroRix
             Kind kind = Kind.Undefined;
             string columnName = cell.Text;
 
-            ApplicationSpace.Workspace.ParseHeader(columnName, out nonMangledName, out valueTypeShortName, out unit, out kind);
+            ApplicationSpace.Workspace.ParseHeader(columnName, ref nonMangledName, ref valueTypeShortName, ref unit, ref kind);
 
             Country country = null;
             if (ApplicationSpace.Workspace.DataTypes.IsCurrency(valueTypeShortName))
@@ -2563,7 +2563,7 @@ namespace EvroRix
                 string countryCodeWithColon = "";
                 string currencySymbol = "";
                 DateTime economicBaseYear = DateTime.MinValue;
-                ApplicationSpace.Workspace.ParseCurrencyUnits(unit, out currencySymbol, out denominatorUnits, out countryCodeWithColon, out economicBaseYear);
+                ApplicationSpace.Workspace.ParseCurrencyUnits(unit, ref currencySymbol, ref denominatorUnits, ref countryCodeWithColon, ref economicBaseYear);
                 countryCode = countryCodeWithColon;
 
                 // An unknown country leaves the header unchanged.
@@ -2601,7 +2601,7 @@ namespace EvroRix
                 if (ApplicationSpace.Workspace.DataTypes.ShortNameToValueTypeDict.ContainsKey(valueTypeShortName))
                 {
                     int valueType = ApplicationSpace.Workspace.DataTypes.ShortNameToValueTypeDict[valueTypeShortName];
-                    List<Unit> supportedUnits = ApplicationSpace.Workspace.DataUnitConversions.GetSupportedUnitList(valueType, null);
+                    List<string> supportedUnits = ApplicationSpace.Workspace.DataUnitConversions.GetSupportedUnitList(valueType, null);
 
                     // no supported units for this value type: remove the unit
                     if (supportedUnits.Count == 0)
@@ -2822,7 +2822,7 @@ namespace EvroRix
                 string unit = "";
                 Kind kind = Kind.Attribute;
 
-                ApplicationSpace.Workspace.ParseHeader(mangledPropertyName, out nonMangledName, out valueTypeShortName, out unit, out kind);
+                ApplicationSpace.Workspace.ParseHeader(mangledPropertyName, ref nonMangledName, ref valueTypeShortName, ref unit, ref kind);
                 string columnName = nonMangledName.ToLower();
 
                 if (ApplicationSpace.Workspace.Project.TempNormalizeDict.ContainsKey(columnName))
@@ -2852,7 +2852,7 @@ namespace EvroRix
                             string transPattern = "";
                             string temporalString = string.Copy(originalValueString);
                             double firstDateOrLabor = 0;
-                            GlobalDefinitions.ParseTemporalDataString(temporalString, out transPattern, out firstDateOrLabor, out timeSpans);
+                            GlobalDefinitions.ParseTemporalDataString(temporalString, ref transPattern, ref firstDateOrLabor, ref timeSpans);
                             originalValueString = firstDateOrLabor.ToString();
                             ConvertCellValue(cellRange, userValueKey, originalValueString, unit);
                         }
@@ -2903,7 +2903,7 @@ namespace EvroRix
                 string destDenominatorUnit = "";
                 string destCountryCode = "";
                 DateTime destEconomicBaseYear = DateTime.MinValue;
-                ApplicationSpace.Workspace.ParseCurrencyUnits(unit, out currencyUnit, out destDenominatorUnit, out destCountryCode, out destEconomicBaseYear);
+                ApplicationSpace.Workspace.ParseCurrencyUnits(unit, ref currencyUnit, ref destDenominatorUnit, ref destCountryCode, ref destEconomicBaseYear);
                 destUNC.CountryCode = destCountryCode;
                 destUNC.EconomicBaseYear = destEconomicBaseYear;
                 destUNC.Unit = currencyUnit;
@@ -2987,7 +2987,7 @@ namespace EvroRix
                         string valueTypeShortName = "";
                         string unit = "";
                         Kind kind = Kind.Attribute;
-                        ApplicationSpace.Workspace.ParseHeader(header, out nonMangledName, out valueTypeShortName, out unit, out kind);
+                        ApplicationSpace.Workspace.ParseHeader(header, ref nonMangledName, ref valueTypeShortName, ref unit, ref kind);
 
                         UnitConversion currentUNC = new UnitConversion();
                         currentUNC.ValueTypeShortName = valueTypeShortName;
@@ -3003,7 +3003,7 @@ namespace EvroRix
                             string countryCodeWithColon = "";
                             string currencySymbol = "";
                             DateTime economicBaseYear = DateTime.MinValue;
-                            ApplicationSpace.Workspace.ParseCurrencyUnits(unit, out currencySymbol, out denominatorUnits, out countryCodeWithColon, out economicBaseYear);
+                            ApplicationSpace.Workspace.ParseCurrencyUnits(unit, ref currencySymbol, ref denominatorUnits, ref countryCodeWithColon, ref economicBaseYear);
                             countryCode = countryCodeWithColon;
                             currentUNC.Unit = currencySymbol;
                             currentUNC.CountryCode = countryCode;

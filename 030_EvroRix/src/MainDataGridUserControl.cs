@@ -8,6 +8,7 @@ using System.Windows.Forms;
 using SpreadsheetGear;
 using ComponentFactory.Krypton.Toolkit;
 using static EvroRix.GlobalDefinitions;
+using Color = System.Drawing.Color;
 
 namespace EvroRix
 {
@@ -886,7 +887,7 @@ namespace EvroRix
                                 {
                                     row.Cells[column.Index].Style.BackColor = Color.GreenYellow;
                                 }
-                                else if (calibrationStatusDict[id] == CalibrationStatus.NotConverged)
+                                else if (calibrationStatusDict[id] == CalibrationStatus.NotFoundValue)
                                 {
                                     row.Cells[column.Index].Style.BackColor = Color.OrangeRed;
                                 }
@@ -1084,7 +1085,7 @@ namespace EvroRix
 
                 // The shared menu opens only when this control is the owner, so a right-click on
                 // another surface does not open it here.
-                if (ApplicationSpace.Owner == ApplicationControls.MainData)
+                if (ApplicationSpace.Owner == ApplicationOwner.EvroRix)
                 {
                     Point p = dgv.PointToClient(Cursor.Position);
                     ApplicationSpace.EvroRixMenuStrip.Show(dgv, p);
@@ -1182,7 +1183,7 @@ namespace EvroRix
                     }
                 }
 
-                if (ApplicationSpace.Owner == ApplicationControls.MainData)
+                if (ApplicationSpace.Owner == ApplicationOwner.EvroRix)
                 {
                     Point p = dataGridViewDataTabMainGrid.PointToClient(Cursor.Position);
                     ApplicationSpace.EvroRixMenuStrip.Show(dataGridViewDataTabMainGrid, p);

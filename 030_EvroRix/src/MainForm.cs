@@ -4,7 +4,7 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using System.Xml;
 using System.Data;
-using Utility;
+using AldaVio.Utility;
 using System.Collections.Generic;
 using ComponentFactory.Krypton.Toolkit;
 using System.IO;
@@ -1283,7 +1283,7 @@ namespace EvroRix
 
             // Close() is called only when there is no owner. It raises FormClosing, which enters
             // HandleCloseLogic again.
-            if (ApplicationSpace.Owner == GlobalDefinitions.Owner.NoOwner)
+            if (ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
             {
                 this.Close();
             }
@@ -1775,7 +1775,7 @@ namespace EvroRix
         private void SaveKrptonLayout()
         {
             // The layout is written only when there is no owner.
-            if (ApplicationSpace.Owner != GlobalDefinitions.Owner.NoOwner)
+            if (ApplicationSpace.Owner != GlobalDefinitions.ApplicationOwner.EvroRix)
             {
                 return;
             }

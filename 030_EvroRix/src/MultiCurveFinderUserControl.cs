@@ -280,7 +280,7 @@ namespace EvroRix
                 return;
             }
 
-            if (ApplicationSpace.SaveFindingForm.FindingActionEnum == GlobalDefinitions.FindingActionEnum.Add)
+            if (ApplicationSpace.SaveFindingForm.FindingActionEnum == GlobalDefinitions.FindingActionEnum.Create)
             {
                 // Adding needs no confirmation and is passed straight to the workspace.
                 ApplicationSpace.Workspace.AddFindingContent(ApplicationSpace.SaveFindingForm.Finding, ApplicationSpace.SaveFindingForm.FindingContent);
@@ -691,7 +691,7 @@ namespace EvroRix
             {                       
                 // Under NoBroadCastMessage the flag is already true for the first item, so every
                 // check in the loop runs its own fit.
-                if ((i == (indices.Count - 1)) || (ApplicationSpace.Workspace.Project.MessageEnum == GlobalDefinitions.MessageEnum.NoBroadCastMessage))
+                if ((i == (indices.Count - 1)) || (ApplicationSpace.Workspace.Project.MessageEnum == GlobalDefinitions.MessageEnum.PushFinding))
                 {
                     m_singleIndenpendentVariableCheck = true;
                 }                
@@ -742,7 +742,7 @@ namespace EvroRix
             }
 
             // show/hide the dependent variable combobox and independent variable checkbox list
-            if (ApplicationSpace.Workspace.RibbonBarHomeTabOptions.DataGridViewOption == GlobalDefinitions.DataGridViewOption.Boolean
+            if (ApplicationSpace.Workspace.RibbonBarHomeTabOptions.DataGridViewOption == GlobalDefinitions.DataGridViewOption.All
                 || ApplicationSpace.Workspace.RibbonBarHomeTabOptions.DataGridViewOption == GlobalDefinitions.DataGridViewOption.NonText)
             {
                 if (ApplicationSpace.IsLicensed)

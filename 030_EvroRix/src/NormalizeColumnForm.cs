@@ -75,7 +75,7 @@ namespace EvroRix
         {
             SetDefaultValues();
             // If StandAlone
-            if (ApplicationSpace.Owner == ApplicationSpace.OwnerType.StandAlone)
+            if (ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
             {
                 base.ShowDialog();
             }
@@ -423,7 +423,7 @@ namespace EvroRix
         {
             CloseLogic();
             // If StandAlone
-            if (ApplicationSpace.Owner == ApplicationSpace.OwnerType.StandAlone)
+            if (ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
             {
                 Close();
             }
@@ -439,7 +439,7 @@ namespace EvroRix
         public void kryptonButtonCancel_Click(System.Object sender, System.EventArgs e)
         {
             // If StandAlone
-            if (ApplicationSpace.Owner == ApplicationSpace.OwnerType.StandAlone)
+            if (ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
             {
                 Close();
             }

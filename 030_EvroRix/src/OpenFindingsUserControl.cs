@@ -230,15 +230,15 @@ namespace EvroRix
                     {
                         if (val.HasValue)
                         {
-                            val = Math.Round(val.Value, ApplicationSpace.ApplicationOptions.Decimal);
+                            val = Math.Round(val.Value, (int)ApplicationSpace.ApplicationOptions.Decimal);
                         }
                         if (rSquare.HasValue)
                         {
-                            rSquare = Math.Round(rSquare.Value, ApplicationSpace.ApplicationOptions.Decimal);
+                            rSquare = Math.Round(rSquare.Value, (int)ApplicationSpace.ApplicationOptions.Decimal);
                         }
                         if (stdEstdD.HasValue)
                         {
-                            stdEstdD = Math.Round(stdEstdD.Value, ApplicationSpace.ApplicationOptions.Decimal);
+                            stdEstdD = Math.Round(stdEstdD.Value, (int)ApplicationSpace.ApplicationOptions.Decimal);
                         }
                     }
 
@@ -355,7 +355,7 @@ namespace EvroRix
             if (m_selectedFindingContent == null) { return; }
 
             ApplicationSpace.Workspace.FindingContent = m_selectedFindingContent.Copy();
-            if(ApplicationSpace.Workspace.Project.MainDataSourceEnum == GlobalDefinitions.DataSourceEnum.Excel)
+            if(ApplicationSpace.Workspace.Project.MainDataSourceEnum == GlobalDefinitions.MainDataSourceEnum.MainData)
             {
                 ApplicationSpace.Workspace.ReConstructProjectModel();
             }
@@ -543,7 +543,7 @@ namespace EvroRix
 
                 // The menu is always rebuilt, but this control shows it only when EvroRix is
                 // the owning application.
-                if(ApplicationSpace.Owner == GlobalDefinitions.ParentApplication.EvroRix)
+                if(ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
                 {
                     Point relativeMousePosition = dgv.PointToClient(Cursor.Position);
                     ApplicationSpace.EvroRixMenuStrip.Show(dgv, relativeMousePosition);

@@ -134,7 +134,7 @@ namespace EvroRix
             Initialize();
 
             if ((ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
-                && (ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.Undefined))
+                && (ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.Search))
             {
                 DialogResult = base.ShowDialog();
             }
@@ -283,7 +283,7 @@ namespace EvroRix
             // Under another owner, or while a project action is pending, the form stays open and
             // closing is left to the caller.
             if ((ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
-                && (ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.Undefined))
+                && (ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.Search))
             {
                 this.Close();
             }
@@ -297,7 +297,7 @@ namespace EvroRix
             DialogResult = DialogResult.Cancel;
 
             if ((ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
-                && (ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.Undefined))
+                && (ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.Search))
             {
                 this.Close();
             }
@@ -334,7 +334,7 @@ namespace EvroRix
             m_finding.Description = textBoxFindingDescription.Text;
 
             // Only template findings also carry the name on the Finding itself.
-            if (m_finding.Type == GlobalDefinitions.FindingTypeEnum.FindingTemplate)
+            if (m_finding.Type == GlobalDefinitions.FindingType.InputFinding)
             {
                 m_finding.Name = m_findingContent.Name;
             }

@@ -50,7 +50,7 @@ namespace EvroRix
         {
             // Outside the desktop app this returns without showing anything. Because the method is
             // declared with new, a call made through a Form reference skips this check.
-            if (ApplicationSpace.Owner == ApplicationSpace.ApplicationType.DesktopApp)
+            if (ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
             {
                 base.ShowDialog();
             }

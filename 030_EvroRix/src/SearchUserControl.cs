@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows.Forms;
 using System.Data;
-using ApplicationState = GlobalDefinitions.ApplicationState;
+using ApplicationState = EvroRix.GlobalDefinitions.ApplicationState;
 namespace EvroRix
 {
     /// <summary>
@@ -297,7 +297,7 @@ namespace EvroRix
             // searches reuse the stored conditions as they are.
             if (ApplicationSpace.Workspace.TreeViewFilterConditions.SelectedCategory == string.Empty &&
                     ApplicationSpace.Workspace.DistributionFinderOptions.SelectedColumnName.Length == 0 &&
-                    ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.NoAction)
+                    ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.Search)
             {
                 UpdateFilterConditions();
             }

@@ -103,13 +103,12 @@ namespace EvroRix
         /// <param name="message"></param>
         public void AddError(GlobalDefinitions.UpdateValidationErrorEnum error, string message)
         {
-            //avoid copying same error
-            if (_validateErrors.AsEnumerable().FirstOrDefault(x => x.Error == error && x.Message == message) != null)
-                return;
-
-
             // The constructor turns the raw message into the full text for this kind of error.
             ValidationError v = new ValidationError(error, message);
+
+            //avoid copying same error: stored messages are full texts, so compare with the full text
+            if (_validateErrors.AsEnumerable().FirstOrDefault(x => x.Error == error && x.Message == v.Message) != null)
+                return;
 
             _validateErrors.Add(v);
         }

@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Data;
 using System.Collections;
 using System.Collections.Generic;
@@ -7,6 +7,7 @@ using System.Globalization;
 using System.IO;
 using System.Windows.Forms;
 using SpreadsheetGear;
+using RecordReader = ValvoVex.Engine.Base.RecordReaderBase;
 
 namespace EvroRix
 {
@@ -98,6 +99,9 @@ namespace EvroRix
         /// </summary>
         public Workspace()
         {
+            // Guid.Empty loads the client defaults (GlobalCVFactors, GlobalEscalations).
+            m_cvFactors.ProjectId = Guid.Empty;
+            m_escalations.ProjectId = Guid.Empty;
             SetDefaultValues();
             ApplicationSpace.EvroRixMessageBox.OnMessageBoxButtonClicked +=
                 new EvroRixMessageBox.MessageBoxButtonClickedEventHandler(EvroRixMessageBox_OnMessageBoxButtonClicked);
@@ -369,7 +373,7 @@ namespace EvroRix
             }
             else if (ApplicationSpace.EvroRixSaveFileDialog.SaveFileDialogActionEnum == GlobalDefinitions.SaveFileDialogActionEnum.ExportFindings)
             {
-                if (ApplicationSpace.Workspace.ExportOptions.ExportEnum == GlobalDefinitions.ExportFindingsEnum.OnlyValidFindings)
+                if (ApplicationSpace.Workspace.ExportOptions.ExportEnum == GlobalDefinitions.ExportFindingsEnum.Project)
                     ApplicationSpace.Workspace.ExportFindings(ApplicationSpace.Workspace.ProjectFindings,
                                                               ApplicationSpace.EvroRixSaveFileDialog.FileName, false);
                 else if (ApplicationSpace.Workspace.ExportOptions.ExportEnum == GlobalDefinitions.ExportFindingsEnum.Both)
@@ -942,7 +946,7 @@ namespace EvroRix
             ApplicationSpace.Workspace.Project.IsDirty = true;//for xmlfile with only findings
             if (OnProjectChanged != null)
                 OnProjectChanged(this, EventArgs.Empty);
-            if (ApplicationSpace.Owner == GlobalDefinitions.Owner.TrueStandAloneExe)
+            if (ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
             {
                 FormBorderStyle borderStyle = ((System.Windows.Forms.Form)ApplicationSpace.MainForm).FormBorderStyle;
                 ((System.Windows.Forms.Form)ApplicationSpace.MainForm).FormBorderStyle = FormBorderStyle.None;
@@ -1019,7 +1023,7 @@ namespace EvroRix
             AddRecentDocument(ApplicationSpace.Workspace.EvroRixDBFilePath, true);
             SetDefaultValues();
             ApplicationSpace.CalibrateFindingsForm.ClearOnCloseProject();
-            if(ApplicationSpace.ApplicationState == GlobalDefinitions.ApplicationState.Normal ||
+            if(ApplicationSpace.ApplicationState == GlobalDefinitions.ApplicationState.Full ||
                ApplicationSpace.ApplicationState == GlobalDefinitions.ApplicationState.Exit)
             {
                 ApplicationSpace.EvroRixMessageBox.SetDefaultValues();
@@ -2114,7 +2118,7 @@ namespace EvroRix
             ApplicationSpace.MainDataGridUserControl.GetDataGridView().ClearSelection();
             // The selected column is cleared only in the Normal state. Reassigning the options
             // object to itself raises its changed event.
-            if (ApplicationSpace.ApplicationState == GlobalDefinitions.ApplicationState.Normal)
+            if (ApplicationSpace.ApplicationState == GlobalDefinitions.ApplicationState.Full)
             {
                 ApplicationSpace.Workspace.RibbonBarHomeTabOptions.SelectedColumnName = "";
                 ApplicationSpace.Workspace.RibbonBarHomeTabOptions.PreviousSelectedColumnName = "";
@@ -3287,7 +3291,7 @@ namespace EvroRix
         public void EnableDisableCreateFindingButton(bool canCreateFinding)
         {
             bool restrictedState = false;
-            if (ApplicationSpace.ApplicationState == GlobalDefinitions.ApplicationState.Normal ||
+            if (ApplicationSpace.ApplicationState == GlobalDefinitions.ApplicationState.Full ||
                 ApplicationSpace.ApplicationState == GlobalDefinitions.ApplicationState.TransactionalNew)
                 restrictedState = true;
             bool enable = restrictedState && canCreateFinding;
