@@ -84,18 +84,31 @@ namespace Trendline
                 {
                     return "";
                 }
-                string[] c = m_fits[TrendLineType].Select(Format).ToArray();
+                double[] c = m_fits[TrendLineType];
                 switch (TrendLineType)
                 {
-                    case TrendLineType.Linear: return "y = " + c[0] + "x + " + c[1];
-                    case TrendLineType.Log: return "y = " + c[0] + "ln(x) + " + c[1];
-                    case TrendLineType.Exponential: return "y = " + c[0] + "e^(" + c[1] + "x)";
-                    case TrendLineType.Power: return "y = " + c[0] + "x^" + c[1];
-                    case TrendLineType.Polynomial2: return "y = " + c[0] + "x^2 + " + c[1] + "x + " + c[2];
-                    case TrendLineType.Polynomial3: return "y = " + c[0] + "x^3 + " + c[1] + "x^2 + " + c[2] + "x + " + c[3];
-                    default: return "y = " + c[0] + " + " + c[1] + "x^" + c[2];
+                    case TrendLineType.Linear: return "y = " + Sum(c[0], "x", c[1], "");
+                    case TrendLineType.Log: return "y = " + Sum(c[0], "ln(x)", c[1], "");
+                    case TrendLineType.Exponential: return "y = " + Format(c[0]) + "e^(" + Format(c[1]) + "x)";
+                    case TrendLineType.Power: return "y = " + Format(c[0]) + "x^" + Format(c[1]);
+                    case TrendLineType.Polynomial2: return "y = " + Sum(c[0], "x^2", c[1], "x", c[2], "");
+                    case TrendLineType.Polynomial3: return "y = " + Sum(c[0], "x^3", c[1], "x^2", c[2], "x", c[3], "");
+                    default: return "y = " + Sum(c[0], "", c[1], "x^" + Format(c[2]));
                 }
             }
+        }
+
+        /// <summary>Coefficient and term pairs joined with their signs: 2, "x", -3, "" gives "2x - 3".</summary>
+        private string Sum(params object[] coefficientsAndTerms)
+        {
+            string sum = "";
+            for (int i = 0; i < coefficientsAndTerms.Length; i += 2)
+            {
+                double coefficient = (double)coefficientsAndTerms[i];
+                string sign = coefficient < 0 ? (i == 0 ? "-" : " - ") : (i == 0 ? "" : " + ");
+                sum += sign + Format(Math.Abs(coefficient)) + coefficientsAndTerms[i + 1];
+            }
+            return sum;
         }
 
         public double SolveForYValue(double x)

@@ -11,14 +11,14 @@ namespace Program.Tests.EvroRix
         public void LinearDataFitsExactlyAndSolves()
         {
             List<double?> x = new List<double?> { 1, 2, 3, 4, null };
-            List<double?> y = new List<double?> { 5, 7, 9, 11, 100 };
+            List<double?> y = new List<double?> { -1, 1, 3, 5, 100 };
 
             TrendLineClass line = TrendlineEngine.CalculateTrendline(x, y, 3);
 
             Assert.Equal(TrendLineType.Linear, line.TrendLineType);
-            Assert.Equal("y = 2x + 3", line.EquationForm);
+            Assert.Equal("y = 2x - 3", line.EquationForm);
             Assert.Equal(1, line.R2, 9);
-            Assert.Equal(23, line.SolveForYValue(10), 9);
+            Assert.Equal(17, line.SolveForYValue(10), 9);
         }
 
         [Fact]
