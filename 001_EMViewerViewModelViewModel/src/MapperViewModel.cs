@@ -31,6 +31,8 @@ namespace EMViewerViewModel.ViewModel
         public event EventHandler<MapperViewModel_LaunchWbsCopyDlgEventArgs> LaunchWbsCopyDlgEvent;
         public event EventHandler<MapperViewModel_AllowExitEventArgs> AllowExitEvent;
 
+        public MainWindowViewModel Main { get { return main; } }
+
         /// <summary>Drops of global items record a pattern while set.</summary>
         public bool PatternMode { get; set; }
 

@@ -5,6 +5,7 @@ using System.IO;
 using System.Linq;
 using System.Data.SqlClient;
 using System.Data;
+using DataSet = System.Data.DataSet;
 using EMViewerLib.Domain;
 using System.Text.RegularExpressions;
 using System.Globalization;
@@ -958,7 +959,7 @@ namespace EMViewerLib.DAL
 		/// Uses its own Application instance, separate from _tpApp, and closes it at the end. Any
 		/// exception ends the export silently, and icons saved before it stay saved.
 		/// </summary>
-		public void UpdateImages(IImageHandler imgH)
+		public void UpdateImages(LaunchPadUtility.IImageHandler imgH)
 		{
 			LogMsg("TP2014_SR3.UpdateImages start", LaunchPadUtility.UtilityCollection.DEBUG_NORMAL);
 			try

@@ -4,6 +4,8 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Data;
+using DataSet = System.Data.DataSet;
+using Utility = EMViewerLib.Domain.Utility;
 using System.Data.SqlClient;
 using System.Globalization;
 using System.IO;

@@ -3,6 +3,8 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using DataSet = System.Data.DataSet;
+using Utility = EMViewerLib.Domain.Utility;
 using System.Data.SqlClient;
 using System.IO;
 

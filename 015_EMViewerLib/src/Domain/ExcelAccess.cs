@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using SpreadsheetGear;
 using SpreadsheetGear.Data;
+using SpreadsheetGear.Utility;
 
 namespace EMViewerLib.Domain
 {
