@@ -63,7 +63,7 @@ namespace LaunchPadUtility
     /// <summary>
     /// The inputs and metrics that carry life-cycle (time-phased) values, read from two text files
     /// with one "CostObjectInternalName,InternalName" pair a line; "*" as the cost object stands for
-    /// any. A missing file gives an empty list.
+    /// any, and lines starting with "#" are comments. A missing file gives an empty list.
     /// </summary>
     public class LifeCylcleList
     {
@@ -82,6 +82,7 @@ namespace LaunchPadUtility
             if (!File.Exists(file)) return set;
             foreach (string line in File.ReadAllLines(file))
             {
+                if (line.StartsWith("#")) continue;
                 string[] parts = line.Split(',');
                 if (parts.Length == 2) set.Add(parts[0].Trim() + "," + parts[1].Trim());
             }
