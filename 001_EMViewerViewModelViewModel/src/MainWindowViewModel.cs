@@ -29,6 +29,7 @@ namespace EMViewerViewModel.ViewModel
         private readonly IStringMapper myStringMapper;
         private readonly IImageHandler imageHandler;
         private readonly List<string> logLines = new List<string>();
+        private readonly LaunchInfo launchInfo;
         private string mapFileName = string.Empty;
         private bool showZeroActs = true;
 
@@ -47,7 +48,8 @@ namespace EMViewerViewModel.ViewModel
             project.SetAppPath(appPath);
             project.SetLog(this);
             project.SetStringMapper(myStringMapper);
-            project.SetLaunchInfo(li ?? new LaunchInfo());
+            launchInfo = li ?? new LaunchInfo();
+            project.SetLaunchInfo(launchInfo);
             project.SetLifeCycle();
         }
 
@@ -221,7 +223,7 @@ namespace EMViewerViewModel.ViewModel
         {
             try
             {
-                if (project.IsProjectOpen() && !project.IsOpenProjectFromFile() && project.GetPbsTreeBase() != null && CmdControl.CanRunCommand(Commands.SaveTPMap))
+                if (CurProjectDetails != null && project.IsProjectOpen() && !project.IsOpenProjectFromFile())
                 {
                     project.FillPBSAssignmentsAndWbsFromFile(fileName);
                 }
@@ -340,31 +342,42 @@ namespace EMViewerViewModel.ViewModel
         public void ExportMapping(string fileName) { project.ExportMappingToFile(fileName, true); }
 
         /// <summary>
-        /// Writes the map for the product: ProPricer and BOEMax through their own exports, the
-        /// others by handing the file to the product's program and saving its answer back.
+        /// Writes the map for the product: ProPricer and BOEMax through their own exports; for the
+        /// others the map goes to a temporary .tpmap that the product's program packages into the
+        /// target file.
         /// </summary>
         public void ExportToProduct(ExternalProduct ep, string fileName)
         {
-            if (ep.Name == "ProPricer") project.ExportProPricer(fileName);
-            else if (ep.Name == "BOEMax") project.ExportBOEMax();
-            else
+            if (ep.Name == "ProPricer") { project.ExportProPricer(fileName); return; }
+            if (ep.Name == "BOEMax") { project.ExportBOEMax(); return; }
+            LaunchInfo li = new LaunchInfo(launchInfo);
+            li.curLaunchMode = LaunchInfo.LaunchMode.LaunchTE;
+            li.LaunchFileName = project.CreateTempTPMapFile();
+            li.TargetFile = fileName;
+            li.CurExternalProduct = ep;
+            project.SetLaunchInfo(li);
+            try
             {
-                project.ProcessExternalFile(ep, fileName);
                 project.SaveToExternalProduct();
+            }
+            finally
+            {
+                project.SetLaunchInfo(launchInfo);
             }
         }
 
-        /// <summary>Takes the WBS (and mapping) that the product's program returns.</summary>
+        /// <summary>
+        /// Hands the product's file to its program, which returns the WBS (and mapping) in a
+        /// temporary .tpmap that is then read onto the open PBS.
+        /// </summary>
         public void ImportFromProduct(ExternalProduct ep, string fileName)
         {
             if (ep.Name == "ProPricer") project.GetWBSfromProPricer();
             else if (ep.Name == "BOEMax") project.GetWBSfromBOEMax();
-            else project.FillPBSAssignmentsAndWbsFromFileForTPQDV(project.ProcessExternalFile(ep, fileName));
-            Done(Commands.ImportWbsFromQDV == ProductCommand(ep) ? Commands.ImportWbsFromQDV : Commands.ImportWbsFromExcel);
+            else project.FillPBSAssignmentsAndWbsFromFile(project.ProcessExternalFile(ep, fileName));
+            Done(ep.Name == "TPQDV" ? Commands.ImportWbsFromQDV : Commands.ImportWbsFromExcel);
             RefreshTrees();
         }
-
-        private static Commands ProductCommand(ExternalProduct ep) { return ep.Name == "TPQDV" ? Commands.ImportWbsFromQDV : Commands.Undefined; }
         #endregion
 
         #region Mapping grid (EditMappingUC)
