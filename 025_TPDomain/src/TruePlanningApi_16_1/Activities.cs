@@ -205,6 +205,10 @@ namespace TruePlanningApi_16_1
         CostObjectDefinition Definition { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(18)] get; }
         [DispId(20)]
         Attributes Attributes { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(20)] get; }
+
+        double LaborRequirement { get; }
+
+        bool IsWorksheetSetInherited { get; set; }
     }
 
     [Guid("A3F9BDC1-6DE1-4A72-8756-C669E281E0B8")]
@@ -254,6 +258,8 @@ namespace TruePlanningApi_16_1
         Resources Resources { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(16)] get; }
         [DispId(17)]
         ActivityDefinition Definition { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(17)] get; }
+
+        double LaborRequirement { get; }
     }
 
     [Guid("6A516587-9844-472A-A84E-54B1E35D58DF")]
