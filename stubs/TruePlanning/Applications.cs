@@ -68,6 +68,7 @@ namespace TruePlanningStandIn
         void TruePlanningApi_16_1.IApplication.GetGridOptions(TruePlanningApi_16_1.GridOptions gridOptions) { App.GetGridOptions(gridOptions); }
         TruePlanningApi_16_1.DataSet TruePlanningApi_16_1.IApplication.GetDataSet(TruePlanningApi_16_1.GridOptions gridOptions) { return App.GetDataSet(gridOptions); }
         void TruePlanningApi_16_1.IApplication.CloseApplication() { App.CloseApplication(); }
+        TruePlanningApi_16_1.Session TruePlanningApi_16_1.IApplication.Login(object connection) { return App.Login(connection); }
     }
 
     /// <summary>
@@ -90,6 +91,7 @@ namespace TruePlanningStandIn
         void TruePlanningApi_16_2.IApplication.GetGridOptions(TruePlanningApi_16_2.GridOptions gridOptions) { App.GetGridOptions(gridOptions); }
         TruePlanningApi_16_2.DataSet TruePlanningApi_16_2.IApplication.GetDataSet(TruePlanningApi_16_2.GridOptions gridOptions) { return App.GetDataSet(gridOptions); }
         void TruePlanningApi_16_2.IApplication.CloseApplication() { App.CloseApplication(); }
+        TruePlanningApi_16_2.Session TruePlanningApi_16_2.IApplication.Login(object connection) { return App.Login(connection); }
     }
 
 }
