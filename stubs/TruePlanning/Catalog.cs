@@ -75,7 +75,7 @@ namespace TruePlanningStandIn
             new ResourceDefinition { Name = "Material", ResourceType = 1, UnitCost = 0.25 },
         };
 
-        public static readonly string[] MetricNames = { "Total Labor Hours", "Total Cost" };
+        public static readonly string[] MetricNames = { "Total Labor Hours", "Total Cost", "Estimated Cost", "Labor Requirement" };
 
         public static readonly List<Country> Countries = new List<Country>
         {

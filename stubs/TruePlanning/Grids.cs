@@ -70,6 +70,14 @@ namespace TruePlanningStandIn
                 default:
                     throw new NotSupportedException("The TruePlanning stand-in has no grid view " + options.GridType);
             }
+            // A "ColumnInfo" list keeps only the named columns, in its order.
+            object info;
+            if (options.Lists.TryGetValue("ColumnInfo", out info))
+            {
+                int[] cols = Convert.ToString(info).Split(';').Select(n => Array.IndexOf(d.Columns, n)).Where(i => i >= 0).ToArray();
+                d.Columns = cols.Select(i => d.Columns[i]).ToArray();
+                d.Rows = d.Rows.Select(r => cols.Select(i => r[i]).ToArray()).ToList();
+            }
             return d;
         }
     }

@@ -121,6 +121,8 @@ namespace TruePlanningStandIn
             {
                 co.Metrics.ItemByName("Total Labor Hours").Value = co.LaborRequirement;
                 co.Metrics.ItemByName("Total Cost").Value = co.EstimatedCost;
+                co.Metrics.ItemByName("Estimated Cost").Value = co.EstimatedCost;
+                co.Metrics.ItemByName("Labor Requirement").Value = co.LaborRequirement;
             }
         }
 

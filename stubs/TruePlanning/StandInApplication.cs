@@ -94,6 +94,8 @@ namespace TruePlanningStandIn
         public Action<int, string, object> Setter;
 
         public int GetRowCount(int grid) { return Rows.Count; }
+        public int GetDataGridCount() { return 1; }
+        public void ClearData() { }
 
         public object GetColumnDescriptor(int grid)
         {
