@@ -70,13 +70,20 @@ namespace TruePlanningStandIn
                 default:
                     throw new NotSupportedException("The TruePlanning stand-in has no grid view " + options.GridType);
             }
-            // A "ColumnInfo" list keeps only the named columns, in its order.
+            // A "ColumnInfo" list keeps only the named columns, in its order. The views with one row
+            // per cost object also give each row's identity: Indent, Row, Name, WorksheetSetName and
+            // Cost Object Name.
             object info;
             if (options.Lists.TryGetValue("ColumnInfo", out info))
             {
-                int[] cols = Convert.ToString(info).Split(';').Select(n => Array.IndexOf(d.Columns, n)).Where(i => i >= 0).ToArray();
-                d.Columns = cols.Select(i => d.Columns[i]).ToArray();
-                d.Rows = d.Rows.Select(r => cols.Select(i => r[i]).ToArray()).ToList();
+                bool perCostObject = options.GridType.StartsWith("CProjectElement") && d.Rows.Count == cos.Count;
+                Func<int, string, object> identity = (r, n) =>
+                    n == "Indent" ? cos[r].Level : n == "Row" ? r : n == "Name" ? cos[r].Name
+                    : n == "WorksheetSetName" ? cos[r].WorksheetSet?.Name : (object)cos[r].Definition.Name;
+                string[] identities = perCostObject ? new[] { "Indent", "Row", "Name", "WorksheetSetName", "Cost Object Name" } : new string[0];
+                string[] names = Convert.ToString(info).Split(';').Where(n => d.Columns.Contains(n) || identities.Contains(n)).ToArray();
+                d.Rows = d.Rows.Select((row, r) => names.Select(n => identities.Contains(n) ? identity(r, n) : row[Array.IndexOf(d.Columns, n)]).ToArray()).ToList();
+                d.Columns = names;
             }
             return d;
         }
