@@ -132,6 +132,37 @@ namespace Program.Tests.TrueViewer
         }
 
         [Fact]
+        public void FindingsFromATemplateHoldOnlyItsColumns()
+        {
+            FindAntennas();
+            string template = Path.Combine(Dir, "template.xlsx");
+            using (XLWorkbook wb = new XLWorkbook())
+            {
+                IXLWorksheet ws = wb.AddWorksheet("Findings");
+                string[] headers = { "Level", "Row", "Name", "Definition Name", "Weight (Number;;Input)", "Estimated Cost (Number;;Metric)" };
+                for (int c = 0; c < headers.Length; c++)
+                {
+                    ws.Cell(1, c + 1).Value = headers[c];
+                }
+                wb.SaveAs(template);
+            }
+            string findings = Path.Combine(Dir, "findings.xlsx");
+            Vm.BuildFindingsFileFromTemplate(template, findings, false);
+            Gui.WaitForTask();
+
+            using (XLWorkbook wb = new XLWorkbook(findings))
+            {
+                IXLWorksheet ws = wb.Worksheet(1);
+                Assert.Equal(new[] { "Level", "Row (Number;;Input)", "Name", "Cost Object Name", "Weight (Number;;Input)", "Estimated Cost (Number;;Metric)" },
+                    ws.Row(1).CellsUsed().Select(c => c.GetString()));
+                Assert.Equal(new[] { "0", "1", "2", "0", "1", "2" }, Enumerable.Range(2, 6).Select(r => ws.Cell(r, 1).GetString()));
+                Assert.Equal(new[] { "Radar", "Array", "Antenna", "Rover", "Array", "Antenna" }, Enumerable.Range(2, 6).Select(r => ws.Cell(r, 3).GetString()));
+                Assert.Equal(new[] { 100.0, 300.0 }, new[] { ws.Cell(4, 5).GetDouble(), ws.Cell(7, 5).GetDouble() });
+                Assert.Equal(7, ws.LastRowUsed().RowNumber());
+            }
+        }
+
+        [Fact]
         public void PhaseChartWorkbookHoldsCostAndLabourOfTheCheckedProjects()
         {
             FindAntennas();
