@@ -433,7 +433,7 @@ namespace TrueViewerViewModels
                 ExcelData tmpEDCost = new ExcelData();
                 tmpEDCost.FillFromExcelData(tmpEDCompleteSet);
                 // Each chart gets its own ExcelData filled from the same complete set, and a
-                // different pair of column indexes is removed from each.
+                // different pair of column indexes (name and value) is kept in each.
                 tmpEDCost.RemoveUnusedColumns(new List<int>() { 0, 1 });
 
                 ExcelData tmpEDLaborRequirements = new ExcelData();
