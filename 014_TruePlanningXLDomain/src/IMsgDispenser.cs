@@ -19,8 +19,8 @@ namespace TruePlanningXLDomain
         void LogMsg(string msg);
         void SendErrMsg(string inMsg, string inDetail);
         /// <summary>
-        /// Returns nothing, so no yes/no answer is available from the call itself.
+        /// True when the handler of AskYesNoEvent answered yes.
         /// </summary>
-        void AskYesNo(String inMsg);
+        bool AskYesNo(String inMsg);
     }
 }

@@ -50,6 +50,7 @@ namespace TruePlanningXLDomain {
             foreach(string s in iV.Units) {
                 Units.Add(s);
             }
+            Calculators = new List<string>(iV.Calculators);
         }
 
         public int AllowZero { get; set; }
@@ -102,13 +103,13 @@ namespace TruePlanningXLDomain {
         public string GetFindingsHeader(string inName) {
             string header = inName + " (" + GetDataTypeString() + ";;Input)";
 
-            // Order matters: "NumbePerSoftwareSize;" must come before "SoftwareSize;". Otherwise
-            // it would become "NumbePerNumber;" and stay unmatched. The trailing ';' matches only
+            // Order matters: "NumberPerSoftwareSize;" must come before "SoftwareSize;". Otherwise
+            // it would become "NumberPerNumber;" and stay unmatched. The trailing ';' matches only
             // the end of the type token.
             List<string> keywords = new List<string>()
                 {
                     "NumberPerUnitWeight;",
-                    "NumbePerSoftwareSize;",
+                    "NumberPerSoftwareSize;",
                     "SoftwareSize;",
                     "Software Size;",
                     "HoursPerNumber;",
@@ -154,7 +155,7 @@ namespace TruePlanningXLDomain {
             // These named inputs are matched by name and type together, so other inputs of type
             // Number are unaffected.
             if(header.Contains("Component Type (Number;")) {
-                header = header.Replace("Component Type (Number;", "Component Type; (Text;");
+                header = header.Replace("Component Type (Number;", "Component Type (Text;");
             }
             if (header.Contains("Security Level (Number;")) {
                 header = header.Replace("Security Level (Number;", "Security Level (Text;");

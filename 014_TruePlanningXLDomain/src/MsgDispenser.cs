@@ -40,12 +40,15 @@ namespace TruePlanningXLDomain {
                 ErrorMsgEvent(this, new MsgDispencer_DisplayTwoPartMsgEventArgs(inMsg, inDetail));
             }
         }
-        public void AskYesNo(string inMsg) {
-            // Reset before every prompt. Nothing in this class sets it to true.
+        public bool AskYesNo(string inMsg) {
+            // Reset before every prompt; the handler answers through the event's IsYes.
             isYes = false;
             if(AskYesNoEvent != null) {
-                AskYesNoEvent(this, new MsgDispenser_DisplayMsgEventArgs(inMsg));
+                MsgDispenser_DisplayMsgEventArgs e = new MsgDispenser_DisplayMsgEventArgs(inMsg);
+                AskYesNoEvent(this, e);
+                isYes = e.IsYes;
             }
+            return isYes;
         }
     }
 }

@@ -643,7 +643,7 @@ namespace TruePlanningXLDomain
                     {
                         if (!this.selectedImpMet.ContainsKey(ord))
                         {
-                            InputMetricSelection ims = new InputMetricSelection() { Name = name, Type = typ, Order = ord };
+                            InputMetricSelection ims = new InputMetricSelection() { Name = name, Type = typ, Order = ord, FullPath = fpath };
                             this.selectedImpMet.Add(ord, ims);
                         }
                     }
@@ -663,7 +663,7 @@ namespace TruePlanningXLDomain
 
                     if (!this.pastImpMet.ContainsKey(ord))
                     {
-                        InputMetricSelection ims = new InputMetricSelection() { Name = name, Type = typ, Order = ord};
+                        InputMetricSelection ims = new InputMetricSelection() { Name = name, Type = typ, Order = ord, FullPath = fpath };
                         this.pastImpMet.Add(ord, ims);
                     }
                 }

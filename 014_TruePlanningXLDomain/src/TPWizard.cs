@@ -112,11 +112,11 @@ namespace TruePlanningXLDomain
             foreach (KeyValuePair<int, TPWizard> tp in tpWiz)
             {
                 // Reading starts one row below the set name, so input cells on the name row itself
-                // are not read. Column 1 holds the input name, column 2 the value, column 3 the
+                // are not read, and stops at the next set's name. Column 1 holds the input name, column 2 the value, column 3 the
                 // unit.
                 for (int i = tp.Key + 1; i < inExcel.RowCnt; i++)
                 {
-                    if (string.IsNullOrWhiteSpace(CO2S(ea, tp.Key, nameCol)) == true)
+                    if (string.IsNullOrWhiteSpace(CO2S(ea, i, nameCol)) == false)
                     {
                         break;
                     }
