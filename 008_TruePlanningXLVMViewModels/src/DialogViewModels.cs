@@ -201,14 +201,17 @@ namespace TruePlanningXLVM.ViewModels
     }
 
     /// <summary>
-    /// The columns of the input/metric sheet: each column is one input or metric, held as its
-    /// name, type and full path.
+    /// The columns of the input/metric sheet: each column is one input, metric or unit, held as
+    /// its name, type and full path ("type~!~name"). One column is the current one, which the
+    /// column calls work on.
     /// </summary>
     public class SelInputMetricsViewModel
     {
         private readonly string myTPVersion;
         private IBrain myBrain;
         private List<InputMetricSelection> myColumns = new List<InputMetricSelection>();
+        private int myCurrent;
+        private bool includeAllInputs, onlyOnCalculate, onlyOnOpen;
 
         public SelInputMetricsViewModel(string tpVersion, bool displayEmptyInpMetMsg)
         {
@@ -223,6 +226,10 @@ namespace TruePlanningXLVM.ViewModels
         {
             myBrain = brain;
             myColumns = selected.Values.ToList();
+            Preferences prefs = brain.GetPreferences();
+            includeAllInputs = prefs.IncludeAllInputs;
+            onlyOnCalculate = prefs.OnlyUpdateOutputsOnCalculate;
+            onlyOnOpen = prefs.OnlyUpdateOutputsOnOpen;
         }
 
         public void SetDisplayEmptyInpMetMsg(bool display)
@@ -236,6 +243,112 @@ namespace TruePlanningXLVM.ViewModels
             return myColumns.Select(c => new List<string> { c.Name, c.Type, c.FullPath }).ToList();
         }
 
+        public object[,] GetColumnData()
+        {
+            object[,] ret = new object[myColumns.Count, 3];
+            for (int i = 0; i < myColumns.Count; i++)
+            {
+                ret[i, 0] = myColumns[i].Name;
+                ret[i, 1] = myColumns[i].Type;
+                ret[i, 2] = myColumns[i].FullPath;
+            }
+            return ret;
+        }
+
+        /// <summary>
+        /// The children of a tree path: the kinds Input and Metric at the top, then the names
+        /// TruePlanning offers of that kind.
+        /// </summary>
+        public object[,] GetTreeData(string path)
+        {
+            List<string> items = string.IsNullOrEmpty(path)
+                ? new List<string> { TPXLConstants.InputTypeInput, TPXLConstants.InputTypeMetric }
+                : myBrain.GetCatalog(path);
+            return Column(items);
+        }
+
+        internal static object[,] Column(List<string> items)
+        {
+            object[,] ret = new object[items.Count, 1];
+            for (int i = 0; i < items.Count; i++)
+            {
+                ret[i, 0] = items[i];
+            }
+            return ret;
+        }
+
+        public void SetCurrentColumn(int colNumb)
+        {
+            myCurrent = colNumb;
+        }
+
+        public void AddColClicked()
+        {
+            myColumns.Add(Blank());
+            myCurrent = myColumns.Count - 1;
+        }
+
+        public void ClearColumn()
+        {
+            myColumns[myCurrent] = Blank();
+        }
+
+        public void RemoveColumn()
+        {
+            myColumns.RemoveAt(myCurrent);
+            myCurrent = Math.Max(0, Math.Min(myCurrent, myColumns.Count - 1));
+        }
+
+        public void RemoveAllColumns()
+        {
+            myColumns.Clear();
+            myCurrent = 0;
+        }
+
+        /// <summary>A unit column for the current input, right of it.</summary>
+        public void AddUnit()
+        {
+            InputMetricSelection input = myColumns[myCurrent];
+            string name = input.Name + TPXLConstants.UnitsStr;
+            myColumns.Insert(myCurrent + 1, new InputMetricSelection { Name = name, Type = TPXLConstants.InputTypeUnit, FullPath = TPXLConstants.InputTypeUnit + Constants.Delimiter + name });
+        }
+
+        /// <summary>Puts the input or metric at a tree path ("type~!~name") into the current column.</summary>
+        public void SetColumnData(string value, string type)
+        {
+            string[] parts = value.Split(new[] { Constants.Delimiter }, StringSplitOptions.None);
+            myColumns[myCurrent] = new InputMetricSelection { Name = parts.Last(), Type = parts.First(), FullPath = value };
+        }
+
+        /// <summary>Takes the columns of the Cost Objects sheet: the metrics TruePlanning names, the rest inputs.</summary>
+        public void ImportFromPBS()
+        {
+            ExcelData sheet = myBrain.GetSheetDataByName(Constants.SheetIdCostObject);
+            List<string> metrics = myBrain.GetCatalog(TPXLConstants.InputTypeMetric);
+            myColumns.Clear();
+            for (int c = 1; c < sheet.ColCnt; c++)
+            {
+                string name = Convert.ToString(sheet.Data[0, c]);
+                string type = metrics.Contains(name) ? TPXLConstants.InputTypeMetric : TPXLConstants.InputTypeInput;
+                myColumns.Add(new InputMetricSelection { Name = name, Type = type, FullPath = type + Constants.Delimiter + name });
+            }
+        }
+
+        public void IncludeAllInputsChanged(bool includeAll)
+        {
+            includeAllInputs = includeAll;
+        }
+
+        public void UpdateOutputsOnlyOnCalculate(bool onlyUpdate)
+        {
+            onlyOnCalculate = onlyUpdate;
+        }
+
+        public void UpdateOutputsOnlyOnOpen(bool onlyUpdate)
+        {
+            onlyOnOpen = onlyUpdate;
+        }
+
         public void RemoveColumns(List<int> columns)
         {
             myColumns = myColumns.Where((c, i) => !columns.Contains(i)).ToList();
@@ -246,16 +359,19 @@ namespace TruePlanningXLVM.ViewModels
             myColumns = inpMetData.Select(c => new InputMetricSelection { Name = c[0], Type = c[1], FullPath = c[2] }).ToList();
         }
 
-        /// <summary>Stores the columns, in their order, as the selected inputs and metrics.</summary>
+        /// <summary>Stores the columns, in their order, as the selected inputs and metrics, with the three choices.</summary>
         public void OKClicked()
         {
             Preferences prefs = myBrain.GetPreferences();
             prefs.selectedImpMet = new SortedDictionary<int, InputMetricSelection>();
-            for (int i = 0; i < myColumns.Count; i++)
+            foreach (InputMetricSelection column in myColumns.Where(c => c.Name != Constants.InputMetricSelectionBlank))
             {
-                myColumns[i].Order = i;
-                prefs.selectedImpMet.Add(i, myColumns[i]);
+                column.Order = prefs.selectedImpMet.Count;
+                prefs.selectedImpMet.Add(column.Order, column);
             }
+            prefs.IncludeAllInputs = includeAllInputs;
+            prefs.OnlyUpdateOutputsOnCalculate = onlyOnCalculate;
+            prefs.OnlyUpdateOutputsOnOpen = onlyOnOpen;
             myBrain.UpdatePreferences(prefs);
             myBrain.SavePreferenceData();
             IsCancled = false;
@@ -265,13 +381,22 @@ namespace TruePlanningXLVM.ViewModels
         {
             IsCancled = true;
         }
+
+        private static InputMetricSelection Blank()
+        {
+            return new InputMetricSelection { Name = Constants.InputMetricSelectionBlank, Type = "", FullPath = "" };
+        }
     }
 
-    /// <summary>The temporal inputs shown on the Temporals sheet, as full paths.</summary>
+    /// <summary>
+    /// The temporal inputs shown on the Temporals sheet, as full paths: one is picked in the tree
+    /// or the list, then added or removed.
+    /// </summary>
     public class TemporalSelectedViewModel
     {
         private readonly string myTPVersion;
         private IBrain myBrain;
+        private string myToAdd, myToRemove;
 
         public TemporalSelectedViewModel(string tpVersion)
         {
@@ -287,6 +412,26 @@ namespace TruePlanningXLVM.ViewModels
             SelectedTemporals = new List<string>(selected);
         }
 
+        public object[,] GetTreeData(string path) => SelInputMetricsViewModel.Column(myBrain.GetCatalog(TPXLConstants.InputTypeTemporal));
+        public object[,] GetSelectedTemporals() => SelInputMetricsViewModel.Column(SelectedTemporals);
+        public void SelectedToBeTreeNode(string temporal) { myToAdd = temporal; }
+        public void InputSelectedForRemoval(string temporal) { myToRemove = temporal; }
+
+        public void AddButtonPressed()
+        {
+            if (myToAdd != null && !SelectedTemporals.Contains(myToAdd)) SelectedTemporals.Add(myToAdd);
+        }
+
+        public void RemoveButtonPressed()
+        {
+            SelectedTemporals.Remove(myToRemove);
+        }
+
+        public void ClearButtonPressed()
+        {
+            SelectedTemporals.Clear();
+        }
+
         public void OKClicked()
         {
             IsCancled = false;
@@ -298,11 +443,15 @@ namespace TruePlanningXLVM.ViewModels
         }
     }
 
-    /// <summary>The calculators of the complete parameter set; OK stores them in the preferences.</summary>
+    /// <summary>
+    /// The calculators of the complete parameter set, picked and added or removed like the
+    /// temporals; OK stores them in the preferences.
+    /// </summary>
     public class CalculatorSelectedViewModel
     {
         private readonly string myTPVersion;
         private IBrain myBrain;
+        private string myToAdd, myToRemove;
 
         public CalculatorSelectedViewModel(string tpVersion)
         {
@@ -317,12 +466,43 @@ namespace TruePlanningXLVM.ViewModels
             SelectedCalculators = new SortedDictionary<int, CalculatorSelection>(selected);
         }
 
+        public object[,] GetTreeData(string path) => SelInputMetricsViewModel.Column(myBrain.GetCatalog(TPXLConstants.CalculatorType));
+        public object[,] GetSelectedCalculators() => SelInputMetricsViewModel.Column(SelectedCalculators.Values.Select(c => c.FullPath).ToList());
+        public void SelectedToBeTreeNode(string calculator) { myToAdd = calculator; }
+        public void CalculatorSelectedForRemoval(string calculator) { myToRemove = calculator; }
+
+        /// <summary>Adds the picked calculator ("catalog.name") after the others.</summary>
+        public void AddButtonPressed()
+        {
+            if (myToAdd == null || SelectedCalculators.Values.Any(c => c.FullPath == myToAdd)) return;
+            int order = SelectedCalculators.Count == 0 ? 0 : SelectedCalculators.Keys.Max() + 1;
+            string name = myToAdd.Split(new[] { Constants.CalculatorNameDelimiter }, StringSplitOptions.None).Last();
+            SelectedCalculators.Add(order, new CalculatorSelection { Name = name, Order = order, Type = TPXLConstants.CalculatorType, FullPath = myToAdd });
+        }
+
+        public void RemoveButtonPressed()
+        {
+            foreach (int key in SelectedCalculators.Where(c => c.Value.FullPath == myToRemove).Select(c => c.Key).ToList())
+            {
+                SelectedCalculators.Remove(key);
+            }
+        }
+
+        public void ClearButtonPressed()
+        {
+            SelectedCalculators.Clear();
+        }
+
         public void OKClicked()
         {
             Preferences prefs = myBrain.GetPreferences();
             prefs.UpdateSelectedCalculators(SelectedCalculators);
             myBrain.UpdatePreferences(prefs);
             myBrain.SavePreferenceData();
+        }
+
+        public void CancleClicked()
+        {
         }
     }
 

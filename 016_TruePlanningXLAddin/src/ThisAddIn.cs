@@ -53,7 +53,7 @@ namespace TruePlanningXLAddin
         return;
       if (Globals.ThisAddIn.Application.Workbooks.Count == 1)
         this.EnableButtons(false);
-      this.myMainVM.ExcelClosing(Globals.ThisAddIn.Application.ActiveWorkbook.Name);
+      this.myMainVM.ExcelClosing(Wb.Name);
     }
 
     private void ThisAddIn_Shutdown(object sender, EventArgs e)

@@ -8,10 +8,7 @@ namespace TruePlanningXLAddin
     using Microsoft.Office.Interop.Excel;
     using Microsoft.Office.Tools.Ribbon;
 
-    using TruePlanningXLVM.ViewModelInterfaces;
     using TruePlanningXLVM.ViewModels;
-    using TruePlanningXLVM.Adapters;
-    using TruePlanningXLVM.ViewModels.WpfUserControlModel;
 
 
 

@@ -93,5 +93,7 @@ namespace TruePlanningXLBrain
         List<int> FindMCOptimizerColumnsInInpMetData();
         List<List<string>> AddMCOptimizerColumnstoInpMetData(List<List<string>> inpMetData);
         void GetDetailedMCResults(int row);
+        /// <summary>The names TruePlanning offers of one kind: Input, Metric, Calculator or Temporal.</summary>
+        List<string> GetCatalog(string type);
     }
 }

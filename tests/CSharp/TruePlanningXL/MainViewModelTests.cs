@@ -94,6 +94,7 @@ namespace Program.Tests.TruePlanningXL
         public List<int> FindMCOptimizerColumnsInInpMetData() => new List<int>();
         public List<List<string>> AddMCOptimizerColumnstoInpMetData(List<List<string>> inpMetData) => inpMetData;
         public void GetDetailedMCResults(int row) { }
+        public List<string> GetCatalog(string type) => new List<string>();
     }
 
     public class MainViewModelTests

@@ -1,0 +1,33 @@
+using System;
+using System.Windows.Forms;
+using Microsoft.Office.Tools.Ribbon;
+using TruePlanningXLDomain;
+
+namespace TruePlanningXLAddin
+{
+    public sealed partial class ThisAddIn
+    {
+        /// <summary>The ribbon loads before Startup, as Excel loads it.</summary>
+        protected override IRibbonExtension[] CreateRibbonObjects()
+        {
+            return new IRibbonExtension[] { new TpXlRibbon() };
+        }
+
+        /// <summary>
+        /// Makes the engine and view model, joins Excel's workbook and sheet events to the add-in
+        /// and shows the view model's messages; the buttons work while a workbook is open.
+        /// </summary>
+        private void ThisAddIn_Startup(object sender, EventArgs e)
+        {
+            GetMainVM();
+            IMsgDispenser msg = GetMsgDispener();
+            msg.SendMsgEvent += (s, m) => MessageBox.Show(m.msg, "TruePlanningXL");
+            msg.ErrorMsgEvent += (s, m) => MessageBox.Show(m.Msg, "TruePlanningXL", MessageBoxButtons.OK, MessageBoxIcon.Error);
+            Application.WorkbookOpen += Application_WorkbookOpen;
+            Application.NewWorkbook += Application_WorkbookNew;
+            Application.WorkbookBeforeClose += Application_WorkbookBeforeClose;
+            Application.SheetChange += ThisAddIn_SheetChange;
+            EnableButtons(Application.Workbooks.Count > 0);
+        }
+    }
+}

@@ -1,0 +1,506 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using Microsoft.Office.Interop.Excel;
+using Newtonsoft.Json.Linq;
+using TruePlanningXLDAL;
+using TruePlanningXLDomain;
+using Mid = TPMidShared.Constants;
+
+namespace TruePlanningXLBrain
+{
+    /// <summary>
+    /// The add-in's model: the TruePlanning project, reached through TPMidApp_16_2, and the
+    /// active workbook's sheets. The Cost Objects sheet holds one row per cost object of the
+    /// project (row 2 on, in project order) and one column per selected input or metric, named in
+    /// row 1 after the Name column.
+    /// </summary>
+    public class Brain : IBrain
+    {
+        private const string NameHeader = "Name";
+
+        private static readonly Dictionary<string, string> Resources = new Dictionary<string, string>
+        {
+            { "Err_NoProjectOpen", "No TruePlanning project is open. Open or create a project first." },
+            { "Err_ProjectFromOlderVersionUseSaveAs", "The project was made by an older version of TruePlanning. Use Save As to save it." },
+            { "Err_SetupCalibrationInPreferences", "Calibration is not set up. Choose the calibration inputs and metric first." },
+            { "Err_RequiredInputColumnsNotFound", "The Cost Objects sheet lacks a column for the calibration input or metric." },
+            { "Err_Calibration_CalibrationInputNotSelected", "No calibration input is selected." },
+            { "Err_Calibration_CalibrationMetricNotSelected", "No calibration metric is selected." },
+            { "Err_NotEnoughDataToOpenSheet", "No inputs or metrics are selected, so there is no sheet to show the project on." },
+        };
+
+        private readonly Application myExcel;
+        private readonly IMsgDispenser myMsg;
+        private readonly IFileBridge myFiles;
+        private readonly IXmlBridge myXml;
+        private readonly ILogManager myLog;
+        private readonly string myPrefsPath;
+        private readonly TPMidClient myTP = new TPMidClient();
+
+        private Preferences myPrefs = new Preferences();
+        private string myTPFileName = "";
+        private string myOriginalWorkbook;
+        private string myCreateDefaults = ";;";
+        private string myAPIMessage = "";
+        private bool isAPI, excelDirty, projectDirty;
+        private CurrentOperation myOperation = CurrentOperation.NONE;
+        private readonly Dictionary<string, object[,]> myDirtyCells = new Dictionary<string, object[,]>();
+        private readonly HashSet<string> myCalculatorsToRun = new HashSet<string>();
+
+        public Brain(Application excel, IMsgDispenser msg, IFileBridge files, IXmlBridge xml, ILogManager log, string dataFolder)
+        {
+            myExcel = excel;
+            myMsg = msg;
+            myFiles = files;
+            myXml = xml;
+            myLog = log;
+            myPrefsPath = Path.Combine(dataFolder, Constants.preferenceFile);
+        }
+
+        #region Messages
+        public void SendMsg(string msg)
+        {
+            if (isAPI) myAPIMessage = msg; else myMsg.SendMsg(msg);
+        }
+
+        public void SendStatus(string status) => myMsg.SendStatus(status);
+        public void LogMsg(string msg) => myLog.Log(msg);
+
+        public void SendErrMsg(string msg, string detail)
+        {
+            myLog.Log(detail);
+            if (isAPI) myAPIMessage = msg; else myMsg.SendErrMsg(msg, detail);
+        }
+
+        public string LRS(string strName) => Resources.TryGetValue(strName, out string s) ? s : strName;
+
+        public void SetIsAPI(bool api)
+        {
+            if (api && !isAPI) myAPIMessage = "";
+            isAPI = api;
+        }
+
+        public string GetAPIMessage() => myAPIMessage;
+        public void SetCurrentOperation(CurrentOperation op) { myOperation = op; }
+        #endregion
+
+        #region Preferences
+        public void LoadPreferences()
+        {
+            string xml = myXml.ReadXml(myPrefsPath);
+            myPrefs = new Preferences();
+            if (xml != null) myPrefs.LoadFromXml(xml);
+        }
+
+        public Preferences GetPreferences() => myPrefs;
+        public void UpdatePreferences(Preferences prefs) { myPrefs = prefs; }
+        public void SavePreferenceData() => myXml.WriteXml(myPrefsPath, myPrefs.GetPreferencesAsXml());
+        public bool AnyInputMetricSelected() => myPrefs.AnyInputMetricsSeledted();
+
+        public void SetProjectDataPreferences(bool projectProperties, bool worksheetSets, bool escalations, bool uncertainty, bool attributes, bool notes)
+        {
+            myPrefs.ProjectProperties = projectProperties;
+            myPrefs.WorksheetSets = worksheetSets;
+            myPrefs.Escalations = escalations;
+            myPrefs.RiskResults = uncertainty;
+            myPrefs.Attributes = attributes;
+            myPrefs.Notes = notes;
+        }
+
+        public List<string> GetCreateProjectDefaultValues() => myCreateDefaults.Split(';').ToList();
+        public void SetCreateProjectDefaultValues(string values) { myCreateDefaults = values; }
+
+        public Tuple<List<string>, List<string>, List<string>> GetCreateProjectInfoLists()
+        {
+            JObject ret = myTP.Send(Mid.CmdGetGlobalEscalations, "");
+            return Tuple.Create(Strings(ret, "Countries"), Strings(ret, "Escalations"), Strings(ret, "Years"));
+        }
+        #endregion
+
+        #region Project
+        public bool IsProjectOpen() => !string.IsNullOrEmpty(myTPFileName);
+
+        public bool TestAndNotifyTPProjectOpen()
+        {
+            if (IsProjectOpen()) return true;
+            SendMsg(LRS("Err_NoProjectOpen"));
+            return false;
+        }
+
+        public string GetTPFileName() => myTPFileName;
+        public void SetTPFileName(string fileName) { myTPFileName = fileName; }
+        public bool GetProjectDirty() => projectDirty;
+
+        public bool OpenTruePlanningProject(string projectPath)
+        {
+            if (string.IsNullOrEmpty(projectPath) || !myFiles.FileExists(projectPath))
+            {
+                SendMsg("No project file at " + projectPath);
+                return false;
+            }
+            myTP.Send(Mid.CmdOpenProject, projectPath);
+            myTPFileName = projectPath;
+            projectDirty = false;
+            return true;
+        }
+
+        public void ApiOpenProjectForModelCenter()
+        {
+            OpenTruePlanningProject(myTPFileName);
+        }
+
+        public void CreateTruePlanningProject(string countryName, string escName, string pppYear, bool isMetricDefault, string fileName)
+        {
+            object[,] pbs = GetSheetDataByName(Constants.SheetIdCostObject).Data;
+            myTP.Send(Mid.CmdCreateproject, string.Join(";", fileName, countryName, escName, pppYear, isMetricDefault), GridMessage(pbs, 0));
+            myTPFileName = fileName;
+            projectDirty = true;
+        }
+
+        public void AddGlobalEscalationSet(string escName, string fileName) => myTP.Send(Mid.CmdAddGlobalEsc, escName + ";" + fileName);
+        public void RemoveGlobalEscalation(string escName) => myTP.Send(Mid.CmdRemoveGlobalEsc, escName);
+
+        public void SaveTruePlanningProject()
+        {
+            myTP.Send(Mid.CmdSaveProject, "");
+            projectDirty = false;
+        }
+
+        /// <summary>
+        /// Saves the project and goes on with a copy of it under the new name; false when no name
+        /// is given.
+        /// </summary>
+        public bool SaveAsTruePlanningProject(string fileName)
+        {
+            if (string.IsNullOrEmpty(fileName)) return false;
+            SaveTruePlanningProject();
+            myFiles.CopyFile(myTPFileName, fileName);
+            return OpenTruePlanningProject(fileName);
+        }
+
+        public void StopTruePlanning(string wbName)
+        {
+            myTP.Close();
+            myTPFileName = "";
+            projectDirty = false;
+            myOriginalWorkbook = null;
+        }
+
+        /// <summary>
+        /// Sends the inputs of the Cost Objects sheet to the project, calculates it and fills the
+        /// sheet from it again (only the metrics when the preferences say so).
+        /// </summary>
+        public void CalculateProject(bool fillExcel, bool isCreate, bool updateClones)
+        {
+            SendStatus("Updating project");
+            List<string> inputs = SelectedNames(TPXLConstants.InputTypeInput);
+            ExcelData sheet = GetSheetDataByName(Constants.SheetIdCostObject);
+            List<string> headers = Enumerable.Range(0, sheet.ColCnt).Select(c => Convert.ToString(sheet.Data[0, c])).ToList();
+            JArray grid = new JArray();
+            for (int i = 0; i < inputs.Count; i++)
+            {
+                int col = headers.IndexOf(inputs[i]);
+                for (int r = 1; col >= 0 && r < sheet.RowCnt; r++)
+                {
+                    if (sheet.Data[r, col] != null && Convert.ToString(sheet.Data[r, col]) != "")
+                    {
+                        grid.Add(new JArray(r - 1, i, JToken.FromObject(sheet.Data[r, col])));
+                    }
+                }
+            }
+            if (grid.Count > 0)
+            {
+                myTP.Send(Mid.CmdUpdateProject, Subset(inputs), new JObject { ["TupleCnt"] = grid.Count, ["Grid"] = grid });
+            }
+            SendStatus("Calculating project");
+            myTP.Send(Mid.CmdCalculateProject, myTPFileName);
+            projectDirty = true;
+            FillExcelFromProject(!myPrefs.OnlyUpdateOutputsOnCalculate);
+            excelDirty = false;
+            SendStatus("Calculation complete");
+        }
+
+        /// <summary>
+        /// Runs the calculators marked to run (all selected ones when allCalculators); false when
+        /// there was none to run.
+        /// </summary>
+        public bool RunCalculators(bool allCalculators)
+        {
+            List<string> calcs = allCalculators ? myPrefs.selCalculators.Values.Select(c => c.FullPath).ToList() : myCalculatorsToRun.ToList();
+            if (calcs.Count == 0) return false;
+            myTP.Send(Mid.CmdUpdateCalculatorData, myTPFileName + ";" + string.Join(";", calcs));
+            myCalculatorsToRun.Clear();
+            return true;
+        }
+
+        /// <summary>
+        /// Checks the calibration preferences against the Cost Objects sheet: an error key, or
+        /// which calibration is set up.
+        /// </summary>
+        public string SheetSetUpForCalibration()
+        {
+            if (string.IsNullOrEmpty(myPrefs.CalibrationInput_A)) return "Err_Calibration_CalibrationInputNotSelected";
+            if (string.IsNullOrEmpty(myPrefs.CalibrationMetric)) return "Err_Calibration_CalibrationMetricNotSelected";
+            if (!SheetExistsByID(Constants.SheetIdCostObject)) return "Err_NoCalibrationHeaders";
+            ExcelData sheet = GetSheetDataByName(Constants.SheetIdCostObject);
+            List<string> headers = Enumerable.Range(0, sheet.ColCnt).Select(c => Convert.ToString(sheet.Data[0, c])).ToList();
+            if (!headers.Contains(myPrefs.CalibrationInput_A) || !headers.Contains(myPrefs.CalibrationMetric)
+                || (myPrefs.DoubleCalib && !headers.Contains(myPrefs.CalibrationInput_B)))
+            {
+                return "Err_RequiredInputColumnsNotFound";
+            }
+            return myPrefs.DoubleCalib ? "DoubleCalibSetupValid" : "BasicCalibSetupValid";
+        }
+
+        public void CalibrateBasic(bool worksheetSetsChanged) => Calibrate(false);
+        public void CalibrateDouble(bool worksheetSetsChanged) => Calibrate(true);
+
+        private void Calibrate(bool both)
+        {
+            string data = string.Join(";", myTPFileName, myPrefs.CalibrationCO_A, myPrefs.CalibrationInput_A, myPrefs.CalibrationCO_Metric,
+                myPrefs.CalibrationMetric, myPrefs.CalibrationTolerance, myPrefs.CalibrationMaxTries, both ? myPrefs.CalibrationInput_B : "");
+            myTP.Send(Mid.CmdRunCalibrations, data);
+            projectDirty = true;
+            FillExcelFromProject(true);
+        }
+
+        public Tuple<string, string, string, string, string, List<string>, List<string>> GetCalculatorInputValues(string sheetName, int row, int col)
+        {
+            JObject ret = myTP.Send(Mid.CmdGetCalculatorInputData, string.Join(";", myTPFileName, sheetName, row, col));
+            return Tuple.Create((string)ret["CalcName"], (string)ret["InputName"], (string)ret["Value"], (string)ret["LookupName"],
+                (string)ret["Description"], Strings(ret, "Values"), Strings(ret, "FileValues"));
+        }
+        #endregion
+
+        #region Workbook
+        public bool GetExcelDirty() => excelDirty;
+        public void SetExcelDirty(bool dirty) { excelDirty = dirty; }
+        public string GetOriginalWorkBookName() => myOriginalWorkbook;
+        public void SetOriginalWorkbookName(string wbName) { myOriginalWorkbook = wbName; }
+
+        /// <summary>Keeps the last values written to a cell of a calculator or notes sheet.</summary>
+        public void SetDirtyDictionary(string sheetName, int row, int col, object[,] values)
+        {
+            myDirtyCells[sheetName + "!" + row + "," + col] = values;
+        }
+
+        /// <summary>The calculator of a changed calculator sheet runs on the next Run Calculators.</summary>
+        public void SetCalculatorRunYes(int row, int col, string sheetName, object[,] values)
+        {
+            myCalculatorsToRun.Add(sheetName);
+        }
+
+        /// <summary>A Cost Objects sheet whose first row names the cost objects' column.</summary>
+        public bool ValidPBSSheetExists()
+        {
+            if (!SheetExistsByID(Constants.SheetIdCostObject)) return false;
+            ExcelData sheet = GetSheetDataByName(Constants.SheetIdCostObject);
+            return Enumerable.Range(0, sheet.ColCnt).Any(c => Convert.ToString(sheet.Data[0, c]) == NameHeader);
+        }
+
+        public bool SheetExistsByID(string sheetId) => GetListOfSheets().Contains(sheetId);
+
+        /// <summary>The used cells of the sheet from A1, 0-based; empty when there is no such sheet.</summary>
+        public ExcelData GetSheetDataByName(string sheetName)
+        {
+            ExcelData ret = new ExcelData();
+            Worksheet sheet = FindSheet(sheetName);
+            if (sheet == null) return ret;
+            Range used = sheet.UsedRange;
+            int rows = used.Row + used.Rows.Count - 1, cols = used.Column + used.Columns.Count - 1;
+            ret.SetDataSize(rows, cols);
+            object value = sheet.get_Range(sheet.Cells[1, 1], sheet.Cells[rows, cols]).Value2;
+            if (value is Array block)
+            {
+                for (int r = 0; r < rows; r++)
+                    for (int c = 0; c < cols; c++)
+                        ret.Data[r, c] = block.GetValue(r + 1, c + 1);
+            }
+            else
+            {
+                ret.Data[0, 0] = value;
+            }
+            return ret;
+        }
+
+        public List<string> GetListOfSheets()
+        {
+            List<string> names = new List<string>();
+            if (myExcel.ActiveWorkbook == null) return names;
+            foreach (Worksheet ws in myExcel.ActiveWorkbook.Worksheets) names.Add(ws.Name);
+            return names;
+        }
+
+        public string GetCurrentSheet() => myExcel.ActiveWorkbook == null ? "" : (string)myExcel.ActiveSheet.Name;
+        public void SelectSheetByName(string sheetName) => FindSheet(sheetName)?.Activate();
+        public void SelectSheetById(string sheetId) => SelectSheetByName(sheetId);
+
+        public void UpdateCellOnSheet(string sheetName, int row, int col, string value)
+        {
+            FindSheet(sheetName).Cells[row, col].Value2 = value;
+        }
+
+        /// <summary>A Cost Objects sheet headed by Name and the selected inputs and metrics.</summary>
+        public void CreateCOSheets() => WriteCostObjectHeaders(SelectedNames(null));
+
+        /// <summary>As CreateCOSheets with every input of the project before the selected metrics.</summary>
+        public void CreateCOSheetAllInputs()
+        {
+            List<string> all = Strings(myTP.Send(Mid.CmdGetAllInputHeaders, myTPFileName), "Headers");
+            WriteCostObjectHeaders(all.Concat(SelectedNames(TPXLConstants.InputTypeMetric)).ToList());
+        }
+
+        /// <summary>The Temporal Cost Object sheet, headed by the selected temporal inputs, when any are selected.</summary>
+        public void CreateTemporalSheets()
+        {
+            if (myPrefs.selTemporalInputs.Count == 0) return;
+            WriteHeaders(Constants.SheetIdTemporalCO, new[] { NameHeader }.Concat(myPrefs.selTemporalInputs.Values.Select(t => t.Name)).ToList());
+        }
+
+        /// <summary>One sheet a selected calculator, named after it, with Calculator in A1.</summary>
+        public void CreateCalculatorSheets()
+        {
+            foreach (CalculatorSelection calc in myPrefs.selCalculators.Values)
+            {
+                WriteHeaders(calc.Name, new List<string> { Constants.SheetIdCalculator, calc.FullPath });
+            }
+        }
+
+        /// <summary>Writes the names and the selected inputs (when updateInputs) and metrics of each cost object.</summary>
+        public void FillExcelFromProject(bool updateInputs)
+        {
+            Worksheet sheet = FindSheet(Constants.SheetIdCostObject);
+            if (sheet == null || !IsProjectOpen()) return;
+            ExcelData current = GetSheetDataByName(Constants.SheetIdCostObject);
+            List<string> headers = Enumerable.Range(0, current.ColCnt).Select(c => Convert.ToString(current.Data[0, c])).ToList();
+            JObject names = myTP.Send(Mid.CmdGetAttributeData, myTPFileName);
+            foreach (JToken t in names["Grid"].Where(t => (int)t[1] == 0))
+            {
+                sheet.Cells[(int)t[0] + 2, headers.IndexOf(NameHeader) + 1].Value2 = (string)t[2];
+            }
+            if (updateInputs) FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeInput).Where(headers.Contains).ToList(), Mid.CmdGetInputSubset);
+            FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeMetric).Where(headers.Contains).ToList(), Mid.CmdGetMetricSubset);
+        }
+
+        public void FillExcelFromPreferences()
+        {
+            CreateCOSheets();
+            FillExcelFromProject(true);
+        }
+
+        public void FillPBSSheet() => FillExcelFromProject(false);
+
+        /// <summary>Every metric of the project, right of the Cost Objects sheet's columns.</summary>
+        public void FindingsFullLoad()
+        {
+            Worksheet sheet = FindSheet(Constants.SheetIdCostObject);
+            ExcelData current = GetSheetDataByName(Constants.SheetIdCostObject);
+            List<string> metrics = Strings(myTP.Send(Mid.CmdGetAllMetricHeaders, myTPFileName), "Headers");
+            for (int i = 0; i < metrics.Count; i++)
+            {
+                sheet.Cells[1, current.ColCnt + i + 1].Value2 = metrics[i];
+            }
+            foreach (JToken t in myTP.Send(Mid.CmdGetMetricData, myTPFileName)["Grid"])
+            {
+                sheet.Cells[(int)t[0] + 2, current.ColCnt + (int)t[1] + 1].Value2 = t[2].ToObject<object>();
+            }
+        }
+
+        public void InputDiff() => WriteGrid(Constants.InputDiffSheetName, myTP.Send(Mid.CmdGetInputDiffData, myTPFileName));
+        public void GetPivotData() => WriteGrid(Constants.SheetIdPivotTable, myTP.Send(Mid.CmdGetPivotData, myTPFileName));
+
+        /// <summary>The indexes of the selected inputs and metrics that the MC optimizer added.</summary>
+        public List<int> FindMCOptimizerColumnsInInpMetData() =>
+            myPrefs.selectedImpMet.Values.Select((s, i) => new { s, i }).Where(x => x.s.Type == Constants.SheetIdMCOptimizerData).Select(x => x.i).ToList();
+
+        public List<List<string>> AddMCOptimizerColumnstoInpMetData(List<List<string>> inpMetData)
+        {
+            List<string> names = Strings(myTP.Send(Mid.CmdGetMCOptimizerData, myTPFileName), "Headers");
+            return inpMetData.Concat(names.Select(n => new List<string> { n, Constants.SheetIdMCOptimizerData, n })).ToList();
+        }
+
+        public void GetDetailedMCResults(int row) =>
+            WriteGrid(Constants.SheetIdMCOptimizerData, myTP.Send(Mid.CmdGetMCOptimizerData, myTPFileName + ";" + (row - 2)));
+
+        public List<string> GetCatalog(string type)
+        {
+            string command = type == TPXLConstants.InputTypeMetric ? Mid.CmdGetAllMetricHeaders
+                : type == TPXLConstants.CalculatorType ? Mid.CmdGetCalcDefData : Mid.CmdGetAllInputHeaders;
+            return Strings(myTP.Send(command, myTPFileName), "Headers");
+        }
+        #endregion
+
+        #region Helpers
+        private Worksheet FindSheet(string name)
+        {
+            if (myExcel.ActiveWorkbook == null) return null;
+            foreach (Worksheet ws in myExcel.ActiveWorkbook.Worksheets)
+            {
+                if (ws.Name == name) return ws;
+            }
+            return null;
+        }
+
+        /// <summary>The names of the selected inputs and metrics of that type (all when null), in their order.</summary>
+        private List<string> SelectedNames(string type) =>
+            myPrefs.selectedImpMet.Values.Where(s => type == null || s.Type == type).Select(s => s.Name).ToList();
+
+        private string Subset(List<string> names) => myTPFileName + ";" + string.Join(";", names);
+
+        private void WriteCostObjectHeaders(List<string> names)
+        {
+            WriteHeaders(Constants.SheetIdCostObject, new[] { NameHeader }.Concat(names).ToList());
+        }
+
+        /// <summary>Empties the sheet (made when missing) and writes the headers into row 1.</summary>
+        private void WriteHeaders(string sheetName, List<string> headers)
+        {
+            Worksheet sheet = FindSheet(sheetName);
+            if (sheet == null)
+            {
+                sheet = (Worksheet)myExcel.ActiveWorkbook.Worksheets.Add();
+                sheet.Name = sheetName;
+            }
+            sheet.Cells.ClearContents();
+            for (int c = 0; c < headers.Count; c++)
+            {
+                sheet.Cells[1, c + 1].Value2 = headers[c];
+            }
+        }
+
+        private void FillColumns(Worksheet sheet, List<string> headers, List<string> names, string command)
+        {
+            if (names.Count == 0) return;
+            foreach (JToken t in myTP.Send(command, Subset(names))["Grid"])
+            {
+                sheet.Cells[(int)t[0] + 2, headers.IndexOf(names[(int)t[1]]) + 1].Value2 = t[2].ToObject<object>();
+            }
+        }
+
+        /// <summary>A sheet (emptied first) holding an answer's headers in row 1 and its grid below.</summary>
+        private void WriteGrid(string sheetName, JObject answer)
+        {
+            WriteHeaders(sheetName, Strings(answer, "Headers"));
+            Worksheet sheet = FindSheet(sheetName);
+            foreach (JToken t in answer["Grid"] ?? new JArray())
+            {
+                sheet.Cells[(int)t[0] + 2, (int)t[1] + 1].Value2 = t[2].ToObject<object>();
+            }
+        }
+
+        private static JObject GridMessage(object[,] grid, int firstRow)
+        {
+            JArray tuples = new JArray();
+            for (int r = firstRow; r < grid.GetLength(0); r++)
+                for (int c = 0; c < grid.GetLength(1); c++)
+                    if (grid[r, c] != null) tuples.Add(new JArray(r, c, JToken.FromObject(grid[r, c])));
+            return new JObject { ["RowCnt"] = grid.GetLength(0), ["TupleCnt"] = tuples.Count, ["Grid"] = tuples };
+        }
+
+        private static List<string> Strings(JObject msg, string name) =>
+            msg[name] == null ? new List<string>() : msg[name].Values<string>().ToList();
+        #endregion
+    }
+}

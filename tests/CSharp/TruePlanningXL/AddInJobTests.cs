@@ -1,0 +1,106 @@
+using System;
+using System.IO;
+using Microsoft.Office.Interop.Excel;
+using Microsoft.Office.Tools.Excel;
+using Microsoft.Win32;
+using TruePlanningXLAddin;
+using TrueViewerLib;
+using Xunit;
+using TP = TruePlanningApi_16_2;
+
+namespace Program.Tests.TruePlanningXL
+{
+    /// <summary>
+    /// The add-in loaded by Excel's stand-in, doing its jobs on a project made by the TruePlanning
+    /// stand-in through TPMidApp_16_2.
+    /// </summary>
+    [Collection("TrueViewer")]
+    public class AddInJobTests : IDisposable
+    {
+        readonly string Dir = Path.Combine(Path.GetTempPath(), "tpxl-" + Guid.NewGuid().ToString("N"));
+        const string RegPath = "SOFTWARE\\PRICE Systems";
+
+        public AddInJobTests()
+        {
+            Directory.CreateDirectory(Dir);
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
+            {
+                key.SetValue("AppDataPath", Dir);
+            }
+        }
+
+        public void Dispose()
+        {
+            Registry.CurrentUser.DeleteSubKeyTree(RegPath, false);
+            try { Directory.Delete(Dir, true); } catch (IOException) { }
+        }
+
+        /// <summary>A project with an assembly "Array" holding a hardware component "Antenna" of that weight.</summary>
+        string MakeProject(string name, double weight)
+        {
+            TP.Application app = new TP.Application();
+            TP.Project p = app.NewProject(name, null, null, Type.Missing, 0);
+            TP.CostObject root = null;
+            foreach (TP.CostObject co in p.CostObjects)
+            {
+                root = root ?? co;
+            }
+            TP.CostObject array = root.New(app.CostObjectDefinitions.ItemByName("Assembly"), "Array", TP.InsertAs.Child);
+            TP.CostObject antenna = array.New(app.CostObjectDefinitions.ItemByName("Hardware Component"), "Antenna", TP.InsertAs.Child);
+            antenna.Inputs.ItemByName("Weight").Value = weight;
+            p.Export(name, Dir);
+            return Path.Combine(Dir, name + ".tpprj");
+        }
+
+        static void SelectWeightAndCost(ITPXLApi api)
+        {
+            api.LaunchInputMetricSelector();
+            api.SelectInputsMetrics_AddColumn();
+            api.SelectInputsMetrics_SetColumnData("Input~!~Weight", "PBS");
+            api.SelectInputsMetrics_AddColumn();
+            api.SelectInputsMetrics_SetColumnData("Metric~!~Estimated Cost", "PBS");
+            api.SelectInputsMetrics_OK();
+        }
+
+        [Fact]
+        public void OpenChangeCalculateSaveAndClose()
+        {
+            string file = MakeProject("Radar", 100);
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                Assert.False(host.ClickButton("btn_Calc"));
+                Workbook wb = host.NewWorkbook();
+                var api = (ITPXLApi)host.AutomationObject;
+                SelectWeightAndCost(api);
+
+                api.OpenProject(file, false, null, null);
+                Assert.Equal("", api.GetAPIMessage());
+                object[,] sheet = api.GetSheetData("Cost Objects");
+                Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost" }, new[] { sheet[0, 0], sheet[0, 1], sheet[0, 2] });
+                Assert.Equal("Antenna", sheet[3, 0]);
+                Assert.Equal(100.0, sheet[3, 1]);
+
+                Assert.True(host.ClickButton("btn_Calc"));
+                double before = (double)api.GetSheetData("Cost Objects")[3, 2];
+                host.ChangeCells("B4", 250.0);
+                Assert.True(api.GetCalculatedFlag());
+                Assert.True(host.ClickButton("btn_Calc"));
+                Assert.False(api.GetCalculatedFlag());
+                Assert.True((double)api.GetSheetData("Cost Objects")[3, 2] > before);
+
+                Assert.True(host.ClickButton("btn_Save"));
+                Assert.False(api.GetProjectSavedFlag());
+                string copy = Path.Combine(Dir, "Radar2.tpprj");
+                api.SaveAsProject(false, copy);
+                Assert.Equal(copy, api.GetCurrentProject());
+
+                Assert.True(host.CloseWorkbook(wb));
+                Assert.Equal("", api.GetCurrentProject());
+                Assert.False(host.ClickButton("btn_Calc"));
+            }
+            var tp = new TP2016_2();
+            string weight = tp.ProcessCommand(JsonTools.GenerateSimpleJsonCmdString("GetInputSubset", Path.Combine(Dir, "Radar2.tpprj") + ";Weight"));
+            Assert.Contains("[2,0,250", weight.Replace(".0", ""));
+        }
+    }
+}
