@@ -14,6 +14,9 @@ namespace TruePlanningApi_16_2
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface IApplication
     {
+        /// <summary>The open projects.</summary>
+        Projects Projects { get; }
+
 
         /// <summary>
         /// Members of these ComImport interfaces have no managed body and are forwarded to the COM

@@ -65,6 +65,9 @@ namespace TruePlanningApi_16_2
         [DispId(36)]
         DateTime ExchangeRateYear { [DispId(36)] get; [DispId(36)] [param: In] set; }
 
+        /// <summary>The BOE configuration saved with the project (JSON text).</summary>
+        string BOEConfiguration { get; set; }
+
         // Methods
         [DispId(17)]
         void Save();
