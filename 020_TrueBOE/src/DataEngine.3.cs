@@ -9,7 +9,6 @@ using System.Windows;
 using TrueBOE.Model;
 using static TrueBOE.Model.Global;
 using SpreadsheetGear;
-using TrueBOE.Features;
 using Microsoft.WindowsAPICodePack.Dialogs;
 
 namespace TrueBOE

@@ -14,7 +14,6 @@ using Microsoft.Win32;
 using Newtonsoft.Json;
 using SpreadsheetGear;
 using TrueBOE.Model;
-using TrueBOE.Wizard;
 using Trendline;
 using Xceed.Wpf.Toolkit;
 using static TrueBOE.Model.Global;

@@ -1,6 +1,7 @@
+using CommonUtilities;
+
 namespace TrueBOE
 {
-	using CommonUtilities;
 	using Newtonsoft.Json.Linq;
 	using SpreadsheetGear;
 	using System;

@@ -5,13 +5,8 @@ using System.Linq;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 
-using TPApi;
-using TPApi.ToolPakClass;
-using TPApi.ToolPakClass.CostEstimation;
 
-using TrueBOE.Engine;
 using TrueBOE.Model;
-using TrueBOE.Forms;
 
 namespace TrueBOE
 {

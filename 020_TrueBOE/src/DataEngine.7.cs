@@ -8,11 +8,8 @@ using CommonUtilities;
 using CommonUtilities.Extensions;
 using TrueBOE.Model;
 using Newtonsoft.Json.Linq;
-using TrueBOE.Util;
 using PRICEChartLibrary;
-using CommonUtilities.DBAccess;
 using SpreadsheetGear.Drawing;
-using TrueBOE.View;
 using System.Data.SqlClient;
 
 namespace TrueBOE {

@@ -14,6 +14,7 @@ using TruePlanningApi_16_2;
 using TrueBOE.Model;
 using static TrueBOE.Model.Global;
 using IWorksheet = SpreadsheetGear.IWorksheet;
+using DataSet = System.Data.DataSet;
 namespace TrueBOE
 {
     public partial class DataEngine

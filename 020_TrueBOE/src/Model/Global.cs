@@ -37,6 +37,7 @@ namespace TrueBOE.Model
             Material = 1,
             OtherCost = 2,
             Unknown = 3,
+            Direct = 4,
         }
         /// <summary>
         /// Matching ignores case, and null, empty or unrecognized text gives Unknown. Labor is

@@ -1,5 +1,5 @@
 using Xceed.Wpf.Toolkit.PropertyGrid.Attributes;
-using Global;
+using static TrueBOE.Model.Global;
 
 namespace TrueBOE.Model
 {

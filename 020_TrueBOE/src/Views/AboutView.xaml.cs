@@ -2,8 +2,8 @@ using System;
 using System.Windows;
 using System.Windows.Controls;
 using TrueBOE.Model;
-using AldaVio;
-using TrueBOE.Model.Global;
+using static TrueBOE.Model.Global;
+using AldaVio.Utility;
 using System.Diagnostics;
 
 namespace TrueBOE.Views
