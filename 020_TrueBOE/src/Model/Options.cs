@@ -52,14 +52,14 @@ namespace TrueBOE.Model
                 // metadata, so the lock is shared by every Options instance, not just this one.
                 var property = TypeDescriptor.GetProperties(GetType())["ShowCEREquation"];
                 var attribute = (ReadOnlyAttribute)property.Attributes[typeof(ReadOnlyAttribute)];
-                var isReadOnly = attribute.GetType().GetField("isReadOnly",
+                var isReadOnly = attribute.GetType().GetField(ReadOnlyFieldName,
                 System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
                 // Equation and historical data stay locked while charts are off.
                 isReadOnly.SetValue(attribute, !_showChart);
 
                 property = TypeDescriptor.GetProperties(GetType())["ShowHistoricalData"];
                 attribute = (ReadOnlyAttribute)property.Attributes[typeof(ReadOnlyAttribute)];
-                isReadOnly = attribute.GetType().GetField("isReadOnly",
+                isReadOnly = attribute.GetType().GetField(ReadOnlyFieldName,
                 System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
                 isReadOnly.SetValue(attribute, !_showChart);
 
@@ -74,6 +74,14 @@ namespace TrueBOE.Model
         }
 
         private bool _showChart;
+
+        /// <summary>
+        /// The private field behind ReadOnlyAttribute.IsReadOnly: "isReadOnly" in the .NET
+        /// Framework, the property's backing field under Mono.
+        /// </summary>
+        private static readonly string ReadOnlyFieldName =
+            typeof(ReadOnlyAttribute).GetField("isReadOnly", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance) != null
+                ? "isReadOnly" : "<IsReadOnly>k__BackingField";
 
         /// <summary>
         /// ReadOnly(true) only affects the grid. Code can still assign this property at any time.
@@ -107,7 +115,7 @@ namespace TrueBOE.Model
                 // Statistics can be edited only while historical data is shown.
                 var property = TypeDescriptor.GetProperties(GetType())["ShowHistoricalDataStatistics"];
                 var attribute = (ReadOnlyAttribute)property.Attributes[typeof(ReadOnlyAttribute)];
-                var isReadOnly = attribute.GetType().GetField("isReadOnly",
+                var isReadOnly = attribute.GetType().GetField(ReadOnlyFieldName,
                 System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
                 isReadOnly.SetValue(attribute, !_showHistoricalData);
 
@@ -189,7 +197,7 @@ namespace TrueBOE.Model
                 }
                 var property = TypeDescriptor.GetProperties(GetType())["FirstLevel"];
                 var attribute = (ReadOnlyAttribute)property.Attributes[typeof(ReadOnlyAttribute)];
-                var isReadOnly = attribute.GetType().GetField("isReadOnly",
+                var isReadOnly = attribute.GetType().GetField(ReadOnlyFieldName,
                 System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
                 isReadOnly.SetValue(attribute, _WBSActRes);
             }
@@ -370,7 +378,7 @@ namespace TrueBOE.Model
         {
             var property = TypeDescriptor.GetProperties(GetType())[propertyName];
             var attribute = (ReadOnlyAttribute)property.Attributes[typeof(ReadOnlyAttribute)];
-            var isReadOnly = attribute.GetType().GetField("isReadOnly",
+            var isReadOnly = attribute.GetType().GetField(ReadOnlyFieldName,
                 System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
             isReadOnly.SetValue(attribute, readOnly);
         }

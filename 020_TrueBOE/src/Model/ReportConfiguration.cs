@@ -13,11 +13,8 @@ namespace TrueBOE.Model
         public UserConfiguration UserConfiguration { get; set; } = new UserConfiguration();
         public string DataSource { get; set; } = string.Empty;
         public List<string> MappingNames { get; } = new List<string>();
-        public string SelectMappingName
-        {
-            get { return UserConfiguration.SelectMappingName; }
-            set { UserConfiguration.SelectMappingName = value; }
-        }
+        /// <summary>The mapping chosen in the data source view; the user configuration keeps its own copy.</summary>
+        public string SelectMappingName { get; set; } = string.Empty;
         public string ReportPath { get; set; } = string.Empty;
         public string ReportName { get; set; } = string.Empty;
         public string CurrencySymbol { get; set; } = "$";
@@ -41,16 +38,16 @@ namespace TrueBOE.Model
             { NameDefinition.MappingItemID, typeof(string) },
             { NameDefinition.MappingItemName, typeof(string) },
             { NameDefinition.MappingItemIndent, typeof(int) },
-            { NameDefinition.FirstLevelCostObjectID, typeof(string) },
-            { NameDefinition.FirstLevelCostObjectName, typeof(string) },
-            { NameDefinition.CostObjectID, typeof(string) },
-            { NameDefinition.CostObjectName, typeof(string) },
-            { NameDefinition.ActivityID, typeof(string) },
-            { NameDefinition.ActivityName, typeof(string) },
             { NameDefinition.ResourceID, typeof(string) },
             { NameDefinition.ResourceName, typeof(string) },
             { NameDefinition.ResourceType, typeof(string) },
             { NameDefinition.DistributionType, typeof(string) },
+            { NameDefinition.ActivityID, typeof(string) },
+            { NameDefinition.ActivityName, typeof(string) },
+            { NameDefinition.CostObjectID, typeof(string) },
+            { NameDefinition.CostObjectName, typeof(string) },
+            { NameDefinition.FirstLevelCostObjectID, typeof(string) },
+            { NameDefinition.FirstLevelCostObjectName, typeof(string) },
             { NameDefinition.WorksheetSetName, typeof(string) },
             { NameDefinition.WorksheetCOName, typeof(string) },
             { NameDefinition.WorksheetActName, typeof(string) },
