@@ -467,9 +467,10 @@ namespace TrueBOE
                         var distinctValues = view.ToTable(true, NameDefinition.CostObjectID);
                         if (distinctValues != null)
                         {
-                            foreach (var distinctRow in distinctValues.Rows)
+                            foreach (DataRow distinctRow in distinctValues.Rows)
                             {
-                                var newRow = wbsCERSelectionJalvelinForCostObjectTable.Rows.Add(distinctRow);
+                                var newRow = wbsCERSelectionJalvelinForCostObjectTable.Rows.Add();
+                                newRow[NameDefinition.CostObjectID] = distinctRow[NameDefinition.CostObjectID];
                                 newRow[NameDefinition.MappingItemID] = wbsActId;
                             }
                         }

@@ -55,5 +55,20 @@ namespace Program.Tests.TrueBOE
             Assert.Equal(660.0, Convert.ToDouble(main.Cells[3, total].Value), 6);
             Assert.Equal(2359.5 * 3 + 660, _dataSource.ActivityIdToRowIndexesDict["A1"].TotalCost, 6);
         }
+
+        [Fact]
+        public void CERSelectionPerWBSActivityTakesTheCostObjectsOfItsResources()
+        {
+            var saved = new UserConfiguration { SelectMappingName = "M1" };
+            saved.Options.WBSActRes = true;
+            _project.BOEConfiguration = JsonConvert.SerializeObject(saved);
+
+            Open();
+
+            DataTable perActivity = _dataSource.CERDataSet.Tables[NameDefinition.CERSelectionForCostObjectsJalvelinTableName];
+            DataRow row = Assert.Single(perActivity.AsEnumerable());
+            Assert.Equal("1.1", row[NameDefinition.MappingItemID]);
+            Assert.Equal("1.1", row[NameDefinition.CostObjectID]);
+        }
     }
 }
