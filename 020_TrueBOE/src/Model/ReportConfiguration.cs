@@ -23,7 +23,7 @@ namespace TrueBOE.Model
         /// <summary>Set by Create: the data is loaded with the CER columns and their calculation.</summary>
         public bool CalculateCER { get; set; }
         /// <summary>Activity rows of the same name are summed into one row in the report.</summary>
-        public bool GroupByName { get; set; }
+        public bool GroupByName { get; set; } = true;
 
         public Dictionary<string, Type> MainDataColumnToDataTypeDict { get; } = new Dictionary<string, Type>();
         public Dictionary<string, Type> PBSDataColumnToDataTypeDict { get; } = new Dictionary<string, Type>
@@ -67,6 +67,7 @@ namespace TrueBOE.Model
             { NameDefinition.FirstLevelCostObjectID, typeof(string) },
             { NameDefinition.FirstLevelCostObjectName, typeof(string) },
             { NameDefinition.PercentageAssigned, typeof(double) },
+            { NameDefinition.PercentageOfTotal, typeof(double) },
             { NameDefinition.Labor, typeof(double) },
             { NameDefinition.Cost, typeof(double) },
         };

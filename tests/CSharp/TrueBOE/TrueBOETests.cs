@@ -70,5 +70,78 @@ namespace Program.Tests.TrueBOE
             Assert.Equal("1.1", row[NameDefinition.MappingItemID]);
             Assert.Equal("1.1", row[NameDefinition.CostObjectID]);
         }
+
+        [Fact]
+        public void CreateWritesTheWorkbookAndTheWordReport()
+        {
+            Open();
+            // Create reloads the data with the CER columns, then writes the report.
+            _configuration.CalculateCER = true;
+            _configuration.CreateMainDataColumnToDataTypeDict();
+            _engine.CreateReportData();
+            _engine.FillReportData();
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            Directory.CreateDirectory(folder);
+            _configuration.ReportPath = folder + Path.DirectorySeparatorChar;
+            _configuration.ReportName = "BOE";
+            var report = new ReportEngine(_dataSource, _configuration);
+
+            Call(report, "WriteoutExcelDataFile", _configuration.ReportPath, _configuration.ReportName);
+            WriteWordReport(report, Path.Combine(folder, "BOE.docx"));
+
+            using (var workbook = new ClosedXML.Excel.XLWorkbook(Path.Combine(folder, "BOE.xlsx")))
+            {
+                Assert.True(workbook.Worksheets.Contains("Main Data"));
+            }
+            string text = DocxText(Path.Combine(folder, "BOE.docx"));
+            Assert.Contains(NameDefinition.SummaryofMapping, text);
+            Assert.Contains("Engineer", text);
+            Assert.Contains(NameDefinition.APPENDIX, text);
+        }
+
+        /// <summary>
+        /// WriteoutWordReport's steps on the Word stand-in's document, behind its line that starts
+        /// Word through COM (which Mono can't).
+        /// </summary>
+        private static void WriteWordReport(ReportEngine report, string fileName)
+        {
+            var word = new Microsoft.Office.Interop.Word.ApplicationClass();
+            var document = word.Documents.Add();
+            Call(report, "PreDocumentFormatAdjust", document);
+            report.PageWidth = document.PageSetup.PageWidth;
+            report.LeftMargin = document.PageSetup.LeftMargin;
+            report.RightMargin = document.PageSetup.RightMargin;
+            Call(report, "WriteDocumentSummary", document);
+            Call(report, "InsertPageBreak", document);
+            Call(report, "AddTableOfContents", document);
+            Call(report, "InsertPageBreak", document);
+            Call(report, "WriteMappingSummary", document);
+            Call(report, "WriteItems", document, string.Empty, report.GetItemActColumnDict(), report.GetItemResColumnDict());
+            Call(report, "WriteAppendix", document);
+            Call(report, "PostDocumentFormatAdjust", document);
+            object name = fileName;
+            document.SaveAs(ref name);
+        }
+
+        private static object Call(object target, string method, params object[] arguments)
+        {
+            try
+            {
+                return target.GetType().GetMethod(method, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(target, arguments);
+            }
+            catch (System.Reflection.TargetInvocationException e)
+            {
+                System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e.InnerException).Throw();
+                throw;
+            }
+        }
+
+        private static string DocxText(string fileName)
+        {
+            using (var document = DocumentFormat.OpenXml.Packaging.WordprocessingDocument.Open(fileName, false))
+            {
+                return document.MainDocumentPart.Document.Body.InnerText;
+            }
+        }
     }
 }
