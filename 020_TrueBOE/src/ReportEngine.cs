@@ -2377,7 +2377,7 @@ namespace TrueBOE
 
                     //note: create an image using the chart bytearray directly failed. (will lead to out of memeory exception)
 
-                    string tempFilePath = System.IO.Path.GetTempPath() + string.Format("{0}{1}", new Guid(), NameDefinition.ExtensionJPEG);
+                    string tempFilePath = System.IO.Path.GetTempPath() + string.Format("{0}{1}", Guid.NewGuid(), NameDefinition.ExtensionJPEG);
                     image100.Save(tempFilePath);
 
                     // LinkToFile false and SaveWithDocument true embed the picture, which is why

@@ -112,7 +112,8 @@ namespace TrueBOE.Model
         public Dictionary<string, string> ReportTableActivityColumnDict { get; } = new Dictionary<string, string>
         {
             { NameDefinition.ActivityID, NameDefinition.ActivityID },
-            { NameDefinition.ActivityName, NameDefinition.Activity },
+            { NameDefinition.ActivityName, NameDefinition.ActivityName },
+            { NameDefinition.Labor, NameDefinition.GetItemWithUnit(NameDefinition.Labor, NameDefinition.Hours) },
             { NameDefinition.PercentageOfTotal, NameDefinition.PercentageOfTotal },
         };
         public Dictionary<string, string> ReportTableResourcesColumnDict { get; } = new Dictionary<string, string>();

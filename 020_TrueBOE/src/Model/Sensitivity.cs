@@ -71,7 +71,7 @@ namespace TrueBOE.Model
                 if (trendline != null)
                 {
                     trendline.TrendLineType = GetTrendLineType(options.EquationType, trendline);
-                    result.LiteralEquation = trendline.EquationForm;
+                    result.LiteralEquation = GetLiteralEquation(trendline);
                     result.Equation = trendline.TrendLineType + " : " + trendline.EquationForm;
                     result.CalculatedYValue = trendline.SolveForYValue(result.XValue);
                 }
@@ -97,6 +97,26 @@ namespace TrueBOE.Model
             if (equationType == Global.EquationType.Linear) return TrendLineType.Linear;
             string best = trendline.GetBestShownR2TrendlineTypeName();
             return best == string.Empty ? TrendLineType.Linear : (TrendLineType)Enum.Parse(typeof(TrendLineType), best);
+        }
+
+        /// <summary>The fitted equation with explicit operators, as a worksheet formula takes it: "y = 10*x + 5".</summary>
+        private static string GetLiteralEquation(TrendLineClass trendline)
+        {
+            string[] c = trendline.Coefficients.Select(v => v.ToString("R", CultureInfo.InvariantCulture)).ToArray();
+            if (c.Length == 0)
+            {
+                return string.Empty;
+            }
+            switch (trendline.TrendLineType)
+            {
+                case TrendLineType.Linear: return $"y = {c[0]}*x + {c[1]}";
+                case TrendLineType.Log: return $"y = {c[0]}*LN(x) + {c[1]}";
+                case TrendLineType.Exponential: return $"y = {c[0]}*EXP({c[1]}*x)";
+                case TrendLineType.Power: return $"y = {c[0]}*x^{c[1]}";
+                case TrendLineType.Polynomial2: return $"y = {c[0]}*x^2 + {c[1]}*x + {c[2]}";
+                case TrendLineType.Polynomial3: return $"y = {c[0]}*x^3 + {c[1]}*x^2 + {c[2]}*x + {c[3]}";
+                default: return $"y = {c[0]} + {c[1]}*x^{c[2]}";
+            }
         }
 
         private DataTable GetHistoricalData(string findingData, string yItem)

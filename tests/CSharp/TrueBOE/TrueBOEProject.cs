@@ -16,7 +16,8 @@ namespace Program.Tests.TrueBOE
     /// <summary>
     /// A TruePlanning project the tests make: one system with a hardware item whose activity
     /// "Design" has a labor resource (10 and 20 hours in Jan and Feb 2024) and a material resource
-    /// (500 in Jan), rates, a mapping "M1" of WBS 1 / 1.1 / 1.1.1, 1.1.2, and the BOE grids that
+    /// (500 in Jan), rates, a mapping "M1" of WBS 1 / 1.1 / 1.1.1, 1.1.2, the sensitivity of the
+    /// engineer's hours to the widget's weight (y = 10x + 5, weight 3) with historical data, and the BOE grids that
     /// TruePlanning answers for it. Open hands it to a DataEngine as the application.
     /// </summary>
     internal sealed class TrueBOEProject
@@ -57,6 +58,14 @@ namespace Program.Tests.TrueBOE
             ["yAxisItemName"] = "Design", ["yAxisItemGroupName"] = "Activities", ["yAxisItemShortName"] = "ActivityLaborRequirements", ["yAxisItemGroupShortName"] = "Activities",
         };
 
+        public static JObject Sensitivity() => new JObject
+        {
+            ["findingContentId"] = "F1", ["inputName"] = "Weight", ["inputDescription"] = "Weight of the widget", ["inputNotes"] = "", ["defaultValue"] = 2.0,
+            ["currentValue"] = new JObject { ["xAxisValue"] = 3.0 },
+            ["xAxisItemName"] = "Weight", ["xAxisItemShortName"] = "Weight", ["yAxisItemName"] = "Design", ["yAxisItemShortName"] = "ResourceLaborRequirements",
+            ["points"] = new JArray(new[] { 1.0, 2.0, 4.0, 5.0 }.Select(x => new JObject { ["xAxisValue"] = x, ["yValues"] = new JObject { ["Design:Engineer"] = 10 * x + 5 } })),
+        };
+
         /// <summary>The BOE grids, each a one-cell table of JSON named as TruePlanning names it.</summary>
         public DataSet BOEGrids()
         {
@@ -68,33 +77,37 @@ namespace Program.Tests.TrueBOE
                         new JObject { ["costObjectLevel"] = 1, ["costObjectName"] = "System", ["costObjectOrder"] = "1", ["costObjectDefinitionName"] = "System" },
                         new JObject { ["costObjectLevel"] = 2, ["costObjectName"] = "Widget", ["costObjectOrder"] = "1.1", ["costObjectDefinitionName"] = "Hardware Component" }),
                     ["resourcesData"] = new JArray(
-                        Resource("R1", "Engineer", "Labor", new[] { 10.0, 20.0 }, new[] { 1000.0, 2000.0 }),
-                        Resource("R2", "Parts", "Material", new[] { 0.0, 0.0 }, new[] { 500.0, 0.0 })),
+                        Resource("A1.1", "Engineer", "Labor", new[] { 10.0, 20.0 }, new[] { 1000.0, 2000.0 }),
+                        Resource("A1.2", "Parts", "Material", new[] { 0.0, 0.0 }, new[] { 500.0, 0.0 })),
                 },
                 ["DirectRates"] = new JObject
                 {
-                    ["directRates"] = new JArray(new JObject { ["resourceId"] = "R1", ["resourceName"] = "Engineer", ["distributionType"] = "Uniform", ["startPeriod"] = January, ["rates"] = new JArray(100.0, 100.0) }),
+                    ["directRates"] = new JArray(
+                        new JObject { ["resourceId"] = "A1.1", ["resourceName"] = "Engineer", ["distributionType"] = "Uniform", ["startPeriod"] = January, ["rates"] = new JArray(100.0, 100.0) },
+                        new JObject { ["resourceId"] = "A1.2", ["resourceName"] = "Parts", ["distributionType"] = "Uniform", ["startPeriod"] = January, ["rates"] = new JArray(1.0, 1.0) }),
                     ["startPeriodYear"] = 2024, ["startPeriodMonth"] = 1, ["endPeriodYear"] = 2024, ["endPeriodMonth"] = 2,
                 },
                 ["BurdenRates"] = new JObject
                 {
                     ["burdenRates"] = new JArray(
-                        new JObject { ["resourceId"] = "R1", ["worksheetResourceName"] = "Engineer", ["inputs"] = new JObject { ["Fringe"] = new JArray(0.3), ["Overhead"] = new JArray(0.5), ["Overtime"] = new JArray(0.1), ["General and Administrative"] = new JArray(0.1), ["Cost of Money"] = new JArray(0.0), ["Fee/Profit"] = new JArray(0.0) } },
-                        new JObject { ["resourceId"] = "R2", ["worksheetResourceName"] = "Parts", ["inputs"] = new JObject { ["Material Burden"] = new JArray(0.2), ["General and Administrative"] = new JArray(0.1), ["Cost of Money"] = new JArray(0.0), ["Fee/Profit"] = new JArray(0.0) } }),
+                        new JObject { ["resourceId"] = "A1.1", ["worksheetResourceName"] = "Engineer", ["inputs"] = new JObject { ["Fringe"] = new JArray(0.3), ["Overhead"] = new JArray(0.5), ["Overtime"] = new JArray(0.1), ["General and Administrative"] = new JArray(0.1), ["Cost of Money"] = new JArray(0.0), ["Fee/Profit"] = new JArray(0.0) } },
+                        new JObject { ["resourceId"] = "A1.2", ["worksheetResourceName"] = "Parts", ["inputs"] = new JObject { ["Material Burden"] = new JArray(0.2), ["General and Administrative"] = new JArray(0.1), ["Cost of Money"] = new JArray(0.0), ["Fee/Profit"] = new JArray(0.0) } }),
                     ["startPeriodYear"] = 2024, ["endPeriodYear"] = 2024,
                 },
                 ["CERSelection"] = new JObject
                 {
                     ["cerInfoForCostObjectTypes"] = new JArray(), ["cerInfoForCostObjects"] = new JArray(), ["cerSelectionForCostObjectTypes"] = new JArray(),
-                    ["cerSelectionsFindingData"] = new JArray(), ["cerSelectionJalvelinForCostObjects"] = new JArray(),
+                    ["cerSelectionsFindingData"] = new JArray(new JObject { ["findingContentId"] = "F1", ["findingData"] = "[[\"Old 1\",1,16],[\"Old 2\",2,24],[\"Old 3\",4,46]]" }),
+                    ["cerSelectionJalvelinForCostObjects"] = new JArray(),
                     ["cerSelectionForCostObjects"] = new JArray(CERSelection("1.1.1"), CERSelection("1.1.2")),
                 },
+                ["Sensitivity"] = new JObject { ["costObjects"] = new JArray(new JObject { ["costObjectId"] = "1.1", ["sensitivity"] = Sensitivity() }) },
                 ["ProjectProperties"] = new JObject { ["projectPropertiesProjectType"] = 0 },
                 ["Mapping_M1"] = new JObject
                 {
                     ["mappingResourceData"] = new JArray(
                         Mapping("1", "Program", 0, null, null, null, 0), Mapping("1.1", "Design", 1, null, null, null, 0),
-                        Mapping("1.1.1", "Engineer", 2, "R1", "Engineer", "Labor", 1.0), Mapping("1.1.2", "Parts", 2, "R2", "Parts", "Material", 1.0)),
+                        Mapping("1.1.1", "Engineer", 2, "A1.1", "Engineer", "Labor", 1.0), Mapping("1.1.2", "Parts", 2, "A1.2", "Parts", "Material", 1.0)),
                 },
             };
             var dataSet = new DataSet();

@@ -74,6 +74,19 @@ namespace Program.Tests.TrueBOE
         [Fact]
         public void CreateWritesTheWorkbookAndTheWordReport()
         {
+            var saved = new UserConfiguration { SelectMappingName = "M1" };
+            saved.Options.ShowHistoricalDataTable = true;
+            var selections = new WBSCERSelectionForCostObject { MappingName = "M1" };
+            foreach (string item in new[] { "1.1.1", "1.1.2" })
+            {
+                selections.CERSelectionForCostObjects.Add(new CERSelectionForCostObject
+                {
+                    MappingItemId = item, CostObjectId = "1.1", InputName = "Weight", XAxisItemName = "Weight", XAxisItemShortName = "Weight", XAxisItemGroupShortName = "Inputs",
+                    YAxisItemName = "Engineer", YAxisItemShortName = "ResourceLaborRequirements", YAxisItemGroupShortName = "Resources",
+                });
+            }
+            saved.WBSCERSelectionForCostObjects.Add(selections);
+            _project.BOEConfiguration = JsonConvert.SerializeObject(saved);
             Open();
             // Create reloads the data with the CER columns, then writes the report.
             _configuration.CalculateCER = true;
@@ -87,7 +100,17 @@ namespace Program.Tests.TrueBOE
             var report = new ReportEngine(_dataSource, _configuration);
 
             Call(report, "WriteoutExcelDataFile", _configuration.ReportPath, _configuration.ReportName);
-            WriteWordReport(report, Path.Combine(folder, "BOE.docx"));
+            // A picture another report left in the temp folder under a name of its own does not stop this one.
+            string otherPicture = Path.Combine(Path.GetTempPath(), Guid.Empty + NameDefinition.ExtensionJPEG);
+            Directory.CreateDirectory(otherPicture);
+            try
+            {
+                WriteWordReport(report, Path.Combine(folder, "BOE.docx"));
+            }
+            finally
+            {
+                Directory.Delete(otherPicture);
+            }
 
             using (var workbook = new ClosedXML.Excel.XLWorkbook(Path.Combine(folder, "BOE.xlsx")))
             {
@@ -97,6 +120,12 @@ namespace Program.Tests.TrueBOE
             Assert.Contains(NameDefinition.SummaryofMapping, text);
             Assert.Contains("Engineer", text);
             Assert.Contains(NameDefinition.APPENDIX, text);
+            Assert.Contains("y = 10x + 5", text);
+            Assert.Contains(NameDefinition.GoodnessOfFit, text);
+            using (var docx = System.IO.Compression.ZipFile.OpenRead(Path.Combine(folder, "BOE.docx")))
+            {
+                Assert.Contains(docx.Entries, e => e.FullName.Contains("media/"));
+            }
         }
 
         /// <summary>
