@@ -97,19 +97,53 @@ namespace TrueBOE
         }
 
         /// <summary>
-        /// Writes the burden rates: one quoted line a burden pool (resource and rate input) with its
-        /// rate of each year, from the Burden Rates table.
+        /// Writes the burden rates: one quoted line a burden pool of the direct-rate file and rate
+        /// input, with its rate of each year from the Burden Rates table. The pools are named as
+        /// the .ddr writer names them: per mapped resource item in WBSActRes mode, otherwise per
+        /// worksheet-set resource row.
         /// </summary>
         private void ExportProPricerBurdenRateFile(string burFileName, Project project, List<Task> tasks, Dictionary<Tuple<string, string, string>, SortedDictionary<DateTime, List<Tuple<int, double>>>> resIdToResInfoDict)
         {
             DataTable burdenRates = _reportDataSource.BurdenRatesDataTable;
+            var pools = new List<Tuple<string, IEnumerable<DataRow>>>();
+            if (_reportConfiguration.UserConfiguration.Options.WBSActRes)
+            {
+                foreach (var key in resIdToResInfoDict.Keys)
+                {
+                    var resourceIds = _reportDataSource.ResourceMappingDataMappingItemIdToRowsDict[key.Item1].Select(r => r[NameDefinition.ResourceID].ToString()).ToList();
+                    pools.Add(Tuple.Create<string, IEnumerable<DataRow>>($"{key.Item2}_{NameDefinition.BurdenPool}", burdenRates.AsEnumerable().Where(r => resourceIds.Contains(r[NameDefinition.ResourceID].ToString()))));
+                }
+            }
+            else
+            {
+                int ctr = 1;
+                string curWksht = string.Empty;
+                foreach (DataRow row in _reportDataSource.WorksheetSetsDataTable.Rows)
+                {
+                    if (row[NameDefinition.WS_Resource] == DBNull.Value)
+                    {
+                        continue;
+                    }
+                    if (curWksht != row[NameDefinition.WS_Worksheet].ToString())
+                    {
+                        curWksht = row[NameDefinition.WS_Worksheet].ToString();
+                        ctr = 1;
+                    }
+                    string resource = row[NameDefinition.WS_Resource].ToString();
+                    pools.Add(Tuple.Create<string, IEnumerable<DataRow>>($"{curWksht}_{ctr}_{resource}_{NameDefinition.BurdenPool}", burdenRates.AsEnumerable().Where(r => r[NameDefinition.WorksheetResourceName].ToString() == resource)));
+                    ctr++;
+                }
+            }
+
             List<DataColumn> yearColumns = burdenRates.Columns.Cast<DataColumn>().Where(c => int.TryParse(c.ColumnName, out _)).ToList();
             var lines = new List<string> { "\"Burden Pool\",\"Rate Input\"," + string.Join(",", yearColumns.Select(c => $"\"{c.ColumnName}\"")) };
-            foreach (DataRow row in burdenRates.Rows)
+            foreach (var pool in pools)
             {
-                string pool = $"{row[NameDefinition.WorksheetResourceName]}_{NameDefinition.BurdenPool}";
-                lines.Add($"\"{pool}\",\"{row[NameDefinition.WorksheetResourceInput]}\"," +
-                    string.Join(",", yearColumns.Select(c => $"\"{Convert.ToString(row[c], CultureInfo.InvariantCulture)}\"")));
+                foreach (DataRow row in pool.Item2)
+                {
+                    lines.Add($"\"{pool.Item1}\",\"{row[NameDefinition.WorksheetResourceInput]}\"," +
+                        string.Join(",", yearColumns.Select(c => $"\"{Convert.ToString(row[c], CultureInfo.InvariantCulture)}\"")));
+                }
             }
             File.WriteAllLines(burFileName, lines);
         }

@@ -102,6 +102,12 @@ namespace Program.Tests.TrueBOE
                     ["cerSelectionForCostObjects"] = new JArray(CERSelection("1.1.1"), CERSelection("1.1.2")),
                 },
                 ["Sensitivity"] = new JObject { ["costObjects"] = new JArray(new JObject { ["costObjectId"] = "1.1", ["sensitivity"] = Sensitivity() }) },
+                ["WorksheetSets"] = new JObject
+                {
+                    ["worksheetSets"] = new JArray(
+                        new JObject { ["worksheet"] = "WS1", ["costObject"] = "Widget", ["activity"] = "Design", ["resource"] = "Engineer", ["resourceType"] = "Labor", ["unitCost"] = 100.0, ["eby"] = January, ["2024-01-01"] = 100.0, ["2024-02-01"] = 110.0 },
+                        new JObject { ["worksheet"] = "WS1", ["costObject"] = "Widget", ["activity"] = "Design", ["resource"] = "Parts", ["resourceType"] = "Material", ["unitCost"] = 1.0, ["eby"] = null, ["2024-01-01"] = 1.0, ["2024-02-01"] = 1.0 }),
+                },
                 ["ProjectProperties"] = new JObject { ["projectPropertiesProjectType"] = 0 },
                 ["Mapping_M1"] = new JObject
                 {

@@ -172,5 +172,124 @@ namespace Program.Tests.TrueBOE
                 return document.MainDocumentPart.Document.Body.InnerText;
             }
         }
+
+        [Fact]
+        public void SaveKeepsTheConfigurationInTheProjectAndOpenReadsItBack()
+        {
+            Open();
+            _configuration.UserConfiguration.Options.ShowLaborCost = true;
+
+            _engine.SaveUserConfiguration(string.Empty);
+
+            Assert.Equal(1, _project.Saves);
+            var reopened = new ReportConfiguration();
+            DataEngine engine = _project.Engine(new ReportDataSource(), reopened);
+            engine.OpenProject("Estimate.tpprj");
+            engine.FillCER("M1");
+            Assert.True(reopened.UserConfiguration.Options.ShowLaborCost);
+            Assert.Equal("M1", reopened.UserConfiguration.SelectMappingName);
+        }
+
+        [Fact]
+        public void SaveOfAProjectOfAnUnknownTypeGoesToTheNewFile()
+        {
+            Open();
+            _dataSource.ProjectProperties.ProjectType = Global.ProjectTypes.UNKNOWN;
+            Assert.False(_engine.IsProjectCurrentVersion());
+
+            _engine.SaveUserConfiguration("Estimate 2.tpprj");
+
+            Assert.Equal("Estimate 2.tpprj", _project.SavedAs);
+            Assert.Equal(0, _project.Saves);
+        }
+
+        [Fact]
+        public void ProPricerExportWritesTheTaskResourceRateAndTimePhasedFiles()
+        {
+            Open();
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            Directory.CreateDirectory(folder);
+
+            _engine.ExportProPricerFiles(Path.Combine(folder, "Est.tsk"));
+
+            Assert.Contains("\"1.1\",\"Design\",\"1\"", File.ReadAllLines(Path.Combine(folder, "Est.tsk")));
+            var resources = System.Xml.Linq.XDocument.Load(Path.Combine(folder, "Est.xml")).Root.Elements("Resource").ToList();
+            Assert.Equal(new[] { "R1:Engineer", "R2:Parts" }, resources.Select(r => r.Attribute("Id").Value + ":" + r.Attribute("Name").Value));
+            string[] timePhased = File.ReadAllLines(Path.Combine(folder, "Est.csv"));
+            Assert.Contains("\"1.1\",\"R1\",\"02/01/2024\",\"20\",\"0\"", timePhased);
+            Assert.Contains("\"1.1\",\"R2\",\"01/01/2024\",\"0\",\"500\"", timePhased);
+            Assert.Contains("\"WS1_1_Engineer_Burden Pool\",\"Fringe\",\"0.3\"", File.ReadAllLines(Path.Combine(folder, "Est.bur")));
+            string[] directRates = File.ReadAllLines(Path.Combine(folder, "Est.ddr"));
+            Assert.StartsWith("\"WS1_1_Engineer\",\"Labor\"", directRates[0]);
+            Assert.EndsWith(",\"100\",\"110\"", directRates[0]);
+        }
+
+        [Fact]
+        public void OptionsChangeTheReportsResourceColumns()
+        {
+            Open();
+            Options edited = _configuration.UserConfiguration.Options.Clone();
+            edited.ShowLaborCost = true;
+            edited.ShowTotalCost = true;
+
+            // OptionsView's OK: the edits go into the live options, then the columns are rebuilt.
+            _configuration.UserConfiguration.Options.Copy(edited);
+            _configuration.CreateReportTableResourcesColumnDict();
+
+            Assert.Contains("Labor ($)", _configuration.ReportTableResourcesColumnDict.Keys);
+            Assert.Contains("Total ($)", _configuration.ReportTableResourcesColumnDict.Keys);
+        }
+
+        [Fact]
+        public void CERSelectionPerCostObjectTypeIsCopiedToItsCostObjects()
+        {
+            var saved = new UserConfiguration { SelectMappingName = "M1" };
+            var selections = new WBSCERSelectionForCostObject { MappingName = "M1" };
+            selections.CERSelectionForCostObjects.Add(new CERSelectionForCostObject { MappingItemId = "1.1.1", CostObjectId = "1.1", CostObjectDefinitionName = "Hardware Component" });
+            selections.CERSelectionForCostObjects.Add(new CERSelectionForCostObject { MappingItemId = "1.1.3", CostObjectId = "1.2", CostObjectDefinitionName = "Software Component", InputName = "Size" });
+            saved.WBSCERSelectionForCostObjects.Add(selections);
+            var byType = new CERSelectionsForCostObjectType { MappingName = "M1" };
+            byType.CERSelectionForCostObjectTypes.Add(new CERSelectionForCostObjectType { CostObjectDefinitionName = "Hardware Component", InputName = "Weight", XAxisItemShortName = "Weight", YAxisItemShortName = "ActivityCosts" });
+            saved.CERSelectionsForCostObjectTypes.Add(byType);
+            _configuration.UserConfiguration = saved;
+
+            new ReportEngine(_dataSource, _configuration).UpdateCERSelectionForCostObjects();
+
+            Assert.Equal("Weight", selections.CERSelectionForCostObjects[0].InputName);
+            Assert.Equal("ActivityCosts", selections.CERSelectionForCostObjects[0].YAxisItemShortName);
+            Assert.Equal("Size", selections.CERSelectionForCostObjects[1].InputName);
+        }
+
+        [Fact]
+        public void SensitivityFitsTheChosenEquationAndItsFitToHistoricalData()
+        {
+            Sensitivity sensitivity = Sensitivity.FromJson(TrueBOEProject.Sensitivity().ToString());
+            var options = new Options { EquationType = Global.EquationType.Power, ShowChart = false };
+
+            sensitivity.Calculate("[[\"Old 1\",1,16],[\"Old 2\",2,24],[\"Old 3\",4,46]]", options, null);
+
+            SensitivityResult power = sensitivity.XItemYItemToBytesDict[Tuple.Create("Weight", "Design:Engineer")];
+            Assert.StartsWith("Power", power.Equation);
+            Assert.Null(power.Bytes);
+
+            options.EquationType = Global.EquationType.BestR2;
+            sensitivity.Calculate("[[\"Old 1\",1,16],[\"Old 2\",2,24],[\"Old 3\",4,46]]", options, null);
+            SensitivityResult best = sensitivity.XItemYItemToBytesDict[Tuple.Create("Weight", "Design:Engineer")];
+            Assert.Equal("y = 10*x + 5", best.LiteralEquation);
+            Assert.Equal(35, best.CalculatedYValue, 9);
+            Assert.Equal(new[] { 15.0, 25.0, 45.0 }, best.ExpectedYValue.Select(v => Math.Round(v, 9)));
+
+            var fit = new AldaVio.Statistics.PRICEGoodnessOfFit(new[] { 1.0, 2, 4 }, new[] { 16.0, 24, 46 }, best.ExpectedYValue.ToArray(), true);
+            Assert.Equal(Math.Sqrt(3), fit.StandardError, 9);
+            double mean = (16 + 24 + 46) / 3.0;
+            Assert.Equal(1 - 3 / new[] { 16.0, 24, 46 }.Sum(y => (y - mean) * (y - mean)), fit.R2, 9);
+        }
+
+        [Fact]
+        public void TheLicenceCheckRefusesSoTheWindowCloses()
+        {
+            // MainWindow's CheckLicense passes only an empty message; the licence library refuses here.
+            Assert.False(string.IsNullOrEmpty(Global.LicenseInfo.ErrorMessage));
+        }
     }
 }
