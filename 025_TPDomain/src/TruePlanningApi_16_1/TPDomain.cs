@@ -162,6 +162,12 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.InteropServices.DispIdAttribute(13)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         System.Array GetColumnDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
+
+        int GetDataGridCount();
+
+        void SetGrid(int gridIndex, GridOptions options, object grid);
+
+        void ClearData();
     }
     
     /// <summary>
@@ -392,6 +398,8 @@ namespace TruePlanningApi_16_1 {
         [return: System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Interface)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         Escalation New([System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)] string Name, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.OptionalAttribute()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Interface)] Country Country, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.OptionalAttribute()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Struct)] object yearEconomics, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.OptionalAttribute()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Struct)] object startFiscalYear);
+
+        Escalation ItemByName(string name);
     }
     
     /// <summary>
@@ -435,6 +443,8 @@ namespace TruePlanningApi_16_1 {
             "ers, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         new System.Collections.IEnumerator GetEnumerator();
+
+        GlobalEscalation ItemByName(string name);
     }
     
     /// <summary>
@@ -452,6 +462,8 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.InteropServices.DispIdAttribute(4)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void SetFeatureValue([System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)] string featureName, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)] string Value);
+
+        void SetFeatureList(string featureName, string Value);
     }
     
     /// <summary>
@@ -550,6 +562,8 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.InteropServices.DispIdAttribute(28)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void CloseApplication();
+
+        Session Login(object connection);
     }
     
     /// <summary>
@@ -749,5 +763,7 @@ namespace TruePlanningApi_16_1 {
             [return: System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Struct)]
             get;
         }
+
+        Selections Selections { get; }
     }
 }

@@ -45,5 +45,9 @@ namespace TruePlanningApi_16_2
         CostObjectDefinition Definition { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(18)] get; }
         [DispId(20)]
         Attributes Attributes { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(20)] get; }
+
+        double LaborRequirement { get; }
+
+        bool IsWorksheetSetInherited { get; set; }
     }
 }
