@@ -126,6 +126,22 @@ namespace Program.Tests.TrueBOE
             return dataSet;
         }
 
+        /// <summary>The inputs changed from their defaults: the widget weighs 3 instead of 2.</summary>
+        private static DataSet InputDiff()
+        {
+            var dataSet = new DataSet();
+            DataTable table = dataSet.Tables.Add();
+            table.Columns.Add("InputDiff");
+            table.Rows.Add(new JObject
+            {
+                ["inputDiffData"] = new JArray(new JObject
+                {
+                    ["row"] = "1", ["costObjectName"] = "Widget", ["inputName"] = "Weight", ["defaultValue"] = "2", ["defaultUnits"] = "kg", ["value"] = "3", ["units"] = "kg", ["notes"] = "Heavier casing",
+                }),
+            }.ToString(Formatting.None));
+            return dataSet;
+        }
+
         private static DataSet MappingNames()
         {
             var dataSet = new DataSet();
@@ -161,7 +177,7 @@ namespace Program.Tests.TrueBOE
                 {
                     ["SetFeatureValue"] = f => Features[(string)f[0]] = (string)f[1],
                 }),
-                ["GetDataSet"] = a => Grids(_gridType == "CMappingNodeListViewBuilder" ? MappingNames() : BOEGrids()),
+                ["GetDataSet"] = a => Grids(_gridType == "CMappingNodeListViewBuilder" ? MappingNames() : _gridType == "CProjectElementInputDiffDataEngine" ? InputDiff() : BOEGrids()),
             });
         }
 

@@ -76,6 +76,7 @@ namespace Program.Tests.TrueBOE
         {
             var saved = new UserConfiguration { SelectMappingName = "M1" };
             saved.Options.ShowHistoricalDataTable = true;
+            saved.Options.IncludeInputDiff = true;
             var selections = new WBSCERSelectionForCostObject { MappingName = "M1" };
             foreach (string item in new[] { "1.1.1", "1.1.2" })
             {
@@ -122,6 +123,7 @@ namespace Program.Tests.TrueBOE
             Assert.Contains(NameDefinition.APPENDIX, text);
             Assert.Contains("y = 10x + 5", text);
             Assert.Contains(NameDefinition.GoodnessOfFit, text);
+            Assert.Contains("Heavier casing", text);
             using (var docx = System.IO.Compression.ZipFile.OpenRead(Path.Combine(folder, "BOE.docx")))
             {
                 Assert.Contains(docx.Entries, e => e.FullName.Contains("media/"));
@@ -146,6 +148,11 @@ namespace Program.Tests.TrueBOE
             Call(report, "InsertPageBreak", document);
             Call(report, "WriteMappingSummary", document);
             Call(report, "WriteItems", document, string.Empty, report.GetItemActColumnDict(), report.GetItemResColumnDict());
+            if (report.ReportConfiguration.UserConfiguration.Options.IncludeInputDiff)
+            {
+                Call(report, "InsertPageBreak", document);
+                Call(report, "WriteInputDiff", document);
+            }
             Call(report, "WriteAppendix", document);
             Call(report, "PostDocumentFormatAdjust", document);
             object name = fileName;
