@@ -10,8 +10,9 @@ using Xunit;
 
 namespace Program.Tests.TrueBOE
 {
-    public class TrueBOETests
+    public class TrueBOETests : IDisposable
     {
+        private readonly string _folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
         private readonly TrueBOEProject _project = new TrueBOEProject();
         private readonly ReportDataSource _dataSource = new ReportDataSource();
         private readonly ReportConfiguration _configuration = new ReportConfiguration();
@@ -22,6 +23,14 @@ namespace Program.Tests.TrueBOE
             var saved = new UserConfiguration { SelectMappingName = "M1" };
             _project.BOEConfiguration = JsonConvert.SerializeObject(saved);
             _engine = _project.Engine(_dataSource, _configuration);
+        }
+
+        public void Dispose()
+        {
+            if (Directory.Exists(_folder))
+            {
+                Directory.Delete(_folder, true);
+            }
         }
 
         /// <summary>Open as DataSourceView and MainWindow run it: open, choose the mapping, load.</summary>
@@ -94,7 +103,7 @@ namespace Program.Tests.TrueBOE
             _configuration.CreateMainDataColumnToDataTypeDict();
             _engine.CreateReportData();
             _engine.FillReportData();
-            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            string folder = _folder;
             Directory.CreateDirectory(folder);
             _configuration.ReportPath = folder + Path.DirectorySeparatorChar;
             _configuration.ReportName = "BOE";
@@ -214,7 +223,7 @@ namespace Program.Tests.TrueBOE
         public void ProPricerExportWritesTheTaskResourceRateAndTimePhasedFiles()
         {
             Open();
-            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            string folder = _folder;
             Directory.CreateDirectory(folder);
 
             _engine.ExportProPricerFiles(Path.Combine(folder, "Est.tsk"));
