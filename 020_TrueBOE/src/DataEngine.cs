@@ -14,6 +14,7 @@ using TruePlanningApi_16_2;
 using TrueBOE.Model;
 using static TrueBOE.Model.Global;
 using IWorksheet = SpreadsheetGear.IWorksheet;
+using DataSet = System.Data.DataSet;
 namespace TrueBOE
 {
     public partial class DataEngine
@@ -466,9 +467,10 @@ namespace TrueBOE
                         var distinctValues = view.ToTable(true, NameDefinition.CostObjectID);
                         if (distinctValues != null)
                         {
-                            foreach (var distinctRow in distinctValues.Rows)
+                            foreach (DataRow distinctRow in distinctValues.Rows)
                             {
-                                var newRow = wbsCERSelectionJalvelinForCostObjectTable.Rows.Add(distinctRow);
+                                var newRow = wbsCERSelectionJalvelinForCostObjectTable.Rows.Add();
+                                newRow[NameDefinition.CostObjectID] = distinctRow[NameDefinition.CostObjectID];
                                 newRow[NameDefinition.MappingItemID] = wbsActId;
                             }
                         }
