@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.IO.Pipes;
 using TPMidShared;
 using TrueViewerLib;
@@ -30,10 +31,27 @@ namespace TPMidApp_16_2
                 string line;
                 while ((line = reader.ReadLine()) != null && line != Constants.CmdClose)
                 {
-                    writer.WriteLine(engine.ProcessCommand(line).Replace("\r", " ").Replace("\n", " "));
+                    writer.WriteLine(Answer(engine, line).Replace("\r", " ").Replace("\n", " "));
                 }
             }
             return 0;
+        }
+
+        /// <summary>A new project is made here and then opened by TP2016_2; the rest is TP2016_2's.</summary>
+        private static string Answer(TP2016_2 engine, string line)
+        {
+            if (JsonTools.ProcessForCmdAndCmdData(line).FirstOrDefault() != Constants.CmdCreateproject)
+            {
+                return engine.ProcessCommand(line);
+            }
+            try
+            {
+                return engine.ProcessCommand(JsonTools.GenerateSimpleJsonCmdString(Constants.CmdOpenProject, ProjectCreator.Create(line)));
+            }
+            catch (Exception ex)
+            {
+                return JsonTools.GenerateSimpleJsonCmdString(Constants.CmdError, ex.ToString());
+            }
         }
 
         private static void Log(string msg)

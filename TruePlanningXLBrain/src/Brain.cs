@@ -153,9 +153,10 @@ namespace TruePlanningXLBrain
 
         public void CreateTruePlanningProject(string countryName, string escName, string pppYear, bool isMetricDefault, string fileName)
         {
+            // Named first, so a failed creation's file is the one the caller removes.
+            myTPFileName = fileName;
             object[,] pbs = GetSheetDataByName(Constants.SheetIdCostObject).Data;
             myTP.Send(Mid.CmdCreateproject, string.Join(";", fileName, countryName, escName, pppYear, isMetricDefault), GridMessage(pbs, 0));
-            myTPFileName = fileName;
             projectDirty = true;
         }
 

@@ -102,5 +102,41 @@ namespace Program.Tests.TruePlanningXL
             string weight = tp.ProcessCommand(JsonTools.GenerateSimpleJsonCmdString("GetInputSubset", Path.Combine(Dir, "Radar2.tpprj") + ";Weight"));
             Assert.Contains("[2,0,250", weight.Replace(".0", ""));
         }
+
+        [Fact]
+        public void CreateProjectFromTheCostObjectsSheetWithAnEscalationSet()
+        {
+            string file = Path.Combine(Dir, "Rover.tpprj");
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                Workbook wb = host.NewWorkbook();
+                ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
+                host.ChangeCells("A1:E4", new object[,]
+                {
+                    { "Level", "Name", "Definition Name", "Weight", "Estimated Cost" },
+                    { 0, "Rover", "System Folder", null, null },
+                    { 1, "Chassis", "Assembly", null, null },
+                    { 2, "Wheel", "Hardware Component", 40.0, null },
+                });
+                var api = (ITPXLApi)host.AutomationObject;
+                SelectWeightAndCost(api);
+
+                api.CreateProject("United States", "United States Escalation Table (2015)", "2015", file);
+
+                Assert.Equal("", api.GetAPIMessage());
+                Assert.Equal(file, api.GetCurrentProject());
+                object[,] sheet = api.GetSheetData("Cost Objects");
+                Assert.Equal("Wheel", sheet[3, 1]);
+                Assert.True((double)sheet[3, 4] > 0);
+                Assert.False(api.GetProjectSavedFlag());
+
+                api.CreateProject("Atlantis", "United States Escalation Table (2015)", "2015", Path.Combine(Dir, "Bad.tpprj"));
+                Assert.Contains("No country Atlantis", api.GetAPIMessage());
+                Assert.Equal(file, api.GetCurrentProject());
+                Assert.False(File.Exists(Path.Combine(Dir, "Bad.tpprj")));
+            }
+            string weight = new TP2016_2().ProcessCommand(JsonTools.GenerateSimpleJsonCmdString("GetInputSubset", file + ";Weight"));
+            Assert.Contains("[2,0,40", weight.Replace(".0", ""));
+        }
     }
 }
