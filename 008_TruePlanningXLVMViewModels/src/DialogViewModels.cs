@@ -390,7 +390,7 @@ namespace TruePlanningXLVM.ViewModels
 
     /// <summary>
     /// The temporal inputs shown on the Temporals sheet, as full paths: one is picked in the tree
-    /// or the list, then added or removed.
+    /// or the list, then added or removed; OK stores them in the preferences.
     /// </summary>
     public class TemporalSelectedViewModel
     {
@@ -432,8 +432,13 @@ namespace TruePlanningXLVM.ViewModels
             SelectedTemporals.Clear();
         }
 
+        /// <summary>Stores the selection in the preferences.</summary>
         public void OKClicked()
         {
+            Preferences prefs = myBrain.GetPreferences();
+            prefs.UpdateSelectedTemporalInputs(SelectedTemporals);
+            myBrain.UpdatePreferences(prefs);
+            myBrain.SavePreferenceData();
             IsCancled = false;
         }
 

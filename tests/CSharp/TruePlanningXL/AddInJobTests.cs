@@ -1,5 +1,7 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using Microsoft.Office.Interop.Excel;
 using Microsoft.Office.Tools.Excel;
 using Microsoft.Win32;
@@ -19,19 +21,25 @@ namespace Program.Tests.TruePlanningXL
     {
         readonly string Dir = Path.Combine(Path.GetTempPath(), "tpxl-" + Guid.NewGuid().ToString("N"));
         const string RegPath = "SOFTWARE\\PRICE Systems";
+        readonly object OldDataPath;
 
+        /// <summary>The add-in keeps its preferences in the folder that TruePlanning's registry key names.</summary>
         public AddInJobTests()
         {
             Directory.CreateDirectory(Dir);
             using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
             {
+                OldDataPath = key.GetValue("AppDataPath");
                 key.SetValue("AppDataPath", Dir);
             }
         }
 
         public void Dispose()
         {
-            Registry.CurrentUser.DeleteSubKeyTree(RegPath, false);
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
+            {
+                if (OldDataPath == null) key.DeleteValue("AppDataPath", false); else key.SetValue("AppDataPath", OldDataPath);
+            }
             try { Directory.Delete(Dir, true); } catch (IOException) { }
         }
 
@@ -137,6 +145,48 @@ namespace Program.Tests.TruePlanningXL
             }
             string weight = new TP2016_2().ProcessCommand(JsonTools.GenerateSimpleJsonCmdString("GetInputSubset", file + ";Weight"));
             Assert.Contains("[2,0,40", weight.Replace(".0", ""));
+        }
+
+        [Fact]
+        public void SelectionsAreKeptForTheNextSessionAndFindingsAddEveryMetric()
+        {
+            string file = MakeProject("Radar", 100);
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                Workbook wb = host.NewWorkbook();
+                var api = (ITPXLApi)host.AutomationObject;
+                SelectWeightAndCost(api);
+                api.OpenProject(file, false, null, null);
+                api.LaunchTemporalSelector();
+                api.SelectTemporals_SelectForAdd("Hardware~!~Weight~!~Weight");
+                api.SelectTemporals_Add();
+                api.SelectTemporals_OK();
+                api.LaunchCalculatorSelector();
+                api.SelectCalculators_SelectForAdd("Hardware.Mass Calculator");
+                api.SelectCalculators_Add();
+                api.SelectCalculators_OK();
+
+                api.GenerateFindingsSheet();
+                object[,] sheet = api.GetSheetData("Cost Objects");
+                List<object> headers = Enumerable.Range(0, sheet.GetLength(1)).Select(c => sheet[0, c]).ToList();
+                Assert.Equal(2, headers.Count(h => (string)h == "Estimated Cost"));
+                Assert.Equal(sheet[3, 2], sheet[3, headers.LastIndexOf("Estimated Cost")]);
+
+                api.InputDiff();
+                Assert.Contains("Invalid or no command", api.GetAPIMessage());
+                host.CloseWorkbook(wb);
+            }
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                host.NewWorkbook();
+                var api = (ITPXLApi)host.AutomationObject;
+                api.LaunchTemporalSelector();
+                Assert.Equal(new object[,] { { "Hardware~!~Weight~!~Weight" } }, api.SelectTemporals_GetSelectedTemporals());
+                api.LaunchCalculatorSelector();
+                Assert.Equal(new object[,] { { "Hardware.Mass Calculator" } }, api.SelectCalculators_GetSelectedCalculators());
+                api.LaunchInputMetricSelector();
+                Assert.Equal("Estimated Cost", api.SelectInputsMetrics_GetColumnData()[1, 0]);
+            }
         }
     }
 }
