@@ -55,7 +55,7 @@ namespace TruePlanningXLDomain {
             List<string> keywords = new List<string>()
                 {
                     "NumberPerUnitWeight;",
-                    "NumbePerSoftwareSize;",
+                    "NumberPerSoftwareSize;",
                     "SoftwareSize;",
                     "Software Size;",
                     "HoursPerNumber;",

@@ -14,12 +14,21 @@ namespace TruePlanningXLAddin
         }
 
         /// <summary>
-        /// Makes the engine and view model, joins Excel's workbook and sheet events to the add-in
-        /// and shows the view model's messages; the buttons work while a workbook is open.
+        /// Makes the engine and view model, joins Excel's workbook and sheet events to the add-in,
+        /// asks the two dirty-state questions and shows the view model's messages in message
+        /// boxes; the buttons work while a workbook is open.
         /// </summary>
         private void ThisAddIn_Startup(object sender, EventArgs e)
         {
-            GetMainVM();
+            GetMainVM().DirtyProjectHandlingEvent += (s, d) =>
+            {
+                DialogResult answer = MessageBox.Show("The TruePlanning project has unsaved changes. Save them?", "TruePlanningXL",
+                    MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question);
+                d.VM.userSelectedAction = answer == DialogResult.Yes ? d.VM.SaveStr : answer == DialogResult.No ? d.VM.IgnoreStr : d.VM.CancelStr;
+            };
+            myMainVM.DirtyExcelHandlingEvent += (s, d) => d.VM.Calculate =
+                MessageBox.Show("The sheets changed since the project was calculated. Calculate first?", "TruePlanningXL",
+                    MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes;
             IMsgDispenser msg = GetMsgDispener();
             msg.SendMsgEvent += (s, m) => MessageBox.Show(m.msg, "TruePlanningXL");
             msg.ErrorMsgEvent += (s, m) => MessageBox.Show(m.Msg, "TruePlanningXL", MessageBoxButtons.OK, MessageBoxIcon.Error);
