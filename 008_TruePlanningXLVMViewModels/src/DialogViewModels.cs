@@ -164,10 +164,21 @@ namespace TruePlanningXLVM.ViewModels
         }
 
         /// <summary>
-        /// Lays the calibration columns that the stored preferences name onto the sheets.
+        /// Selects the calibration inputs and metric where they are not selected yet, so the
+        /// sheets get their columns.
         /// </summary>
         public void CreateColumns()
         {
+            Preferences prefs = myBrain.GetPreferences();
+            var needed = new List<Tuple<string, string>> { Tuple.Create(CalibInputA, TPXLConstants.InputTypeInput), Tuple.Create(CalibMetric, TPXLConstants.InputTypeMetric) };
+            if (DoubleCalibCLicked) needed.Add(Tuple.Create(CalibInputB, TPXLConstants.InputTypeInput));
+            foreach (var n in needed.Where(n => !string.IsNullOrEmpty(n.Item1) && !prefs.selectedImpMet.Values.Any(s => s.Name == n.Item1)))
+            {
+                int order = prefs.selectedImpMet.Count == 0 ? 0 : prefs.selectedImpMet.Keys.Max() + 1;
+                prefs.selectedImpMet.Add(order, new InputMetricSelection { Name = n.Item1, Type = n.Item2, Order = order, FullPath = n.Item2 + Constants.Delimiter + n.Item1 });
+            }
+            myBrain.UpdatePreferences(prefs);
+            myBrain.SavePreferenceData();
             myBrain.FillExcelFromPreferences();
         }
     }
@@ -512,7 +523,8 @@ namespace TruePlanningXLVM.ViewModels
     }
 
     /// <summary>
-    /// Favourite reports of the cost object on the given row of the Cost Objects sheet.
+    /// The favourite reports of TruePlanning, for the cost object on a row of the Cost Objects
+    /// sheet.
     /// </summary>
     public class ReportsViewModel
     {
@@ -525,25 +537,9 @@ namespace TruePlanningXLVM.ViewModels
             myRow = row;
         }
 
-        /// <summary>
-        /// The favourite's columns (named on the sheet of that name, in its header row) for the
-        /// cost object's row of the Cost Objects sheet.
-        /// </summary>
         public object[,] CreateReportSheet(string favoriteName, int row)
         {
-            object[,] favorite = myBrain.GetSheetDataByName(favoriteName).Data;
-            object[,] costObjects = myBrain.GetSheetDataByName("Cost Objects").Data;
-            var headers = Enumerable.Range(0, costObjects.GetLength(1)).Select(c => Convert.ToString(costObjects[0, c])).ToList();
-            int cols = favorite.GetLength(1);
-            object[,] report = new object[2, cols];
-            for (int c = 0; c < cols; c++)
-            {
-                string header = Convert.ToString(favorite[0, c]);
-                int at = headers.IndexOf(header);
-                report[0, c] = header;
-                report[1, c] = at < 0 || row >= costObjects.GetLength(0) ? null : costObjects[row, at];
-            }
-            return report;
+            return myBrain.GetReport(favoriteName, row);
         }
     }
 }

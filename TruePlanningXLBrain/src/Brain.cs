@@ -431,6 +431,18 @@ namespace TruePlanningXLBrain
                 : type == TPXLConstants.CalculatorType ? Mid.CmdGetCalcDefData : Mid.CmdGetAllInputHeaders;
             return Strings(myTP.Send(command, myTPFileName), "Headers");
         }
+
+        public object[,] GetReport(string favoriteName, int row)
+        {
+            JObject answer = myTP.Send(Mid.CmdGetReportData, string.Join(";", myTPFileName, favoriteName, row - 2));
+            List<string> headers = Strings(answer, "Headers");
+            object[,] ret = new object[(int?)answer["RowCnt"] ?? 0, headers.Count];
+            foreach (JToken t in answer["Grid"] ?? new JArray())
+            {
+                ret[(int)t[0], (int)t[1]] = t[2].ToObject<object>();
+            }
+            return ret;
+        }
         #endregion
 
         #region Helpers

@@ -95,5 +95,7 @@ namespace TruePlanningXLBrain
         void GetDetailedMCResults(int row);
         /// <summary>The names TruePlanning offers of one kind: Input, Metric, Calculator or Temporal.</summary>
         List<string> GetCatalog(string type);
+        /// <summary>A favourite report of TruePlanning for the cost object on that row of the Cost Objects sheet.</summary>
+        object[,] GetReport(string favoriteName, int row);
     }
 }

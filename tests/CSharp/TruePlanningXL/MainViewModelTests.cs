@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using TruePlanningXLBrain;
 using TruePlanningXLDomain;
 using TruePlanningXLVM.ViewModels;
@@ -17,6 +18,7 @@ namespace Program.Tests.TruePlanningXL
         public bool ProjectDirty, ExcelDirty, OpenSucceeds = true, PbsValid = true;
         public CurrentOperation Operation;
         public Exception CreateFails;
+        public string CalibrationStatus = "BasicCalibSetupValid";
 
         void Call(string name) { Calls.Add(name); }
 
@@ -63,7 +65,7 @@ namespace Program.Tests.TruePlanningXL
         public void StopTruePlanning(string wbName) { Call("Stop"); FileName = ""; }
         public void CalculateProject(bool fillExcel, bool isCreate, bool updateClones) => Call("Calculate");
         public bool RunCalculators(bool allCalculators) { Call("RunCalculators"); return false; }
-        public string SheetSetUpForCalibration() => "";
+        public string SheetSetUpForCalibration() => CalibrationStatus;
         public void CalibrateBasic(bool worksheetSetsChanged) => Call("CalibrateBasic");
         public void CalibrateDouble(bool worksheetSetsChanged) => Call("CalibrateDouble");
         public Tuple<string, string, string, string, string, List<string>, List<string>> GetCalculatorInputValues(string sheetName, int row, int col) => null;
@@ -95,6 +97,7 @@ namespace Program.Tests.TruePlanningXL
         public List<List<string>> AddMCOptimizerColumnstoInpMetData(List<List<string>> inpMetData) => inpMetData;
         public void GetDetailedMCResults(int row) { }
         public List<string> GetCatalog(string type) => new List<string>();
+        public object[,] GetReport(string favoriteName, int row) => new object[0, 0];
     }
 
     public class MainViewModelTests
@@ -184,6 +187,28 @@ namespace Program.Tests.TruePlanningXL
 
             Assert.Equal(new List<string> { "Hardware~!~Labor~!~Rate" }, brain.Prefs.GetSelectedTemporalInputFullPaths());
             Assert.Contains("SavePreferenceData", brain.Calls);
+        }
+
+        [Fact]
+        public void CalibrationWithoutAnInputOpensTheSetupWhichSelectsItsColumns()
+        {
+            var brain = new RecordingBrain { FileName = "a.tpprj", CalibrationStatus = "Err_Calibration_CalibrationInputNotSelected" };
+            var vm = new MainViewModel(brain, "16.2");
+            vm.LaunchSetupCalibrationEvent += (s, e) =>
+            {
+                e.VM.CalibInputA = "Weight";
+                e.VM.CalibMetric = "Estimated Cost";
+                e.VM.CalibTolerance = 0.5;
+                e.VM.CreateColumnsClicked = true;
+                e.VM.Cancled = false;
+            };
+
+            vm.RunCalibration("Book1");
+
+            Assert.StartsWith("SendMsg Err_Calibration_CalibrationInputNotSelected", brain.Calls[0]);
+            Assert.DoesNotContain("CalibrateBasic", brain.Calls);
+            Assert.Equal(0.5, brain.Prefs.CalibrationTolerance);
+            Assert.Equal(new[] { "Input~!~Weight", "Metric~!~Estimated Cost" }, brain.Prefs.selectedImpMet.Values.Select(c => c.FullPath));
         }
 
         [Fact]
