@@ -89,6 +89,7 @@ namespace EMViewerTree
         {
             if (cmd == Commands.CreatePattern) new PatternCreate(this) { DataContext = mapper }.ShowDialog();
             else if (cmd == Commands.ApplyPattern) new PatternApply(this) { DataContext = mapper }.ShowDialog();
+            else if (cmd == Commands.EditMapping || cmd == Commands.MappingWorksheet) MappingGrid.Update();
             else vm.RunCommand(cmd);
         }
 
