@@ -95,27 +95,27 @@ namespace TruePlanningStandIn
 
         public static readonly Items<CostObjectDefinition> Definitions = new Items<CostObjectDefinition>(new[]
         {
-            Definition("System Folder", "System Folder", new[] { "Development", "Production" },
+            Definition("System Folder", new[] { "Development", "Production" },
                 Numeric("Labor Rate Factor", 1, 0.1, 10)),
-            Definition("Folder", "Folder", new string[0]),
-            Definition("Assembly", "Assembly", new[] { "Development", "Production" },
+            Definition("Folder", new string[0]),
+            Definition("Assembly", new[] { "Development", "Production" },
                 Numeric("Functional Complexity", 5, 0.5, 50), Numeric("Integration Complexity", 1, 0.1, 10)),
-            Definition("Hardware Component", "HardwareComponent", new[] { "Development", "Production", "Operation and Support" },
+            Definition("Hardware Component", new[] { "Development", "Production", "Operation and Support" },
                 Numeric("Weight", 100, 0, 100000, "Weight Calculator", "Unit Weight", "Units"), Numeric("Manufacturing Complexity", 5, 0.5, 50),
                 Numeric("Quantity", 1, 1, 10000), Choice("Equipment Type", "Electronic", "Electronic", "Mechanical"),
                 Temporal("Production Quantity")),
-            Definition("Software Component", "SoftwareComponent", new[] { "Development", "Operation and Support" },
+            Definition("Software Component", new[] { "Development", "Operation and Support" },
                 Numeric("New Code Size", 1000, 0, 10000000, "Size Calculator", "Function Points", "Lines Per Point"), Numeric("Adapted Code Size", 0, 0, 10000000),
                 Numeric("Reused Code Size", 0, 0, 10000000), Numeric("Deleted Code Size", 0, 0, 10000000), Numeric("Functional Complexity", 5, 0.5, 50),
                 Choice("Language", "C#", "C#", "C++", "Java")),
         });
 
-        private static CostObjectDefinition Definition(string name, string internalName, string[] activities, params InputDefinition[] inputs)
+        private static CostObjectDefinition Definition(string name, string[] activities, params InputDefinition[] inputs)
         {
             return new CostObjectDefinition
             {
                 Name = name,
-                InternalName = internalName,
+                InternalName = name,
                 InputDefinitions = new Items<InputDefinition>(inputs),
                 ActivityDefinitions = new Items<ActivityDefinition>(activities.Select(a => Activities[a])),
             };

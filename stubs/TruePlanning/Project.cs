@@ -152,7 +152,7 @@ namespace TruePlanningStandIn
         public void Export(string fileName, string filePath)
         {
             string name = fileName.EndsWith(".tpprj", StringComparison.OrdinalIgnoreCase) ? fileName : fileName + ".tpprj";
-            ProjectFile.Write(this, Path.Combine(filePath ?? string.Empty, name));
+            ProjectFile.Write(this, Path.Combine(filePath ?? string.Empty, name.TrimStart('\\', '/')));
         }
     }
 }

@@ -19,10 +19,12 @@ namespace TruePlanningStandIn
     public class StandInProxy : RealProxy, IRemotingTypeInfo
     {
         private readonly object target;
+        private readonly Type type;
 
         private StandInProxy(Type type, object target) : base(type)
         {
             this.target = target;
+            this.type = type;
         }
 
         public string TypeName { get; set; }
@@ -92,7 +94,7 @@ namespace TruePlanningStandIn
                 object result = Call(target, call.MethodName, args, method.DeclaringType);
                 if (method.ReturnType == typeof(IEnumerator))
                 {
-                    result = WrapItems((IEnumerator)result, ItemType(method.DeclaringType));
+                    result = WrapItems((IEnumerator)result, ItemType(method.DeclaringType == typeof(IEnumerable) ? type : method.DeclaringType));
                 }
                 else
                 {
