@@ -18,11 +18,11 @@ namespace TruePlanningStandIn
         TruePlanningApi_14_2.GlobalEscalations TruePlanningApi_14_2.IApplication.GlobalEscalations { get { return App.GlobalEscalations; } }
         TruePlanningApi_14_2.Countries TruePlanningApi_14_2.IApplication.Countries { get { return App.Countries; } }
         TruePlanningApi_14_2.CostObjectDefinitions TruePlanningApi_14_2.IApplication.CostObjectDefinitions { get { return App.CostObjectDefinitions; } }
-        TruePlanningApi_14_2.Project TruePlanningApi_14_2.IApplication.NewProject(string name, TruePlanningApi_14_2.Country country, TruePlanningApi_14_2.GlobalEscalation globalEscalation, object connString, int pppYear) { return App.NewProject(name, country, globalEscalation, connString, pppYear); }
-        TruePlanningApi_14_2.Project TruePlanningApi_14_2.IApplication.OpenProject(string filePath, object ownerName, object connString) { return App.OpenProject(filePath, ownerName, connString); }
-        TruePlanningApi_14_2.GridOptions TruePlanningApi_14_2.IApplication.NewGridOptions(string gridType) { return App.NewGridOptions(gridType); }
-        void TruePlanningApi_14_2.IApplication.GetGridOptions(TruePlanningApi_14_2.GridOptions gridOptions) { App.GetGridOptions(gridOptions); }
-        TruePlanningApi_14_2.DataSet TruePlanningApi_14_2.IApplication.GetDataSet(TruePlanningApi_14_2.GridOptions gridOptions) { return App.GetDataSet(gridOptions); }
+        TruePlanningApi_14_2.Project TruePlanningApi_14_2.IApplication.NewProject(string Name, TruePlanningApi_14_2.Country Country, TruePlanningApi_14_2.GlobalEscalation GlobalEscalation, object connString, int PPPYear) { return App.NewProject(Name, Country, GlobalEscalation, connString, PPPYear); }
+        TruePlanningApi_14_2.Project TruePlanningApi_14_2.IApplication.OpenProject(string filePath, object OwnerName, object connString) { return App.OpenProject(filePath, OwnerName, connString); }
+        TruePlanningApi_14_2.GridOptions TruePlanningApi_14_2.IApplication.NewGridOptions(string GridType) { return App.NewGridOptions(GridType); }
+        void TruePlanningApi_14_2.IApplication.GetGridOptions(TruePlanningApi_14_2.GridOptions GridOptions) { App.GetGridOptions(GridOptions); }
+        TruePlanningApi_14_2.DataSet TruePlanningApi_14_2.IApplication.GetDataSet(TruePlanningApi_14_2.GridOptions GridOptions) { return App.GetDataSet(GridOptions); }
         void TruePlanningApi_14_2.IApplication.CloseApplication() { App.CloseApplication(); }
         TruePlanningApi_14_2.Session TruePlanningApi_14_2.IApplication.Login(TruePlanningApi_14_2.Connection connection) { return App.Login(connection); }
     }
@@ -41,12 +41,14 @@ namespace TruePlanningStandIn
         TruePlanningApi_16_0.GlobalEscalations TruePlanningApi_16_0.IApplication.GlobalEscalations { get { return App.GlobalEscalations; } }
         TruePlanningApi_16_0.Countries TruePlanningApi_16_0.IApplication.Countries { get { return App.Countries; } }
         TruePlanningApi_16_0.CostObjectDefinitions TruePlanningApi_16_0.IApplication.CostObjectDefinitions { get { return App.CostObjectDefinitions; } }
-        TruePlanningApi_16_0.Project TruePlanningApi_16_0.IApplication.NewProject(string name, TruePlanningApi_16_0.Country country, TruePlanningApi_16_0.GlobalEscalation globalEscalation, object connString, int pppYear) { return App.NewProject(name, country, globalEscalation, connString, pppYear); }
-        TruePlanningApi_16_0.Project TruePlanningApi_16_0.IApplication.OpenProject(string filePath, object ownerName, object connString) { return App.OpenProject(filePath, ownerName, connString); }
-        TruePlanningApi_16_0.GridOptions TruePlanningApi_16_0.IApplication.NewGridOptions(string gridType) { return App.NewGridOptions(gridType); }
-        void TruePlanningApi_16_0.IApplication.GetGridOptions(TruePlanningApi_16_0.GridOptions gridOptions) { App.GetGridOptions(gridOptions); }
-        TruePlanningApi_16_0.DataSet TruePlanningApi_16_0.IApplication.GetDataSet(TruePlanningApi_16_0.GridOptions gridOptions) { return App.GetDataSet(gridOptions); }
+        TruePlanningApi_16_0.ActivityTypes TruePlanningApi_16_0.IApplication.ActivityTypes { get { return App.ActivityTypes; } }
+        TruePlanningApi_16_0.Project TruePlanningApi_16_0.IApplication.NewProject(string Name, TruePlanningApi_16_0.Country Country, TruePlanningApi_16_0.GlobalEscalation GlobalEscalation, object connString, int PPPYear) { return App.NewProject(Name, Country, GlobalEscalation, connString, PPPYear); }
+        TruePlanningApi_16_0.Project TruePlanningApi_16_0.IApplication.OpenProject(string filePath, object OwnerName, object connString) { return App.OpenProject(filePath, OwnerName, connString); }
+        TruePlanningApi_16_0.GridOptions TruePlanningApi_16_0.IApplication.NewGridOptions(string GridType) { return App.NewGridOptions(GridType); }
+        void TruePlanningApi_16_0.IApplication.GetGridOptions(TruePlanningApi_16_0.GridOptions GridOptions) { App.GetGridOptions(GridOptions); }
+        TruePlanningApi_16_0.DataSet TruePlanningApi_16_0.IApplication.GetDataSet(TruePlanningApi_16_0.GridOptions GridOptions) { return App.GetDataSet(GridOptions); }
         void TruePlanningApi_16_0.IApplication.CloseApplication() { App.CloseApplication(); }
+        TruePlanningApi_16_0.Session TruePlanningApi_16_0.IApplication.Login(TruePlanningApi_16_0.Connection connection) { return App.Login(connection); }
     }
 
     /// <summary>
@@ -62,12 +64,14 @@ namespace TruePlanningStandIn
         TruePlanningApi_16_1.GlobalEscalations TruePlanningApi_16_1.IApplication.GlobalEscalations { get { return App.GlobalEscalations; } }
         TruePlanningApi_16_1.Countries TruePlanningApi_16_1.IApplication.Countries { get { return App.Countries; } }
         TruePlanningApi_16_1.CostObjectDefinitions TruePlanningApi_16_1.IApplication.CostObjectDefinitions { get { return App.CostObjectDefinitions; } }
-        TruePlanningApi_16_1.Project TruePlanningApi_16_1.IApplication.NewProject(string name, TruePlanningApi_16_1.Country country, TruePlanningApi_16_1.GlobalEscalation globalEscalation, object connString, int pppYear) { return App.NewProject(name, country, globalEscalation, connString, pppYear); }
-        TruePlanningApi_16_1.Project TruePlanningApi_16_1.IApplication.OpenProject(string filePath, object ownerName, object connString) { return App.OpenProject(filePath, ownerName, connString); }
-        TruePlanningApi_16_1.GridOptions TruePlanningApi_16_1.IApplication.NewGridOptions(string gridType) { return App.NewGridOptions(gridType); }
-        void TruePlanningApi_16_1.IApplication.GetGridOptions(TruePlanningApi_16_1.GridOptions gridOptions) { App.GetGridOptions(gridOptions); }
-        TruePlanningApi_16_1.DataSet TruePlanningApi_16_1.IApplication.GetDataSet(TruePlanningApi_16_1.GridOptions gridOptions) { return App.GetDataSet(gridOptions); }
+        TruePlanningApi_16_1.ActivityTypes TruePlanningApi_16_1.IApplication.ActivityTypes { get { return App.ActivityTypes; } }
+        TruePlanningApi_16_1.Project TruePlanningApi_16_1.IApplication.NewProject(string Name, TruePlanningApi_16_1.Country Country, TruePlanningApi_16_1.GlobalEscalation GlobalEscalation, object connString, int PPPYear) { return App.NewProject(Name, Country, GlobalEscalation, connString, PPPYear); }
+        TruePlanningApi_16_1.Project TruePlanningApi_16_1.IApplication.OpenProject(string filePath, object OwnerName, object connString) { return App.OpenProject(filePath, OwnerName, connString); }
+        TruePlanningApi_16_1.GridOptions TruePlanningApi_16_1.IApplication.NewGridOptions(string GridType) { return App.NewGridOptions(GridType); }
+        void TruePlanningApi_16_1.IApplication.GetGridOptions(TruePlanningApi_16_1.GridOptions GridOptions) { App.GetGridOptions(GridOptions); }
+        TruePlanningApi_16_1.DataSet TruePlanningApi_16_1.IApplication.GetDataSet(TruePlanningApi_16_1.GridOptions GridOptions) { return App.GetDataSet(GridOptions); }
         void TruePlanningApi_16_1.IApplication.CloseApplication() { App.CloseApplication(); }
+        TruePlanningApi_16_1.Session TruePlanningApi_16_1.IApplication.Login(TruePlanningApi_16_1.Connection connection) { return App.Login(connection); }
     }
 
     /// <summary>
@@ -84,12 +88,16 @@ namespace TruePlanningStandIn
         TruePlanningApi_16_2.GlobalEscalations TruePlanningApi_16_2.IApplication.GlobalEscalations { get { return App.GlobalEscalations; } }
         TruePlanningApi_16_2.Countries TruePlanningApi_16_2.IApplication.Countries { get { return App.Countries; } }
         TruePlanningApi_16_2.CostObjectDefinitions TruePlanningApi_16_2.IApplication.CostObjectDefinitions { get { return App.CostObjectDefinitions; } }
-        TruePlanningApi_16_2.Project TruePlanningApi_16_2.IApplication.NewProject(string name, TruePlanningApi_16_2.Country country, TruePlanningApi_16_2.GlobalEscalation globalEscalation, object connString, int pppYear) { return App.NewProject(name, country, globalEscalation, connString, pppYear); }
-        TruePlanningApi_16_2.Project TruePlanningApi_16_2.IApplication.OpenProject(string filePath, object ownerName, object connString) { return App.OpenProject(filePath, ownerName, connString); }
-        TruePlanningApi_16_2.GridOptions TruePlanningApi_16_2.IApplication.NewGridOptions(string gridType) { return App.NewGridOptions(gridType); }
-        void TruePlanningApi_16_2.IApplication.GetGridOptions(TruePlanningApi_16_2.GridOptions gridOptions) { App.GetGridOptions(gridOptions); }
-        TruePlanningApi_16_2.DataSet TruePlanningApi_16_2.IApplication.GetDataSet(TruePlanningApi_16_2.GridOptions gridOptions) { return App.GetDataSet(gridOptions); }
+        TruePlanningApi_16_2.ActivityTypes TruePlanningApi_16_2.IApplication.ActivityTypes { get { return App.ActivityTypes; } }
+        TruePlanningApi_16_2.Projects TruePlanningApi_16_2.IApplication.Projects { get { return App.Projects; } }
+        TruePlanningApi_16_2.Project TruePlanningApi_16_2.IApplication.NewProject(string Name, TruePlanningApi_16_2.Country Country, TruePlanningApi_16_2.GlobalEscalation GlobalEscalation, object connString, int PPPYear) { return App.NewProject(Name, Country, GlobalEscalation, connString, PPPYear); }
+        TruePlanningApi_16_2.Project TruePlanningApi_16_2.IApplication.OpenProject(string filePath, object OwnerName, object connString) { return App.OpenProject(filePath, OwnerName, connString); }
+        TruePlanningApi_16_2.GridOptions TruePlanningApi_16_2.IApplication.NewGridOptions(string GridType) { return App.NewGridOptions(GridType); }
+        void TruePlanningApi_16_2.IApplication.GetGridOptions(TruePlanningApi_16_2.GridOptions GridOptions) { App.GetGridOptions(GridOptions); }
+        TruePlanningApi_16_2.DataSet TruePlanningApi_16_2.IApplication.GetDataSet(TruePlanningApi_16_2.GridOptions GridOptions) { return App.GetDataSet(GridOptions); }
         void TruePlanningApi_16_2.IApplication.CloseApplication() { App.CloseApplication(); }
+        TruePlanningApi_16_2.Session TruePlanningApi_16_2.IApplication.Login(TruePlanningApi_16_2.Connection connection) { return App.Login(connection); }
+        void TruePlanningApi_16_2.IApplication.CreateDataSet(TruePlanningApi_16_2.GridOptions GridOptions, object Grid) { App.CreateDataSet(GridOptions, Grid); }
     }
 
 }

@@ -67,6 +67,9 @@ namespace TruePlanningStandIn
     public class Connection
     {
         public string Name { get; set; }
+        public string DataServer { get { return "localhost"; } }
+        public string DataBase { get { return "TruePlanning"; } }
+        public string _GetConnectionString() { return "Data Source=" + DataServer + ";Initial Catalog=" + DataBase; }
     }
 
     public class Escalation
@@ -102,12 +105,23 @@ namespace TruePlanningStandIn
     {
         public MetricDefinition Definition { get; set; }
         public string Name { get { return Definition.Name; } }
+        public string Id { get { return Catalog.Id(Name); } }
+        public string Unit { get { return Name.Contains("Hours") ? "Hours" : "Currency"; } }
         public double Value { get; set; }
     }
 
     public class MetricDefinition
     {
         public string Name { get; set; }
+        public string InternalName { get { return Name.Replace(" ", "_"); } }
+        public int DataType { get { return Catalog.Number; } }
+    }
+
+    public class ActivityType
+    {
+        public string Name { get; set; }
+        public string Id { get { return Name; } }
+        public string InternalName { get { return Name; } }
     }
 
     public class CalculatorInput
@@ -136,6 +150,7 @@ namespace TruePlanningStandIn
     public class Input
     {
         public InputDefinition Definition { get; set; }
+        public string Id { get { return Definition.Id; } }
         public string Name { get { return Definition.Name; } }
         public object Value { get; set; }
         public object DefaultValue { get { return Definition.DefaultValue; } }

@@ -24,6 +24,7 @@ namespace TruePlanningStandIn
         public DateTime ExchangeRateYear { get; set; } = new DateTime(2016, 1, 1);
         public string OwnerName { get; set; } = Environment.UserName;
         public string InUseBy { get { return string.Empty; } }
+        public DateTime LastModified { get; set; }
         public bool LockState { get { return false; } }
         public string FilePath { get; set; }
         public Items<CostObject> CostObjects { get; private set; }
@@ -94,6 +95,7 @@ namespace TruePlanningStandIn
         /// </summary>
         public void Calculate()
         {
+            LastModified = DateTime.Now;
             int months = Math.Max(1, (EndDate.Year - StartDate.Year) * 12 + EndDate.Month - StartDate.Month + 1);
             foreach (CostObject co in CostObjects.List)
             {

@@ -13,6 +13,7 @@ namespace TruePlanningStandIn
         public Items<Country> Countries { get; } = new Items<Country>(Catalog.Countries);
         public Items<CostObjectDefinition> CostObjectDefinitions { get { return Catalog.Definitions; } }
         public ProjectList Projects { get; }
+        public Items<ActivityType> ActivityTypes { get; } = new Items<ActivityType>(new[] { "Development", "Production", "OperationAndSupport" }.Select(n => new ActivityType { Name = n }));
 
         public StandInApplication()
         {
@@ -94,6 +95,8 @@ namespace TruePlanningStandIn
         public Action<int, string, object> Setter;
 
         public int GetRowCount(int grid) { return Rows.Count; }
+        public int GetDataGridCount() { return 1; }
+        public void ClearData() { Rows.Clear(); }
 
         public object GetColumnDescriptor(int grid)
         {

@@ -35,6 +35,10 @@ namespace TruePlanningApi_14_2
     public interface Connection
     {
         string Name { get; }
+
+        string DataServer { get; }
+        string DataBase { get; }
+        string _GetConnectionString();
     }
 }
 

@@ -186,5 +186,7 @@ namespace TruePlanningApi_14_2
         }
 
         Selections Selections { get; }
+
+        string Id { get; }
     }
 }

@@ -32,5 +32,9 @@ namespace TruePlanningApi_14_2
             [MethodImpl(MethodImplOptions.InternalCall)]
             get;
         }
+
+        string Id { get; }
+        string Name { get; }
+        string Unit { get; }
     }
 }

@@ -22,5 +22,9 @@ namespace TruePlanningApi_14_2
             [MethodImpl(MethodImplOptions.InternalCall)]
             get;
         }
+
+        string InternalName { get; }
+
+        DataTypes DataType { get; }
     }
 }

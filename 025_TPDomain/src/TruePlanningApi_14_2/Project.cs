@@ -227,5 +227,7 @@ namespace TruePlanningApi_14_2
             [MethodImpl(MethodImplOptions.InternalCall)]
             get;
         }
+
+        DateTime LastModified { get; }
     }
 }

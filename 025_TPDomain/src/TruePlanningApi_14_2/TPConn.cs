@@ -121,6 +121,12 @@ namespace TruePlanningApi_14_2
         }
 
         double LaborRequirement { get; }
+        /// <summary>
+        /// Uses the same Currency scaling as CostObject.EstimatedCost: four decimal places, with a
+        /// raw 10000 read as 1m.
+        /// </summary>
+        [DispId(14)]
+        double EstimatedCost { [MethodImpl(MethodImplOptions.InternalCall)] [DispId(14)] get; }
     }
 
     [ComImport()]
@@ -345,6 +351,8 @@ namespace TruePlanningApi_14_2
         }
 
         Connection this[int index] { get; }
+
+        Connection ItemByName(string name);
     }
 
     [Guid("47E93669-4CB3-4CA4-AC2F-70F59E87BC2D")]
@@ -457,5 +465,11 @@ namespace TruePlanningApi_14_2
         double LaborRequirement { get; }
 
         bool IsWorksheetSetInherited { get; set; }
+        /// <summary>
+        /// Currency is an 8-byte integer scaled by 10,000, so values carry at most four decimal
+        /// places. For example, a raw 12345678 reads as 1234.5678m.
+        /// </summary>
+        [DispId(5)]
+        decimal EstimatedCost { [return: MarshalAs(UnmanagedType.Currency)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(5)] get; }
     }
 }

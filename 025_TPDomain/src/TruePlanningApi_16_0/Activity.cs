@@ -85,5 +85,12 @@ namespace TruePlanningApi_16_0
             [return: MarshalAs(UnmanagedType.Interface)]
             get;
         }
+        /// <summary>
+        /// Uses the same Currency scaling as CostObject.EstimatedCost: four decimal places, with a
+        /// raw 10000 read as 1m.
+        /// </summary>
+        [DispId(14)]
+        double EstimatedCost { [MethodImpl(MethodImplOptions.InternalCall)] [DispId(14)] get; }
+        double LaborRequirement { get; }
     }
 }

@@ -9,10 +9,13 @@ namespace TruePlanningApi_16_0
 
     [Guid("6209E8E3-3845-40CA-900E-3DE4A66103F3")]
     [ComImportAttribute()]
-    [DefaultMemberAttribute("Item")]
     public interface Connections : IEnumerable
     {
         [DispId(-531)]
         int Count { [MethodImpl(MethodImplOptions.InternalCall)] [DispId(-531)] get; }
+
+        Connection ItemByName(string name);
+
+        Connection this[int index] { get; }
     }
 }

@@ -45,5 +45,6 @@ namespace TruePlanningApi_16_0
         CostObjectDefinition Definition { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(18)] get; }
         [DispId(20)]
         Attributes Attributes { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(20)] get; }
+        double LaborRequirement { get; }
     }
 }

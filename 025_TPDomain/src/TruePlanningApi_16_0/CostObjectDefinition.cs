@@ -19,5 +19,7 @@ namespace TruePlanningApi_16_0
         InputDefinitions InputDefinitions { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(3)] get; }
         [DispId(8)]
         ActivityDefinitions ActivityDefinitions { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(8)] get; }
+
+        dynamic SmallIcon { get; }
     }
 }

@@ -103,5 +103,8 @@ namespace TruePlanningApi_16_0
         [System.Runtime.InteropServices.DispIdAttribute(28)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void CloseApplication();
+        Session Login(Connection connection);
+
+        ActivityTypes ActivityTypes { get; }
     }
 }

@@ -184,5 +184,7 @@ namespace TruePlanningApi_16_0
             [return: System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Struct)]
             get;
         }
+
+        string Id { get; }
     }
 }

@@ -24,5 +24,9 @@ namespace TruePlanningApi_16_0
             [MethodImpl(MethodImplOptions.InternalCall)]
             get;
         }
+
+        string InternalName { get; }
+
+        DataTypes DataType { get; }
     }
 }

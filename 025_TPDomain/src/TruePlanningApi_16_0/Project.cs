@@ -229,5 +229,7 @@ namespace TruePlanningApi_16_0
             [MethodImpl(MethodImplOptions.InternalCall)]
             get;
         }
+
+        DateTime LastModified { get; }
     }
 }

@@ -158,11 +158,14 @@ namespace TruePlanningApi_16_1
 
     [Guid("6209E8E3-3845-40CA-900E-3DE4A66103F3")]
     [ComImportAttribute()]
-    [DefaultMemberAttribute("Item")]
     public interface Connections : IEnumerable
     {
         [DispId(-531)]
         int Count { [MethodImpl(MethodImplOptions.InternalCall)] [DispId(-531)] get; }
+
+        Connection ItemByName(string name);
+
+        Connection this[int index] { get; }
     }
 
     [Guid("77C64DF0-7D11-48B8-B862-06064FAA06C9")]
@@ -221,6 +224,8 @@ namespace TruePlanningApi_16_1
         InputDefinitions InputDefinitions { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(3)] get; }
         [DispId(8)]
         ActivityDefinitions ActivityDefinitions { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(8)] get; }
+
+        dynamic SmallIcon { get; }
     }
 
     [Guid("D08F7C52-2A89-485C-AAA4-BD35FD5ABBC0")]

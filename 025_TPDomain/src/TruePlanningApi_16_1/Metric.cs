@@ -34,5 +34,9 @@ namespace TruePlanningApi_16_1
             [MethodImpl(MethodImplOptions.InternalCall)]
             get;
         }
+
+        string Id { get; }
+        string Name { get; }
+        string Unit { get; }
     }
 }

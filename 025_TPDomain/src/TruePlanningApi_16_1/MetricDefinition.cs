@@ -24,5 +24,9 @@ namespace TruePlanningApi_16_1
             [MethodImpl(MethodImplOptions.InternalCall)]
             get;
         }
+
+        DataTypes DataType { get; }
+
+        string InternalName { get; }
     }
 }

@@ -231,5 +231,7 @@ namespace TruePlanningApi_16_1
         }
 
         void SaveAs(string newName);
+
+        DateTime LastModified { get; }
     }
 }

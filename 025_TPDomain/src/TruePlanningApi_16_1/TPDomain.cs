@@ -127,6 +127,8 @@ namespace TruePlanningApi_16_1 {
             [return: System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)]
             get;
         }
+
+        string CurrencySymbol { get; }
     }
     
     /// <summary>
@@ -162,6 +164,12 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.InteropServices.DispIdAttribute(13)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         System.Array GetColumnDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
+
+        int GetRowCount(int Index);
+        void SetGrid(int Index, GridOptions GridOptions, object Grid);
+
+        int GetDataGridCount();
+        void ClearData();
     }
     
     /// <summary>
@@ -456,6 +464,8 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.InteropServices.DispIdAttribute(4)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void SetFeatureValue([System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)] string featureName, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)] string Value);
+
+        void SetFeatureList(string featureName, object Value);
     }
     
     /// <summary>
@@ -554,6 +564,10 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.InteropServices.DispIdAttribute(28)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void CloseApplication();
+
+        Session Login(Connection connection);
+
+        ActivityTypes ActivityTypes { get; }
     }
     
     /// <summary>
@@ -755,5 +769,7 @@ namespace TruePlanningApi_16_1 {
         }
 
         Selections Selections { get; }
+
+        string Id { get; }
     }
 }

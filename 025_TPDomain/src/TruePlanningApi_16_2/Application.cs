@@ -47,3 +47,27 @@ namespace TruePlanningApi_16_2
         string Name { get; }
     }
 }
+
+namespace TruePlanningApi_16_2
+{
+    using System.Collections;
+    using System.Runtime.InteropServices;
+
+    /// <summary>
+    /// The activity types the application knows, looked up by their ActivityTypeEnum value.
+    /// </summary>
+    [ComImport]
+    [Guid("17924634-09C3-4D4D-B40A-99736B4B8FA3")]
+    public interface ActivityTypes : IEnumerable
+    {
+        ActivityType ItemById(ActivityTypeEnum id);
+    }
+
+    [ComImport]
+    [Guid("B230E8AC-9CFD-4FC7-B3DF-7AAC52144ACF")]
+    public interface ActivityType
+    {
+        string Name { get; }
+        string InternalName { get; }
+    }
+}

@@ -22,5 +22,6 @@ namespace TruePlanningApi_16_2
             [return: System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)]
             get;
         }
+        string CurrencySymbol { get; }
     }
 }

@@ -40,5 +40,11 @@ namespace TruePlanningApi_16_2
         [System.Runtime.InteropServices.DispIdAttribute(13)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         System.Array GetColumnDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
+
+        int GetRowCount(int Index);
+        void SetGrid(int Index, GridOptions GridOptions, object Grid);
+
+        int GetDataGridCount();
+        void ClearData();
     }
 }

@@ -103,5 +103,11 @@ namespace TruePlanningApi_16_2
         [System.Runtime.InteropServices.DispIdAttribute(28)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void CloseApplication();
+        Session Login(Connection connection);
+
+        ActivityTypes ActivityTypes { get; }
+
+        Projects Projects { get; }
+        void CreateDataSet(GridOptions GridOptions, object Grid);
     }
 }

@@ -1,6 +1,7 @@
 namespace TruePlanningApi_16_2
 {
     using System;
+    using System.Runtime.CompilerServices;
     using System.Runtime.InteropServices;
     
     /// <summary>
@@ -80,5 +81,40 @@ namespace TruePlanningApi_16_2
         void Export([MarshalAs(UnmanagedType.BStr), In] string fileName, [MarshalAs(UnmanagedType.BStr), In] string filePath);
         [DispId(40)]
         void SaveAs([MarshalAs(UnmanagedType.BStr), In] string newName);
+        /// <summary>
+        /// Currency is a 64-bit integer scaled by 10,000, which gives four decimal places. For
+        /// example, a raw value of 12345678 reads as 1234.5678.
+        /// </summary>
+        [DispId(12)]
+        decimal EstimatedCost
+        {
+            [DispId(12)]
+            [return: MarshalAs(UnmanagedType.Currency)]
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            get;
+        }
+        /// <summary>
+        /// Read-only VARIANT_BOOL converted to bool.
+        /// </summary>
+        [DispId(27)]
+        bool LockState
+        {
+            [DispId(27)]
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            get;
+        }
+        [DispId(19)]
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        void Open();
+        [DispId(11)]
+        string OwnerName
+        {
+            [DispId(11)]
+            [return: MarshalAs(UnmanagedType.BStr)]
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            get;
+        }
+
+        DateTime LastModified { get; }
     }
 }
