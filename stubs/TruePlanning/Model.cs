@@ -188,6 +188,19 @@ namespace TruePlanningStandIn
         public double LaborRequirement { get; set; }
         public double[] EstimatedCostVector { get; set; }
         public double[] LaborRequirementVector { get; set; }
+        /// <summary>Shares of this resource mapped to WBS elements.</summary>
+        public readonly List<WbsMapping> Mappings = new List<WbsMapping>();
+    }
+
+    /// <summary>
+    /// A resource's share mapped to one WBS element (its node path), in labour and non-labour
+    /// percent.
+    /// </summary>
+    public class WbsMapping
+    {
+        public string NodePath { get; set; }
+        public double PercentLabor { get; set; }
+        public double PercentNonLabor { get; set; }
     }
 
     public class CostObject

@@ -30,6 +30,8 @@ namespace TruePlanningStandIn
         public Items<CostObject> CostObjects { get; private set; }
         public Items<Escalation> Escalations { get; private set; }
         public Items<WorksheetSet> WorksheetSets { get; private set; }
+        /// <summary>WBSs the resources are mapped to: name, then (id, description) rows.</summary>
+        public readonly Dictionary<string, List<string[]>> Wbs = new Dictionary<string, List<string[]>>();
         public double EstimatedCost { get { return CostObjects.List[0].EstimatedCost; } }
 
         public Project(string name, Country country, Escalation escalation)

@@ -1,11 +1,14 @@
 // Stand-in for the TruePlanning application's project file: a .tpprj zip holding XmlProject.xml
-// (project, escalations, worksheet sets, and the cost object tree with its inputs, notes and
-// attributes, nested as the tree is).
+// (project, escalations, worksheet sets, and the cost object tree with its inputs, notes,
+// attributes, activities and resources with their WBS mappings, nested as the tree is),
+// ResourceResults.xlsx (monthly resource costs and hours) and wbsData.xlsx (one sheet per WBS).
 using System;
+using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
+using ClosedXML.Excel;
 using Ionic.Zip;
 
 namespace TruePlanningStandIn
@@ -21,6 +24,7 @@ namespace TruePlanningStandIn
                 new XAttribute("Country", p.Country.Name), new XAttribute("StartDate", Date(p.StartDate)), new XAttribute("EndDate", Date(p.EndDate)),
                 new XAttribute("FiscalYear", p.FiscalYear), new XAttribute("IsApplyEscalation", p.IsApplyEscalation),
                 new XAttribute("OutputYear", Date(p.OutputYear)), new XAttribute("ExchangeRateYear", Date(p.ExchangeRateYear)), new XAttribute("OwnerName", p.OwnerName),
+                new XElement("FiscalMonth", p.FiscalYear),
                 p.Escalations.List.Select(e => new XElement("Escalation", new XAttribute("Name", e.Name), new XAttribute("Country", e.Country.Name),
                     new XAttribute("YearOfEconomics", e.YearOfEconomics), new XAttribute("StartOfFiscalYear", e.StartOfFiscalYear))),
                 p.WorksheetSets.List.Select(WorksheetSet),
@@ -30,6 +34,8 @@ namespace TruePlanningStandIn
             using (ZipFile zip = new ZipFile())
             {
                 zip.AddEntry(XmlName, new XDocument(root).ToString());
+                zip.AddEntry("ResourceResults.xlsx", Results(p));
+                zip.AddEntry("wbsData.xlsx", WbsBook(p));
                 zip.Save(path);
             }
         }
@@ -53,7 +59,17 @@ namespace TruePlanningStandIn
                 co.Inputs.List.Select(i => new XElement("Input", new XAttribute("Name", i.Name), new XAttribute("Value", Text(i.Value)),
                     new XAttribute("IsInherited", i.IsInherited), string.IsNullOrEmpty(i.Note) ? null : new XAttribute("Note", i.Note))),
                 co.Attributes.List.Select(a => new XElement("Attribute", new XElement("InternalName", a.Name), new XElement("Total", a.Value ?? string.Empty))),
+                new XElement("Activities", co.Activities.List.Select(Activity)),
                 co.Children.Select(CostObject));
+        }
+
+        private static XElement Activity(Activity a)
+        {
+            return new XElement("Activity", new XElement("Name", a.Name),
+                new XElement("ResourcePools", a.Resources.List.Select(r => new XElement("ResourcePool", new XElement("Resources", new XElement("Resource",
+                    new XElement("Name", r.Name),
+                    new XElement("MappingAssignments", r.Mappings.Select(m => new XElement("MappingAssignment", new XElement("MappingNodePath", m.NodePath),
+                        new XElement("PercentLabor", m.PercentLabor), new XElement("PercentNonLabor", m.PercentNonLabor))))))))));
         }
 
         public static Project Read(string path)
@@ -105,6 +121,17 @@ namespace TruePlanningStandIn
             }
             p.CostObjects.List.Clear();
             ReadCostObject(p, firstCo, null);
+            using (ZipFile zip = ZipFile.Read(path))
+            using (MemoryStream stream = new MemoryStream())
+            {
+                if (zip.ContainsEntry("wbsData.xlsx"))
+                {
+                    zip["wbsData.xlsx"].Extract(stream);
+                    using (XLWorkbook book = new XLWorkbook(stream))
+                        foreach (IXLWorksheet sheet in book.Worksheets)
+                            p.Wbs[sheet.Name] = sheet.RowsUsed().Select(r => new[] { r.Cell(1).GetString(), r.Cell(2).GetString() }).ToList();
+                }
+            }
             return p;
         }
 
@@ -131,9 +158,94 @@ namespace TruePlanningStandIn
             {
                 co.Attributes.Add((string)a.Element("InternalName")).Value = (string)a.Element("Total");
             }
+            foreach (XElement a in e.Elements("Activities").Elements("Activity"))
+            {
+                foreach (XElement r in a.Descendants("Resource"))
+                {
+                    Resource res = co.Activities.ItemByName((string)a.Element("Name"))?.Resources.ItemByName((string)r.Element("Name"));
+                    res?.Mappings.AddRange(r.Descendants("MappingAssignment").Select(m => new WbsMapping
+                    {
+                        NodePath = (string)m.Element("MappingNodePath"),
+                        PercentLabor = (double)m.Element("PercentLabor"),
+                        PercentNonLabor = (double)m.Element("PercentNonLabor"),
+                    }));
+                }
+            }
             foreach (XElement child in e.Elements("CostObject"))
             {
                 ReadCostObject(p, child, co);
+            }
+        }
+
+        /// <summary>
+        /// Monthly resource costs (sheet ResCosts) and hours (ResLaborRequirements): a row per
+        /// cost object (name in B), per activity (name in C) and per resource (name in D, type in
+        /// G, months from H on under their dates in row 1).
+        /// </summary>
+        private static byte[] Results(Project p)
+        {
+            int months = Math.Max(1, (p.EndDate.Year - p.StartDate.Year) * 12 + p.EndDate.Month - p.StartDate.Month + 1);
+            using (XLWorkbook book = new XLWorkbook())
+            {
+                foreach (bool cost in new[] { true, false })
+                {
+                    IXLWorksheet sheet = book.Worksheets.Add(cost ? "ResCosts" : "ResLaborRequirements");
+                    sheet.Cell(1, 1).Value = "Element";
+                    for (int m = 0; m < months; m++)
+                        sheet.Cell(1, 8 + m).Value = p.StartDate.AddMonths(m).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture);
+                    int row = 2;
+                    foreach (CostObject co in p.CostObjects.List)
+                    {
+                        sheet.Cell(row++, 2).Value = co.Name;
+                        foreach (Activity a in co.Activities.List)
+                        {
+                            sheet.Cell(row, 2).Value = co.Name;
+                            sheet.Cell(row++, 3).Value = a.Name;
+                            foreach (Resource r in a.Resources.List)
+                            {
+                                sheet.Cell(row, 2).Value = co.Name;
+                                sheet.Cell(row, 3).Value = a.Name;
+                                sheet.Cell(row, 4).Value = r.Name;
+                                sheet.Cell(row, 7).Value = r.Definition.ResourceType == 0 ? "Labor" : "Material";
+                                double[] values = (cost ? r.EstimatedCostVector : r.LaborRequirementVector) ?? new double[0];
+                                for (int m = 0; m < values.Length && m < months; m++)
+                                    sheet.Cell(row, 8 + m).Value = values[m];
+                                row++;
+                            }
+                        }
+                    }
+                }
+                return Bytes(book);
+            }
+        }
+
+        /// <summary>
+        /// One sheet per WBS, ids in column A and descriptions in B.
+        /// </summary>
+        private static byte[] WbsBook(Project p)
+        {
+            using (XLWorkbook book = new XLWorkbook())
+            {
+                foreach (KeyValuePair<string, List<string[]>> wbs in p.Wbs)
+                {
+                    IXLWorksheet sheet = book.Worksheets.Add(wbs.Key);
+                    for (int i = 0; i < wbs.Value.Count; i++)
+                    {
+                        sheet.Cell(i + 1, 1).Value = wbs.Value[i][0];
+                        sheet.Cell(i + 1, 2).Value = wbs.Value[i][1];
+                    }
+                }
+                if (p.Wbs.Count == 0) book.Worksheets.Add("WBS");
+                return Bytes(book);
+            }
+        }
+
+        private static byte[] Bytes(XLWorkbook book)
+        {
+            using (MemoryStream stream = new MemoryStream())
+            {
+                book.SaveAs(stream);
+                return stream.ToArray();
             }
         }
 
