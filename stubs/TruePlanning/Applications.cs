@@ -71,7 +71,7 @@ namespace TruePlanningStandIn
         void TruePlanningApi_16_1.IApplication.GetGridOptions(TruePlanningApi_16_1.GridOptions GridOptions) { App.GetGridOptions(GridOptions); }
         TruePlanningApi_16_1.DataSet TruePlanningApi_16_1.IApplication.GetDataSet(TruePlanningApi_16_1.GridOptions GridOptions) { return App.GetDataSet(GridOptions); }
         void TruePlanningApi_16_1.IApplication.CloseApplication() { App.CloseApplication(); }
-        TruePlanningApi_16_1.Session TruePlanningApi_16_1.IApplication.Login(TruePlanningApi_16_1.Connection connection) { return App.Login(connection); }
+        TruePlanningApi_16_1.Session TruePlanningApi_16_1.IApplication.Login(object connection) { return App.Login(connection); }
     }
 
     /// <summary>
@@ -96,7 +96,7 @@ namespace TruePlanningStandIn
         void TruePlanningApi_16_2.IApplication.GetGridOptions(TruePlanningApi_16_2.GridOptions GridOptions) { App.GetGridOptions(GridOptions); }
         TruePlanningApi_16_2.DataSet TruePlanningApi_16_2.IApplication.GetDataSet(TruePlanningApi_16_2.GridOptions GridOptions) { return App.GetDataSet(GridOptions); }
         void TruePlanningApi_16_2.IApplication.CloseApplication() { App.CloseApplication(); }
-        TruePlanningApi_16_2.Session TruePlanningApi_16_2.IApplication.Login(TruePlanningApi_16_2.Connection connection) { return App.Login(connection); }
+        TruePlanningApi_16_2.Session TruePlanningApi_16_2.IApplication.Login(object connection) { return App.Login(connection); }
         void TruePlanningApi_16_2.IApplication.CreateDataSet(TruePlanningApi_16_2.GridOptions GridOptions, object Grid) { App.CreateDataSet(GridOptions, Grid); }
     }
 

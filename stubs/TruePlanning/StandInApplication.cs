@@ -96,7 +96,7 @@ namespace TruePlanningStandIn
 
         public int GetRowCount(int grid) { return Rows.Count; }
         public int GetDataGridCount() { return 1; }
-        public void ClearData() { Rows.Clear(); }
+        public void ClearData() { }
 
         public object GetColumnDescriptor(int grid)
         {

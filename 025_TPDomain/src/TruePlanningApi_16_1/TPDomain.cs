@@ -565,7 +565,7 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void CloseApplication();
 
-        Session Login(Connection connection);
+        Session Login(object connection);
 
         ActivityTypes ActivityTypes { get; }
     }

@@ -103,7 +103,8 @@ namespace TruePlanningApi_16_2
         [System.Runtime.InteropServices.DispIdAttribute(28)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void CloseApplication();
-        Session Login(Connection connection);
+
+        Session Login(object connection);
 
         ActivityTypes ActivityTypes { get; }
 

@@ -71,6 +71,8 @@ namespace TruePlanningApi_16_2
         void Save();
         [DispId(18)]
         void Calculate();
+        [DispId(19)]
+        void Open();
         [DispId(20)]
         void Close();
         /// <summary>
@@ -103,9 +105,6 @@ namespace TruePlanningApi_16_2
             [MethodImpl(MethodImplOptions.InternalCall)]
             get;
         }
-        [DispId(19)]
-        [MethodImpl(MethodImplOptions.InternalCall)]
-        void Open();
         [DispId(11)]
         string OwnerName
         {
