@@ -43,7 +43,7 @@ namespace TruePlanningStandIn
             CostObjects = new Items<CostObject>();
             Escalation first = escalation ?? Catalog.GlobalEscalations[0];
             Escalations.New(first.Name, first.Country, first.YearOfEconomics, first.StartOfFiscalYear);
-            WorksheetSets.New("Default", Country, Escalations.Default);
+            WorksheetSets.New("A", Country, Escalations.Default);
             NewCostObject(Catalog.Definitions.ItemByName("System Folder"), name, null);
         }
 

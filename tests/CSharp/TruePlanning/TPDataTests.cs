@@ -30,7 +30,7 @@ namespace Program.Tests.TruePlanning
         /// Makes a project through CreateProject and CreateSysFolderAndChildrenInTP (an assembly
         /// with a hardware and a software component) and exports it to a .tpprj file.
         /// </summary>
-        internal static string MakeProject(string version, string dir)
+        internal static string MakeProject(string version, string dir, Action<ITPData> more = null)
         {
             ITPData data = Data(version);
             var proj = new TPProject
@@ -50,6 +50,7 @@ namespace Program.Tests.TruePlanning
             root.BuildTree(list, false);
             TPCostObjectBase sysFolder = root;
             data.CreateSysFolderAndChildrenInTP(ref sysFolder);
+            more?.Invoke(data);
             data.ExportProject("Radar.tpprj", dir);
             return Path.Combine(dir, "Radar.tpprj");
         }
@@ -93,7 +94,7 @@ namespace Program.Tests.TruePlanning
             Assert.Contains("CLIN", Enumerable.Range(0, attributes.GetLength(1)).Select(c => attributes[0, c]));
             Assert.Equal(5, attributes.GetLength(0)); // header and four cost objects
             object[,] worksheet = data.GetWorksheetDataDumpFast();
-            Assert.Equal("Default", worksheet[0, 0]);
+            Assert.Equal("A", worksheet[0, 0]);
         }
 
         [Theory]
@@ -107,7 +108,7 @@ namespace Program.Tests.TruePlanning
 
             List<TPWorksheetSetResource> resources = data.GetWorksheetSetResources();
             Assert.NotEmpty(resources);
-            Assert.All(resources, r => Assert.Equal("Default", r.WorksheetSetName));
+            Assert.All(resources, r => Assert.Equal("A", r.WorksheetSetName));
             var calculators = data.ListCalculators();
             Assert.Equal(new[] { "Weight Calculator" }, calculators["Hardware Component"]["Weight"]);
         }
@@ -137,6 +138,41 @@ namespace Program.Tests.TruePlanning
             Assert.Equal("two radars", input.Note);
             Assert.Equal("1/1/2016", act.myRes[0].StartDate);
             Assert.NotEmpty(act.ChartInfoList);
+        }
+    
+
+        /// <summary>
+        /// Worksheet rows as the Excel sheet gives them (1-based, headers in row 1): a new set with
+        /// an activity multiplier and a resource's rate.
+        /// </summary>
+        [Fact]
+        public void WorksheetRowsMakeANewSetWithItsMultipliersAndRates()
+        {
+            string[] headers = { "Worksheet Name", "Country", "Escalation", "Cost Object Name", "Activity Name", "Resource Name", "Multiplier", "Unit Cost",
+                "Overhead", "Overtime", "Cost Of Money", "Fee Or Profit", "General And Administrative", "Economic Base Year", "Material Burden", "Availability", "Time Worked", "Time Worked Unit", "Distribution" };
+            object[][] rows =
+            {
+                new object[] { "SRR", "United States", "United States Escalation Table (2014)", "Hardware Component", "Development", "Activity Multiplier", 1.5 },
+                new object[] { "SRR", "United States", "United States Escalation Table (2014)", "Hardware Component", "Development", "Engineer", 2.0, 150.0 },
+            };
+            var values = new object[rows.Length + 2, headers.Length + 1];
+            var columns = new SortedDictionary<string, int>();
+            for (int c = 0; c < headers.Length; c++)
+            {
+                values[1, c + 1] = headers[c];
+                columns[headers[c]] = c + 1;
+            }
+            for (int r = 0; r < rows.Length; r++)
+                for (int c = 0; c < rows[r].Length; c++)
+                    values[r + 2, c + 1] = rows[r][c];
+            string file = MakeProject(TPUtility.TP2016SR1Name, TempDir(), d => d.AddWorksheetsToProject(values, rows.Length + 1, headers.Length, columns));
+
+            ITPData data = Data(TPUtility.TP2016SR1Name);
+            data.LoadAndCalcProjectFromFile(file);
+            TPWorksheetSetResource engineer = data.GetWorksheetSetResources()
+                .Single(r => r.WorksheetSetName == "SRR" && r.CostObjectName == "Hardware Component" && r.ActivityName == "Development" && r.ResourceName == "Engineer");
+            Assert.Equal(150.0, engineer.UnitCost);
+            Assert.Equal(2.0, engineer.Multiplier);
         }
     }
 }
