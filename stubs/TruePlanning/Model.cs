@@ -23,17 +23,23 @@ namespace TruePlanningStandIn
             this.create = create;
         }
 
-        public int Count { get { return List.Count; } }
+        /// <summary>
+        /// Brings the list up to date before it is read (the project list reads its database).
+        /// </summary>
+        protected virtual void Refresh() { }
+
+        public int Count { get { Refresh(); return List.Count; } }
         public T Item(object index)
         {
             if (index is string) return ItemByName((string)index);
+            Refresh();
             return List[Convert.ToInt32(index)];
         }
-        public T ItemByName(string name) { return List.FirstOrDefault(x => Named.Of(x, "Name") == name); }
-        public T ItemById(string id) { return List.FirstOrDefault(x => string.Equals(Named.Of(x, "Id"), id, StringComparison.OrdinalIgnoreCase)); }
-        public T ItemByInternalName(string name) { return List.FirstOrDefault(x => Named.Of(x, "InternalName") == name); }
-        public T Default { get { return List.FirstOrDefault(); } }
-        public IEnumerator GetEnumerator() { return List.GetEnumerator(); }
+        public T ItemByName(string name) { Refresh(); return List.FirstOrDefault(x => Named.Of(x, "Name") == name); }
+        public T ItemById(string id) { Refresh(); return List.FirstOrDefault(x => string.Equals(Named.Of(x, "Id"), id, StringComparison.OrdinalIgnoreCase)); }
+        public T ItemByInternalName(string name) { Refresh(); return List.FirstOrDefault(x => Named.Of(x, "InternalName") == name); }
+        public T Default { get { Refresh(); return List.FirstOrDefault(); } }
+        public IEnumerator GetEnumerator() { Refresh(); return List.ToList().GetEnumerator(); }
 
         /// <summary>
         /// New(name, ...) of the collections that make their items (escalations, worksheet sets,

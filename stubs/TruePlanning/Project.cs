@@ -23,7 +23,7 @@ namespace TruePlanningStandIn
         public DateTime OutputYear { get; set; } = new DateTime(2016, 1, 1);
         public DateTime ExchangeRateYear { get; set; } = new DateTime(2016, 1, 1);
         public string OwnerName { get; set; } = Environment.UserName;
-        public string InUseBy { get { return string.Empty; } }
+        public string InUseBy { get { return null; } }
         public DateTime LastModified { get; set; }
         public bool LockState { get { return false; } }
         public string FilePath { get; set; }
@@ -143,7 +143,10 @@ namespace TruePlanningStandIn
 
         public void Open() { }
         public void Close() { }
-        public void Save() { SaveAs(FilePath ?? Path.Combine(Path.GetTempPath(), Name + ".tpprj")); }
+        /// <summary>
+        /// Writes back to the file the project came from, or into the project database.
+        /// </summary>
+        public void Save() { SaveAs(FilePath ?? Path.Combine(ProjectList.Database, Id + ".tpprj")); }
 
         public void SaveAs(string path)
         {

@@ -48,7 +48,9 @@ namespace TruePlanningStandIn
     }
 
     /// <summary>
-    /// The open projects; New makes one, Import opens a file.
+    /// The projects of the session: those open, and those saved in the project database (a
+    /// folder of .tpprj files, set by the TRUEPLANNING_DATABASE environment variable). New makes
+    /// one, Import opens a file.
     /// </summary>
     public class ProjectList : Items<Project>
     {
@@ -57,6 +59,27 @@ namespace TruePlanningStandIn
         public ProjectList(StandInApplication app) : base(null, null)
         {
             this.app = app;
+        }
+
+        public static string Database
+        {
+            get
+            {
+                return Environment.GetEnvironmentVariable("TRUEPLANNING_DATABASE")
+                    ?? System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "TruePlanning", "Projects");
+            }
+        }
+
+        protected override void Refresh()
+        {
+            if (!System.IO.Directory.Exists(Database)) return;
+            foreach (string file in System.IO.Directory.GetFiles(Database, "*.tpprj"))
+            {
+                if (!List.Any(p => string.Equals(p.FilePath, file, StringComparison.OrdinalIgnoreCase) || p.Id == System.IO.Path.GetFileNameWithoutExtension(file)))
+                {
+                    List.Add(ProjectFile.Read(file));
+                }
+            }
         }
 
         public new Project New(string name, object country = null, object globalEscalation = null, object unused = null)

@@ -174,5 +174,30 @@ namespace Program.Tests.TruePlanning
             Assert.Equal(150.0, engineer.UnitCost);
             Assert.Equal(2.0, engineer.Multiplier);
         }
+    
+
+        /// <summary>
+        /// A project saved to the database (the stand-in's folder, set by TRUEPLANNING_DATABASE)
+        /// is found by name among the 14.2 session's projects and opened. (GetProjectList reads
+        /// the same list but ends by releasing the application with Marshal.ReleaseComObject,
+        /// which Mono refuses for the stand-in.)
+        /// </summary>
+        [Fact]
+        public void SavedProjectLoadsByNameFromTheSession()
+        {
+            Environment.SetEnvironmentVariable("TRUEPLANNING_DATABASE", TempDir());
+            try
+            {
+                MakeProject(TPUtility.TP2014SR2Name, TempDir(), d => d.SaveProject());
+
+                ITPData data = Data(TPUtility.TP2014SR2Name);
+                data.LoadAndCalcProject("Radar");
+                Assert.Equal(4, data.GetCostObjectListFast().coList.Count);
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("TRUEPLANNING_DATABASE", null);
+            }
+        }
     }
 }
