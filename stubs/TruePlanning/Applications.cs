@@ -84,12 +84,12 @@ namespace TruePlanningStandIn
 
         private TruePlanningApi_16_2.IApplication App { get { return StandInProxy.Wrap<TruePlanningApi_16_2.IApplication>(Inner); } }
 
+        TruePlanningApi_16_2.Projects TruePlanningApi_16_2.IApplication.Projects { get { return App.Projects; } }
         TruePlanningApi_16_2.Connections TruePlanningApi_16_2.IApplication.Connections { get { return App.Connections; } }
         TruePlanningApi_16_2.GlobalEscalations TruePlanningApi_16_2.IApplication.GlobalEscalations { get { return App.GlobalEscalations; } }
         TruePlanningApi_16_2.Countries TruePlanningApi_16_2.IApplication.Countries { get { return App.Countries; } }
         TruePlanningApi_16_2.CostObjectDefinitions TruePlanningApi_16_2.IApplication.CostObjectDefinitions { get { return App.CostObjectDefinitions; } }
         TruePlanningApi_16_2.ActivityTypes TruePlanningApi_16_2.IApplication.ActivityTypes { get { return App.ActivityTypes; } }
-        TruePlanningApi_16_2.Projects TruePlanningApi_16_2.IApplication.Projects { get { return App.Projects; } }
         TruePlanningApi_16_2.Project TruePlanningApi_16_2.IApplication.NewProject(string Name, TruePlanningApi_16_2.Country Country, TruePlanningApi_16_2.GlobalEscalation GlobalEscalation, object connString, int PPPYear) { return App.NewProject(Name, Country, GlobalEscalation, connString, PPPYear); }
         TruePlanningApi_16_2.Project TruePlanningApi_16_2.IApplication.OpenProject(string filePath, object OwnerName, object connString) { return App.OpenProject(filePath, OwnerName, connString); }
         TruePlanningApi_16_2.GridOptions TruePlanningApi_16_2.IApplication.NewGridOptions(string GridType) { return App.NewGridOptions(GridType); }

@@ -25,6 +25,7 @@ namespace TruePlanningStandIn
         public string OwnerName { get; set; } = Environment.UserName;
         public string InUseBy { get { return null; } }
         public DateTime LastModified { get; set; }
+        public string BOEConfiguration { get; set; }
         public bool LockState { get { return false; } }
         public string FilePath { get; set; }
         public Items<CostObject> CostObjects { get; private set; }

@@ -25,6 +25,7 @@ namespace TruePlanningStandIn
                 new XAttribute("FiscalYear", p.FiscalYear), new XAttribute("IsApplyEscalation", p.IsApplyEscalation),
                 new XAttribute("OutputYear", Date(p.OutputYear)), new XAttribute("ExchangeRateYear", Date(p.ExchangeRateYear)), new XAttribute("OwnerName", p.OwnerName),
                 new XElement("FiscalMonth", p.FiscalYear),
+                p.BOEConfiguration == null ? null : new XElement("BOEConfiguration", p.BOEConfiguration),
                 p.Escalations.List.Select(e => new XElement("Escalation", new XAttribute("Name", e.Name), new XAttribute("Country", e.Country.Name),
                     new XAttribute("YearOfEconomics", e.YearOfEconomics), new XAttribute("StartOfFiscalYear", e.StartOfFiscalYear))),
                 p.WorksheetSets.List.Select(WorksheetSet),
@@ -96,6 +97,7 @@ namespace TruePlanningStandIn
                 OutputYear = ParseDate(root.Attribute("OutputYear")),
                 ExchangeRateYear = ParseDate(root.Attribute("ExchangeRateYear")),
                 OwnerName = (string)root.Attribute("OwnerName"),
+                BOEConfiguration = (string)root.Element("BOEConfiguration"),
                 FilePath = path,
             };
             p.Name = (string)root.Attribute("Name");

@@ -44,5 +44,8 @@ namespace TruePlanningApi_16_2
 
         Project this[int Index] { get; }
         int Count { get; }
+
+        /// <summary>The open project of that id, or null.</summary>
+        Project ItemById([In, MarshalAs(UnmanagedType.BStr)] string Id);
     }
 }
