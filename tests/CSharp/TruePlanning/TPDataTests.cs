@@ -79,6 +79,9 @@ namespace Program.Tests.TruePlanning
             Assert.Equal("Radar", root.COCustName);
             var array = (TPCostObjectNode)root.GetChildren().Single();
             Assert.Equal(new[] { "Antenna", "Tracker" }, array.GetChildren().Select(c => c.COCustName));
+
+            data.FillActivityList(root, 10);
+            Assert.Equal(new[] { "Development", "Operation and Support" }, root.GetActivityListFromCO(array.GetChildren()[1].Id));
         }
     
 
