@@ -14,6 +14,9 @@ namespace TruePlanningApi_16_2
     [System.Runtime.InteropServices.ComImportAttribute()]
     public interface IApplication
     {
+        /// <summary>The open projects.</summary>
+        Projects Projects { get; }
+
 
         /// <summary>
         /// Members of these ComImport interfaces have no managed body and are forwarded to the COM
@@ -103,5 +106,11 @@ namespace TruePlanningApi_16_2
         [System.Runtime.InteropServices.DispIdAttribute(28)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void CloseApplication();
+
+        Session Login(object connection);
+
+        ActivityTypes ActivityTypes { get; }
+
+        void CreateDataSet(GridOptions GridOptions, object Grid);
     }
 }
