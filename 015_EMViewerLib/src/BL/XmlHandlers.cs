@@ -9,8 +9,9 @@ using LaunchPadUtility;
 namespace EMViewerLib.BL
 {
     /// <summary>
-    /// The .tpmap file: a TPMap root holding the project, the launch details, the PBS (cost objects,
-    /// activities, resources and their WBS assignments), the WBS and the fiscal-year rows.
+    /// The .tpmap file: a TPWbs root (naming its schema, TPWbsV1_x.xsd) holding the version, the
+    /// project, the launch details, the PBS (cost objects, activities, resources and their WBS
+    /// assignments), the WBS and the fiscal-year rows.
     /// The versions differ in what an assignment and a resource carry:
     /// 1.0 has no Version element and one Percent an assignment; 1.1 adds the Version element;
     /// 1.2 splits the percentage into labor and non-labor; 1.3 adds the hours; 1.4 adds each
@@ -34,7 +35,9 @@ namespace EMViewerLib.BL
         private XDocument BuildDocument(string projName, Guid projId, string currencySymbol, WbsTreeNode wbs, PBSTreeNode pbs,
             List<List<string>> fiscalYearData, LaunchInfo li)
         {
-            XElement root = new XElement("TPMap");
+            XNamespace xsi = "http://www.w3.org/2001/XMLSchema-instance";
+            XElement root = new XElement("TPWbs", new XAttribute(XNamespace.Xmlns + "xsi", xsi),
+                new XAttribute(xsi + "noNamespaceSchemaLocation", "TPWbsV" + Version.Replace('.', '_') + ".xsd"));
             if (Minor >= 1) root.Add(new XElement("Version", Version));
             root.Add(new XElement("Project", new XAttribute("Name", projName ?? string.Empty), new XAttribute("Id", projId),
                 new XAttribute("CurrencySymbol", currencySymbol ?? string.Empty)));

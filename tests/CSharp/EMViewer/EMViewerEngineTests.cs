@@ -125,6 +125,11 @@ namespace Program.Tests.EMViewer
             IXmlHandler writer = (IXmlHandler)Activator.CreateInstance(typeof(XmlHandlerV1_4).Assembly.GetType("EMViewerLib.BL.XmlHandlerV" + version.Replace('.', '_')), new object[] { null });
             writer.SaveFullXmlToFile("Test", Guid.NewGuid(), "$", (WbsTreeNode)p.WbsTree, (PBSTreeNode)p.GetPbsTreeBase(), null, null, file);
             Assert.Equal(version == "1.0", !File.ReadAllText(file).Contains("<Version>"));
+            // labelled as Earned Value writes the file: utf-16 and the unversioned schema
+            string[] lines = File.ReadAllLines(file);
+            lines[0] = lines[0].Replace("utf-8", "utf-16");
+            lines[1] = lines[1].Replace("TPWbsV" + version.Replace('.', '_') + ".xsd", "TPWbs.xsd");
+            File.WriteAllLines(file, lines);
 
             p.CloseProject();
             p.FillPbsAndWbsFromFile(file);
