@@ -98,12 +98,12 @@ namespace CalmeBexApiBL
                 myAP.AddWorksheetCOsToData(wsData.data, wsData.rowCnt, wsData.colCnt);
                 Tuple<object[,], int, int> data = myAP.GetUniqueIdDataAsGrid();
                 Tuple<object[,], int, int> newData = myEng.GetUpdatedUniqueIds(data);
-                myAP.UpdateDataFromGUI(newData.Item1, newData.Item2);
                 if (newData == null)
                 {
                     bContinueProcessing = false;
                     return;
                 }
+                myAP.UpdateDataFromGUI(newData.Item1, newData.Item2);
                 // An empty string means no duplicate IDs remain. Any other text is shown to the
                 // user and another edit round follows.
                 string result = myAP.GetListOfDuplicateUniqueIds();
