@@ -1555,7 +1555,7 @@ namespace CalmeBexApiBL
                     resFileName = string.Empty;
                     throw new Exception(string.Format("Processing cannot be completed. The targeted project does not contain result data. Please confirm the project was saved in a caculated state. -- resultsData: {0} not found as a file: unzip failed for: {1}", resFileName, tpFileName));
                 }
-                if (!System.IO.File.Exists(resFileName))
+                if (!System.IO.File.Exists(mappingFile))
                 {
                     mappingFile = string.Empty;
                     throw new Exception(string.Format("Processing cannot be completed. The target project does not contain mapping data. -- wbsData: {0} not found as a file: unzip failed for: {1}", mappingFile, tpFileName));
