@@ -136,8 +136,7 @@ namespace TrueConverter
             this.Cursor = Cursors.Wait;
             try
             {
-                // This TP2014 SR2 handler passes the same "TP2016" key as the TP2016 button.
-                this.myMV.ProcessSRRData("TP2016");
+                this.myMV.ProcessSRRData(TPBridgeIds.TP2014SR2Name);
                 MessageBox.Show("Action complete");
             }
             finally
@@ -153,7 +152,7 @@ namespace TrueConverter
             this.Cursor = Cursors.Wait;
             try
             {
-                this.myMV.ProcessSRRData("TP2016");
+                this.myMV.ProcessSRRData(TPBridgeIds.TP2016SR2Name);
                 MessageBox.Show("Action complete");
             }
             finally

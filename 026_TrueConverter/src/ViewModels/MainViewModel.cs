@@ -107,9 +107,14 @@ namespace TrueConverter.ViewModels
         private IGuiEngine myEng;
         public string SelectedWbsElement;
         /// <summary>
-        /// True once handlers have been attached to aceitWorker.
+        /// True once the progress and completion handlers have been attached to aceitWorker.
         /// </summary>
         private bool aceitWorkeSet;
+
+        /// <summary>
+        /// The job now attached to aceitWorker's DoWork.
+        /// </summary>
+        private DoWorkEventHandler aceitWork;
 
         /// <summary>
         /// Replaced on every background run and holds the last TpToAceit created.
@@ -472,9 +477,9 @@ namespace TrueConverter.ViewModels
                 {
                     aceitWorkeSet = true;
                     aceitWorker.ProgressChanged += Worker_ReportProcess;
-                    aceitWorker.DoWork += GenerateAcitImportFileWork;
                     aceitWorker.RunWorkerCompleted += Worker_AceitExportComplete;
                 }
+                SetWork(GenerateAcitImportFileWork);
 
                 // Must be true before RunWorkerAsync. TpToAceitSetStausHandler calls
                 // ReportProgress, which throws InvalidOperationException otherwise.
@@ -559,9 +564,9 @@ namespace TrueConverter.ViewModels
                 {
                     aceitWorkeSet = true;
                     aceitWorker.ProgressChanged += Worker_ReportProcess;
-                    aceitWorker.DoWork += GenerateProPricerImportFileWork;
                     aceitWorker.RunWorkerCompleted += Worker_AceitExportComplete;
                 }
+                SetWork(GenerateProPricerImportFileWork);
 
                 aceitWorker.WorkerReportsProgress = true;
                 aceitWorker.RunWorkerAsync(myEng);
@@ -619,9 +624,9 @@ namespace TrueConverter.ViewModels
                 {
                     aceitWorkeSet = true;
                     aceitWorker.ProgressChanged += Worker_ReportProcess;
-                    aceitWorker.DoWork += AddAttributeWork;
                     aceitWorker.RunWorkerCompleted += Worker_AceitExportComplete;
                 }
+                SetWork(AddAttributeWork);
 
                 aceitWorker.WorkerReportsProgress = true;
                 aceitWorker.RunWorkerAsync(myEng);
@@ -698,11 +703,11 @@ namespace TrueConverter.ViewModels
                 {
                     aceitWorkeSet = true;
                     aceitWorker.ProgressChanged += Worker_ReportProcess;
-                    // This method group resolves to the private overload with the DoWork
-                    // signature, not to this public method.
-                    aceitWorker.DoWork += GenerateResourceLoadedReport;
                     aceitWorker.RunWorkerCompleted += Worker_AceitExportComplete;
                 }
+                // This method group resolves to the private overload with the DoWork signature,
+                // not to this public method.
+                SetWork(GenerateResourceLoadedReport);
 
                 aceitWorker.WorkerReportsProgress = true;
                 aceitWorker.RunWorkerAsync(myEng);
@@ -714,6 +719,17 @@ namespace TrueConverter.ViewModels
                 SetCursorArrow();
             }
 
+        }
+
+        /// <summary>
+        /// Puts this command's job on aceitWorker in place of the last command's, so each button
+        /// runs its own job.
+        /// </summary>
+        void SetWork(DoWorkEventHandler work)
+        {
+            aceitWorker.DoWork -= aceitWork;
+            aceitWork = work;
+            aceitWorker.DoWork += aceitWork;
         }
 
         void SetCursorWait()
