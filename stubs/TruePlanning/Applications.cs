@@ -85,6 +85,7 @@ namespace TruePlanningStandIn
         TruePlanningApi_16_2.GlobalEscalations TruePlanningApi_16_2.IApplication.GlobalEscalations { get { return App.GlobalEscalations; } }
         TruePlanningApi_16_2.Countries TruePlanningApi_16_2.IApplication.Countries { get { return App.Countries; } }
         TruePlanningApi_16_2.CostObjectDefinitions TruePlanningApi_16_2.IApplication.CostObjectDefinitions { get { return App.CostObjectDefinitions; } }
+        TruePlanningApi_16_2.Projects TruePlanningApi_16_2.IApplication.Projects { get { return App.Projects; } }
         TruePlanningApi_16_2.Project TruePlanningApi_16_2.IApplication.NewProject(string name, TruePlanningApi_16_2.Country country, TruePlanningApi_16_2.GlobalEscalation globalEscalation, object connString, int pppYear) { return App.NewProject(name, country, globalEscalation, connString, pppYear); }
         TruePlanningApi_16_2.Project TruePlanningApi_16_2.IApplication.OpenProject(string filePath, object ownerName, object connString) { return App.OpenProject(filePath, ownerName, connString); }
         TruePlanningApi_16_2.GridOptions TruePlanningApi_16_2.IApplication.NewGridOptions(string gridType) { return App.NewGridOptions(gridType); }
