@@ -56,30 +56,6 @@ namespace Program.Tests.TrueConverter
         }
 
         [Fact]
-        public void SECoreEvmWritesOneCostObjectRowPerClinWithItsContractType()
-        {
-            string dir = TempDir();
-            MakeFundsReport(dir, "CONTRACT FUNDS STATUS REPORT");
-            string outDir = TempDir();
-            var msg = new CalmeBexGenMsg();
-            List<string> messages = Messages(msg);
-
-            new SECoreEVM().ProcessEVMFile(Path.Combine(dir, "cfsr.xlsx"), Path.Combine(outDir, "Findings.xlsx"), msg);
-
-            Assert.Equal(new[] { "Report complete" }, messages);
-            string output = Directory.GetFiles(outDir, "Findings_*.xlsx").Single();
-            using (var wb = new XLWorkbook(output))
-            {
-                IXLWorksheet ws = wb.Worksheet("Cost Objects");
-                Assert.Equal("Contract Type (Text;;Attribute)", ws.Cell(1, 10).GetString());
-                Assert.Equal(new[] { "0001 Design", "Software Component", "N00019-17-C-0001", "FY2017 RDT&E", "1319", "5000", "8000", "CPFF", "cfsr.xlsx" },
-                    new[] { 1, 2, 3, 4, 7, 8, 9, 10, 11 }.Select(c => ws.Cell(2, c).GetString()));
-                Assert.Equal("FFP", ws.Cell(3, 10).GetString());
-                Assert.True(ws.Cell(4, 1).IsEmpty());
-            }
-        }
-
-        [Fact]
         public void SECoreEvmSaysSoWhenNoSheetHoldsTheReportTitle()
         {
             string dir = TempDir();
@@ -137,7 +113,8 @@ namespace Program.Tests.TrueConverter
             }
             finally
             {
-                Registry.SetValue(key, "AppDataPath", before ?? "NoVal");
+                if (before != null) Registry.SetValue(key, "AppDataPath", before);
+                else Registry.CurrentUser.OpenSubKey(@"SOFTWARE\PRICE Systems\TruePlanning_16_2", true).DeleteValue("AppDataPath");
             }
         }
     }

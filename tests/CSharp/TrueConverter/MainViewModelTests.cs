@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
+using ClosedXML.Excel;
 using CalmeBexApiBL;
 using TrueConverter.ViewModels;
 using Xunit;
@@ -73,6 +75,29 @@ namespace Program.Tests.TrueConverter
             Assert.Equal(3, messages.Count);
             Assert.Empty(cursors);
             Assert.Contains("Getting Excel file for results", engine.Status);
+        }
+
+        [Fact]
+        public void SECoreEvmWritesOneCostObjectRowPerClinWithItsContractType()
+        {
+            string dir = ConverterEngineTests.TempDir();
+            string outDir = ConverterEngineTests.TempDir();
+            mv.GetTargetExcelFileEvent += (s, e) => mv.TargetExcelFile = ConverterEngineTests.MakeFundsReport(dir, "CONTRACT FUNDS STATUS REPORT");
+            outputFiles.Enqueue(Path.Combine(outDir, "Findings.xlsx"));
+
+            mv.ProcessSECoreEvM();
+
+            Assert.Equal(new[] { "Report complete" }, messages);
+            Assert.Equal(new[] { "Wait", "Arrow" }, cursors);
+            using (var wb = new XLWorkbook(Directory.GetFiles(outDir, "Findings_*.xlsx").Single()))
+            {
+                IXLWorksheet ws = wb.Worksheet("Cost Objects");
+                Assert.Equal("Contract Type (Text;;Attribute)", ws.Cell(1, 10).GetString());
+                Assert.Equal(new[] { "0001 Design", "Software Component", "N00019-17-C-0001", "FY2017 RDT&E", "1319", "5000", "8000", "CPFF", "cfsr.xlsx" },
+                    new[] { 1, 2, 3, 4, 7, 8, 9, 10, 11 }.Select(c => ws.Cell(2, c).GetString()));
+                Assert.Equal("FFP", ws.Cell(3, 10).GetString());
+                Assert.True(ws.Cell(4, 1).IsEmpty());
+            }
         }
 
         [Fact]
