@@ -194,7 +194,7 @@ namespace CalmeBexApiBL
                     if (xlWorkbook != null)
                     {
                         xlWorkbook.Close(false, missing, missing);
-                        if (Marshal.IsComObject(xlWorkbook))
+                        if (xlWorkbook != null && Marshal.IsComObject(xlWorkbook))
                         {
                             Marshal.ReleaseComObject(xlWorkbook);
                             Marshal.FinalReleaseComObject(xlWorkbook); ;
@@ -205,7 +205,7 @@ namespace CalmeBexApiBL
                     if (xlApp != null)
                     {
                         xlApp.Quit();
-                        if (Marshal.IsComObject(xlApp))
+                        if (xlApp != null && Marshal.IsComObject(xlApp))
                         {
                             Marshal.ReleaseComObject(xlApp);
                             Marshal.FinalReleaseComObject(xlApp); ;
@@ -222,7 +222,7 @@ namespace CalmeBexApiBL
                 if (xlWorkbook != null)
                 {
                     xlWorkbook.Close(false, missing, missing);
-                    if (Marshal.IsComObject(xlWorkbook))
+                    if (xlWorkbook != null && Marshal.IsComObject(xlWorkbook))
                     {
                         Marshal.ReleaseComObject(xlWorkbook);
                         Marshal.FinalReleaseComObject(xlWorkbook); ;
@@ -233,7 +233,7 @@ namespace CalmeBexApiBL
                 if (xlApp != null)
                 {
                     xlApp.Quit();
-                    if (Marshal.IsComObject(xlApp))
+                    if (xlApp != null && Marshal.IsComObject(xlApp))
                     {
                         Marshal.ReleaseComObject(xlApp);
                         Marshal.FinalReleaseComObject(xlApp); ;
@@ -339,7 +339,7 @@ namespace CalmeBexApiBL
                 // Cleanup the file resources
                 if (xlWorkbook != null)
                 {
-                    if (Marshal.IsComObject(xlWorkbook))
+                    if (xlWorkbook != null && Marshal.IsComObject(xlWorkbook))
                     {
                         Marshal.ReleaseComObject(xlWorkbook);
                         Marshal.FinalReleaseComObject(xlWorkbook); ;
@@ -350,7 +350,7 @@ namespace CalmeBexApiBL
                 if (xlApp != null)
                 {
                     xlApp.Quit();
-                    if (Marshal.IsComObject(xlApp))
+                    if (xlApp != null && Marshal.IsComObject(xlApp))
                     {
                         Marshal.ReleaseComObject(xlApp);
                         Marshal.FinalReleaseComObject(xlApp); ;
@@ -366,7 +366,7 @@ namespace CalmeBexApiBL
                 if (xlWorkbook != null)
                 {
                     xlWorkbook.Close(false, missing, missing);
-                    if (Marshal.IsComObject(xlWorkbook))
+                    if (xlWorkbook != null && Marshal.IsComObject(xlWorkbook))
                     {
                         Marshal.ReleaseComObject(xlWorkbook);
                         Marshal.FinalReleaseComObject(xlWorkbook); ;
@@ -377,7 +377,7 @@ namespace CalmeBexApiBL
                 if (xlApp != null)
                 {
                     xlApp.Quit();
-                    if (Marshal.IsComObject(xlApp))
+                    if (xlApp != null && Marshal.IsComObject(xlApp))
                     {
                         Marshal.ReleaseComObject(xlApp);
                         Marshal.FinalReleaseComObject(xlApp); ;

@@ -118,7 +118,7 @@ namespace CalmeBexApiBL
                 newFile = fPath + @"\" + Path.GetFileNameWithoutExtension(fileName) + "_" + timeStamp + ".xlsx";
                 // Saves to newFile while closing the workbook.
                 xlWorkBook.Close(true, newFile, missing);
-                if (Marshal.IsComObject(xlWorkBook))
+                if (xlWorkBook != null && Marshal.IsComObject(xlWorkBook))
                 {
                     Marshal.ReleaseComObject(xlWorkBook);
                     Marshal.FinalReleaseComObject(xlWorkBook);
@@ -126,7 +126,7 @@ namespace CalmeBexApiBL
                 if (excelApp != null)
                 {
                     excelApp.Quit();
-                    if (Marshal.IsComObject(excelApp))
+                    if (excelApp != null && Marshal.IsComObject(excelApp))
                     {
                         Marshal.ReleaseComObject(excelApp);
                         Marshal.FinalReleaseComObject(excelApp);
@@ -139,7 +139,7 @@ namespace CalmeBexApiBL
                 if (xlWorkBook != null)
                 {
                     xlWorkBook.Close(false, missing, missing);
-                    if (Marshal.IsComObject(xlWorkBook))
+                    if (xlWorkBook != null && Marshal.IsComObject(xlWorkBook))
                     {
                         Marshal.ReleaseComObject(xlWorkBook);
                         Marshal.FinalReleaseComObject(xlWorkBook);
@@ -148,7 +148,7 @@ namespace CalmeBexApiBL
                 if (excelApp != null)
                 {
                     excelApp.Quit();
-                    if (Marshal.IsComObject(excelApp))
+                    if (excelApp != null && Marshal.IsComObject(excelApp))
                     {
                         Marshal.ReleaseComObject(excelApp);
                         Marshal.FinalReleaseComObject(excelApp);

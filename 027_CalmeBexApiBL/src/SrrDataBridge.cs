@@ -123,7 +123,7 @@ namespace CalmeBexApiBL
                 if (targetSRR != null)
                 {
                     targetSRR.Close(false, missing, missing);
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
+                    if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
@@ -132,7 +132,7 @@ namespace CalmeBexApiBL
                 if (xlApp != null)
                 {
                     xlApp.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
+                    if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);
@@ -166,7 +166,7 @@ namespace CalmeBexApiBL
                 modifyRange.Columns.AutoFit();
 
                 targetSRR.Close(true, outputFileName);
-                if (System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
+                if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
                 {
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
                     System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
@@ -174,7 +174,7 @@ namespace CalmeBexApiBL
                 if (xlApp != null)
                 {
                     xlApp.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
+                    if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);
@@ -242,7 +242,7 @@ namespace CalmeBexApiBL
                 // none is present.
                 string newCalFileName = outputFileName.Replace(".xlsx", "_Calibration.xlsx");
                 targetSRR.Close(true, newCalFileName);
-                if (System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
+                if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
                 {
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
                     System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
@@ -250,7 +250,7 @@ namespace CalmeBexApiBL
                 if (xlApp != null)
                 {
                     xlApp.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
+                    if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);
@@ -272,7 +272,7 @@ namespace CalmeBexApiBL
                 if (targetSRR != null)
                 {
                     targetSRR.Close(false, missing, missing);
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
+                    if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
@@ -281,7 +281,7 @@ namespace CalmeBexApiBL
                 if (xlApp != null)
                 {
                     xlApp.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
+                    if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);

@@ -814,7 +814,7 @@ namespace CalmeBexApiBL
                 if (excelWorkbook != null)
                 {
                     ((Microsoft.Office.Interop.Excel._Workbook)excelWorkbook).Close(false, missing, missing);
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
+                    if (excelWorkbook != null && System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excelWorkbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelWorkbook);
@@ -823,7 +823,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excel))
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -866,7 +866,7 @@ namespace CalmeBexApiBL
                 if (excelWorkbook != null)
                 {
                     ((Microsoft.Office.Interop.Excel._Workbook)excelWorkbook).Close(false, missing, missing);
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
+                    if (excelWorkbook != null && System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excelWorkbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelWorkbook);
@@ -875,7 +875,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excel))
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -919,7 +919,7 @@ namespace CalmeBexApiBL
                 if (excelWorkbook != null)
                 {
                     ((Microsoft.Office.Interop.Excel._Workbook)excelWorkbook).Close(false, missing, missing);
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
+                    if (excelWorkbook != null && System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excelWorkbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelWorkbook);
@@ -928,7 +928,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excel))
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -1398,7 +1398,7 @@ namespace CalmeBexApiBL
                 if (excelWorkbook != null)
                 {
                     ((Microsoft.Office.Interop.Excel._Workbook)excelWorkbook).Close(false, missing, missing);
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
+                    if (excelWorkbook != null && System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excelWorkbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelWorkbook);
@@ -1407,7 +1407,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excel))
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -1622,7 +1622,7 @@ namespace CalmeBexApiBL
                 if (workbook != null)
                 {
                     if (!successful) ((Microsoft.Office.Interop.Excel._Workbook)workbook).Close(false, missing, missing);
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(workbook))
+                    if (workbook != null && System.Runtime.InteropServices.Marshal.IsComObject(workbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(workbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(workbook);
@@ -1631,7 +1631,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excel))
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -1706,7 +1706,7 @@ namespace CalmeBexApiBL
                 if (workbook != null)
                 {
                     if (!successful) ((Microsoft.Office.Interop.Excel._Workbook)workbook).Close(false, missing, missing);
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(workbook))
+                    if (workbook != null && System.Runtime.InteropServices.Marshal.IsComObject(workbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(workbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(workbook);
@@ -1715,7 +1715,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excel))
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -1760,7 +1760,7 @@ namespace CalmeBexApiBL
                 if (workbook != null)
                 {
                     if (!successful) ((Microsoft.Office.Interop.Excel._Workbook)workbook).Close(false, missing, missing);
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(workbook))
+                    if (workbook != null && System.Runtime.InteropServices.Marshal.IsComObject(workbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(workbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(workbook);
@@ -1769,7 +1769,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(excel))
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
