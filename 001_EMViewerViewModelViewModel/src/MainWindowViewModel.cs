@@ -28,7 +28,6 @@ namespace EMViewerViewModel.ViewModel
         private readonly TPProject project = TPProject.Instance;
         private readonly IStringMapper myStringMapper;
         private readonly IImageHandler imageHandler;
-        private readonly List<string> logLines = new List<string>();
         private readonly LaunchInfo launchInfo;
         private string mapFileName = string.Empty;
         private bool showZeroActs = true;
@@ -81,7 +80,6 @@ namespace EMViewerViewModel.ViewModel
         public TPProjectDetails CurProjectDetails { get; set; }
         public string MapFileName { get { return mapFileName; } }
         public bool ShowZeroActs { get { return showZeroActs; } }
-        public IList<string> LogLines { get { return logLines; } }
 
         public string Title
         {
@@ -91,7 +89,7 @@ namespace EMViewerViewModel.ViewModel
 
         #region Log and messages
         public void AddMessage(string msg) { AddMessage(msg, UtilityCollection.DEBUG_NORMAL); }
-        public void AddMessage(string msg, string detail) { logLines.Add(detail + ": " + msg); }
+        public void AddMessage(string msg, string detail) { System.Diagnostics.Trace.WriteLine(detail + ": " + msg, "EMViewer"); }
         public void LogMessage(string msg) { AddMessage(msg); }
 
         public void DisplayMessage(string msg)
