@@ -94,7 +94,7 @@ namespace Program.Tests.EMViewer
         }
 
         [Fact]
-        public void ProductImportReadsTheWbsItsProgramReturnsAndProjectsStayBehindTheLicence()
+        public void ProductImportAndExportGoThroughTheProductsProgramsAndProjectsStayBehindTheLicence()
         {
             string map = SavedMap();
             // the product's program: copies the saved map (PBS, WBS, mapping) over the map it is given
@@ -115,6 +115,18 @@ namespace Program.Tests.EMViewer
             Assert.Equal(new[] { "Air Vehicle", "Ground Station" }, p.WbsTree.GetChildren().Select(w => w.Name));
             Assert.Equal(80, p.GetPBSRes(EMViewerEngineTests.LaborA).AssignmentElements.Values.Single().PercentLabor);
             Assert.Contains(Commands.ExportToExcel, vm.GetMenu());
+
+            // export: the map goes to a temporary .tpmap that the product's packager is run on
+            string packager = Path.Combine(dir, "packager.sh");
+            string packaged = Path.Combine(dir, "packaged.tpmap");
+            File.WriteAllText(packager, "#!/bin/sh\ncp \"$1\" '" + packaged + "'\n");
+            System.Diagnostics.Process.Start("chmod", "+x " + packager).WaitForExit();
+            vm.ExportToProduct(new ExternalProduct { Name = "TPQDV", DefaultName = "QDV", ExePath = "packager.sh", Extension = "qdv" }, Path.Combine(dir, "out.qdv"));
+            string name;
+            Guid id;
+            EMViewerLib.BL.XmlHandlerFactory.GetXmlHandler(packaged, null).GetProjectNameandId(out name, out id, packaged);
+            Assert.Equal("TPQDV", name);
+            Assert.Contains("PercentLabor=\"80\"", File.ReadAllText(packaged));
         }
     }
 }
