@@ -56,7 +56,7 @@ Public MustInherit Class DataObjectBase
     ''' Loads from the source what is not loaded yet: the attributes, or with deep all data. With
     ''' reloading, loads again what was loaded.
     ''' </summary>
-    Public Sub LoadSource(ByVal reloading As Boolean, ByVal deep As Boolean)
+    Public Overridable Sub LoadSource(ByVal reloading As Boolean, ByVal deep As Boolean)
         If mSource Is Nothing Then Return
         If reloading Then mLoaded = LoadEnum.None
         Dim wanted As LoadEnum = If(deep, LoadEnum.Deep, LoadEnum.Shallow)
@@ -66,8 +66,13 @@ Public MustInherit Class DataObjectBase
         End If
     End Sub
 
+    ''' <summary>Loads all data from the source, if not loaded yet.</summary>
+    Public Sub LoadSource()
+        LoadSource(False, True)
+    End Sub
+
     ''' <summary>Writes the data into the source, which keeps it until it is committed.</summary>
-    Public Sub UpdateSource()
+    Public Overridable Sub UpdateSource()
         OnUpdatingSource()
     End Sub
 
@@ -87,12 +92,17 @@ Public MustInherit Class DataObjectBase
     Protected Overridable Sub OnUpdatingSource()
     End Sub
 
+    ''' <summary>The source was changed at timestamp: what was loaded from it is loaded again.</summary>
+    Protected Overridable Sub HandleModifiedSource(ByVal timestamp As Date)
+        If mLoaded <> LoadEnum.None Then LoadSource(True, mLoaded = LoadEnum.Deep)
+    End Sub
+
     Private Sub OnBroadcastReceived(ByVal sender As Object, ByVal e As BroadcastArgs) Implements IBroadcastListener.OnBroadcastReceived
-        ' A change to the source makes the next use load again, unless this object holds changes
-        ' of its own that are not written yet. (Its own writes come back here too, and reloading
-        ' them reads what it wrote.)
+        ' A change to the source is taken in, unless this object holds changes of its own that
+        ' are not written yet. (Its own writes come back here too, and reloading them reads what
+        ' it wrote.)
         If e IsNot Nothing AndAlso e.Type = BroadcastTypeFlags.SourceModified AndAlso Not Me.IsModified Then
-            mLoaded = LoadEnum.None
+            HandleModifiedSource(e.Timestamp)
         End If
     End Sub
 
