@@ -80,6 +80,15 @@ Public Enum SourceTypeEnum
     Folder = 2
 
     File = 3
+
+    ''' <summary>The names Librarian uses: a library package is an archive, a directory a folder, a text file a file.</summary>
+    Package = Archive
+    Library = Archive
+    Executable = Archive
+    PathTypePair = Archive
+    Directory = Folder
+    TextFile = File
+    Path = File
 End Enum
 #End Region
 

@@ -9,4 +9,6 @@ Imports System.Runtime.InteropServices
   [Default] = 1
   ''' <summary>The name Workspace and Librarian use for Default.</summary>
   UseDefault = [Default]
+  ''' <summary>The name Librarian uses for a value not known (Default).</summary>
+  Null = [Default]
 End Enum

@@ -7,6 +7,7 @@ Namespace Cryptography
   ''' SHA1.
   ''' </summary>
   Public Interface ISigningKey
+    Inherits IKeyBase
 
 #Region " Digital Signatures "
     ReadOnly Property CanSign() As Boolean

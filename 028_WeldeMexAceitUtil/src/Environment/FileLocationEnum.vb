@@ -69,5 +69,9 @@ Namespace Environment
     UserQueries
     CommonRoot
     Office
+    ''' <summary>The names Librarian uses for the library folders (same values).</summary>
+    SystemLibrariesDirectory = Libraries
+    UserLibrariesDirectory = UserLibraries
+    CustomSharedLibraryDirectory = CustomSharedDb
   End Enum
 End Namespace

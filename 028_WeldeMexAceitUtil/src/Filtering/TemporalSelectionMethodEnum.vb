@@ -8,5 +8,7 @@ Namespace Filtering
     None = -1
     MostRecent = 0
     LeastRecent = 1
+    ''' <summary>The name Librarian uses for MostRecent.</summary>
+    Latest = MostRecent
   End Enum
 End Namespace
