@@ -357,7 +357,7 @@ Public Class DatabaseConverter : Implements IDisposable
 						' fystartmon is stored as a date, and only its month is kept. A
 						' non-fiscal set leaves StartMonth unset.
 						Dim fyStartMonth As DateTime = Convert.ToDateTime(infTableRs.Fields(DBA.INFTABLE.fystartmon).Value)
-						inflationSet.StartMonth = Convert.ToInt16(fyStartMonth.Month)
+						inflationSet.StartMonth = System.Convert.ToInt16(fyStartMonth.Month)
 					End If
 					Dim appropriations As AppropriationCollection = inflationSet.Appropriations
 
@@ -377,9 +377,9 @@ Public Class DatabaseConverter : Implements IDisposable
 							appropriation.Phase = Convert.ToString(apprTableRs.Fields(DBA.APPROP.phase).Value)
 							appropriation.SourceCode = Convert.ToString(apprTableRs.Fields(DBA.APPROP.sourcecode).Value)
 							appropriation.SourceDescription = Convert.ToString(apprTableRs.Fields(DBA.APPROP.sourcedesc).Value)
-							appropriation.BaseYear = Convert.ToInt16(apprTableRs.Fields(DBA.APPROP.baseyear).Value)
+							appropriation.BaseYear = System.Convert.ToInt16(apprTableRs.Fields(DBA.APPROP.baseyear).Value)
 							appropriation.Revision = Convert.ToDateTime(apprTableRs.Fields(DBA.APPROP.revisionda).Value)
-							appropriation.Code = Convert.ToInt32(apprId)
+							appropriation.Code = System.Convert.ToInt32(apprId)
 							Dim inflationRatesSet As InflationRatesCollection = appropriation.InflationRates
 
 							Dim indicesTableRs As ADODB.Recordset = OpenIndicesRecordset(tableName, apprId)
@@ -387,7 +387,7 @@ Public Class DatabaseConverter : Implements IDisposable
 								Do While indicesTableRs IsNot Nothing AndAlso indicesTableRs.EOF = False
 
 									'Get next inflation rate set
-									Dim indexYear As Int16 = Convert.ToInt16(indicesTableRs.Fields(DBA.INDICES.year).Value)
+									Dim indexYear As Int16 = System.Convert.ToInt16(indicesTableRs.Fields(DBA.INDICES.year).Value)
 									Dim indexRate As New InflationRates(indexYear)
 									indexRate.Compound = Convert.ToDouble(indicesTableRs.Fields(DBA.INDICES.raw).Value)
 									indexRate.Composite = Convert.ToDouble(indicesTableRs.Fields(DBA.INDICES.weighted).Value)
@@ -687,7 +687,7 @@ Public Class DatabaseConverter : Implements IDisposable
 
 					Dim cerId As Object = cerTableRs.Fields(DBA.CER.cerid).Value
 					If IsNumeric(cerId) Then
-						cerIdArray(cx) = Convert.ToInt32(cerId).ToString(CerIdNumberFormat)
+						cerIdArray(cx) = System.Convert.ToInt32(cerId).ToString(CerIdNumberFormat)
 					Else
 						cerIdArray(cx) = Convert.ToString(cerId)
 					End If

@@ -14,7 +14,7 @@ Imports WeldeMex.Aceit.Workspace
 <ComVisible(True)> _
 Public Class DefinitionLibrary
   Inherits Library
-  Implements IDefinitionLibrary
+  Implements IDefinitionLibrary, ILibrary
 
 #Region " FIELDS "
 

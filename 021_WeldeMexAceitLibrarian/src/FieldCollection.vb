@@ -6,27 +6,9 @@ Public Interface IFields
 
 #Region " PROPERTIES "
 
-  ReadOnly Property Count() As Integer
-
   Default Property Item(ByVal fieldId As FieldIdEnum) As String
 
-  ReadOnly Property Keys() As ICollection
-
   ReadOnly Property Values() As ICollection
-
-#End Region
-
-#Region " METHODS "
-
-  Function GetAttributes() As AttributesCollection
-
-  Sub SetAttributes(ByVal attributes As Aceit.Util.Xml.AttributesCollection)
-
-  Function Contains(ByVal fieldId As FieldIdEnum) As Boolean
-
-  Function ContainsKey(ByVal fieldId As FieldIdEnum) As Boolean
-
-  Function ContainsValue(ByVal value As String) As Boolean
 
 #End Region
 

@@ -18,6 +18,12 @@ Public Class LibraryCollection
 		MyBase.New()
 	End Sub
 
+	Private ReadOnly Property HierarchicalItem(ByVal index As Integer) As IHierarchicalObject Implements IHierarchicalCollection.Item
+		Get
+			Return Me.Item(index)
+		End Get
+	End Property
+
 	Public Sub New(ByVal items As IEnumerable)
 		MyBase.New(items)
 	End Sub

@@ -41,7 +41,7 @@ Namespace Inflation
             Else
                 Throw New ArgumentException("Invalid discount method")
             End If
-            Return futureValue * (1 / Math.Pow(1 + discountRate, years - offset))
+            Return futureValue * (1 / System.Math.Pow(1 + discountRate, years - offset))
         End Function
 
         ''' <summary>

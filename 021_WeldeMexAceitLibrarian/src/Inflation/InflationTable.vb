@@ -23,10 +23,10 @@ Namespace Inflation
 
     Private mName As String
     ''' <summary>
-    ''' Starts at Date.MaxValue with less-than-or-equal, so every revision qualifies until an as-of
+    ''' Starts at Date.MaxValue with not-after (on or before), so every revision qualifies until an as-of
     ''' date is set.
     ''' </summary>
-    Private mRevisionFilter As New RevisionFilter(Date.MaxValue, TemporalRelationshipEnum.LessThanOrEqualTo, True)
+    Private mRevisionFilter As New RevisionFilter(Date.MaxValue, TemporalRelationshipEnum.After, True)
     Private mInflationSets As New InflationSetCollection
 
     Private mAppropriations As AppropriationCollection

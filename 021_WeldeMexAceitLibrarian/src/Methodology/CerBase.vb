@@ -108,7 +108,7 @@ Partial Public MustInherit Class CerBase
 		''' <value></value>
 		''' 
 		''' <remarks></remarks>
-		Public Property Description() As String Implements IDescription.Description, ICerBase.Description
+		Public Property Description() As String Implements IDescription.Value, ICerBase.Description
 			Get
 				Return mDescription
 			End Get
@@ -124,7 +124,7 @@ Partial Public MustInherit Class CerBase
 		''' <value></value>
 		''' 
 		''' <remarks></remarks>
-		Public Property DefinitionKeyword() As String Implements IDefinitionKeyword.DefinitionKeyword, ICerBase.DefinitionKeyword
+		Public Property DefinitionKeyword() As String Implements IDefinitionKeyword.Value, ICerBase.DefinitionKeyword
 			Get
 				Return mDefinitionKeyword
 			End Get
