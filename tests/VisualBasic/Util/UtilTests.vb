@@ -171,6 +171,11 @@ Namespace UtilSuite
             Assert.Equal(defaultPath, FileLocations.Path(FileLocationEnum.UserLibraries))
             Assert.Throws(Of EnvironmentException)(Sub() KeystonePath.KeystonePath(KeystoneEnum.MyDocuments) = "elsewhere")
         End Sub
+
+        <Fact>
+        Public Sub TheMinimumRequirementsCheckFindsNoLicence()
+            Assert.Equal(String.Empty, New Legacy.Environment().CheckMinimumRequirements(0))
+        End Sub
     End Class
 
 End Namespace
