@@ -540,7 +540,7 @@ Public Class DatabaseConverter : Implements IDisposable
 
 		' Builds a disconnected recordset with one BSTR field per WBSITEMS member, in enum
 		' order. ReadExpansion can then read it by the same positions as a database recordset.
-		For Each field As DBA.WBSITEMS In [Enum].GetValues(GetType(DBA.WBSITEMS))
+		For Each field As DBA.WBSITEMS In System.Enum.GetValues(GetType(DBA.WBSITEMS))
 			iRs.Fields.Append(CType(field, DBA.WBSITEMS).ToString, ADODB.DataTypeEnum.adBSTR)
 		Next
 		iRs.Open()

@@ -94,6 +94,14 @@ Public Class DefinitionCollection
 
 #Region " METHODS "
 
+  ''' <summary>The definition of that keyword (case ignored), or Nothing.</summary>
+  Public Overloads Function Find(ByVal keyword As String) As Definition
+    For Each definition As Definition In Me
+      If definition.Keyword = keyword Then Return definition
+    Next
+    Return Nothing
+  End Function
+
 #End Region
 
 End Class

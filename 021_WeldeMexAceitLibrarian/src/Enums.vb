@@ -3,6 +3,8 @@
 ''' members (see FieldCollection).
 ''' </summary>
 Public Enum FieldIdEnum
+    ''' <summary>No field; never stored.</summary>
+    None
     FiscalYear
     ReferenceCost
     Fee

@@ -74,7 +74,7 @@ Public Class FieldCollection
     ' Walks the enum's names rather than the attributes, so attributes whose names are not enum
     ' members are ignored.
     For Each fieldName As String In System.Enum.GetNames(GetType(FieldIdEnum))
-      Dim fieldId As FieldIdEnum = ParseEnum(Of FieldIdEnum)(fieldName, Nothing)
+      Dim fieldId As FieldIdEnum = ParseEnum(Of FieldIdEnum)(fieldName, CType(Nothing, FieldIdEnum))
       ' Nothing converts to the enum's zero value here, so the zero member is never restored
       ' from attributes.
       If fieldId <> Nothing AndAlso attributes(fieldName) IsNot Nothing Then

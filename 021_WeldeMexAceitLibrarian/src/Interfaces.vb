@@ -84,3 +84,8 @@ End Interface
 Public Interface IDefinitionKeyword
     Property Value() As String
 End Interface
+
+''' <summary>Implemented by Inflation.</summary>
+Public Interface IRevision
+    Property Value() As Date
+End Interface

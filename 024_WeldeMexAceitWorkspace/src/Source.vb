@@ -751,6 +751,10 @@ Partial Public Class FileSource
     ''' Returns an existing child or adds a new unbound one. Nothing on disk is touched until it
     ''' is used or committed. A name match of another type throws.
     ''' </summary>
+    Public Function Open(ByVal name As String) As FileSource
+        Return Open(name, SourceTypeEnum.File)
+    End Function
+
     Public Function Open(ByVal name As String, ByVal type As SourceTypeEnum) As FileSource
         If mType = SourceTypeEnum.Archive OrElse mType = SourceTypeEnum.Folder Then
             Dim sources As SourceCollection = Me.Children

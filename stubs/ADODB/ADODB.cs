@@ -147,6 +147,33 @@ namespace ADODB
             mPosition = 0;
         }
 
+        /// <summary>
+        /// Orders the rows by a field ("name ASC" or "name DESC"); the first row becomes current.
+        /// </summary>
+        public string Sort
+        {
+            get { return mSort; }
+            set
+            {
+                mSort = value;
+                var parts = value.Trim().Split(' ');
+                int index = Fields[parts[0]].Index;
+                var sorted = mRows.OrderBy(r => r[index] is DBNull ? null : r[index], Comparer<object>.Create(CompareValues)).ToList();
+                if (parts.Length > 1 && parts[1].Equals("DESC", StringComparison.OrdinalIgnoreCase)) sorted.Reverse();
+                mRows = sorted;
+                mPosition = 0;
+            }
+        }
+
+        private string mSort;
+
+        private static int CompareValues(object x, object y)
+        {
+            if (x == null || y == null) return x == null ? (y == null ? 0 : -1) : 1;
+            if (x is string || y is string) return string.Compare(Convert.ToString(x), Convert.ToString(y), StringComparison.OrdinalIgnoreCase);
+            return Convert.ToDouble(x).CompareTo(Convert.ToDouble(y));
+        }
+
         public void AddNew()
         {
             mRows.Add(Enumerable.Repeat((object)DBNull.Value, Fields.Count).ToArray());

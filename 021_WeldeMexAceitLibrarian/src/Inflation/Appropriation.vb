@@ -717,7 +717,7 @@ Public Class Appropriation : Inherits InflationData : Implements IAppropriation 
     ' DirectRates is omitted because SetAttributes defaults to it, so the round trip keeps the
     ' value.
     If mCompositeRatesMethod <> CompositeRateMethodEnum.DirectRates Then
-      attributes.Set("composite-rates-method", mCompositeRatesMethod, True)
+      attributes.Set("composite-rates-method", CType(mCompositeRatesMethod, System.Enum), True)
     End If
     ' Start month is written, limited to 1-12, only for fiscal appropriations, and is read back
     ' only under the same condition.

@@ -27,7 +27,21 @@ Namespace Inflation
         Private mDescription As String
         Private mTable As String
         Private mRevision As Date
-        Private mPropertiesTracker As Events.PropertiesTracker
+        Private mPropertiesTracker As New Events.PropertiesTracker(Me, AddressOf OnModified)
+
+        ''' <summary>A copy of discountSet, belonging to library.</summary>
+        Public Sub New(ByVal discountSet As DiscountSet, ByVal library As Library)
+            MyBase.New()
+            Copy(discountSet)
+            mLibrary = library
+        End Sub
+
+        ''' <summary>The set kept in source, in library (whose system flag it takes).</summary>
+        Public Sub New(ByVal name As String, ByVal source As SourceBase, ByVal library As Library)
+            MyBase.New(name, source)
+            mLibrary = library
+            If library IsNot Nothing Then mIsSystem = library.IsSystem
+        End Sub
 
 
         Public ReadOnly Property Library() As Library Implements IDiscountSet.Library

@@ -28,7 +28,31 @@ Namespace Inflation
         Private mIsFiscal As Boolean
         Private mStartMonth As Short
         Private mRevision As Date
-        Private mPropertiesTracker As Events.PropertiesTracker
+        Private mPropertiesTracker As New Events.PropertiesTracker(Me, AddressOf OnModified)
+
+        Public Sub New()
+            MyBase.New()
+        End Sub
+
+        ''' <summary>A new, empty set of a system or user library.</summary>
+        Public Sub New(ByVal isSystem As Boolean)
+            MyBase.New()
+            mIsSystem = isSystem
+        End Sub
+
+        ''' <summary>A copy of appropriationSet, belonging to library.</summary>
+        Public Sub New(ByVal appropriationSet As AppropriationSet, ByVal library As Library)
+            MyBase.New()
+            Copy(appropriationSet)
+            mLibrary = library
+        End Sub
+
+        ''' <summary>The set kept in source, in library (whose system flag it takes).</summary>
+        Public Sub New(ByVal name As String, ByVal source As SourceBase, ByVal library As Library)
+            MyBase.New(name, source)
+            mLibrary = library
+            If library IsNot Nothing Then mIsSystem = library.IsSystem
+        End Sub
 
 
         Public ReadOnly Property Library() As Library Implements IAppropriationSet.Library
@@ -170,7 +194,7 @@ Namespace Inflation
                     ' below, the set is already out of its old library's InflationSets while
                     ' mLibrary still names that library.
                     .InflationSets.Remove(Me)
-                    deletingMode = ToTriState(.IsSystem)
+                    deletingMode = Util.Convert.ToTriState(.IsSystem)
                 End With
             End If
 

@@ -162,10 +162,5 @@ End Interface
 Public Interface IOutlayRatesCollection
 End Interface
 
-''' <summary>Implemented by Inflation.</summary>
-Public Interface IRevision
-    Property Value() As Date
-End Interface
-
 End Namespace
 

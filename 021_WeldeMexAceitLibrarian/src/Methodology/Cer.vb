@@ -162,7 +162,7 @@ Public Class Cer
 		''' <param name="fieldId">field value</param>
 		''' 
 		''' <remarks></remarks>
-		Public Property Field(ByVal fieldId As FieldIdEnum) As String Implements ICer.Field, IFields.Item
+		Default Public Property Field(ByVal fieldId As FieldIdEnum) As String Implements ICer.Field, IFields.Item
 			Get
 				Return mFields(fieldId)
 			End Get

@@ -19,10 +19,10 @@ Public Class CerCollection
   Private Shared Function GetAppropriateCerDelegate(ByVal cerVisibility As HierarchicalVisibilityEnum) As Library.GetItemCollectionDelegate
     Select Case cerVisibility
       ' Any visibility value not listed here makes this function return Nothing.
-      Case All : Return AddressOf GetAllCers
-      Case Leaves : Return AddressOf GetLeafCers
-      Case Branches : Return AddressOf GetBranchCers
-      Case Roots : Return AddressOf GetRootCers
+      Case HierarchicalVisibilityEnum.All : Return AddressOf GetAllCers
+      Case HierarchicalVisibilityEnum.Leaves : Return AddressOf GetLeafCers
+      Case HierarchicalVisibilityEnum.Branches : Return AddressOf GetBranchCers
+      Case HierarchicalVisibilityEnum.Roots : Return AddressOf GetRootCers
     End Select
   End Function
 

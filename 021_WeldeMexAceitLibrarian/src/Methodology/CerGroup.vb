@@ -16,6 +16,9 @@ Public Class CerGroup
 
   REM * * * * *  MEMBERS  * * * * *
   Private mCers As New CerCollection
+  ''' <summary>The children's subject keywords and phase codes, gathered on first read (see Clear).</summary>
+  Private mSubjectKeywords As System.Collections.Specialized.StringCollection
+  Private mPhaseCodes As System.Collections.Specialized.StringCollection
   Private mAggregatesTracker As AggregatesTracker
 
   REM * * * * * CONSTRUCTORS * * * * *

@@ -102,7 +102,7 @@ Namespace Wbs
         '=======================================================================
         ' IFields implementation
         '=======================================================================
-        Public Property Field(fieldId As FieldIdEnum) As String Implements IFields.Item, IVariable.Field
+        Default Public Property Field(fieldId As FieldIdEnum) As String Implements IFields.Item, IVariable.Field
             Get
                 Return mFields(fieldId)
             End Get

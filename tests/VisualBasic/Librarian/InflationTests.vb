@@ -1,0 +1,59 @@
+Imports WeldeMex.Aceit.Librarian
+Imports WeldeMex.Aceit.Librarian.Inflation
+Imports WeldeMex.Aceit.Util.Cryptography
+
+Namespace LibrarianSuite
+
+    ' Inflation between years through the appropriation cache, and the signatures of appropriations.
+    Public Class InflationTests
+
+        ' Procurement (code 3010, term APN), base year 2020: compound (base-year) and composite
+        ' (then-year) indices for 2019 to 2023.
+        Private Shared Function MakeCache() As AppropriationCache
+            Dim cache As New AppropriationCache("cache")
+            Dim procurement As New Appropriation(cache.Appropriations) With {.Name = "Procurement", .Code = 3010, .Term = "APN", .BaseYear = 2020,
+                                                                             .CompositeRatesMethod = CompositeRateMethodEnum.DirectRates}
+            Dim compound As Double() = {0.98, 1.0, 1.02, 1.0404, 1.061208}
+            Dim composite As Double() = {1.0, 1.021, 1.041, 1.062, 1.083}
+            For i As Integer = 0 To 4
+                procurement.InflationRates.Add(New InflationRates(CShort(2019 + i)) With {.Compound = compound(i), .Composite = composite(i)})
+            Next
+            cache.Appropriations.Add(procurement)
+            Return cache
+        End Function
+
+        <Fact>
+        Public Sub InflatesBetweenYearsByCodeAndByTerm()
+            Dim cache As AppropriationCache = MakeCache()
+            Assert.Equal(104.04, cache.InflateByCode(3010, 100, 2020, 2022, InflationMethodEnum.ByToBy), 6)
+            Assert.Equal(100 * 1.062 / 1.021, cache.InflateByTerm("APN", 100, 2020, 2022, InflationMethodEnum.TyToTy), 6)
+            Assert.Equal(100 * 1.0 / 1.041, cache.InflateByTerm("APN", 100, 2021, 2020, InflationMethodEnum.TyToBy), 6)
+            ' Past the last defined year the last escalation carries on: 1.061208 * 1.02.
+            Assert.Equal(100 * 1.061208 * 1.02, cache.InflateByCode(3010, 100, 2020, 2024, InflationMethodEnum.ByToBy), 6)
+        End Sub
+
+        <Fact>
+        Public Sub AnUnknownAppropriationOrAYearWithoutRatesFails()
+            Dim cache As AppropriationCache = MakeCache()
+            Assert.Throws(Of AppropriationNotFoundException)(Function() cache.InflateByCode(9999, 100, 2020, 2022, InflationMethodEnum.ByToBy))
+            Assert.Throws(Of AppropriationNotFoundException)(Function() cache.InflateByTerm("OMN", 100, 2020, 2022, InflationMethodEnum.ByToBy))
+            Assert.Throws(Of InflationFailureException)(Function() cache.InflateByCode(3010, 100, 1990, 2022, InflationMethodEnum.ByToBy))
+        End Sub
+
+        <Fact>
+        Public Sub AnAppropriationSignedWithTheLibrariansKeyVerifiesUntilChanged()
+            Dim signingKey = DirectCast(KeyBase.KeyFactory(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "signing.key"))), ISigningKey)
+            Dim original As Appropriation = MakeCache().FindAppropriation(3010)
+            original.SigningKey = signingKey
+            Dim signedXml As String = original.GetXml()
+
+            Assert.True(New Appropriation(Nothing, signedXml).IsSigned)
+            Assert.False(New Appropriation(Nothing, signedXml.Replace("base-year=""2020""", "base-year=""2021""")).IsSigned)
+            original.SigningKey = New RsaKeyPair("someone else")
+            original.Name = "Procurement (copy)"
+            Assert.False(New Appropriation(Nothing, original.GetXml()).IsSigned)
+        End Sub
+
+    End Class
+
+End Namespace
