@@ -1,0 +1,54 @@
+Imports WeldeMex.Aceit.Librarian
+Imports WeldeMex.Aceit.Librarian.Inflation
+Imports WeldeMex.Aceit.Workspace
+
+Namespace LibrarianSuite
+
+    ' The librarian loads the system library (a folder) and the user's (Custom.zip) through the packager.
+    Public Class LibrarianTests
+        Implements IDisposable
+
+        Private ReadOnly mFolder As String = Path.Combine(Path.GetTempPath(), "librarian-tests-" & Guid.NewGuid().ToString("N"))
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If Directory.Exists(mFolder) Then Directory.Delete(mFolder, True)
+        End Sub
+
+        Private Shared Function MakeSetXml(ByVal code As Integer, ByVal term As String) As String
+            Dim appropriations As New AppropriationSet() With {.Name = "Navy"}
+            Dim appropriation As New Appropriation(appropriations.Appropriations) With {.Name = term, .Code = code, .Term = term, .BaseYear = 2020}
+            appropriation.InflationRates.Add(New InflationRates(2020) With {.Compound = 1.0, .Composite = 1.02})
+            appropriation.InflationRates.Add(New InflationRates(2021) With {.Compound = 1.03, .Composite = 1.05})
+            appropriations.Appropriations.Add(appropriation)
+            Return appropriations.GetXml()
+        End Function
+
+        <Fact>
+        Public Sub LoadsTheSystemFolderAndTheUsersCustomZip()
+            Dim system As String = Path.Combine(mFolder, "System")
+            Directory.CreateDirectory(Path.Combine(system, "Inflation"))
+            File.WriteAllText(Path.Combine(system, "Inflation", "Navy.appropriations"), MakeSetXml(1506, "APN"))
+
+            Dim user As String = Path.Combine(mFolder, "User")
+            Directory.CreateDirectory(user)
+            Using zip As New Ionic.Zip.ZipFile()
+                zip.AddEntry("Inflation/Mine.appropriations", Text.Encoding.UTF8.GetBytes(MakeSetXml(1804, "OMN")))
+                zip.Save(Path.Combine(user, "Custom.zip"))
+            End Using
+
+            Dim librarian As New AceitLibrarian(New Packager(), system, user)
+            Assert.Equal(2, librarian.Libraries.Count)
+            Dim systemInflation = DirectCast(librarian.Libraries(0).Libraries(0), InflationLibrary)
+            Assert.True(systemInflation.IsSystem)
+            Dim navy = DirectCast(systemInflation.InflationSets(0), AppropriationSet)
+            Assert.Equal(103.0, navy.Appropriations(0).Inflate(100, 2020, 2021, InflationMethodEnum.ByToBy), 6)
+
+            Dim custom As Library = librarian.Libraries(1).Libraries(0)
+            Assert.False(custom.IsSystem)
+            Dim mine = DirectCast(DirectCast(custom.Libraries(0), InflationLibrary).InflationSets(0), AppropriationSet)
+            Assert.Equal("OMN", mine.Appropriations(0).Term)
+        End Sub
+
+    End Class
+
+End Namespace
