@@ -1,5 +1,6 @@
 Imports WeldeMex.Aceit.Librarian
 Imports WeldeMex.Aceit.Librarian.Inflation
+Imports WeldeMex.Aceit.Librarian.Methodology
 Imports WeldeMex.Aceit.Workspace
 
 Namespace LibrarianSuite
@@ -47,6 +48,22 @@ Namespace LibrarianSuite
             Assert.False(custom.IsSystem)
             Dim mine = DirectCast(DirectCast(custom.Libraries(0), InflationLibrary).InflationSets(0), AppropriationSet)
             Assert.Equal("OMN", mine.Appropriations(0).Term)
+        End Sub
+
+        <Fact>
+        Public Sub GathersTheCersOfTheMethodologyLibraries()
+            Dim methodology As New MethodologyFile(CType(Nothing, Library))
+            methodology.Cers.Add(New Cer(CType(Nothing, Library), "<cer-item description=""Radar cost"" equation=""A*Weight^B"" Fee=""0.1"" />"))
+            Dim system As String = Path.Combine(mFolder, "System")
+            Directory.CreateDirectory(Path.Combine(system, "Methodology"))
+            File.WriteAllText(Path.Combine(system, "Methodology", "library.methodology"), methodology.GetXml())
+
+            Dim librarian As New AceitLibrarian(New Packager(), system)
+            Dim cers As CerCollection = New MethodologyLibrarian().GetCers(librarian, -1, False, WeldeMex.Aceit.Util.Collections.HierarchicalVisibilityEnum.All)
+            Dim radar = DirectCast(cers(0), Cer)
+            Assert.Equal("Radar cost", radar.Description)
+            Assert.Equal("A*Weight^B", radar.Equation.ToString())
+            Assert.Equal("0.1", radar(FieldIdEnum.Fee))
         End Sub
 
     End Class
