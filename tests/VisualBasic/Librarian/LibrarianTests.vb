@@ -1,6 +1,7 @@
 Imports WeldeMex.Aceit.Librarian
 Imports WeldeMex.Aceit.Librarian.Inflation
 Imports WeldeMex.Aceit.Librarian.Methodology
+Imports WeldeMex.Aceit.Librarian.Wbs
 Imports WeldeMex.Aceit.Workspace
 
 Namespace LibrarianSuite
@@ -64,6 +65,24 @@ Namespace LibrarianSuite
             Assert.Equal("Radar cost", radar.Description)
             Assert.Equal("A*Weight^B", radar.Equation.ToString())
             Assert.Equal("0.1", radar(FieldIdEnum.Fee))
+        End Sub
+
+        <Fact>
+        Public Sub GathersTheVariablesPhasesAndSubjectsOfTheWbsLibraries()
+            Dim system As String = Path.Combine(mFolder, "System")
+            Directory.CreateDirectory(Path.Combine(system, "WBS"))
+            File.WriteAllText(Path.Combine(system, "WBS", "library.wbs"),
+                "<wbs><variables><variable name=""WT"" description=""Weight"" Units=""lb"" /></variables>" &
+                "<phases><phase code=""D"" description=""Development"" /></phases>" &
+                "<subjects><subject keyword=""AV"" description=""Avionics"" /></subjects></wbs>")
+
+            Dim wbs As New WbsLibrarian()
+            Dim librarian As New AceitLibrarian(New Packager(), system)
+            Dim weight As Variable = wbs.GetVariables(librarian, -1, False)(0)
+            Assert.Equal("Weight", weight.Description)
+            Assert.Equal("lb", weight(FieldIdEnum.Units))
+            Assert.Equal("Development", wbs.GetPhases(librarian, -1, False)("D"))
+            Assert.Equal("Avionics", wbs.GetSubjects(librarian, -1, False)("AV"))
         End Sub
 
     End Class
