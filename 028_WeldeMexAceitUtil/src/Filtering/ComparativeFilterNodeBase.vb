@@ -120,6 +120,10 @@ Public MustInherit Class ComparativeFilterNodeBase
          'third check if value object is comparer to evaluate
          Return ToComparativeRelationship(DirectCast(value, IComparable).CompareTo(refValue))
 
+      ElseIf value Is Nothing Then
+         'an item without a value sorts before any reference, and equals none but Nothing
+         Return ToComparativeRelationship(If(refValue Is Nothing, 0, -1))
+
       End If
    End Function
 
