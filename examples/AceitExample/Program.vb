@@ -1,5 +1,7 @@
 Imports System.Text
 Imports WeldeMex.Aceit.AcesFile
+Imports WeldeMex.Aceit.Librarian
+Imports WeldeMex.Aceit.Librarian.Inflation
 Imports WeldeMex.Aceit.Util
 Imports WeldeMex.Aceit.Util.Cryptography
 Imports WeldeMex.Aceit.Util.Forms
@@ -10,7 +12,7 @@ Imports WeldeMex.Aceit.Workspace
 
 ''' <summary>
 ''' Runs the jobs of the ACEIT libraries in a scratch folder and prints what they give:
-'''   AceitExample            session file, XML signing, RTF, file locations, packager
+'''   AceitExample            session file, XML signing, RTF, file locations, packager, librarian
 '''   AceitExample dialogs    also opens Util's dialogs one after another (each closes after 3 s)
 ''' </summary>
 Module Program
@@ -26,6 +28,7 @@ Module Program
         Console.WriteLine("File locations: user libraries in {0}", Environment.FileLocations.Path(Environment.FileLocationEnum.UserLibraries))
         Console.WriteLine("Licence check (no licence here): '{0}'", New Legacy.Environment().CheckMinimumRequirements(0))
         Packages(folder)
+        Libraries(folder)
 
         If args.Length > 0 AndAlso args(0) = "dialogs" Then Dialogs()
     End Sub
@@ -78,6 +81,28 @@ Module Program
         Console.WriteLine("Archive {0}: rates.xml without password -> {1}", Path.GetFileName(zipPath), rates.GetDataStatus())
         reopened.DecryptionKey = New PasswordKey("example", Date.Now, "open sesame")
         Console.WriteLine("  with password -> {0}", rates.GetData(TextEncodingEnum.UTF8))
+    End Sub
+
+    ''' <summary>
+    ''' A system library folder holding an appropriation set signed with the librarian's key: the
+    ''' librarian loads it, checks the signature and inflates with it.
+    ''' </summary>
+    Private Sub Libraries(ByVal folder As String)
+        Dim signingKey = DirectCast(KeyBase.KeyFactory(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "signing.key"))), ISigningKey)
+        Dim navy As New AppropriationSet() With {.Name = "Navy"}
+        Dim apn As New Appropriation(navy.Appropriations) With {.Name = "Aircraft Procurement", .Code = 1506, .Term = "APN", .BaseYear = 2024, .SigningKey = signingKey}
+        apn.InflationRates.Add(New InflationRates(2024) With {.Compound = 1.0, .Composite = 1.021})
+        apn.InflationRates.Add(New InflationRates(2025) With {.Compound = 1.022, .Composite = 1.043})
+        navy.Appropriations.Add(apn)
+        Dim system As String = Path.Combine(folder, "System Libraries")
+        Directory.CreateDirectory(Path.Combine(system, "Inflation"))
+        File.WriteAllText(Path.Combine(system, "Inflation", "Navy.appropriations"), navy.GetXml())
+
+        Dim librarian As New AceitLibrarian(New Packager(), system)
+        Dim loaded As Appropriation = New InflationLibrarian().GetInflationSets(librarian, -1, False).Cast(Of AppropriationSet)().First().Appropriations(0)
+        Console.WriteLine("Librarian: {0} ({1}) signed by the librarian's key: {2}", loaded.Name, loaded.Term, loaded.IsSigned)
+        Console.WriteLine("  100 in 2024 dollars = {0:0.00} in 2025 dollars (base year), {1:0.00} then-year",
+                          loaded.Inflate(100, 2024, 2025, InflationMethodEnum.ByToBy), loaded.Inflate(100, 2024, 2025, InflationMethodEnum.ByToTy))
     End Sub
 
 #Region "Dialogs"
