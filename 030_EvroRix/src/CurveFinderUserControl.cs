@@ -32,7 +32,7 @@ namespace EvroRix
 
         public CurveFinderUserControl()
         {
-            SplitContainer outer = new SplitContainer { Dock = DockStyle.Fill, SplitterDistance = 160 };
+            SplitContainer outer = new SplitContainer { Dock = DockStyle.Fill, FixedPanel = FixedPanel.Panel1 };
             SplitContainer right = new SplitContainer { Dock = DockStyle.Fill, Orientation = Orientation.Horizontal };
             Panel left = new Panel { Dock = DockStyle.Fill };
             left.Controls.Add(m_independentList);

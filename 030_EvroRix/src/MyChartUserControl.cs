@@ -350,6 +350,7 @@ namespace EvroRix
             m_chart.Titles[0].Text = data.ColumnName;
             Series box = AddSeries(data.ColumnName, SeriesChartType.BoxPlot, Color.SteelBlue);
             box.IsVisibleInLegend = false;
+            box.YValuesPerPoint = 6;
             box.Points.Add(new DataPoint(1, new[]
             {
                 WhiskerPercentile == 0 ? sorted.First() : engine.GetValueByPercentage(sorted, WhiskerPercentile / 100.0),
