@@ -223,15 +223,24 @@ namespace EvroRix
 
         /// <summary>
         /// Writes the tree back into the conditions: a text condition keeps the checked values
-        /// and is dropped with none; number and date conditions stay as they are.
+        /// and is dropped with none; a number or date condition is dropped when unchecked.
         /// </summary>
         public void UpdateFilterCondition(Dictionary<ParentItem, ChildItem> conditions)
         {
             foreach (TreeViewItem property in PropertyItems().ToList())
             {
                 ParentItem parent = (ParentItem)property.Tag;
-                if (!conditions.ContainsKey(parent) || ApplicationSpace.Workspace.DataTypes.ValueTypeToIntrinsicTypeDict[parent.ValueType] != GlobalDefinitions.IntrinsicTypeEnum.String)
+                if (!conditions.ContainsKey(parent))
                 {
+                    continue;
+                }
+                CheckBox range = property.Header as CheckBox;
+                if (range != null)
+                {
+                    if (range.IsChecked != true)
+                    {
+                        conditions.Remove(parent);
+                    }
                     continue;
                 }
                 ChildItem child = ReadChild(property, null);
@@ -292,7 +301,7 @@ namespace EvroRix
                     string range = child.StartDate.HasValue || child.EndDate.HasValue
                         ? child.StartDate + " - " + child.EndDate
                         : child.Min + " - " + child.Max;
-                    property.Header = parent.Name + ": " + range;
+                    property.Header = new CheckBox { Name = "checkBoxValue", Content = parent.Name + ": " + range, IsChecked = true };
                 }
                 m_treeView.Items.Add(property);
             }
