@@ -10,6 +10,7 @@ using Xunit;
 
 namespace Program.Tests.EvroRix
 {
+    [Collection("TruePlanning registry key")]
     public class TPSupportTests
     {
         [Fact]
@@ -42,7 +43,7 @@ namespace Program.Tests.EvroRix
             }
             finally
             {
-                Registry.CurrentUser.DeleteSubKeyTree(keyPath, false);
+                using (RegistryKey key = Registry.CurrentUser.OpenSubKey(keyPath, true)) key.DeleteValue("AppDataPath", false);
                 if (Directory.Exists(folder)) Directory.Delete(folder, true);
             }
         }
