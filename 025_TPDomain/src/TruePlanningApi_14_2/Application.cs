@@ -35,6 +35,10 @@ namespace TruePlanningApi_14_2
     public interface Connection
     {
         string Name { get; }
+
+        string DataServer { get; }
+        string DataBase { get; }
+        string _GetConnectionString();
     }
 }
 
@@ -49,5 +53,30 @@ namespace TruePlanningApi_14_2
     [Guid("0696F8DD-A008-4D68-90D0-9BABE14845D8")]
     public interface GlobalDefinition : InputDefinition
     {
+    }
+}
+
+namespace TruePlanningApi_14_2
+{
+    using System.Collections;
+    using System.Runtime.InteropServices;
+
+    /// <summary>
+    /// The choices of a list input, as Input.Selections hands them out.
+    /// </summary>
+    [ComImport]
+    [Guid("AA0B2342-7973-4511-AE4A-87C29C63879B")]
+    public interface Selections : IEnumerable
+    {
+    }
+
+    /// <summary>
+    /// One choice of a list input.
+    /// </summary>
+    [ComImport]
+    [Guid("BD171F16-82A1-4093-B477-5EB50E72AB6D")]
+    public interface Selection
+    {
+        string Name { get; }
     }
 }

@@ -119,6 +119,14 @@ namespace TruePlanningApi_14_2
                 [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime), DispId(17)][return: MarshalAs(UnmanagedType.Interface)]
             get;
         }
+
+        double LaborRequirement { get; }
+        /// <summary>
+        /// Uses the same Currency scaling as CostObject.EstimatedCost: four decimal places, with a
+        /// raw 10000 read as 1m.
+        /// </summary>
+        [DispId(14)]
+        double EstimatedCost { [MethodImpl(MethodImplOptions.InternalCall)] [DispId(14)] get; }
     }
 
     [ComImport()]
@@ -323,7 +331,6 @@ namespace TruePlanningApi_14_2
 
     [Guid("ECE1C52E-BAA2-42A7-B1AF-E83AD2AC1EDC")]
     [ComImport()]
-    [DefaultMember("Item")]
     public interface Connections : IEnumerable
     {
         [DispId(-531)]
@@ -342,6 +349,10 @@ namespace TruePlanningApi_14_2
             [return: MarshalAs(UnmanagedType.Interface)]
             get;
         }
+
+        Connection this[int index] { get; }
+
+        Connection ItemByName(string name);
     }
 
     [Guid("47E93669-4CB3-4CA4-AC2F-70F59E87BC2D")]
@@ -450,5 +461,15 @@ namespace TruePlanningApi_14_2
             [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
             get;
         }
+
+        double LaborRequirement { get; }
+
+        bool IsWorksheetSetInherited { get; set; }
+        /// <summary>
+        /// Currency is an 8-byte integer scaled by 10,000, so values carry at most four decimal
+        /// places. For example, a raw 12345678 reads as 1234.5678m.
+        /// </summary>
+        [DispId(5)]
+        decimal EstimatedCost { [return: MarshalAs(UnmanagedType.Currency)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(5)] get; }
     }
 }

@@ -158,11 +158,14 @@ namespace TruePlanningApi_16_1
 
     [Guid("6209E8E3-3845-40CA-900E-3DE4A66103F3")]
     [ComImportAttribute()]
-    [DefaultMemberAttribute("Item")]
     public interface Connections : IEnumerable
     {
         [DispId(-531)]
         int Count { [MethodImpl(MethodImplOptions.InternalCall)] [DispId(-531)] get; }
+
+        Connection ItemByName(string name);
+
+        Connection this[int index] { get; }
     }
 
     [Guid("77C64DF0-7D11-48B8-B862-06064FAA06C9")]
@@ -203,6 +206,10 @@ namespace TruePlanningApi_16_1
         CostObjectDefinition Definition { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(18)] get; }
         [DispId(20)]
         Attributes Attributes { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(20)] get; }
+
+        double LaborRequirement { get; }
+
+        bool IsWorksheetSetInherited { get; set; }
     }
 
     [Guid("A3F9BDC1-6DE1-4A72-8756-C669E281E0B8")]
@@ -217,6 +224,8 @@ namespace TruePlanningApi_16_1
         InputDefinitions InputDefinitions { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(3)] get; }
         [DispId(8)]
         ActivityDefinitions ActivityDefinitions { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(8)] get; }
+
+        dynamic SmallIcon { get; }
     }
 
     [Guid("D08F7C52-2A89-485C-AAA4-BD35FD5ABBC0")]
@@ -252,6 +261,8 @@ namespace TruePlanningApi_16_1
         Resources Resources { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(16)] get; }
         [DispId(17)]
         ActivityDefinition Definition { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(17)] get; }
+
+        double LaborRequirement { get; }
     }
 
     [Guid("6A516587-9844-472A-A84E-54B1E35D58DF")]

@@ -22,3 +22,52 @@ namespace TruePlanningApi_16_2
     {
     }
 }
+
+namespace TruePlanningApi_16_2
+{
+    using System.Collections;
+    using System.Runtime.InteropServices;
+
+    /// <summary>
+    /// The choices of a list input, as Input.Selections hands them out.
+    /// </summary>
+    [ComImport]
+    [Guid("AA0B2342-7973-4511-AE4A-87C29C63879B")]
+    public interface Selections : IEnumerable
+    {
+    }
+
+    /// <summary>
+    /// One choice of a list input.
+    /// </summary>
+    [ComImport]
+    [Guid("BD171F16-82A1-4093-B477-5EB50E72AB6D")]
+    public interface Selection
+    {
+        string Name { get; }
+    }
+}
+
+namespace TruePlanningApi_16_2
+{
+    using System.Collections;
+    using System.Runtime.InteropServices;
+
+    /// <summary>
+    /// The activity types the application knows, looked up by their ActivityTypeEnum value.
+    /// </summary>
+    [ComImport]
+    [Guid("17924634-09C3-4D4D-B40A-99736B4B8FA3")]
+    public interface ActivityTypes : IEnumerable
+    {
+        ActivityType ItemById(ActivityTypeEnum id);
+    }
+
+    [ComImport]
+    [Guid("B230E8AC-9CFD-4FC7-B3DF-7AAC52144ACF")]
+    public interface ActivityType
+    {
+        string Name { get; }
+        string InternalName { get; }
+    }
+}
