@@ -25,7 +25,7 @@ namespace EvroRix
 
         public DialogResult Show(string text)
         {
-            return Show(text, ApplicationSpace.ApplicationInfo.Title, MessageBoxButtons.OK, MessageBoxIcon.None);
+            return Show(text, ApplicationSpace.ApplicationInfo != null ? ApplicationSpace.ApplicationInfo.Title : "", MessageBoxButtons.OK, MessageBoxIcon.None);
         }
 
         public DialogResult Show(string text, string caption)
