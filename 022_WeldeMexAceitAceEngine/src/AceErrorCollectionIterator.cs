@@ -14,6 +14,7 @@ namespace WeldeMex.Aceit.AceEngine {
       private bool IsFirstTime;
 
       public virtual object Current {
+        get { return GetCurrent(); }
         set {
         }
       }

@@ -10,7 +10,7 @@ namespace WeldeMex.Aceit.AceEngine {
     /// Both constructors give the entry its own 104-byte native copy rather than the engine's
     /// entry.
     /// </summary>
-    unsafe public class Entry : IDisposable {
+    unsafe public partial class Entry : IDisposable {
       public enum Type {
         Input,
         Actual,
@@ -89,6 +89,7 @@ namespace WeldeMex.Aceit.AceEngine {
 
       private bool IsFirstTime;
       public virtual object Current {
+        get { return GetCurrent(); }
         set {
         }
       }

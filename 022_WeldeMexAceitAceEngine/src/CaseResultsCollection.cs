@@ -83,6 +83,7 @@ namespace WeldeMex.Aceit.AceEngine
 
             unsafe virtual public Object Current
             {
+                get { return GetCurrent(); }
                 set
                 {
                 }

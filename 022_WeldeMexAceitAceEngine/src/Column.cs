@@ -241,6 +241,7 @@ namespace WeldeMex.Aceit.AceEngine
 
             unsafe virtual public Object Current
             {
+                get { return GetCurrent(); }
                 set
                 {
                 }

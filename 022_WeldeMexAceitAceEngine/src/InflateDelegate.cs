@@ -63,7 +63,7 @@ internal partial class InflateDelegate
     /// </summary>
     private double InflateCode(int code, double value, short fromYear, short toYear, int method)
     {
-        return this.m_Cache.Inflate(code, value, fromYear, toYear, (InflationMethodEnum) method);
+        return this.m_Cache.InflateByCode(code, value, fromYear, toYear, (InflationMethodEnum) method);
     }
 
     /// <summary>
@@ -71,7 +71,7 @@ internal partial class InflateDelegate
     /// </summary>
     private unsafe double InflateTerm(sbyte* term, double value, short fromYear, short toYear, int method)
     {
-        return this.m_Cache.Inflate(new string(term), value, fromYear, toYear, (InflationMethodEnum) method);
+        return this.m_Cache.InflateByTerm(new string(term), value, fromYear, toYear, (InflationMethodEnum) method);
     }
 
     private delegate double CodeDelegate(int code, double value, short fromYear, short toYear, int method);

@@ -111,6 +111,7 @@ namespace WeldeMex.Aceit.AceEngine
             /// </summary>
             public virtual object Current
             {
+                get { return GetCurrent(); }
                 set
                 {
                 }

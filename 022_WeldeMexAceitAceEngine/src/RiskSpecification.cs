@@ -39,7 +39,6 @@ namespace WeldeMex.Aceit.AceEngine {
       }
     }
 
-    [System.Runtime.CompilerServices.IndexerName("CDF")]
     public RiskCDFEntry this[int Index] {
       get {
         return GetCDFEntry(Index);

@@ -93,6 +93,7 @@ namespace WeldeMex.Aceit.AceEngine
 
             virtual public Object Current
             {
+                get { return GetCurrent(); }
                 set
                 {
                 }

@@ -574,4 +574,15 @@ Public Class Math
             End If
         Loop
     End Function
+
+    ''' <summary>The scale that turns Random's fractions into whole numbers (AceEngine's random seeds).</summary>
+    Public Const MaxRandNum As Integer = Integer.MaxValue
+    Private Shared ReadOnly sRandom As New System.Random()
+
+    ''' <summary>A random fraction, at least 0 and under 1.</summary>
+    Public Shared Function Random() As Double
+        SyncLock sRandom
+            Return sRandom.NextDouble()
+        End SyncLock
+    End Function
 End Class
