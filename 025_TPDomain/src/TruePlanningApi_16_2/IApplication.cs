@@ -108,5 +108,9 @@ namespace TruePlanningApi_16_2
         void CloseApplication();
 
         Session Login(object connection);
+
+        ActivityTypes ActivityTypes { get; }
+
+        void CreateDataSet(GridOptions GridOptions, object Grid);
     }
 }
