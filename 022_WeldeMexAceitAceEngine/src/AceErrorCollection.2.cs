@@ -80,11 +80,6 @@ namespace WeldeMex.Aceit.AceEngine
             get { return m_Error->Row; }
         }
 
-        public SeverityLevel Severity
-        {
-            get { return (SeverityLevel)m_Error->Severity; }
-        }
-
         public string Message
         {
             get { return m_Error->Text; }

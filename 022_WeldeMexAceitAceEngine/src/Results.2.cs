@@ -140,11 +140,6 @@ namespace WeldeMex.Aceit.AceEngine
             m_Results = Results;
         }
 
-        public int CaseID
-        {
-            get { return m_Results->CaseId(); }
-        }
-
         /// <summary>The row's value (its point estimate).</summary>
         public double GetValue(int Row)
         {

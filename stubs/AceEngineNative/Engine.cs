@@ -253,24 +253,17 @@ internal sealed class EngineModel
             sbyte* term = Native.Ansi(app);
             try
             {
-                if (!Marshal.GetDelegateForFunctionPointer<HasTermFn>(HasTerm)(term, true))
+                if (((delegate* unmanaged[Stdcall]<sbyte*, byte, byte>)HasTerm)(term, 1) == 0)
                     throw new EngineException(EngineError.AppropriationNotFound, row, "Appropriation " + app + " not found.");
-                return Marshal.GetDelegateForFunctionPointer<TermFn>(InflateTerm)(term, value, from, to, 0);
+                return ((delegate* unmanaged[Stdcall]<sbyte*, double, short, short, int, double>)InflateTerm)(term, value, from, to, 0);
             }
             finally { Marshal.FreeHGlobal((IntPtr)term); }
         }
         int code;
-        if (!int.TryParse(app, out code) || !Marshal.GetDelegateForFunctionPointer<HasCodeFn>(HasCode)(code, true))
+        if (!int.TryParse(app, out code) || ((delegate* unmanaged[Stdcall]<int, byte, byte>)HasCode)(code, 1) == 0)
             throw new EngineException(EngineError.AppropriationNotFound, row, "Appropriation " + app + " not found.");
-        return Marshal.GetDelegateForFunctionPointer<CodeFn>(InflateCode)(code, value, from, to, 0);
+        return ((delegate* unmanaged[Stdcall]<int, double, short, short, int, double>)InflateCode)(code, value, from, to, 0);
     }
-
-    internal delegate double CodeFn(int code, double value, short fromYear, short toYear, int method);
-    internal unsafe delegate double TermFn(sbyte* term, double value, short fromYear, short toYear, int method);
-    [return: MarshalAs(UnmanagedType.U1)]
-    internal delegate bool HasCodeFn(int code, [MarshalAs(UnmanagedType.U1)] bool includeActiveTables);
-    [return: MarshalAs(UnmanagedType.U1)]
-    internal unsafe delegate bool HasTermFn(sbyte* term, [MarshalAs(UnmanagedType.U1)] bool includeActiveTables);
 
     /// <summary>Base-year results of a calculation, or null (with an error) when inflation fails.</summary>
     internal EngineResults ToBaseYear(EngineResults source, bool withRisk)

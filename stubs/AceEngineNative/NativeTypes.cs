@@ -223,7 +223,6 @@ public unsafe struct TResults
     public bool TResults_HasRiskStats() { return Results.Draws != null; }
     public TResults* TResults_GetBY(bool isWithRiskOK, bool cache) { return Of(Results.Model.ToBaseYear(Results, isWithRiskOK)); }
     internal double GetValue(int row) { return Results.Values[row]; }
-    internal int CaseId() { return Results.CaseId; }
     internal TRiskRow* GetRiskRow(int row)
     {
         double[] draws = Results.Draws == null ? null : Results.Draws[row];
