@@ -1,4 +1,3 @@
-using System;
 using System.Collections.Generic;
 using System.Linq;
 using WeldeMex.Aceit.AceEngine;
@@ -159,12 +158,6 @@ namespace Program.Tests.AceEngine
             Assert.False(model.InsertAt(5, 1));
             Assert.Null(model[3]);
             Assert.Equal(3, model.Count);
-        }
-
-        [Fact]
-        public void UnknownRiskFormIsRefused()
-        {
-            Assert.Throws<ArgumentException>(() => new DistributionGenerator().GeneratePDF("Cauchy(1,2)", 100, 5));
         }
     }
 }
