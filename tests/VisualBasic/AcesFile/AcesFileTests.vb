@@ -15,8 +15,9 @@ Namespace AcesFile
             Directory.CreateDirectory(mFolder)
         End Sub
 
+        ' Each test closes its sessions, which removes their temporary folders. (RemoveTempFolders
+        ' would remove every session folder on the machine, also those of tests running elsewhere.)
         Public Sub Dispose() Implements IDisposable.Dispose
-            mLibrary.RemoveTempFolders(True)
             Directory.Delete(mFolder, True)
         End Sub
 

@@ -160,15 +160,18 @@ Namespace UtilSuite
 
         <Fact>
         Public Sub ALocationFollowsItsKeystoneAndFallsBackToItsDefault()
-            Dim defaultPath As String = FileLocations.Path(FileLocationEnum.UserLibraries)
+            ' A version of its own, so that runs elsewhere on the machine (the registry is shared) see nothing of it.
+            Dim version As String = "0." & Guid.NewGuid().ToString("N")
+            Assert.Null(FileLocations.Path(FileLocationEnum.UserLibraries, version))
             Try
-                FileLocations.Keystone(FileLocationEnum.UserLibraries) = New KeystonePath("<User Data Root>\Shared Libs", Runtime.GetAssemblyVersion)
-                Assert.Equal(KeystonePath.ExpandKeystones("<My Documents>\ACEIT Data\Shared Libs", Runtime.GetAssemblyVersion),
-                             FileLocations.Path(FileLocationEnum.UserLibraries))
+                FileLocations.Keystone(FileLocationEnum.UserLibraries, version) = New KeystonePath("<User Data Root>\Shared Libs", version)
+                Assert.Equal(KeystonePath.ExpandKeystones("<My Documents>\ACEIT Data\Shared Libs", version),
+                             FileLocations.Path(FileLocationEnum.UserLibraries, version))
             Finally
-                FileLocations.Keystone(FileLocationEnum.UserLibraries) = Nothing
+                FileLocations.Keystone(FileLocationEnum.UserLibraries, version) = Nothing
             End Try
-            Assert.Equal(defaultPath, FileLocations.Path(FileLocationEnum.UserLibraries))
+            Assert.Null(FileLocations.Path(FileLocationEnum.UserLibraries, version))
+            Assert.NotNull(FileLocations.Path(FileLocationEnum.UserLibraries))
             Assert.Throws(Of EnvironmentException)(Sub() KeystonePath.KeystonePath(KeystoneEnum.MyDocuments) = "elsewhere")
         End Sub
 
