@@ -54,6 +54,24 @@ Namespace LibrarianSuite
             Assert.False(New Appropriation(Nothing, original.GetXml()).IsSigned)
         End Sub
 
+        <Fact>
+        Public Sub SpreadsByTheOutlayProfileAndDiscountsByTheDiscountTable()
+            Dim procurement As Appropriation = MakeCache().FindAppropriation(3010)
+            procurement.OutlayRates.Add(New OutlayRates(2020, 0.6, 0.4))
+            Assert.Equal(New Double() {60, 40}, procurement.Expend(New Double() {100}))
+
+            Dim table As New DiscountTable(Nothing)
+            table.EffectiveYear = 2024
+            Dim tenYears As New DiscountRates(10)
+            tenYears.Rate(DiscountRateEnum.Real) = 0.02
+            tenYears.Rate(DiscountRateEnum.Nominal) = 0.04
+            table.DiscountRates.Add(tenYears)
+            Dim copy As New DiscountTable(Nothing, table.GetXml())
+            Dim rates As DiscountRates = copy.DiscountRates.Find(10)
+            Assert.Equal(1000 / System.Math.Pow(1.02, 10), rates.GetPresentValue(DiscountMethodEnum.EndOfYear, DiscountRateEnum.Real, 1000, 10), 6)
+            Assert.Equal(1000 / System.Math.Pow(1.04, 9.5), rates.GetPresentValue(DiscountMethodEnum.MiddleOfYear, DiscountRateEnum.Nominal, 1000, 10), 6)
+        End Sub
+
     End Class
 
 End Namespace

@@ -17,7 +17,7 @@ Namespace LibrarianSuite
         End Sub
 
         Private Shared Function MakeSetXml(ByVal code As Integer, ByVal term As String) As String
-            Dim appropriations As New AppropriationSet() With {.Name = "Navy"}
+            Dim appropriations As New AppropriationSet() With {.Name = "Navy", .Table = "Navy Indices", .Description = "Navy Indices", .Revision = New Date(2020, 2, 1)}
             Dim appropriation As New Appropriation(appropriations.Appropriations) With {.Name = term, .Code = code, .Term = term, .BaseYear = 2020}
             appropriation.InflationRates.Add(New InflationRates(2020) With {.Compound = 1.0, .Composite = 1.02})
             appropriation.InflationRates.Add(New InflationRates(2021) With {.Compound = 1.03, .Composite = 1.05})
@@ -49,6 +49,23 @@ Namespace LibrarianSuite
             Assert.False(custom.IsSystem)
             Dim mine = DirectCast(DirectCast(custom.Libraries(0), InflationLibrary).InflationSets(0), AppropriationSet)
             Assert.Equal("OMN", mine.Appropriations(0).Term)
+        End Sub
+
+        <Fact>
+        Public Sub InflatesThroughTheActiveInflationTablesOfTheLibraries()
+            Dim system As String = Path.Combine(mFolder, "System")
+            Directory.CreateDirectory(Path.Combine(system, "Inflation"))
+            File.WriteAllText(Path.Combine(system, "Inflation", "Navy.appropriations"), MakeSetXml(1506, "APN"))
+            Dim librarian As New AceitLibrarian(New Packager(), system)
+
+            Dim cache As New AppropriationCache("session")
+            Dim tables As InflationTableCollection = New InflationLibrarian().GetInflationTables(librarian, -1, False)
+            Assert.Equal("Navy Indices", tables(0).Name)
+            Assert.Throws(Of AppropriationNotFoundException)(Function() cache.InflateByTerm("APN", 100, 2020, 2021, InflationMethodEnum.ByToBy))
+            cache.ActiveTables.Add(tables(0))
+            Assert.Equal(103.0, cache.InflateByTerm("APN", 100, 2020, 2021, InflationMethodEnum.ByToBy), 6)
+            ' The appropriation found in a table is kept in the cache.
+            Assert.True(cache.HasAppropriationCode(1506))
         End Sub
 
         <Fact>
