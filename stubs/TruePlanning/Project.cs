@@ -23,12 +23,16 @@ namespace TruePlanningStandIn
         public DateTime OutputYear { get; set; } = new DateTime(2016, 1, 1);
         public DateTime ExchangeRateYear { get; set; } = new DateTime(2016, 1, 1);
         public string OwnerName { get; set; } = Environment.UserName;
-        public string InUseBy { get { return string.Empty; } }
+        public string InUseBy { get { return null; } }
+        public DateTime LastModified { get; set; }
+        public string BOEConfiguration { get; set; }
         public bool LockState { get { return false; } }
         public string FilePath { get; set; }
         public Items<CostObject> CostObjects { get; private set; }
         public Items<Escalation> Escalations { get; private set; }
         public Items<WorksheetSet> WorksheetSets { get; private set; }
+        /// <summary>WBSs the resources are mapped to: name, then (id, description) rows.</summary>
+        public readonly Dictionary<string, List<string[]>> Wbs = new Dictionary<string, List<string[]>>();
         public double EstimatedCost { get { return CostObjects.List[0].EstimatedCost; } }
 
         public Project(string name, Country country, Escalation escalation)
@@ -40,7 +44,7 @@ namespace TruePlanningStandIn
             CostObjects = new Items<CostObject>();
             Escalation first = escalation ?? Catalog.GlobalEscalations[0];
             Escalations.New(first.Name, first.Country, first.YearOfEconomics, first.StartOfFiscalYear);
-            WorksheetSets.New("Default", Country, Escalations.Default);
+            WorksheetSets.New("A", Country, Escalations.Default);
             NewCostObject(Catalog.Definitions.ItemByName("System Folder"), name, null);
         }
 
@@ -94,6 +98,7 @@ namespace TruePlanningStandIn
         /// </summary>
         public void Calculate()
         {
+            LastModified = DateTime.Now;
             int months = Math.Max(1, (EndDate.Year - StartDate.Year) * 12 + EndDate.Month - StartDate.Month + 1);
             foreach (CostObject co in CostObjects.List)
             {
@@ -139,7 +144,10 @@ namespace TruePlanningStandIn
 
         public void Open() { }
         public void Close() { }
-        public void Save() { SaveAs(FilePath ?? Path.Combine(Path.GetTempPath(), Name + ".tpprj")); }
+        /// <summary>
+        /// Writes back to the file the project came from, or into the project database.
+        /// </summary>
+        public void Save() { SaveAs(FilePath ?? Path.Combine(ProjectList.Database, Id + ".tpprj")); }
 
         public void SaveAs(string path)
         {
@@ -154,7 +162,7 @@ namespace TruePlanningStandIn
         public void Export(string fileName, string filePath)
         {
             string name = fileName.EndsWith(".tpprj", StringComparison.OrdinalIgnoreCase) ? fileName : fileName + ".tpprj";
-            ProjectFile.Write(this, Path.Combine(filePath ?? string.Empty, name));
+            ProjectFile.Write(this, Path.Combine(filePath ?? string.Empty, name.TrimStart('\\', '/')));
         }
     }
 }

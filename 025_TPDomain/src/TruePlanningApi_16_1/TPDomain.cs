@@ -127,6 +127,8 @@ namespace TruePlanningApi_16_1 {
             [return: System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)]
             get;
         }
+
+        string CurrencySymbol { get; }
     }
     
     /// <summary>
@@ -163,10 +165,10 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         System.Array GetColumnDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
 
+        int GetRowCount(int Index);
+        void SetGrid(int Index, GridOptions GridOptions, object Grid);
+
         int GetDataGridCount();
-
-        void SetGrid(int gridIndex, GridOptions options, object grid);
-
         void ClearData();
     }
     
@@ -463,7 +465,7 @@ namespace TruePlanningApi_16_1 {
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void SetFeatureValue([System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)] string featureName, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)] string Value);
 
-        void SetFeatureList(string featureName, string Value);
+        void SetFeatureList(string featureName, object Value);
     }
     
     /// <summary>
@@ -564,6 +566,8 @@ namespace TruePlanningApi_16_1 {
         void CloseApplication();
 
         Session Login(object connection);
+
+        ActivityTypes ActivityTypes { get; }
     }
     
     /// <summary>
@@ -765,5 +769,7 @@ namespace TruePlanningApi_16_1 {
         }
 
         Selections Selections { get; }
+
+        string Id { get; }
     }
 }

@@ -41,10 +41,10 @@ namespace TruePlanningApi_16_2
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         object[,] GetColumnDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
 
+        int GetRowCount(int Index);
+        void SetGrid(int Index, GridOptions GridOptions, object Grid);
+
         int GetDataGridCount();
-
-        void SetGrid(int gridIndex, GridOptions options, object grid);
-
         void ClearData();
     }
 }
