@@ -101,8 +101,10 @@ namespace Program.Tests.TruePlanningXL
                 api.SaveAsProject(false, copy);
                 Assert.Equal(copy, api.GetCurrentProject());
 
+                Workbook other = host.NewWorkbook();
                 Assert.True(host.CloseWorkbook(wb));
                 Assert.Equal("", api.GetCurrentProject());
+                Assert.True(host.CloseWorkbook(other));
                 Assert.False(host.ClickButton("btn_Calc"));
             }
             var tp = new TP2016_2();
