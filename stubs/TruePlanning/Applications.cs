@@ -74,7 +74,7 @@ namespace TruePlanningStandIn
     /// The TruePlanning 16.2 application.
     /// </summary>
     [Guid("975FB53E-09B1-46AF-9102-2665275F1BAC")]
-    public class TruePlanning162 : TruePlanningApi_16_2.Application, IStandInApplication
+    public partial class TruePlanning162 : TruePlanningApi_16_2.Application, IStandInApplication
     {
         public StandInApplication Inner { get; } = new StandInApplication();
 

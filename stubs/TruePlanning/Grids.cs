@@ -10,6 +10,7 @@ namespace TruePlanningStandIn
     {
         public static DataSet Make(StandInApplication app, GridOptions options)
         {
+            if (options.Lists.ContainsKey("ColumnInfo") || options.GridType == "CSelectionGridViewBuilder") return ColumnGrids.Make(app, options);
             Project p = app.Projects.ItemById(options.Feature("ProjectToken")) ?? app.Projects.List.LastOrDefault();
             if (p == null)
             {

@@ -148,6 +148,8 @@ namespace TruePlanningStandIn
         public Items<Selection> Selections { get { return new Items<Selection>(Definition.Choices.Select(c => new Selection { Name = c })); } }
         public Items<Selection> UnitList { get { return new Items<Selection>(new[] { new Selection { Name = Definition.Unit } }); } }
         public Items<Calculator> calculators { get; set; }
+        /// <summary>Uncertainty settings by grid name (UncertaintyMethod, Pessimistic).</summary>
+        public readonly Dictionary<string, object> Uncertainty = new Dictionary<string, object>();
     }
 
     public class Activity

@@ -29,6 +29,8 @@ namespace TruePlanningStandIn
         public Items<CostObject> CostObjects { get; private set; }
         public Items<Escalation> Escalations { get; private set; }
         public Items<WorksheetSet> WorksheetSets { get; private set; }
+        /// <summary>Document properties (Author, Subject, Title, Comments).</summary>
+        public readonly Dictionary<string, string> Properties = new Dictionary<string, string>();
         public double EstimatedCost { get { return CostObjects.List[0].EstimatedCost; } }
 
         public Project(string name, Country country, Escalation escalation)

@@ -24,6 +24,7 @@ namespace TruePlanningStandIn
                 p.Escalations.List.Select(e => new XElement("Escalation", new XAttribute("Name", e.Name), new XAttribute("Country", e.Country.Name),
                     new XAttribute("YearOfEconomics", e.YearOfEconomics), new XAttribute("StartOfFiscalYear", e.StartOfFiscalYear))),
                 p.WorksheetSets.List.Select(WorksheetSet),
+                p.Properties.Select(kv => new XElement("Property", new XAttribute("Name", kv.Key), new XAttribute("Value", kv.Value))),
                 CostObject(p.CostObjects.List[0]));
             string dir = Path.GetDirectoryName(Path.GetFullPath(path));
             Directory.CreateDirectory(dir);
@@ -51,7 +52,10 @@ namespace TruePlanningStandIn
                 new XElement("Name", co.Name),
                 string.IsNullOrEmpty(co.Note) ? null : new XElement("Notes", co.Note),
                 co.Inputs.List.Select(i => new XElement("Input", new XAttribute("Name", i.Name), new XAttribute("Value", Text(i.Value)),
-                    new XAttribute("IsInherited", i.IsInherited), string.IsNullOrEmpty(i.Note) ? null : new XAttribute("Note", i.Note))),
+                    new XAttribute("IsInherited", i.IsInherited), string.IsNullOrEmpty(i.Note) ? null : new XAttribute("Note", i.Note),
+                    i.Uncertainty.Select(u => new XAttribute(u.Key, Text(u.Value))),
+                    i.calculators.List.Select(c => new XElement("Calculator", new XAttribute("Name", c.Name),
+                        c.CalculatorInputs.List.Select(ci => new XElement("CalculatorInput", new XAttribute("Name", ci.Name), new XAttribute("Value", Text(ci.Value)))))))),
                 co.Attributes.List.Select(a => new XElement("Attribute", new XElement("InternalName", a.Name), new XElement("Total", a.Value ?? string.Empty))),
                 co.Children.Select(CostObject));
         }

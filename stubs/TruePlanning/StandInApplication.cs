@@ -118,7 +118,7 @@ namespace TruePlanningStandIn
         }
 
         /// <summary>
-        /// Writes a grid given as (row, column, value) triples, or as a table of rows.
+        /// Writes a grid given as (row, column, value) triples (empty entries skipped), or as a table of rows.
         /// </summary>
         public void SetGrid(int grid, object options, object values)
         {
@@ -128,7 +128,7 @@ namespace TruePlanningStandIn
             {
                 if (triples)
                 {
-                    Setter?.Invoke(Convert.ToInt32(v[i, 0]), Columns[Convert.ToInt32(v[i, 1])], v[i, 2]);
+                    if (v[i, 0] != null) Setter?.Invoke(Convert.ToInt32(v[i, 0]), Columns[Convert.ToInt32(v[i, 1])], v[i, 2]);
                     continue;
                 }
                 for (int c = 0; c < v.GetLength(1) && c < Columns.Length; c++)

@@ -40,5 +40,18 @@ namespace TruePlanningApi_16_2
         [System.Runtime.InteropServices.DispIdAttribute(13)]
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         System.Array GetColumnDescriptor([System.Runtime.InteropServices.In()] int gridIndex);
+        /// <summary>
+        /// The number of rows of the specified grid.
+        /// </summary>
+        [System.Runtime.InteropServices.DispIdAttribute(14)]
+        [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
+        int GetRowCount([System.Runtime.InteropServices.In()] int gridIndex);
+        /// <summary>
+        /// Writes (row, column, value) entries into the specified grid; the columns count in the
+        /// options' ColumnInfo.
+        /// </summary>
+        [System.Runtime.InteropServices.DispIdAttribute(15)]
+        [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
+        void SetGrid([System.Runtime.InteropServices.In()] int gridIndex, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Interface)] GridOptions GridOptions, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Struct)] object grid);
     }
 }

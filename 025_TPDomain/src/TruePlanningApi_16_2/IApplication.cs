@@ -98,6 +98,23 @@ namespace TruePlanningApi_16_2
         DataSet GetDataSet([System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Interface)] GridOptions GridOptions);
 
         /// <summary>
+        /// The open projects; CreateDataSet adds the one it makes.
+        /// </summary>
+        [System.Runtime.InteropServices.DispIdAttribute(22)]
+        Projects Projects {
+            [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
+            [System.Runtime.InteropServices.DispIdAttribute(22)]
+            [return: System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Interface)]
+            get;
+        }
+        /// <summary>
+        /// Makes a new project from a grid of (row, column, value) entries whose row 0 holds the
+        /// column titles.
+        /// </summary>
+        [System.Runtime.InteropServices.DispIdAttribute(29)]
+        [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
+        void CreateDataSet([System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Interface)] GridOptions GridOptions, [System.Runtime.InteropServices.In()] [System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.Struct)] object grid);
+        /// <summary>
         /// This is void with no arguments; a failure surfaces only as an exception.
         /// </summary>
         [System.Runtime.InteropServices.DispIdAttribute(28)]
