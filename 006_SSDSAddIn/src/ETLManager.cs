@@ -468,7 +468,7 @@ namespace SSDSAddIn
                     OriginalMGAs[wndx] = mgaValueDouble;
                     wndx++;
 
-                    gRow = SetFixedGridValues(gRow, ref inputGrid, idx, costObjInfo.Indent, pbsRow, thisName, costObjInfo.CostObjectType);
+                    gRow = SetFixedGridValues(gRow, ref inputGrid, idx, costObjInfo.Indent, pbsRow++, thisName, costObjInfo.CostObjectType);
 
 
                     // Only Hardware Components get numeric inputs. Other cost object types keep
@@ -625,7 +625,7 @@ namespace SSDSAddIn
                     {
                         costObjInfo.Indent = Constants.BASELEVELINDENT + 1;
                         costObjInfo.CostObjectType = "Assembly";
-                        gRow = SetFixedGridValues(gRow, ref inputGrid, idx, costObjInfo.Indent, pbsRow, thisName, costObjInfo.CostObjectType);
+                        gRow = SetFixedGridValues(gRow, ref inputGrid, idx, costObjInfo.Indent, pbsRow++, thisName, costObjInfo.CostObjectType);
                         idx++;
                     }
                     else
@@ -634,7 +634,7 @@ namespace SSDSAddIn
                         costObjInfo.CostObjectType = "Software Component";
 
                         pbsRowReal++;
-                        gRow = SetFixedGridValues(gRow, ref inputGrid, idx, costObjInfo.Indent, pbsRow, thisName, costObjInfo.CostObjectType);
+                        gRow = SetFixedGridValues(gRow, ref inputGrid, idx, costObjInfo.Indent, pbsRow++, thisName, costObjInfo.CostObjectType);
                         if (costObjInfo.CostObjectType == "Software Component")
                         {
                             // Contractor WBS Number

@@ -112,5 +112,14 @@ namespace SSDSAddIn
         }
 
         #endregion
+
+        private System.ComponentModel.IContainer components = null;
+        internal Microsoft.Office.Tools.Ribbon.RibbonTab SSDS;
+        internal Microsoft.Office.Tools.Ribbon.RibbonGroup grpHardware;
+        internal Microsoft.Office.Tools.Ribbon.RibbonButton btnCreateProject;
+        internal Microsoft.Office.Tools.Ribbon.RibbonGroup grpSoftware;
+        internal Microsoft.Office.Tools.Ribbon.RibbonButton btnCreateProjectSoftware;
+        internal Microsoft.Office.Tools.Ribbon.RibbonGroup grpAbout;
+        internal Microsoft.Office.Tools.Ribbon.RibbonButton btnAbout;
     }
 }
