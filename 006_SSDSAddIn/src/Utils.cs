@@ -324,7 +324,8 @@ namespace SSDSAddIn
     /// <summary>
     /// Finds the sheet tagged with the mapping-rule custom property, or, when none exists, copies
     /// the first sheet of a chosen mapping file in after thisWS. Fills eqMap keyed by unpadded WBS
-    /// number. Returns false on cancel, on a name clash, or when no row qualifies.
+    /// number. Returns false on cancel, on a name clash, when no row qualifies, or when a row fails
+    /// (such as a WBS number given twice).
     /// </summary>
     public static bool ValidMappingTable(Worksheet thisWS, out SortedDictionary<string, EquipTypeParms> eqMap)
     {
@@ -428,6 +429,7 @@ namespace SSDSAddIn
       catch (Exception ex)
       {
         DisplayCatchMessage(errMsg, ex.Message);
+        valid = false;
       }
 
       return valid;

@@ -143,6 +143,8 @@ namespace SSDSExample
         /// </summary>
         public static List<string> AnsweringDialogs(Action action, string mappingFile, string projectFile)
         {
+            // Mono's file dialog falls back to the desktop folder when the one it used last is gone.
+            Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory));
             List<string> seen = new List<string>();
             HashSet<Form> handled = new HashSet<Form>();
             int ticks = 0;
