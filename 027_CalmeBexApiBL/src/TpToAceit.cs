@@ -98,12 +98,12 @@ namespace CalmeBexApiBL
                 myAP.AddWorksheetCOsToData(wsData.data, wsData.rowCnt, wsData.colCnt);
                 Tuple<object[,], int, int> data = myAP.GetUniqueIdDataAsGrid();
                 Tuple<object[,], int, int> newData = myEng.GetUpdatedUniqueIds(data);
-                myAP.UpdateDataFromGUI(newData.Item1, newData.Item2);
                 if (newData == null)
                 {
                     bContinueProcessing = false;
                     return;
                 }
+                myAP.UpdateDataFromGUI(newData.Item1, newData.Item2);
                 // An empty string means no duplicate IDs remain. Any other text is shown to the
                 // user and another edit round follows.
                 string result = myAP.GetListOfDuplicateUniqueIds();
@@ -814,7 +814,7 @@ namespace CalmeBexApiBL
                 if (excelWorkbook != null)
                 {
                     ((Microsoft.Office.Interop.Excel._Workbook)excelWorkbook).Close(false, missing, missing);
-                    if (excelWorkbook != null)
+                    if (excelWorkbook != null && System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excelWorkbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelWorkbook);
@@ -823,7 +823,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (excel != null)
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -866,7 +866,7 @@ namespace CalmeBexApiBL
                 if (excelWorkbook != null)
                 {
                     ((Microsoft.Office.Interop.Excel._Workbook)excelWorkbook).Close(false, missing, missing);
-                    if (excelWorkbook != null)
+                    if (excelWorkbook != null && System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excelWorkbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelWorkbook);
@@ -875,7 +875,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (excel != null)
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -919,7 +919,7 @@ namespace CalmeBexApiBL
                 if (excelWorkbook != null)
                 {
                     ((Microsoft.Office.Interop.Excel._Workbook)excelWorkbook).Close(false, missing, missing);
-                    if (excelWorkbook != null)
+                    if (excelWorkbook != null && System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excelWorkbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelWorkbook);
@@ -928,7 +928,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (excel != null)
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -1398,7 +1398,7 @@ namespace CalmeBexApiBL
                 if (excelWorkbook != null)
                 {
                     ((Microsoft.Office.Interop.Excel._Workbook)excelWorkbook).Close(false, missing, missing);
-                    if (excelWorkbook != null)
+                    if (excelWorkbook != null && System.Runtime.InteropServices.Marshal.IsComObject(excelWorkbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excelWorkbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excelWorkbook);
@@ -1407,7 +1407,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (excel != null)
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -1555,7 +1555,7 @@ namespace CalmeBexApiBL
                     resFileName = string.Empty;
                     throw new Exception(string.Format("Processing cannot be completed. The targeted project does not contain result data. Please confirm the project was saved in a caculated state. -- resultsData: {0} not found as a file: unzip failed for: {1}", resFileName, tpFileName));
                 }
-                if (!System.IO.File.Exists(resFileName))
+                if (!System.IO.File.Exists(mappingFile))
                 {
                     mappingFile = string.Empty;
                     throw new Exception(string.Format("Processing cannot be completed. The target project does not contain mapping data. -- wbsData: {0} not found as a file: unzip failed for: {1}", mappingFile, tpFileName));
@@ -1622,7 +1622,7 @@ namespace CalmeBexApiBL
                 if (workbook != null)
                 {
                     if (!successful) ((Microsoft.Office.Interop.Excel._Workbook)workbook).Close(false, missing, missing);
-                    if (workbook != null)
+                    if (workbook != null && System.Runtime.InteropServices.Marshal.IsComObject(workbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(workbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(workbook);
@@ -1631,7 +1631,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (excel != null)
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -1706,7 +1706,7 @@ namespace CalmeBexApiBL
                 if (workbook != null)
                 {
                     if (!successful) ((Microsoft.Office.Interop.Excel._Workbook)workbook).Close(false, missing, missing);
-                    if (workbook != null)
+                    if (workbook != null && System.Runtime.InteropServices.Marshal.IsComObject(workbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(workbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(workbook);
@@ -1715,7 +1715,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (excel != null)
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);
@@ -1760,7 +1760,7 @@ namespace CalmeBexApiBL
                 if (workbook != null)
                 {
                     if (!successful) ((Microsoft.Office.Interop.Excel._Workbook)workbook).Close(false, missing, missing);
-                    if (workbook != null)
+                    if (workbook != null && System.Runtime.InteropServices.Marshal.IsComObject(workbook))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(workbook);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(workbook);
@@ -1769,7 +1769,7 @@ namespace CalmeBexApiBL
                 if (excel != null)
                 {
                     excel.Quit();
-                    if (excel != null)
+                    if (excel != null && System.Runtime.InteropServices.Marshal.IsComObject(excel))
                     {
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(excel);
                         System.Runtime.InteropServices.Marshal.FinalReleaseComObject(excel);

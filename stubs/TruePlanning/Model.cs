@@ -23,17 +23,23 @@ namespace TruePlanningStandIn
             this.create = create;
         }
 
-        public int Count { get { return List.Count; } }
+        /// <summary>
+        /// Brings the list up to date before it is read (the project list reads its database).
+        /// </summary>
+        protected virtual void Refresh() { }
+
+        public int Count { get { Refresh(); return List.Count; } }
         public T Item(object index)
         {
             if (index is string) return ItemByName((string)index);
+            Refresh();
             return List[Convert.ToInt32(index)];
         }
-        public T ItemByName(string name) { return List.FirstOrDefault(x => Named.Of(x, "Name") == name); }
-        public T ItemById(string id) { return List.FirstOrDefault(x => string.Equals(Named.Of(x, "Id"), id, StringComparison.OrdinalIgnoreCase)); }
-        public T ItemByInternalName(string name) { return List.FirstOrDefault(x => Named.Of(x, "InternalName") == name); }
-        public T Default { get { return List.FirstOrDefault(); } }
-        public IEnumerator GetEnumerator() { return List.GetEnumerator(); }
+        public T ItemByName(string name) { Refresh(); return List.FirstOrDefault(x => Named.Of(x, "Name") == name); }
+        public T ItemById(string id) { Refresh(); return List.FirstOrDefault(x => string.Equals(Named.Of(x, "Id"), id, StringComparison.OrdinalIgnoreCase)); }
+        public T ItemByInternalName(string name) { Refresh(); return List.FirstOrDefault(x => Named.Of(x, "InternalName") == name); }
+        public T Default { get { Refresh(); return List.FirstOrDefault(); } }
+        public IEnumerator GetEnumerator() { Refresh(); return List.ToList().GetEnumerator(); }
 
         /// <summary>
         /// New(name, ...) of the collections that make their items (escalations, worksheet sets,
@@ -67,6 +73,9 @@ namespace TruePlanningStandIn
     public class Connection
     {
         public string Name { get; set; }
+        public string DataServer { get { return "localhost"; } }
+        public string DataBase { get { return "TruePlanning"; } }
+        public string _GetConnectionString() { return "Data Source=" + DataServer + ";Initial Catalog=" + DataBase; }
     }
 
     public class Escalation
@@ -102,12 +111,23 @@ namespace TruePlanningStandIn
     {
         public MetricDefinition Definition { get; set; }
         public string Name { get { return Definition.Name; } }
+        public string Id { get { return Catalog.Id(Name); } }
+        public string Unit { get { return Name.Contains("Hours") ? "Hours" : "Currency"; } }
         public double Value { get; set; }
     }
 
     public class MetricDefinition
     {
         public string Name { get; set; }
+        public string InternalName { get { return Name.Replace(" ", "_"); } }
+        public int DataType { get { return Catalog.Number; } }
+    }
+
+    public class ActivityType
+    {
+        public string Name { get; set; }
+        public string Id { get { return Name; } }
+        public string InternalName { get { return Name; } }
     }
 
     public class CalculatorInput
@@ -136,6 +156,7 @@ namespace TruePlanningStandIn
     public class Input
     {
         public InputDefinition Definition { get; set; }
+        public string Id { get { return Definition.Id; } }
         public string Name { get { return Definition.Name; } }
         public object Value { get; set; }
         public object DefaultValue { get { return Definition.DefaultValue; } }
@@ -175,6 +196,19 @@ namespace TruePlanningStandIn
         public double LaborRequirement { get; set; }
         public double[] EstimatedCostVector { get; set; }
         public double[] LaborRequirementVector { get; set; }
+        /// <summary>Shares of this resource mapped to WBS elements.</summary>
+        public readonly List<WbsMapping> Mappings = new List<WbsMapping>();
+    }
+
+    /// <summary>
+    /// A resource's share mapped to one WBS element (its node path), in labour and non-labour
+    /// percent.
+    /// </summary>
+    public class WbsMapping
+    {
+        public string NodePath { get; set; }
+        public double PercentLabor { get; set; }
+        public double PercentNonLabor { get; set; }
     }
 
     public class CostObject

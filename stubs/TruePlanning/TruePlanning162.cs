@@ -1,23 +1,14 @@
 // Stand-in for the TruePlanning 16.2 application's grid calls: a new project made from a grid
-// (CreateDataSet), the open projects, and the views named by a column list
-// (SetFeatureList("ColumnInfo", "A;B")), one row per cost object in tree order: inputs, their
-// uncertainty (GridName), notes, calculator inputs, project properties, and the selection lists.
+// (CreateDataSet), and the views whose columns are named by a column list
+// (SetFeatureList("ColumnInfo", "A;B")), a column's index being its place in the list, one row
+// per cost object in tree order: input uncertainty (GridName), notes, calculator inputs; and the
+// project properties and the selection lists.
 using System;
 using System.Collections.Generic;
 using System.Linq;
 
 namespace TruePlanningStandIn
 {
-    public partial class TruePlanning162
-    {
-        TruePlanningApi_16_2.Projects TruePlanningApi_16_2.IApplication.Projects { get { return StandInProxy.Wrap<TruePlanningApi_16_2.Projects>(Inner.Projects); } }
-
-        void TruePlanningApi_16_2.IApplication.CreateDataSet(TruePlanningApi_16_2.GridOptions gridOptions, object grid)
-        {
-            Inner.Projects.List.Add(ColumnGrids.NewProject((object[,])grid));
-        }
-    }
-
     public static class ColumnGrids
     {
         private static readonly string[] Structure = { "Indent", "Row", "Name", "Cost Object Name" };
@@ -101,6 +92,15 @@ namespace TruePlanningStandIn
             return calculator;
         }
 
+        /// <summary>
+        /// The views served here; Grids serves the others.
+        /// </summary>
+        public static bool Serves(GridOptions options)
+        {
+            return options.GridType == "CSelectionGridViewBuilder" || options.GridType == "CProjectDataEngine" || options.GridType == "CProjectElementCalculatorInputDataEngine"
+                || (options.Lists.ContainsKey("ColumnInfo") && (options.GridType == "CProjectElementNotesViewEngine" || options.Feature("GridName") != null));
+        }
+
         public static DataSet Make(StandInApplication app, GridOptions options)
         {
             DataSet d = new DataSet();
@@ -133,10 +133,7 @@ namespace TruePlanningStandIn
                 case "CProjectElementInputDataEngine":
                     d.Setter = (row, column, value) =>
                     {
-                        if (Structure.Contains(column)) return;
-                        Input input = InputOf(cos[row], column);
-                        if (gridName == null) input.Value = value;
-                        else input.Uncertainty[gridName] = value;
+                        if (!Structure.Contains(column)) InputOf(cos[row], column).Uncertainty[gridName] = value;
                     };
                     break;
                 case "CProjectElementNotesViewEngine":

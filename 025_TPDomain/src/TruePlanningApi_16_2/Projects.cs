@@ -1,18 +1,51 @@
 namespace TruePlanningApi_16_2
 {
+    using System;
+    using System.Collections;
+    using System.Reflection;
+    using System.Runtime.CompilerServices;
     using System.Runtime.InteropServices;
+    using System.Runtime.InteropServices.CustomMarshalers;
 
     /// <summary>
-    /// The application's open projects, by position from 0.
+    /// A collection of Project objects.
     /// </summary>
-    [ComImport]
-    [Guid("6D0F8C1E-8B0B-4C7A-9F4E-2B1C3A5D7E90")]
-    public interface Projects
+    [ComImport()]
+    [CompilerGenerated()]
+    [Guid("c1e7a8fe-ea29-4f3a-b0fc-a27f45c6bcb4")]
+    public interface Projects : System.Collections.IEnumerable
     {
-        [DispId(0)]
-        Project this[[In] int Index] { [DispId(0)] [return: MarshalAs(UnmanagedType.Interface)] get; }
 
-        [DispId(-531)]
-        int Count { [DispId(-531)] get; }
+        /// <summary>
+        /// DispId -4 is the standard new-enum id. The marshaler exposes the server's IEnumVARIANT
+        /// as an IEnumerator for foreach.
+        /// </summary>
+        [DispId(-4)]
+        [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalTypeRef=typeof(EnumeratorToEnumVariantMarshaler), MarshalCookie="9EC3392E-C8CF-4173-8BD0-6C2B26A9DBC0")]
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        new System.Collections.IEnumerator GetEnumerator();
+
+        /// <summary>
+        /// Country and GlobalEscalation are optional. Omitting them from C# passes null interface
+        /// pointers, and the server chooses what happens then.
+        /// </summary>
+        [DispId(3)]
+        [return: MarshalAs(UnmanagedType.Interface)]
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        Project New([In()] [MarshalAs(UnmanagedType.BStr)] string Name, [In()] [Optional()] [MarshalAs(UnmanagedType.Interface)] Country Country, [In()] [Optional()] [MarshalAs(UnmanagedType.Interface)] GlobalEscalation GlobalEscalation);
+
+        /// <summary>
+        /// Takes one full path, unlike Project.Export, which splits the file name from the folder.
+        /// </summary>
+        [DispId(7)]
+        [return: MarshalAs(UnmanagedType.Interface)]
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        Project Import([In()] [MarshalAs(UnmanagedType.BStr)] string filePath);
+
+        Project this[int Index] { get; }
+        int Count { get; }
+
+        /// <summary>The open project of that id, or null.</summary>
+        Project ItemById([In, MarshalAs(UnmanagedType.BStr)] string Id);
     }
 }
