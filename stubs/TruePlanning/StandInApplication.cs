@@ -43,7 +43,7 @@ namespace TruePlanningStandIn
         public GridOptions NewGridOptions(string gridType) { return new GridOptions { GridType = gridType }; }
         public void GetGridOptions(GridOptions options) { }
         public DataSet GetDataSet(GridOptions options) { return Grids.Make(this, options); }
-        public void CreateDataSet(GridOptions options, object grid) { Grids.Make(this, options).SetGrid(0, options, grid); }
+        public void CreateDataSet(GridOptions options, object grid) { Projects.List.Add(ColumnGrids.NewProject((object[,])grid)); }
         public void CloseApplication() { Projects.List.Clear(); }
     }
 
@@ -144,7 +144,7 @@ namespace TruePlanningStandIn
         }
 
         /// <summary>
-        /// Writes a grid given as (row, column, value) triples, or as a table of rows.
+        /// Writes a grid given as (row, column, value) triples (empty entries skipped), or as a table of rows.
         /// </summary>
         public void SetGrid(int grid, object options, object values)
         {
@@ -154,7 +154,7 @@ namespace TruePlanningStandIn
             {
                 if (triples)
                 {
-                    Setter?.Invoke(Convert.ToInt32(v[i, 0]), Columns[Convert.ToInt32(v[i, 1])], v[i, 2]);
+                    if (v[i, 0] != null) Setter?.Invoke(Convert.ToInt32(v[i, 0]), Columns[Convert.ToInt32(v[i, 1])], v[i, 2]);
                     continue;
                 }
                 for (int c = 0; c < v.GetLength(1) && c < Columns.Length; c++)
