@@ -158,7 +158,9 @@ namespace TruePlanningStandIn
         public InputDefinition Definition { get; set; }
         public string Id { get { return Definition.Id; } }
         public string Name { get { return Definition.Name; } }
-        public object Value { get; set; }
+        private object value;
+        /// <summary>Over-time values come out as COM hands arrays over: object[].</summary>
+        public object Value { get { return value is Array ? ((Array)value).Cast<object>().ToArray() : value; } set { this.value = value; } }
         public object DefaultValue { get { return Definition.DefaultValue; } }
         public bool IsInherited { get; set; }
         public bool IsInheritanceAvailable { get { return true; } }

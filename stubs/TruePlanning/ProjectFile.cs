@@ -258,7 +258,7 @@ namespace TruePlanningStandIn
 
         private static string Text(object value)
         {
-            if (value is double[]) return string.Join(" ", ((double[])value).Select(d => d.ToString("R", CultureInfo.InvariantCulture)));
+            if (value is Array) return string.Join(" ", ((Array)value).Cast<object>().Select(d => Convert.ToDouble(d).ToString("R", CultureInfo.InvariantCulture)));
             return Convert.ToString(value, CultureInfo.InvariantCulture);
         }
 

@@ -276,5 +276,43 @@ namespace Program.Tests.EMViewer
             Assert.Equal("Hardware A note", p.GetNoteInfo(CoA).Single().Note);
             p.SetAppPath(string.Empty);
         }
+
+        /// <summary>
+        /// Opens a TruePlanning project file through each bridge that reaches the stand-in application
+        /// and fills the PBS and the global cost object trees, over-time inputs included.
+        /// </summary>
+        [Theory]
+        [InlineData(TPProject.TP2014SR3Name)]
+        [InlineData(TPProject.TP2016SR1Name)]
+        [InlineData(TPProject.TP2016SR2Name)]
+        public void OpeningATruePlanningProjectFillsThePbsAndGlobalCostObjectTrees(string version)
+        {
+            string file = Program.Tests.TruePlanning.TPDataTests.MakeProject(TPDomain.TPUtility.TP2016SR1Name, dir);
+            File.WriteAllText(Path.Combine(dir, "LCInputList.txt"), string.Empty);
+            File.WriteAllText(Path.Combine(dir, "LCMetricList.txt"), string.Empty);
+            TPProject p = TPProject.Instance;
+            p.SetLog(new NullLog());
+            p.SetStringMapper(StringMapperFactory.GetCurrentMapper());
+            p.SetAppPath(dir + Path.DirectorySeparatorChar);
+            p.SetLifeCycle();
+            try
+            {
+                p.OpenProject(new TPProjectDetails { Name = "Radar", TPVersion = version, FileName = file });
+                p.FillTrees();
+
+                PBSTreeBase array = p.GetPbsTreeBase().GetChildren().Single();
+                Assert.Equal("Array", array.Name);
+                Assert.Equal(new[] { "Antenna", "Tracker" }, array.GetChildren().Select(c => c.Name));
+                Assert.Equal("0", p.GetPBSCO(array.GetChildren()[0].Id).GetInputs().Single(i => i.Name == "Production Quantity").Value);
+                Assert.Equal(new[] { "Assembly", "Hardware Component", "Software Component" }, p.GCOTree.GetChildNodes().Select(g => g.Name).OrderBy(n => n));
+            }
+            finally
+            {
+                p.CloseTruePlanning();
+                p.SetAppPath(string.Empty);
+                // the other tests open maps alone, which the engine does only while no bridge was made
+                typeof(TPProject).GetField("_tpBridge", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
+            }
+        }
     }
 }
