@@ -11,6 +11,14 @@ namespace TruePlanningStandIn
         public static DataSet Make(StandInApplication app, GridOptions options)
         {
             if (ColumnGrids.Serves(options)) return ColumnGrids.Make(app, options);
+            if (options.GridType == "CGlobalEscalationView")
+            {
+                // The application's escalation tables, no project needed.
+                DataSet tables = new DataSet { Columns = new[] { "Name", "Country", "Year Of Economics", "Start Of Fiscal Year" } };
+                foreach (Escalation e in app.GlobalEscalations.List)
+                    tables.Rows.Add(new object[] { e.Name, e.Country.Name, e.YearOfEconomics, e.StartOfFiscalYear });
+                return tables;
+            }
             Project p = app.Projects.ItemById(options.Feature("ProjectToken")) ?? app.Projects.List.LastOrDefault();
             if (p == null)
             {
