@@ -37,15 +37,18 @@ namespace TPMidApp_16_2
             return 0;
         }
 
-        /// <summary>A new project is made here and then opened by TP2016_2; the rest is TP2016_2's.</summary>
+        /// <summary>
+        /// A new project is made here and then opened by TP2016_2; MidCommands answers the commands
+        /// TP2016_2 lacks; the rest is TP2016_2's.
+        /// </summary>
         private static string Answer(TP2016_2 engine, string line)
         {
-            if (JsonTools.ProcessForCmdAndCmdData(line).FirstOrDefault() != Constants.CmdCreateproject)
-            {
-                return engine.ProcessCommand(line);
-            }
             try
             {
+                if (JsonTools.ProcessForCmdAndCmdData(line).FirstOrDefault() != Constants.CmdCreateproject)
+                {
+                    return MidCommands.Answer(engine, line) ?? engine.ProcessCommand(line);
+                }
                 return engine.ProcessCommand(JsonTools.GenerateSimpleJsonCmdString(Constants.CmdOpenProject, ProjectCreator.Create(line)));
             }
             catch (Exception ex)

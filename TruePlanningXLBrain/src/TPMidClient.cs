@@ -53,7 +53,8 @@ namespace TruePlanningXLBrain
             {
                 return;
             }
-            string pipeName = "TPMidApp_16_2_" + Process.GetCurrentProcess().Id;
+            // One pipe a client: another add-in session of this process has its own program.
+            string pipeName = "TPMidApp_16_2_" + Process.GetCurrentProcess().Id + "_" + Guid.NewGuid().ToString("N");
             string exe = Path.Combine(Path.GetDirectoryName(typeof(TPMidClient).Assembly.Location), Constants.TPMidAppExeName);
             ProcessStartInfo psi = Type.GetType("Mono.Runtime") == null
                 ? new ProcessStartInfo(exe, pipeName)

@@ -149,6 +149,39 @@ namespace Program.Tests.TruePlanningXL
         }
 
         [Fact]
+        public void CreateDialogListsTheCountriesAndGlobalEscalationSets()
+        {
+            string file = Path.Combine(Dir, "Probe.tpprj");
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                Workbook wb = host.NewWorkbook();
+                ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
+                host.ChangeCells("A1:C3", new object[,] { { "Level", "Name", "Definition Name" }, { 0, "Probe", "System Folder" }, { 1, "Body", "Assembly" } });
+                var api = (ITPXLApi)host.AutomationObject;
+                SelectWeightAndCost(api);
+                TruePlanningXLVM.ViewModels.CreateProjectInfoViewModel shown = null;
+                ((ThisAddIn)host.AddIn).GetMainVM().CreateProjectInfoEvent += (s, e) =>
+                {
+                    shown = e.VM;
+                    e.VM.SelectedCountryName = e.VM.Countries[1];
+                    e.VM.SelectedEscalName = e.VM.Escalations.Last();
+                    e.VM.SelectedPPPYear = e.VM.PPPYears.Last();
+                    e.VM.IsCanceled = false;
+                };
+
+                api.CreateProject(null, null, null, file);
+
+                Assert.Equal("", api.GetAPIMessage());
+                Assert.Equal(new[] { "United States", "United Kingdom" }, shown.Countries);
+                Assert.Equal("United States Escalation Table (2013)", shown.Escalations[0]);
+                Assert.Equal(new[] { "2013", "2014", "2015", "2016" }, shown.PPPYears);
+                Assert.Equal(file, api.GetCurrentProject());
+            }
+            TP.Project project = new TP.Application().OpenProject(file, Type.Missing, Type.Missing);
+            Assert.Equal("United Kingdom", project.Country.Name);
+        }
+
+        [Fact]
         public void SelectionsAreKeptForTheNextSessionAndFindingsAddEveryMetric()
         {
             string file = MakeProject("Radar", 100);

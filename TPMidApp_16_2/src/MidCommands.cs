@@ -1,0 +1,80 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using Newtonsoft.Json.Linq;
+using TPMidShared;
+using TrueViewerLib;
+using TP = TruePlanningApi_16_2;
+
+namespace TPMidApp_16_2
+{
+    /// <summary>
+    /// The commands of TPMidShared that the add-in sends and TP2016_2 does not answer, answered
+    /// through TruePlanning's grid views on TP2016_2's own application and open project. A grid
+    /// answer holds the view's column names (Headers), RowCnt and the (row, column, value) tuples.
+    /// </summary>
+    public static class MidCommands
+    {
+        /// <summary>The answer to the command, or null when it is TP2016_2's to answer.</summary>
+        public static string Answer(TP2016_2 engine, string line)
+        {
+            List<string> cmd = JsonTools.ProcessForCmdAndCmdData(line);
+            string[] data = (cmd.Count > 1 ? cmd[1] : "").Split(';');
+            switch (cmd.FirstOrDefault())
+            {
+                case Constants.CmdGetGlobalEscalations:
+                    return GlobalEscalations();
+                default:
+                    return null;
+            }
+        }
+
+        /// <summary>The countries, the global escalation sets and their years of economics, for the create dialog.</summary>
+        private static string GlobalEscalations()
+        {
+            TP.Application app = new TP.Application();
+            JObject tables = Grid(app, null, Constants.TPGridTypeGlobalEscalation);
+            List<JToken> cells = tables["Grid"].ToList();
+            int yearCol = tables["Headers"].Values<string>().ToList().IndexOf("Year Of Economics");
+            return new JObject
+            {
+                ["Command"] = Constants.CmdSuccess,
+                ["Countries"] = new JArray(app.Countries.Cast<TP.Country>().Select(c => c.Name)),
+                ["Escalations"] = new JArray(cells.Where(t => (int)t[1] == 0).Select(t => (string)t[2])),
+                ["Years"] = new JArray(cells.Where(t => (int)t[1] == yearCol).Select(t => Convert.ToString(t[2])).Distinct().OrderBy(y => y)),
+            }.ToString(Newtonsoft.Json.Formatting.None);
+        }
+
+        /// <summary>A grid view of the project (or of the application when project is null) as a grid answer.</summary>
+        private static JObject Grid(TP.Application app, TP.Project project, string gridType, Dictionary<string, string> features = null)
+        {
+            TP.GridOptions options = app.NewGridOptions(gridType);
+            if (project != null) options.SetFeatureValue(Constants.TPGridOptionFeatureProjectToken, project.Id);
+            foreach (KeyValuePair<string, string> f in features ?? new Dictionary<string, string>()) options.SetFeatureValue(f.Key, f.Value);
+            app.GetGridOptions(options);
+            TP.DataSet ds = app.GetDataSet(options);
+            object[,] columns = ds.GetColumnDescriptor(0), cells = ds.GetGrid(0);
+            return new JObject
+            {
+                ["Command"] = Constants.CmdNoCommand,
+                ["Headers"] = new JArray(Enumerable.Range(0, columns.GetLength(0)).Select(c => Convert.ToString(columns[c, 0]))),
+                ["RowCnt"] = ds.GetRowCount(0),
+                ["TupleCnt"] = cells.GetLength(0),
+                ["Grid"] = new JArray(Enumerable.Range(0, cells.GetLength(0)).Select(i => new JArray(cells[i, 0], cells[i, 1], JToken.FromObject(cells[i, 2])))),
+            };
+        }
+
+        /// <summary>
+        /// TP2016_2's application and its project of that file, opened by TP2016_2 as its own
+        /// commands open it (kept open with its unsaved changes when it is the one open).
+        /// </summary>
+        private static TP.Project OpenProject(TP2016_2 engine, string file, out TP.Application app)
+        {
+            const BindingFlags flags = BindingFlags.NonPublic | BindingFlags.Instance;
+            TP.Project project = (TP.Project)typeof(TP2016_2).GetMethod("GetProjectFromFile", flags).Invoke(engine, new object[] { file });
+            app = (TP.Application)typeof(TP2016_2).GetField("tpApp", flags).GetValue(engine);
+            return project;
+        }
+    }
+}
