@@ -37,6 +37,7 @@ namespace TruePlanningStandIn
                                     d.Rows.Add(new object[] { s.Name, c.Name, a.Name, r.Name, r.ResourceType == 0 ? "Labor" : "Material", r.UnitCost, a.Multiplier, r.Multiplier, s.Country.Name });
                     break;
                 case "CProjectElementActResDetailDataEngine":
+                case "CProjectElementPivotTableDataEngine":
                 case "CProjectResourceMonthlyDataEngine":
                     bool monthly = options.GridType == "CProjectResourceMonthlyDataEngine";
                     int months = cos.SelectMany(c => c.Activities.List).SelectMany(a => a.Resources.List).Select(r => r.EstimatedCostVector == null ? 0 : r.EstimatedCostVector.Length).DefaultIfEmpty(0).Max();
@@ -54,6 +55,13 @@ namespace TruePlanningStandIn
                     foreach (CostObject c in cos)
                         d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name }.Concat(attributes.Select(n => (object)c.Attributes.ItemByName(n)?.Value)).ToArray());
                     d.Setter = (row, column, value) => cos[row].Attributes.Add(column).Value = Convert.ToString(value);
+                    break;
+                case "CProjectElementInputDiffDataEngine":
+                    // Each input whose value differs from its definition's default.
+                    d.Columns = new[] { "Element", "Id", "Cost Object Type", "Input", "Value", "Default Value" };
+                    foreach (CostObject c in cos)
+                        foreach (Input i in c.Inputs.List.Where(i => !i.Definition.IsTemporal && Convert.ToString(i.Value) != Convert.ToString(i.DefaultValue)))
+                            d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name, i.Name, i.Value, i.DefaultValue });
                     break;
                 case "CProjectEscalationDataEngine":
                     d.Columns = new[] { "Name", "Country", "Year Of Economics", "Start Of Fiscal Year" };
