@@ -25,6 +25,10 @@ namespace TPMidApp_16_2
             {
                 case Constants.CmdGetGlobalEscalations:
                     return GlobalEscalations();
+                case Constants.CmdGetPivotData:
+                    return ProjectGrid(engine, data[0], Constants.TPGridTypeGetPivotData);
+                case Constants.CmdGetInputDiffData:
+                    return ProjectGrid(engine, data[0], Constants.TPGridTypeInputDiff);
                 default:
                     return null;
             }
@@ -44,6 +48,13 @@ namespace TPMidApp_16_2
                 ["Escalations"] = new JArray(cells.Where(t => (int)t[1] == 0).Select(t => (string)t[2])),
                 ["Years"] = new JArray(cells.Where(t => (int)t[1] == yearCol).Select(t => Convert.ToString(t[2])).Distinct().OrderBy(y => y)),
             }.ToString(Newtonsoft.Json.Formatting.None);
+        }
+
+        /// <summary>A grid view of the project of that file.</summary>
+        private static string ProjectGrid(TP2016_2 engine, string file, string gridType)
+        {
+            TP.Project project = OpenProject(engine, file, out TP.Application app);
+            return Grid(app, project, gridType).ToString(Newtonsoft.Json.Formatting.None);
         }
 
         /// <summary>A grid view of the project (or of the application when project is null) as a grid answer.</summary>

@@ -25,6 +25,9 @@ namespace Program.Tests.TruePlanningXL
         /// <summary>The add-in keeps its preferences in the folder that TruePlanning's registry key names.</summary>
         public AddInJobTests()
         {
+            // Excel loads the add-in once a process, each test anew: the ribbons kept of the last one go.
+            typeof(ThisAddIn).Assembly.GetType("TruePlanningXLAddin.Globals")
+                .GetField("ribbons", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
             Directory.CreateDirectory(Dir);
             using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
             {
@@ -182,6 +185,53 @@ namespace Program.Tests.TruePlanningXL
         }
 
         [Fact]
+        public void InputDiffListsTheInputsChangedFromTheirDefaults()
+        {
+            string file = MakeProject("Radar", 250);
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                Workbook wb = host.NewWorkbook();
+                var api = (ITPXLApi)host.AutomationObject;
+                SelectWeightAndCost(api);
+                api.OpenProject(file, false, null, null);
+
+                api.InputDiff();
+
+                Assert.Equal("", api.GetAPIMessage());
+                object[,] diff = api.GetSheetData("Input Diff");
+                Assert.Equal(new object[] { "Element", "Input", "Value", "Default Value" }, new[] { diff[0, 0], diff[0, 3], diff[0, 4], diff[0, 5] });
+                Assert.Equal(new object[] { "Antenna", "Weight", 250.0, 100.0 }, new[] { diff[1, 0], diff[1, 3], diff[1, 4], diff[1, 5] });
+                Assert.Equal(2, diff.GetLength(0));
+                host.CloseWorkbook(wb);
+            }
+        }
+
+        [Fact]
+        public void PivotSheetHoldsEachResourceOfTheProject()
+        {
+            string file = MakeProject("Radar", 100);
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                Workbook wb = host.NewWorkbook();
+                var api = (ITPXLApi)host.AutomationObject;
+                SelectWeightAndCost(api);
+                api.OpenProject(file, false, null, null);
+                api.Calculate();
+                var vm = ((ThisAddIn)host.AddIn).GetMainVM();
+
+                vm.SetIsAPI(true);
+                vm.GetPivotData(wb.Name);
+
+                Assert.Equal("", api.GetAPIMessage());
+                object[,] pivot = api.GetSheetData("Pivot Table Data");
+                Assert.Equal(new object[] { "Element", "Activity", "Resource", "Cost" }, new[] { pivot[0, 0], pivot[0, 3], pivot[0, 4], pivot[0, 7] });
+                int antenna = Enumerable.Range(1, pivot.GetLength(0) - 1).Count(r => (string)pivot[r, 0] == "Antenna");
+                Assert.Equal(6, antenna);
+                Assert.True(Enumerable.Range(1, pivot.GetLength(0) - 1).Sum(r => Convert.ToDouble(pivot[r, 7])) > 0);
+            }
+        }
+
+        [Fact]
         public void SelectionsAreKeptForTheNextSessionAndFindingsAddEveryMetric()
         {
             string file = MakeProject("Radar", 100);
@@ -206,8 +256,6 @@ namespace Program.Tests.TruePlanningXL
                 Assert.Equal(2, headers.Count(h => (string)h == "Estimated Cost"));
                 Assert.Equal(sheet[3, 2], sheet[3, headers.LastIndexOf("Estimated Cost")]);
 
-                api.InputDiff();
-                Assert.Contains("Invalid or no command", api.GetAPIMessage());
                 host.CloseWorkbook(wb);
             }
             using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
