@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Data;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
@@ -134,6 +135,23 @@ namespace Program.Tests.SSDS
                 .Single(c => (string)c.Attribute("Name") == "Language").Element("CalculatorInput").Attribute("Value");
             Assert.Equal("C++", language("Guidance"));
             Assert.Equal("Java", language("Telemetry"));   // "Ada and Java": the known language of the words
+        }
+
+        [Fact]
+        public void IndentureLevelsPutDeeperUnitsOnTheLowestLevelAndHoldersAboveIt()
+        {
+            System.Data.DataTable table = new System.Data.DataTable();
+            table.Columns.Add(Constants.XL_WBS);
+            foreach (string wbs in new[] { "2", "2.1", "2.2", "2.2.1", "2.2.1.1", "3" })
+                table.Rows.Add(wbs);
+            DataEngine engine = new DataEngine();
+            int start = engine.GetIndentLevel(table.Rows[0]);
+
+            Func<int, string[]> place = levels => table.Rows.Cast<DataRow>().Select(r => engine.GetCostObjectInfo(table, r, 3, start, levels, "Hardware Component", "Folder"))
+                .Select(i => i.Indent + " " + i.CostObjectType).ToArray();
+
+            Assert.Equal(new[] { "3 Folder", "4 Hardware Component", "4 Folder", "5 Hardware Component", "5 Hardware Component", "3 Hardware Component" }, place(3));
+            Assert.Equal(new[] { "3 Folder", "4 Hardware Component", "4 Hardware Component", "4 Hardware Component", "4 Hardware Component", "3 Hardware Component" }, place(2));
         }
 
         [Fact]
