@@ -14,7 +14,7 @@ namespace AldaVio
     /// </summary>
     public class ApplicationInfo
     {
-        public string Title { get; private set; }
+        public string Title { get; set; }
         public string Description { get; private set; }
         /// <summary>
         /// The file version in the comma form of a version resource, e.g. "16,2,1045,7".

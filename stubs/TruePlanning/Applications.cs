@@ -98,6 +98,7 @@ namespace TruePlanningStandIn
         void TruePlanningApi_16_2.IApplication.CloseApplication() { App.CloseApplication(); }
         TruePlanningApi_16_2.Session TruePlanningApi_16_2.IApplication.Login(object connection) { return App.Login(connection); }
         void TruePlanningApi_16_2.IApplication.CreateDataSet(TruePlanningApi_16_2.GridOptions GridOptions, object Grid) { App.CreateDataSet(GridOptions, Grid); }
+        TruePlanningApi_16_2.DataSet TruePlanningApi_16_2.IApplication.RunBatchCalibrations(string filePath, string inputName, string targetName, string costObjectName, double tolerance, int iterations, System.DateTime start, System.DateTime end) { return App.RunBatchCalibrations(filePath, inputName, targetName, costObjectName, tolerance, iterations, start, end); }
     }
 
 }

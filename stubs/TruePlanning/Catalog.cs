@@ -63,6 +63,8 @@ namespace TruePlanningStandIn
         public Items<InputDefinition> InputDefinitions { get; set; }
         public Items<InputDefinition> GlobalDefinitions { get; set; } = new Items<InputDefinition>();
         public Items<ActivityDefinition> ActivityDefinitions { get; set; }
+        /// <summary>The definitions that hold other cost objects.</summary>
+        public bool IsParent { get { return Name == "System Folder" || Name == "Folder" || Name == "Assembly"; } }
     }
 
     public static class Catalog

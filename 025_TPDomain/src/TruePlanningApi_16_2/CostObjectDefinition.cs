@@ -21,5 +21,7 @@ namespace TruePlanningApi_16_2
         ActivityDefinitions ActivityDefinitions { [return: MarshalAs(UnmanagedType.Interface)] [MethodImpl(MethodImplOptions.InternalCall)] [DispId(8)] get; }
 
         dynamic SmallIcon { get; }
+
+        bool IsParent { get; }
     }
 }

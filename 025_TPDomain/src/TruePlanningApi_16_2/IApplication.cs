@@ -112,5 +112,7 @@ namespace TruePlanningApi_16_2
         ActivityTypes ActivityTypes { get; }
 
         void CreateDataSet(GridOptions GridOptions, object Grid);
+
+        DataSet RunBatchCalibrations(string filePath, string inputName, string targetName, string costObjectName, double tolerance, int iterations, DateTime start, DateTime end);
     }
 }
