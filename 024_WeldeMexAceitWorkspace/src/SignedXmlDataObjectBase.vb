@@ -108,15 +108,15 @@ Public MustInherit Class SignedXmlDataObjectBase
 		Return unsignedXml
 	End Function
 
-	''' <summary>
-	''' Wraps the given xml as an enveloped signature. GetXml and Signature rely on this being
-	''' set after a load.
-	''' </summary>
 	''' <summary>A copy signs with the same key as the object it copies.</summary>
 	Protected Sub Copy(ByVal dataObject As SignedXmlDataObjectBase)
 		Me.mSigningKey = dataObject.mSigningKey
 	End Sub
 
+	''' <summary>
+	''' Wraps the given xml as an enveloped signature. GetXml and Signature rely on this being
+	''' set after a load.
+	''' </summary>
 	Protected Overloads Sub AttachSignature(ByVal xmlString As String)
 		Me.mSignature = New EnvelopedSignature(xmlString)
 	End Sub

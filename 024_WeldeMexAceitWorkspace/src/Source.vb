@@ -747,14 +747,15 @@ Partial Public Class FileSource
         MyBase.RemoveListener(listener, type)
     End Sub
 
-    ''' <summary>
-    ''' Returns an existing child or adds a new unbound one. Nothing on disk is touched until it
-    ''' is used or committed. A name match of another type throws.
-    ''' </summary>
+    ''' <summary>The child file of that name (see the overload below).</summary>
     Public Function Open(ByVal name As String) As FileSource
         Return Open(name, SourceTypeEnum.File)
     End Function
 
+    ''' <summary>
+    ''' Returns an existing child or adds a new unbound one. Nothing on disk is touched until it
+    ''' is used or committed. A name match of another type throws.
+    ''' </summary>
     Public Function Open(ByVal name As String, ByVal type As SourceTypeEnum) As FileSource
         If mType = SourceTypeEnum.Archive OrElse mType = SourceTypeEnum.Folder Then
             Dim sources As SourceCollection = Me.Children
