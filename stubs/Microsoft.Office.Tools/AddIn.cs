@@ -1,9 +1,7 @@
 // Stand-in for the VSTO runtime (Microsoft.Office.Tools and Microsoft.Office.Tools.Excel): the
 // add-in base class, its factory and the task-pane and smart-tag collections of the generated code.
 using System;
-using System.Collections.Generic;
 using System.ComponentModel;
-using System.Windows.Forms;
 using Microsoft.Office.Tools.Ribbon;
 using Microsoft.VisualStudio.Tools.Applications.Runtime;
 
@@ -22,17 +20,11 @@ namespace Microsoft.Office.Tools
         protected AddInBase(Factory factory, IServiceProvider serviceProvider, string primaryCookie, string identifier)
         {
             this.factory = factory;
-            ServiceProvider = serviceProvider;
-            PrimaryCookie = primaryCookie;
-            Identifier = identifier;
         }
 
         public event EventHandler Startup;
         public event EventHandler Shutdown;
 
-        public string Identifier { get; }
-        protected string PrimaryCookie { get; }
-        protected IServiceProvider ServiceProvider { get; }
         public CachedDataHost DataHost { get; } = new CachedDataHost();
 
         public void BeginInit()
@@ -76,56 +68,11 @@ namespace Microsoft.Office.Tools
         internal IRibbonExtension[] RibbonObjects() => CreateRibbonObjects();
     }
 
-    public sealed class CustomTaskPane
-    {
-        internal CustomTaskPane(UserControl control, string title)
-        {
-            Control = control;
-            Title = title;
-        }
-
-        public event EventHandler VisibleChanged;
-
-        public UserControl Control { get; }
-        public string Title { get; }
-        public int Width { get; set; } = 300;
-        public int Height { get; set; }
-
-        private bool visible;
-
-        public bool Visible
-        {
-            get => visible;
-            set
-            {
-                if (visible != value)
-                {
-                    visible = value;
-                    VisibleChanged?.Invoke(this, EventArgs.Empty);
-                }
-            }
-        }
-    }
-
     public sealed class CustomTaskPaneCollection : ISupportInitialize, IDisposable
     {
-        private readonly List<CustomTaskPane> panes = new List<CustomTaskPane>();
-
         internal CustomTaskPaneCollection()
         {
         }
-
-        public int Count => panes.Count;
-        public CustomTaskPane this[int index] => panes[index];
-
-        public CustomTaskPane Add(UserControl control, string title)
-        {
-            var pane = new CustomTaskPane(control, title);
-            panes.Add(pane);
-            return pane;
-        }
-
-        public bool Remove(CustomTaskPane customTaskPane) => panes.Remove(customTaskPane);
 
         public void BeginInit()
         {
@@ -135,7 +82,9 @@ namespace Microsoft.Office.Tools
         {
         }
 
-        public void Dispose() => panes.Clear();
+        public void Dispose()
+        {
+        }
     }
 
     public sealed class SmartTagCollection : ISupportInitialize, IDisposable

@@ -1,5 +1,5 @@
 // Stand-in for Excel as the host of a VSTO add-in (not part of the runtime): it makes the add-in,
-// runs its startup, loads its ribbons, opens, creates and closes workbooks (raising Excel's events),
+// runs its startup, loads its ribbons, creates and closes workbooks (raising Excel's events),
 // changes cells as a user does (raising SheetChange) and clicks ribbon buttons by name.
 using System;
 using System.Linq;
@@ -34,7 +34,6 @@ namespace Microsoft.Office.Tools.Excel
         /// <summary>What the add-in offers other programs through Excel's COM add-ins list.</summary>
         public object AutomationObject => AddIn.AutomationObject();
 
-        public Workbook OpenWorkbook(string path) => Application.Workbooks.Open(path);
         public Workbook NewWorkbook() => Application.Workbooks.Add();
 
         /// <summary>Closes without saving; false when a WorkbookBeforeClose handler cancelled.</summary>

@@ -14,8 +14,6 @@ namespace Microsoft.Office.Tools.Ribbon
     public delegate void RibbonControlEventHandler(object sender, RibbonControlEventArgs e);
     public delegate void RibbonUIEventHandler(object sender, RibbonUIEventArgs e);
 
-    public enum RibbonControlIdType { Custom, Office }
-
     public class RibbonControlEventArgs : EventArgs
     {
         public RibbonControlEventArgs(RibbonControl control)
@@ -42,21 +40,12 @@ namespace Microsoft.Office.Tools.Ribbon
         public RibbonTab CreateRibbonTab() => new RibbonTab();
         public RibbonGroup CreateRibbonGroup() => new RibbonGroup();
         public RibbonButton CreateRibbonButton() => new RibbonButton();
-        public RibbonToggleButton CreateRibbonToggleButton() => new RibbonToggleButton();
         public RibbonMenu CreateRibbonMenu() => new RibbonMenu();
-        public RibbonSeparator CreateRibbonSeparator() => new RibbonSeparator();
-    }
-
-    public sealed class RibbonControlId
-    {
-        public RibbonControlIdType ControlIdType { get; set; }
-        public string OfficeId { get; set; }
     }
 
     public abstract class RibbonComponent : Component
     {
         public string Name { get; set; }
-        public object Tag { get; set; }
 
         public void SuspendLayout()
         {
@@ -79,8 +68,6 @@ namespace Microsoft.Office.Tools.Ribbon
         public bool Visible { get; set; } = true;
         public string Label { get; set; }
         public string ScreenTip { get; set; }
-        public string SuperTip { get; set; }
-        public string KeyTip { get; set; }
     }
 
     public class RibbonButton : RibbonControl
@@ -89,39 +76,14 @@ namespace Microsoft.Office.Tools.Ribbon
 
         public RibbonControlSize ControlSize { get; set; }
         public Image Image { get; set; }
-        public string ImageName { get; set; }
-        public string OfficeImageId { get; set; }
         public bool ShowImage { get; set; }
-        public bool ShowLabel { get; set; } = true;
-        public string Description { get; set; }
 
-        internal virtual void PerformClick() => Click?.Invoke(this, new RibbonControlEventArgs(this));
-    }
-
-    public class RibbonToggleButton : RibbonButton
-    {
-        public bool Checked { get; set; }
-
-        internal override void PerformClick()
-        {
-            Checked = !Checked;
-            base.PerformClick();
-        }
-    }
-
-    public class RibbonSeparator : RibbonControl
-    {
+        internal void PerformClick() => Click?.Invoke(this, new RibbonControlEventArgs(this));
     }
 
     public class RibbonMenu : RibbonControl
     {
         public Collection<RibbonControl> Items { get; } = new Collection<RibbonControl>();
-        public RibbonControlSize ControlSize { get; set; }
-        public RibbonControlSize ItemSize { get; set; }
-        public Image Image { get; set; }
-        public string OfficeImageId { get; set; }
-        public bool ShowImage { get; set; }
-        public bool Dynamic { get; set; }
         internal override IEnumerable<RibbonComponent> Children => Items;
     }
 
@@ -134,7 +96,6 @@ namespace Microsoft.Office.Tools.Ribbon
     public class RibbonTab : RibbonControl
     {
         public Collection<RibbonGroup> Groups { get; } = new Collection<RibbonGroup>();
-        public RibbonControlId ControlId { get; } = new RibbonControlId();
         internal override IEnumerable<RibbonComponent> Children => Groups;
     }
 

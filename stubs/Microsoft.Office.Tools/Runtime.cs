@@ -18,7 +18,6 @@ namespace Microsoft.VisualStudio.Tools.Applications.Runtime
 
     public interface IHostItemProvider
     {
-        object GetHostObject(Type primaryType, string primaryCookie);
     }
 
     /// <summary>Keeps which members of a host item are cached in the document; nothing is cached until an add-in asks.</summary>
