@@ -574,27 +574,11 @@ namespace CalmeBexApiBL
             return val.ToString();
         }
         /// <summary>
-        /// Imports the file into a 14.2 session, calculates it and reads the worksheet view:
-        /// rows, columns and grid, in the order the other bridges return them.
+        /// The worksheet view of the file, read through the same 14.2 API as TP2014Bridge reads it.
         /// </summary>
         public Tuple<object[,], object[,], object[,]> GetWorksheetData(string fileName)
         {
-            Type tpType = Type.GetTypeFromCLSID(new Guid("2B763B2C-9F4C-4A65-8F47-338CB685D759"));
-            TruePlanningApi_14_2.Application tp = (TruePlanningApi_14_2.Application)Activator.CreateInstance(tpType);
-            TruePlanningApi_14_2.Session ses = tp.Login(tp.Connections[0]);
-            TruePlanningApi_14_2.Project proj = ses.Projects.Import(fileName);
-            proj.Calculate();
-
-            TruePlanningApi_14_2.GridOptions gridOptions = tp.NewGridOptions("CWorksheetDataViewLogic");
-            tp.GetGridOptions(gridOptions);
-            TruePlanningApi_14_2.DataSet data = tp.GetDataSet(gridOptions);
-            object[,] columns = (object[,])data.GetColumnDescriptor(0);
-            object[,] rows = (object[,])data.GetRowDescriptor(0);
-            object[,] grid = (object[,])data.GetGrid(0);
-
-            proj.Close();
-            ses.Logout();
-            return new Tuple<object[,], object[,], object[,]>(rows, columns, grid);
+            return new TP2014Bridge().GetWorksheetData(fileName);
         }
     }
 }
