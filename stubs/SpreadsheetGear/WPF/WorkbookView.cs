@@ -55,16 +55,6 @@ namespace SpreadsheetGear.Windows.Controls
         public void GetLock() { }
         public void ReleaseLock() { }
 
-        /// <summary>Ends an edit of the active cell: the handlers may change the entry before it is stored.</summary>
-        public void EnterCell(string entry)
-        {
-            var args = new CellEndEditEventArgs(entry);
-            if (CellEndEdit != null) CellEndEdit(this, args);
-            if (args.Cancel) return;
-            ActiveCell.Entry = args.Entry;
-            if (RangeChanged != null) RangeChanged(this, new RangeChangedEventArgs(ActiveCell));
-        }
-
         public void Copy() { _clipboard = RangeSelection; _cut = false; }
         public void Cut() { _clipboard = RangeSelection; _cut = true; }
 
