@@ -39,7 +39,7 @@ namespace EMViewerViewModel.ViewModel
             Msg = new Messenger();
             CmdControl = new CommandControl(tpInstalled);
             ExtProducts = new ExternalProductViewModel();
-            ExtProducts.ExternalProducts = products ?? new List<ExternalProduct>();
+            ExtProducts.ExternalProducts = products;
             PbsTree = new TPSystemFolderViewModel();
             GcoTree = new GcoTopTreeItem();
             WbsTree = new WbsTopTreeItem();
@@ -47,7 +47,7 @@ namespace EMViewerViewModel.ViewModel
             project.SetAppPath(appPath);
             project.SetLog(this);
             project.SetStringMapper(myStringMapper);
-            launchInfo = li ?? new LaunchInfo();
+            launchInfo = li;
             project.SetLaunchInfo(launchInfo);
             project.SetLifeCycle();
         }
