@@ -6,27 +6,9 @@ Public Interface IFields
 
 #Region " PROPERTIES "
 
-  ReadOnly Property Count() As Integer
-
   Default Property Item(ByVal fieldId As FieldIdEnum) As String
 
-  ReadOnly Property Keys() As ICollection
-
   ReadOnly Property Values() As ICollection
-
-#End Region
-
-#Region " METHODS "
-
-  Function GetAttributes() As AttributesCollection
-
-  Sub SetAttributes(ByVal attributes As Aceit.Util.Xml.AttributesCollection)
-
-  Function Contains(ByVal fieldId As FieldIdEnum) As Boolean
-
-  Function ContainsKey(ByVal fieldId As FieldIdEnum) As Boolean
-
-  Function ContainsValue(ByVal value As String) As Boolean
 
 #End Region
 
@@ -92,7 +74,7 @@ Public Class FieldCollection
     ' Walks the enum's names rather than the attributes, so attributes whose names are not enum
     ' members are ignored.
     For Each fieldName As String In System.Enum.GetNames(GetType(FieldIdEnum))
-      Dim fieldId As FieldIdEnum = ParseEnum(Of FieldIdEnum)(fieldName, Nothing)
+      Dim fieldId As FieldIdEnum = ParseEnum(Of FieldIdEnum)(fieldName, CType(Nothing, FieldIdEnum))
       ' Nothing converts to the enum's zero value here, so the zero member is never restored
       ' from attributes.
       If fieldId <> Nothing AndAlso attributes(fieldName) IsNot Nothing Then
