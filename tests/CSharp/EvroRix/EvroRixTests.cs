@@ -1,0 +1,198 @@
+using System;
+using System.Data;
+using System.IO;
+using System.Linq;
+using EvroRix;
+using Xunit;
+
+namespace Program.Tests.EvroRix
+{
+    /// <summary>
+    /// The program's classes that load under Mono (ApplicationSpace itself needs
+    /// WindowsFormsIntegration, which Mono lacks).
+    /// </summary>
+    public class EvroRixTests
+    {
+        [Fact]
+        public void KnowledgeBaseFolderZipsAndOpensAgain()
+        {
+            string root = Path.Combine(Path.GetTempPath(), "kb-" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                EvroRixFile saved = new EvroRixFile { KBFolderPath = Path.Combine(root, "saved") };
+                saved.CreateKBFolder();
+                File.WriteAllText(Path.Combine(saved.KBFolderPath, "FilterConditions.xml"), "<FilterConditions/>");
+                Directory.CreateDirectory(Path.Combine(saved.KBFolderPath, "Findings"));
+                File.WriteAllBytes(Path.Combine(saved.KBFolderPath, "Findings", "Finding.xlsx"), new byte[] { 1, 2, 3 });
+                string kb = Path.Combine(root, "Project.tpfkb");
+                saved.ZipKBFile(kb);
+
+                EvroRixFile opened = new EvroRixFile { KBFolderPath = Path.Combine(root, "opened") };
+                opened.UnZipKBFile(kb);
+
+                Assert.Equal("<FilterConditions/>", File.ReadAllText(Path.Combine(opened.KBFolderPath, "FilterConditions.xml")));
+                Assert.Equal(new byte[] { 1, 2, 3 }, File.ReadAllBytes(Path.Combine(opened.KBFolderPath, "Findings", "Finding.xlsx")));
+            }
+            finally
+            {
+                if (Directory.Exists(root)) Directory.Delete(root, true);
+            }
+        }
+
+        [Fact]
+        public void OpeningSkipsEntriesThatLeaveTheFolder()
+        {
+            string root = Path.Combine(Path.GetTempPath(), "kb-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(root);
+            try
+            {
+                string kb = Path.Combine(root, "Bad.tpfkb");
+                using (Ionic.Zip.ZipFile zip = new Ionic.Zip.ZipFile())
+                {
+                    zip.AddEntry("Data.csv", "a");
+                    zip.AddEntry("../Outside.csv", "b");
+                    zip.Save(kb);
+                }
+                EvroRixFile opened = new EvroRixFile { KBFolderPath = Path.Combine(root, "kb") };
+                opened.UnZipKBFile(kb);
+
+                Assert.True(File.Exists(Path.Combine(root, "kb", "Data.csv")));
+                Assert.False(File.Exists(Path.Combine(root, "Outside.csv")));
+            }
+            finally
+            {
+                Directory.Delete(root, true);
+            }
+        }
+
+        [Fact]
+        public void CsvFieldsWithCommasQuotesAndLineBreaksReadBackWhole()
+        {
+            string[] fields = { "Pump", "big, \"new\"", "two\nlines" };
+            string line = string.Join(",", fields.Select(EvroRixFile.Csv.Escape));
+
+            using (EvroRixFile.CsvReader reader = new EvroRixFile.CsvReader(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(line + "\nnext,row\n"))))
+            {
+                string[][] rows = reader.RowEnumerator.Cast<string[]>().ToArray();
+
+                Assert.Equal(fields, rows[0]);
+                Assert.Equal(new[] { "next", "row" }, rows[1]);
+            }
+        }
+
+        [Fact]
+        public void DistributionStatisticsSkipEmptyCellsAndInterpolateQuartiles()
+        {
+            DataTable table = new DataTable();
+            table.Columns.Add("Cost", typeof(double));
+            foreach (object value in new object[] { 4.0, DBNull.Value, 1.0, 3.0, 2.0 })
+            {
+                table.Rows.Add(value);
+            }
+
+            DataTable statistics = new DistributionEngine().GenerateDistributionStatisticsTable(table, "Cost");
+            Func<string, double> stat = name => (double)statistics.Rows.Cast<DataRow>().Single(r => (string)r["Statistics"] == name)["Data"];
+
+            Assert.Equal(1, stat("Min"));
+            Assert.Equal(4, stat("Max"));
+            Assert.Equal(1.75, stat("25%"), 10);
+            Assert.Equal(3.25, stat("75%"), 10);
+            Assert.Equal(2.5, stat("Mean"), 10);
+        }
+
+        [Fact]
+        public void MultiCurveFitGivesTheDependentValueOfNewIndependentValues()
+        {
+            DataTable table = new DataTable();
+            table.Columns.Add("Weight", typeof(double));
+            table.Columns.Add("Power", typeof(double));
+            table.Columns.Add("Cost", typeof(double));
+            double[,] inputs = { { 1, 1 }, { 2, 5 }, { 3, 2 }, { 4, 7 }, { 6, 3 } };
+            for (int i = 0; i < inputs.GetLength(0); i++)
+            {
+                table.Rows.Add(inputs[i, 0], inputs[i, 1], 1.5 * inputs[i, 0] - 0.5 * inputs[i, 1] + 4);
+            }
+            MultiCurveFitEngine engine = new MultiCurveFitEngine();
+            engine.Calculate(table, "Cost", new System.Collections.Generic.List<string> { "Weight", "Power" });
+
+            DataTable names = new DataTable();
+            names.Columns.Add("Name", typeof(string));
+            names.Rows.Add("Weight");
+            names.Rows.Add("Power");
+            double cost = engine.GetEquationValue(new System.Collections.Generic.Dictionary<string, double> { { "Weight", 2 }, { "Power", 3 } }, names);
+
+            Assert.Equal(5.5, cost, 9);
+            Assert.Equal(1, engine.MLRA.RSquared, 9);
+        }
+
+        [Fact]
+        public void HistogramBucketsCountTheMaximumInTheLastBin()
+        {
+            DistributionDataLogic data = new DistributionDataLogic { TestYValues = new double[] { 0, 2, 5, 7.5, 10 } };
+            data.FindMinMaxValue();
+            double width = data.GetHistogramIntervalWidth(4);
+
+            int[] counts = Enumerable.Range(0, 4).Select(bin => data.GetDataPointsInBucket(data.MinValue + bin * width, width)).ToArray();
+
+            // Bins are half-open; the last one also takes the maximum.
+            Assert.Equal(new[] { 2, 0, 1, 2 }, counts);
+        }
+
+        [Fact]
+        public void LogNormalFitTakesItsParametersFromTheLogs()
+        {
+            PRICELogNormalDistribution logNormal = new PRICELogNormalDistribution(new[] { Math.E, Math.Pow(Math.E, 3) });
+
+            Assert.Equal(Math.Exp(2), logNormal.Median, 9);
+            Assert.Equal(1, logNormal.Mode, 9);
+        }
+
+        [Theory]
+        [InlineData("Weight(Mass;lb;Metric)", "Weight", "Mass", "lb", GlobalDefinitions.Kind.Metric)]
+        [InlineData("\"Cost (Currency;$,US,2010)\"", "Cost", "Currency", "$,US,2010", GlobalDefinitions.Kind.Attribute)]
+        [InlineData("Size(Length;m;Huge)", "Size", "Length", "m", GlobalDefinitions.Kind.Undefined)]
+        [InlineData("Name", "Name", "", "", GlobalDefinitions.Kind.Attribute)]
+        public void HeadersSplitIntoNameTypeUnitAndKind(string header, string name, string type, string unit, GlobalDefinitions.Kind kind)
+        {
+            string parsedName = null, parsedType = null, parsedUnit = null;
+            GlobalDefinitions.Kind parsedKind = GlobalDefinitions.Kind.Undefined;
+
+            Header().ParseHeader(header, ref parsedName, ref parsedType, ref parsedUnit, ref parsedKind);
+
+            Assert.Equal(new object[] { name, type, unit, kind }, new object[] { parsedName, parsedType, parsedUnit, parsedKind });
+        }
+
+        [Fact]
+        public void HeaderWithFourPartsIsRefused()
+        {
+            string name = null, type = null, unit = null;
+            GlobalDefinitions.Kind kind = GlobalDefinitions.Kind.Undefined;
+
+            Assert.Throws<Exception>(() => Header().ParseHeader("X(Mass;lb;Metric;Extra)", ref name, ref type, ref unit, ref kind));
+        }
+
+        // ParseHeader uses no state of the workspace, whose construction needs ApplicationSpace
+        // (not loadable under Mono).
+        private static Workspace Header()
+        {
+            return (Workspace)System.Runtime.Serialization.FormatterServices.GetUninitializedObject(typeof(Workspace));
+        }
+
+        [Fact]
+        public void ValidationErrorsMakeAFindingInvalidUntilCleared()
+        {
+            UpdateValidation validation = new UpdateValidation();
+            validation.AddError(GlobalDefinitions.UpdateValidationErrorEnum.MissingValue, "Cost has no value");
+            validation.AddError(GlobalDefinitions.UpdateValidationErrorEnum.NotEnoughRows, "Too few rows");
+            validation.AddError(GlobalDefinitions.UpdateValidationErrorEnum.MissingValue, "Cost has no value");
+
+            Assert.False(validation.IsValid());
+            string[] lines = validation.GetErrorMessages().Split(new[] { Environment.NewLine }, StringSplitOptions.None);
+            Assert.Equal(2, lines.Length);
+            Assert.EndsWith("Cost has no value", lines[0]);
+            Assert.EndsWith("Too few rows", lines[1]);
+            validation.Clear();
+            Assert.True(validation.IsValid());
+        }
+    }
+}
