@@ -55,7 +55,7 @@ namespace ComponentFactory.Krypton.Ribbon
     public class KryptonRibbonGroupButton : KryptonRibbonGroupItem
     {
         private readonly CheckBox _button = new CheckBox { Appearance = Appearance.Button, AutoCheck = false, AutoSize = true, TextImageRelation = TextImageRelation.ImageBeforeText, Margin = new Padding(1) };
-        private string _line1 = "", _line2 = "";
+        private string _line1 = "";
         private Image _large, _small;
 
         public KryptonRibbonGroupButton() { _button.Click += OnClick; }
@@ -64,8 +64,7 @@ namespace ComponentFactory.Krypton.Ribbon
         public GroupButtonType ButtonType { get; set; }
         public KryptonContextMenu KryptonContextMenu { get; set; }
         public ContextMenuStrip ContextMenuStrip { get; set; }
-        public string TextLine1 { get { return _line1; } set { _line1 = value ?? ""; _button.Text = (_line1 + " " + _line2).Trim(); } }
-        public string TextLine2 { get { return _line2; } set { _line2 = value ?? ""; _button.Text = (_line1 + " " + _line2).Trim(); } }
+        public string TextLine1 { get { return _line1; } set { _line1 = value ?? ""; _button.Text = _line1.Trim(); } }
         public Image ImageLarge { get { return _large; } set { _large = value; } }
         public Image ImageSmall { get { return _small; } set { _small = value; _button.Image = value; } }
         public string ToolTipTitle { get; set; }
@@ -95,7 +94,6 @@ namespace ComponentFactory.Krypton.Ribbon
         public event EventHandler Click;
         public event EventHandler CheckedChanged;
         public string TextLine1 { get { return _radio.Text; } set { _radio.Text = value; } }
-        public string TextLine2 { get; set; }
         public bool Checked
         {
             get { return _radio.Checked; }
@@ -153,11 +151,9 @@ namespace ComponentFactory.Krypton.Ribbon
         public event EventHandler DialogBoxLauncherClick;
         public KryptonRibbonGroupContainerCollection Items { get; private set; }
         public string TextLine1 { get { return Box.Text; } set { Box.Text = value; } }
-        public string TextLine2 { get; set; }
         public Image Image { get; set; }
         public string KeyTipDialogLauncher { get; set; }
         public string KeyTipGroup { get; set; }
-        public bool DialogBoxLauncher { get; set; }
         public int MinimumWidth { get { return Box.MinimumSize.Width; } set { Box.MinimumSize = new Size(value, 0); } }
         private bool _visible = true;
         public bool Visible { get { return _visible; } set { _visible = value; Box.Visible = value; } }
@@ -232,8 +228,6 @@ namespace ComponentFactory.Krypton.Ribbon
         public List<KryptonRibbonRecentDoc> AppButtonRecentDocs { get; private set; }
         public Size AppButtonMinRecentSize { get; set; }
         public string AppButtonText { get; set; }
-        public Image AppButtonImage { get; set; }
-        public bool AppButtonVisible { get; set; } = true;
     }
 
     public class KryptonRibbon : UserControl, ISupportInitialize

@@ -28,14 +28,12 @@ namespace ComponentFactory.Krypton.Toolkit
         private Font _font;
         internal PaletteContentText(Action<Font> apply) { _apply = apply; }
         public Font Font { get { return _font; } set { _font = value; if (value != null) _apply(value); } }
-        public Color Color1 { get; set; }
     }
 
     public class PaletteContent
     {
-        internal PaletteContent(Action<Font> apply) { ShortText = new PaletteContentText(apply); LongText = new PaletteContentText(apply); }
+        internal PaletteContent(Action<Font> apply) { ShortText = new PaletteContentText(apply); }
         public PaletteContentText ShortText { get; private set; }
-        public PaletteContentText LongText { get; private set; }
     }
 
     public class PaletteHeader
@@ -50,11 +48,9 @@ namespace ComponentFactory.Krypton.Toolkit
         internal PaletteState(Action<Font> text, Action<Font> header)
         {
             ShortText = new PaletteContentText(text);
-            LongText = new PaletteContentText(text);
             HeaderPrimary = new PaletteHeader(header);
         }
         public PaletteContentText ShortText { get; private set; }
-        public PaletteContentText LongText { get; private set; }
         public PaletteHeader HeaderPrimary { get; private set; }
     }
 
@@ -93,7 +89,6 @@ namespace ComponentFactory.Krypton.Toolkit
     public class KryptonForm : Form
     {
         public PaletteMode PaletteMode { get; set; }
-        public KryptonPalette Palette { get; set; }
     }
 
     public class KryptonLabel : Label
@@ -188,10 +183,6 @@ namespace ComponentFactory.Krypton.Toolkit
     public class DataGridViewStyles
     {
         public DataGridViewStyle Style { get; set; }
-        public DataGridViewStyle StyleColumn { get; set; }
-        public DataGridViewStyle StyleRow { get; set; }
-        public DataGridViewStyle StyleDataCells { get; set; }
-        public DataGridViewStyle StyleBackground { get; set; }
     }
 
     public class KryptonDataGridView : DataGridView
@@ -283,7 +274,6 @@ namespace ComponentFactory.Krypton.Toolkit
         public ButtonSpecHeaderGroupCollection ButtonSpecs { get; private set; }
         public HeaderGroupValues ValuesPrimary { get; private set; }
         public PaletteState StateCommon { get; private set; }
-        public bool HeaderVisiblePrimary { get { return _header.Visible; } set { _header.Visible = value; } }
         public bool HeaderVisibleSecondary { get; set; }
 
         public VisualOrientation HeaderPositionPrimary
