@@ -63,30 +63,40 @@ namespace TruePlanningStandIn
                 case "CProjectElementMetricDataEngine":
                     bool inputs = options.GridType == "CProjectElementInputDataEngine";
                     string[] names = inputs ? cos.SelectMany(c => c.Inputs.List.Where(i => !i.Definition.IsTemporal).Select(i => i.Name)).Distinct().ToArray() : Catalog.MetricNames;
-                    d.Columns = new[] { "Element", "Id", "Cost Object Type" }.Concat(names).ToArray();
+                    d.Columns = Identity.Take(inputs ? 5 : 4).Concat(names).ToArray();
                     foreach (CostObject c in cos)
-                        d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name }.Concat(names.Select(n => inputs ? c.Inputs.ItemByName(n)?.Value : (object)c.Metrics.ItemByName(n).Value)).ToArray());
+                        d.Rows.Add(Identify(c, inputs ? 5 : 4).Concat(names.Select(n => inputs ? c.Inputs.ItemByName(n)?.Value : (object)c.Metrics.ItemByName(n).Value)).ToArray());
                     d.Setter = (row, column, value) => { Input i = inputs ? cos[row].Inputs.ItemByName(column) : null; if (i != null) i.Value = value; };
                     break;
                 default:
                     throw new NotSupportedException("The TruePlanning stand-in has no grid view " + options.GridType);
             }
-            // A "ColumnInfo" list keeps only the named columns, in its order. The views with one row
-            // per cost object also give each row's identity: Indent, Row, Name, WorksheetSetName and
-            // Cost Object Name.
+            // A "ColumnInfo" list keeps only the named columns: the views with one row per cost
+            // object give each row's identity first, in the order of Identity, the others follow
+            // in the list's order.
             object info;
             if (options.Lists.TryGetValue("ColumnInfo", out info))
             {
                 bool perCostObject = options.GridType.StartsWith("CProjectElement") && d.Rows.Count == cos.Count;
-                Func<int, string, object> identity = (r, n) =>
-                    n == "Indent" ? cos[r].Level : n == "Row" ? r : n == "Name" ? cos[r].Name
-                    : n == "WorksheetSetName" ? cos[r].WorksheetSet?.Name : (object)cos[r].Definition.Name;
-                string[] identities = perCostObject ? new[] { "Indent", "Row", "Name", "WorksheetSetName", "Cost Object Name" } : new string[0];
-                string[] names = Convert.ToString(info).Split(';').Where(n => d.Columns.Contains(n) || identities.Contains(n)).ToArray();
-                d.Rows = d.Rows.Select((row, r) => names.Select(n => identities.Contains(n) ? identity(r, n) : row[Array.IndexOf(d.Columns, n)]).ToArray()).ToList();
+                string[] asked = Convert.ToString(info).Split(';');
+                string[] identities = Identity.Where(n => perCostObject && asked.Contains(n)).ToArray();
+                string[] names = identities.Concat(asked.Where(n => d.Columns.Contains(n) && !identities.Contains(n))).ToArray();
+                d.Rows = d.Rows.Select((row, r) => names.Select(n => d.Columns.Contains(n) ? row[Array.IndexOf(d.Columns, n)] : Identify(cos[r], 5)[Array.IndexOf(Identity, n)]).ToArray()).ToList();
                 d.Columns = names;
             }
             return d;
+        }
+
+        /// <summary>
+        /// The columns that start the input and metric views (the input view's alone with
+        /// WorksheetSetName): the cost object's level in the tree, its row counted from 1, its name
+        /// and its definition's name.
+        /// </summary>
+        private static readonly string[] Identity = { "Indent", "Row", "Name", "Cost Object Name", "WorksheetSetName" };
+
+        private static object[] Identify(CostObject c, int count)
+        {
+            return new object[] { c.Level, c.Project.CostObjects.List.IndexOf(c) + 1, c.Name, c.Definition.Name, c.WorksheetSet?.Name }.Take(count).ToArray();
         }
     }
 }

@@ -1,6 +1,7 @@
 // Stand-in for the TruePlanning application's project file: a .tpprj zip holding XmlProject.xml
 // (project, escalations, worksheet sets, and the cost object tree with its inputs, notes,
-// attributes, activities and resources with their WBS mappings, nested as the tree is),
+// attributes, activities and resources with their WBS mappings, nested as the tree is; the
+// Project element is the system folder, named by its CustomName, its children the CostObjects),
 // ResourceResults.xlsx (monthly resource costs and hours) and wbsData.xlsx (one sheet per WBS).
 using System;
 using System.Collections.Generic;
@@ -30,7 +31,7 @@ namespace TruePlanningStandIn
                     new XAttribute("YearOfEconomics", e.YearOfEconomics), new XAttribute("StartOfFiscalYear", e.StartOfFiscalYear))),
                 p.WorksheetSets.List.Select(WorksheetSet),
                 p.Properties.Select(kv => new XElement("Property", new XAttribute("Name", kv.Key), new XAttribute("Value", kv.Value))),
-                CostObject(p.CostObjects.List[0]));
+                new XElement("CustomName", p.CostObjects.List[0].Name), Content(p.CostObjects.List[0]));
             string dir = Path.GetDirectoryName(Path.GetFullPath(path));
             Directory.CreateDirectory(dir);
             using (ZipFile zip = new ZipFile())
@@ -53,7 +54,12 @@ namespace TruePlanningStandIn
 
         private static XElement CostObject(CostObject co)
         {
-            return new XElement("CostObject", new XAttribute("Id", co.Id),
+            return new XElement("CostObject", Content(co));
+        }
+
+        private static object[] Content(CostObject co)
+        {
+            return new object[] { new XElement("UID", co.Id),
                 co.OwnSet == null ? null : new XAttribute("WorksheetSet", co.OwnSet.Name),
                 new XElement("DefinitionName", co.Definition.Name),
                 new XElement("Name", co.Name),
@@ -65,7 +71,7 @@ namespace TruePlanningStandIn
                         c.CalculatorInputs.List.Select(ci => new XElement("CalculatorInput", new XAttribute("Name", ci.Name), new XAttribute("Value", Text(ci.Value)))))))),
                 co.Attributes.List.Select(a => new XElement("Attribute", new XElement("InternalName", a.Name), new XElement("Total", a.Value ?? string.Empty))),
                 new XElement("Activities", co.Activities.List.Select(Activity)),
-                co.Children.Select(CostObject));
+                co.Children.Select(CostObject) };
         }
 
         private static XElement Activity(Activity a)
@@ -89,8 +95,7 @@ namespace TruePlanningStandIn
             }
             Country country = CountryOf((string)root.Attribute("Country"));
             XElement[] escalations = root.Elements("Escalation").ToArray();
-            XElement firstCo = root.Element("CostObject");
-            Project p = new Project((string)firstCo.Element("Name"), country, null)
+            Project p = new Project((string)root.Element("CustomName"), country, null)
             {
                 Id = (string)root.Attribute("Id"),
                 ProductVersion = (string)root.Attribute("ProductVersionNum"),
@@ -126,7 +131,7 @@ namespace TruePlanningStandIn
                 }
             }
             p.CostObjects.List.Clear();
-            ReadCostObject(p, firstCo, null);
+            ReadCostObject(p, root, null);
             using (ZipFile zip = ZipFile.Read(path))
             using (MemoryStream stream = new MemoryStream())
             {
@@ -144,7 +149,7 @@ namespace TruePlanningStandIn
         private static void ReadCostObject(Project p, XElement e, CostObject parent)
         {
             CostObjectDefinition definition = Catalog.Definitions.ItemByName((string)e.Element("DefinitionName"));
-            CostObject co = p.NewCostObject(definition, (string)e.Element("Name"), parent, (string)e.Attribute("Id"));
+            CostObject co = p.NewCostObject(definition, (string)e.Element("Name"), parent, (string)e.Element("UID"));
             co.Note = (string)e.Element("Notes");
             if (e.Attribute("WorksheetSet") != null)
             {
@@ -186,7 +191,8 @@ namespace TruePlanningStandIn
         /// <summary>
         /// Monthly resource costs (sheet ResCosts) and hours (ResLaborRequirements): a row per
         /// cost object (name in B), per activity (name in C) and per resource (name in D, type in
-        /// G, months from H on under their dates in row 1).
+        /// G, months from H on under their dates in row 1). Its cost objects are those of the XML,
+        /// counted alike: the system folder's are left out.
         /// </summary>
         private static byte[] Results(Project p)
         {
@@ -200,7 +206,7 @@ namespace TruePlanningStandIn
                     for (int m = 0; m < months; m++)
                         sheet.Cell(1, 8 + m).Value = p.StartDate.AddMonths(m).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture);
                     int row = 2;
-                    foreach (CostObject co in p.CostObjects.List)
+                    foreach (CostObject co in p.CostObjects.List.Skip(1))
                     {
                         sheet.Cell(row++, 2).Value = co.Name;
                         foreach (Activity a in co.Activities.List)

@@ -121,10 +121,13 @@ namespace TruePlanningStandIn
         public int GetDataGridCount() { return 1; }
         public void ClearData() { }
 
+        /// <summary>
+        /// A row per column: its name, its index and its data type (Text or Number).
+        /// </summary>
         public object GetColumnDescriptor(int grid)
         {
-            object[,] d = new object[Columns.Length, 2];
-            for (int i = 0; i < Columns.Length; i++) { d[i, 0] = Columns[i]; d[i, 1] = i; }
+            object[,] d = new object[Columns.Length, 3];
+            for (int i = 0; i < Columns.Length; i++) { d[i, 0] = Columns[i]; d[i, 1] = i; d[i, 2] = Rows.Select(r => r[i]).FirstOrDefault(v => v != null) is string ? "Text" : "Number"; }
             return d;
         }
 

@@ -59,6 +59,7 @@ namespace Program.Tests.TrueViewer
             Assert.Equal(string.Empty, Run(tp, "OpenProject", file));
             Assert.Equal(3, (int)JObject.Parse(Run(tp, "GetInputData", file))["RowCnt"]);
             Assert.Contains("Estimated Cost", JObject.Parse(Run(tp, "GetAllMetricHeaders", file))["Headers"].Values<string>());
+            Assert.Contains("Weight", JObject.Parse(Run(tp, "GetAllInputHeaders", file))["Headers"].Values<string>());
             Assert.Contains("Unit Cost", JObject.Parse(Run(tp, "CmdGetWorksheetSetData", file))["Headers"].Values<string>());
             Assert.Equal("Antenna", (string)Cell(Run(tp, "CmdGetAttributeData", file), 2, 0));
             Assert.Equal("Success", (string)JObject.Parse(Run(tp, "CalculateProject", file))["Command"]);
@@ -128,6 +129,26 @@ namespace Program.Tests.TrueViewer
                 Assert.Contains("Estimated Cost (Number;;Metric)", headers);
                 Assert.Equal(new[] { "Radar.tpprj", "Radar.tpprj", "Radar.tpprj", "Rover.tpprj", "Rover.tpprj", "Rover.tpprj" },
                     Enumerable.Range(2, 6).Select(r => ws.Cell(r, 5).GetString()));
+            }
+        }
+
+        [Fact]
+        public void FindingsOfASearchHoldOnlyTheFoundCostObjects()
+        {
+            FindAntennas();
+            string findings = Path.Combine(Dir, "findings.xlsx");
+            Vm.BuildFindingsFile(findings, true);
+            Gui.WaitForTask();
+            Assert.Equal("File: " + findings + " created", Gui.CompleteMsg);
+
+            using (XLWorkbook wb = new XLWorkbook(findings))
+            {
+                IXLWorksheet ws = wb.Worksheet(1);
+                Assert.Equal(new[] { "Level", "Row (Number;;Input)", "Name", "Definition Name", "Source File" }, Enumerable.Range(1, 5).Select(c => ws.Cell(1, c).GetString()));
+                Assert.Equal(new[] { "2", "Antenna", "Hardware Component" }, Enumerable.Range(1, 4).Where(c => c != 2).Select(c => ws.Cell(2, c).GetString()));
+                Assert.Equal(new[] { "Antenna", "Antenna" }, Enumerable.Range(2, 2).Select(r => ws.Cell(r, 3).GetString()));
+                Assert.Equal(new[] { "Radar.tpprj", "Rover.tpprj" }, Enumerable.Range(2, 2).Select(r => ws.Cell(r, 5).GetString()));
+                Assert.Equal(3, ws.LastRowUsed().RowNumber());
             }
         }
 
