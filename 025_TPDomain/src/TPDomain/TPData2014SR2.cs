@@ -94,7 +94,7 @@ namespace TPDomain
             if (disposed)
                 return; 
            
-            if (disposing && myApp != null)
+            if (disposing && myApp != null && Marshal.IsComObject(myApp))
             {
                  
                 // ReleaseComObject lowers the runtime wrapper's count once. FinalReleaseComObject
@@ -246,7 +246,7 @@ namespace TPDomain
             // Dispose finds nothing to release.
             if (mySes != null)
                 mySes.Logout();
-            if (myApp != null)
+            if (myApp != null && Marshal.IsComObject(myApp))
             {
                 Marshal.ReleaseComObject(myApp);
                 Marshal.FinalReleaseComObject(myApp);

@@ -60,7 +60,7 @@ namespace TPDomain
             if (disposing)
             {
                 // Release unmanaged resources. 
-                if (myApp != null)
+                if (myApp != null && Marshal.IsComObject(myApp))
                 {
                     Marshal.ReleaseComObject(myApp);
                     Marshal.FinalReleaseComObject(myApp);
@@ -132,7 +132,7 @@ namespace TPDomain
         public void CloseSessionAndApp()
         {
             string s=myID.ToString();
-            if(myApp != null)
+            if(myApp != null && Marshal.IsComObject(myApp))
             {
                 Marshal.ReleaseComObject(myApp);
                 Marshal.FinalReleaseComObject(myApp);

@@ -74,7 +74,7 @@ namespace TPDomain
         {
             if (!disposed)
             {
-                if (disposing && myApp != null)
+                if (disposing && myApp != null && Marshal.IsComObject(myApp))
                 {
                     Marshal.ReleaseComObject(myApp);
                     Marshal.FinalReleaseComObject(myApp);
@@ -152,7 +152,7 @@ namespace TPDomain
         public void CloseSessionAndApp()
         {
             string bypass = myID.ToString();
-            if (myApp != null)
+            if (myApp != null && Marshal.IsComObject(myApp))
             {                
                 Marshal.ReleaseComObject(myApp);
                 Marshal.FinalReleaseComObject(myApp);

@@ -72,7 +72,7 @@ namespace TPDomain
 
             // ReleaseComObject drops one reference on the runtime wrapper, and
             // FinalReleaseComObject then drops the rest.
-            if (disposing && this.myApp != null)
+            if (disposing && this.myApp != null && Marshal.IsComObject(myApp))
             {
                 Marshal.ReleaseComObject(myApp);
                 Marshal.FinalReleaseComObject(myApp);
@@ -144,7 +144,7 @@ namespace TPDomain
         {
             string myId = this.myID.ToString();
 
-            if (this.myApp != null)
+            if (this.myApp != null && Marshal.IsComObject(myApp))
             {
                 Marshal.ReleaseComObject(myApp);
                 Marshal.FinalReleaseComObject(myApp);

@@ -13,17 +13,10 @@ namespace Program.Tests.TruePlanning
     /// </summary>
     public class TPDataTests
     {
-        /// <summary>
-        /// The finalizers of the ITPData classes release their application with
-        /// Marshal.ReleaseComObject, which throws (and ends the process) on the stand-in, a
-        /// managed object: the tests keep them from running.
-        /// </summary>
         internal static ITPData Data(string version)
         {
             TPDataFactory.Setup(TPDataFactory.DataFactoryType.Prod);
-            ITPData data = TPDataFactory.GetTPData(version);
-            GC.SuppressFinalize(data);
-            return data;
+            return TPDataFactory.GetTPData(version);
         }
 
         /// <summary>
@@ -181,9 +174,7 @@ namespace Program.Tests.TruePlanning
 
         /// <summary>
         /// A project saved to the database (the stand-in's folder, set by TRUEPLANNING_DATABASE)
-        /// is found by name among the 14.2 session's projects and opened. (GetProjectList reads
-        /// the same list but ends by releasing the application with Marshal.ReleaseComObject,
-        /// which Mono refuses for the stand-in.)
+        /// is listed by the 14.2 session, with its cost and owner, and opened by name.
         /// </summary>
         [Fact]
         public void SavedProjectLoadsByNameFromTheSession()
@@ -192,6 +183,10 @@ namespace Program.Tests.TruePlanning
             try
             {
                 MakeProject(TPUtility.TP2014SR2Name, TempDir(), d => d.SaveProject());
+
+                System.Data.DataRow listed = Data(TPUtility.TP2014SR2Name).GetProjectList().Rows.Cast<System.Data.DataRow>().Single();
+                Assert.Equal("Radar", listed["Project Name"]);
+                Assert.Equal(Environment.UserName, listed["Owner"]);
 
                 ITPData data = Data(TPUtility.TP2014SR2Name);
                 data.LoadAndCalcProject("Radar");
