@@ -38,7 +38,7 @@ namespace TrueConverter
             {
                 // Every change is copied to the view model, so it holds the current choice when OK
                 // is clicked.
-                myVM.curSelected = cb.SelectedItem.ToString();
+                myVM.curSelected = cb.SelectedItem?.ToString();
             }
         }
 
