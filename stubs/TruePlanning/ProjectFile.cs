@@ -164,6 +164,13 @@ namespace TruePlanningStandIn
                     : input.Definition.DataType == Catalog.Number ? (object)double.Parse(value, CultureInfo.InvariantCulture) : value;
                 input.IsInherited = (bool)i.Attribute("IsInherited");
                 input.Note = (string)i.Attribute("Note");
+                foreach (XElement c in i.Elements("Calculator"))
+                    foreach (XElement ci in c.Elements("CalculatorInput"))
+                    {
+                        CalculatorInput calculatorInput = input.calculators.ItemByName((string)c.Attribute("Name"))?.CalculatorInputs.ItemByName((string)ci.Attribute("Name"));
+                        string text = (string)ci.Attribute("Value");
+                        if (calculatorInput != null) calculatorInput.Value = double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, out double v) ? (object)v : text;
+                    }
             }
             foreach (XElement a in e.Elements("Attribute"))
             {
