@@ -29,6 +29,10 @@ namespace TPMidApp_16_2
                     return ProjectGrid(engine, data[0], Constants.TPGridTypeGetPivotData);
                 case Constants.CmdGetInputDiffData:
                     return ProjectGrid(engine, data[0], Constants.TPGridTypeInputDiff);
+                case Constants.CmdGetCalcDefData:
+                    return CalculatorPaths();
+                case Constants.CmdUpdateCalculatorData:
+                    return RunCalculators(engine, data[0], data.Skip(1).ToList());
                 default:
                     return null;
             }
@@ -48,6 +52,36 @@ namespace TPMidApp_16_2
                 ["Escalations"] = new JArray(cells.Where(t => (int)t[1] == 0).Select(t => (string)t[2])),
                 ["Years"] = new JArray(cells.Where(t => (int)t[1] == yearCol).Select(t => Convert.ToString(t[2])).Distinct().OrderBy(y => y)),
             }.ToString(Newtonsoft.Json.Formatting.None);
+        }
+
+        /// <summary>Each calculator of the catalog as "cost object.input.calculator", for the calculator selector.</summary>
+        private static string CalculatorPaths()
+        {
+            List<string> paths = new List<string>();
+            foreach (TP.CostObjectDefinition co in new TP.Application().CostObjectDefinitions)
+                foreach (TP.InputDefinition input in co.InputDefinitions)
+                    foreach (TP.CalculatorDefinition calc in input.CalculatorDefinitions)
+                        paths.Add(string.Join(".", co.Name, input.Name, calc.Name));
+            return new JObject { ["Command"] = Constants.CmdSuccess, ["Headers"] = new JArray(paths) }.ToString(Newtonsoft.Json.Formatting.None);
+        }
+
+        /// <summary>
+        /// Runs each named calculator (a path, or the calculator's name alone for all cost objects
+        /// and inputs) and puts its result into the input it serves.
+        /// </summary>
+        private static string RunCalculators(TP2016_2 engine, string file, List<string> calculators)
+        {
+            TP.Project project = OpenProject(engine, file, out TP.Application app);
+            foreach (string[] path in calculators.Select(c => c.Split('.')))
+                foreach (TP.CostObject co in project.CostObjects)
+                    foreach (TP.Input input in co.Inputs)
+                        foreach (TP.Calculator calc in input.calculators)
+                        {
+                            if (calc.Name != path.Last() || (path.Length > 2 && (co.Definition.Name != path[0] || input.Name != path[1]))) continue;
+                            calc.Calculate();
+                            calc.MapOutputs();
+                        }
+            return JsonTools.GenerateSimpleJsonCmdString(Constants.CmdSuccess, file);
         }
 
         /// <summary>A grid view of the project of that file.</summary>

@@ -232,6 +232,43 @@ namespace Program.Tests.TruePlanningXL
         }
 
         [Fact]
+        public void ChangedCalculatorSheetRunsItsCalculatorIntoTheProject()
+        {
+            string file = MakeProject("Radar", 100);
+            TP.Application tp = new TP.Application();
+            TP.Project p = tp.OpenProject(file, Type.Missing, Type.Missing);
+            TP.GridOptions options = tp.NewGridOptions("CProjectElementCalculatorInputDataEngine");
+            options.SetFeatureValue("CostObjectName", "Hardware Component");
+            options.SetFeatureValue("InputName", "Weight");
+            options.SetFeatureValue("CalculatorName", "Weight Calculator");
+            options.SetFeatureList("ColumnInfo", "Unit Weight;Units");
+            tp.GetDataSet(options).SetGrid(0, options, new object[,] { { 2, 0, 5.0 }, { 2, 1, 4.0 } });
+            p.Export("Radar", Dir);
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                Workbook wb = host.NewWorkbook();
+                var api = (ITPXLApi)host.AutomationObject;
+                SelectWeightAndCost(api);
+                api.LaunchCalculatorSelector();
+                string path = (string)api.SelectCalculators_GetTreeData("")[0, 0];
+                Assert.Equal("Hardware Component.Weight.Weight Calculator", path);
+                api.SelectCalculators_SelectForAdd(path);
+                api.SelectCalculators_Add();
+                api.SelectCalculators_OK();
+                api.OpenProject(file, false, null, null);
+
+                ((Worksheet)wb.Worksheets["Weight Calculator"]).Activate();
+                host.ChangeCells("A3", "Antenna");
+                api.RunCalculators();
+                api.SaveProject(false);
+
+                Assert.Equal("", api.GetAPIMessage());
+            }
+            string weight = new TP2016_2().ProcessCommand(JsonTools.GenerateSimpleJsonCmdString("GetInputSubset", file + ";Weight"));
+            Assert.Contains("[2,0,20", weight.Replace(".0", ""));
+        }
+
+        [Fact]
         public void SelectionsAreKeptForTheNextSessionAndFindingsAddEveryMetric()
         {
             string file = MakeProject("Radar", 100);
