@@ -33,6 +33,8 @@ namespace TPMidApp_16_2
                     return CalculatorPaths();
                 case Constants.CmdUpdateCalculatorData:
                     return RunCalculators(engine, data[0], data.Skip(1).ToList());
+                case Constants.CmdRunCalibrations:
+                    return Calibrate(engine, data, JObject.Parse(line));
                 default:
                     return null;
             }
@@ -82,6 +84,45 @@ namespace TPMidApp_16_2
                             calc.MapOutputs();
                         }
             return JsonTools.GenerateSimpleJsonCmdString(Constants.CmdSuccess, file);
+        }
+
+        /// <summary>
+        /// CmdData "file;cost object A;input A;metric cost object;metric;tolerance;tries;input B",
+        /// Grid the target metric of each cost object (row, 0, target): input A of each such cost
+        /// object is set, by the secant method, until the calculated metric is within the
+        /// tolerance (a fraction of the target) or the tries are used up; cost objects without
+        /// input A are left as they are.
+        /// </summary>
+        private static string Calibrate(TP2016_2 engine, string[] data, JObject msg)
+        {
+            TP.Project project = OpenProject(engine, data[0], out TP.Application app);
+            List<TP.CostObject> cos = project.CostObjects.Cast<TP.CostObject>().ToList();
+            double tolerance = double.Parse(data[5]);
+            int tries = int.Parse(data[6]);
+            List<string> failed = new List<string>();
+            foreach (JToken t in msg["Grid"] ?? new JArray())
+            {
+                TP.CostObject co = cos[(int)t[0]];
+                TP.Input input = co.Inputs.ItemByName(data[2]);
+                if (input == null) continue;
+                double target = (double)t[2];
+                Func<double, double> miss = x =>
+                {
+                    input.Value = x;
+                    project.Calculate();
+                    return Convert.ToDouble((object)co.Metrics.ItemByName(data[4]).Value) - target;
+                };
+                double x1 = Convert.ToDouble((object)input.Value), x0 = x1 == 0 ? 1 : x1 * 1.1, f0 = miss(x0), f1 = miss(x1);
+                for (int i = 0; i < tries && Math.Abs(f1) > tolerance * Math.Abs(target) && f1 != f0; i++)
+                {
+                    double x2 = x1 - f1 * (x1 - x0) / (f1 - f0);
+                    x0 = x1; f0 = f1;
+                    x1 = x2; f1 = miss(x1);
+                }
+                if (Math.Abs(f1) > tolerance * Math.Abs(target)) failed.Add(co.Name);
+            }
+            return failed.Count == 0 ? JsonTools.GenerateSimpleJsonCmdString(Constants.CmdSuccess, data[0])
+                : JsonTools.GenerateSimpleJsonCmdString(Constants.CmdError, "Calibration did not converge for " + string.Join(", ", failed));
         }
 
         /// <summary>A grid view of the project of that file.</summary>

@@ -262,7 +262,11 @@ namespace TruePlanningXLBrain
         {
             string data = string.Join(";", myTPFileName, myPrefs.CalibrationCO_A, myPrefs.CalibrationInput_A, myPrefs.CalibrationCO_Metric,
                 myPrefs.CalibrationMetric, myPrefs.CalibrationTolerance, myPrefs.CalibrationMaxTries, both ? myPrefs.CalibrationInput_B : "");
-            myTP.Send(Mid.CmdRunCalibrations, data);
+            // The targets: the numbers in the sheet's metric column, one a cost object.
+            ExcelData sheet = GetSheetDataByName(Constants.SheetIdCostObject);
+            int col = Enumerable.Range(0, sheet.ColCnt).First(c => Convert.ToString(sheet.Data[0, c]) == myPrefs.CalibrationMetric);
+            JArray targets = new JArray(Enumerable.Range(1, sheet.RowCnt - 1).Where(r => sheet.Data[r, col] is double).Select(r => new JArray(r - 1, 0, sheet.Data[r, col])));
+            myTP.Send(Mid.CmdRunCalibrations, data, new JObject { ["TupleCnt"] = targets.Count, ["Grid"] = targets });
             projectDirty = true;
             FillExcelFromProject(true);
         }

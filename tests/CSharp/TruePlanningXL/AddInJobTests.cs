@@ -269,6 +269,31 @@ namespace Program.Tests.TruePlanningXL
         }
 
         [Fact]
+        public void CalibrationSetsTheInputSoTheMetricMeetsTheSheetsTarget()
+        {
+            string file = MakeProject("Radar", 100);
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                Workbook wb = host.NewWorkbook();
+                var api = (ITPXLApi)host.AutomationObject;
+                SelectWeightAndCost(api);
+                ((ThisAddIn)host.AddIn).GetMainVM().LaunchSetupCalibrationEvent += (s, e) => { };
+                api.SetupCalibration("", "Weight", "", "Estimated Cost", 0.001, 50, false, false, false, true);
+                api.OpenProject(file, false, null, null);
+                api.Calculate();
+                double cost = (double)api.GetSheetData("Cost Objects")[3, 2];
+                host.ChangeCells("C4", cost * 3);
+
+                api.RunCalibration();
+
+                Assert.Equal("", api.GetAPIMessage());
+                object[,] sheet = api.GetSheetData("Cost Objects");
+                Assert.InRange((double)sheet[3, 2], cost * 3 * 0.999, cost * 3 * 1.001);
+                Assert.True((double)sheet[3, 1] > 200);
+            }
+        }
+
+        [Fact]
         public void SelectionsAreKeptForTheNextSessionAndFindingsAddEveryMetric()
         {
             string file = MakeProject("Radar", 100);
