@@ -15,8 +15,8 @@ namespace TruePlanningXLAddin
 
         /// <summary>
         /// Makes the engine and view model, joins Excel's workbook and sheet events to the add-in,
-        /// asks the two dirty-state questions and shows the view model's messages in message
-        /// boxes; the buttons work while a workbook is open.
+        /// asks the two dirty-state questions, shows the view model's messages in message boxes
+        /// and its other dialogs in the add-in's dialog; the buttons work while a workbook is open.
         /// </summary>
         private void ThisAddIn_Startup(object sender, EventArgs e)
         {
@@ -29,6 +29,7 @@ namespace TruePlanningXLAddin
             myMainVM.DirtyExcelHandlingEvent += (s, d) => d.VM.Calculate =
                 MessageBox.Show("The sheets changed since the project was calculated. Calculate first?", "TruePlanningXL",
                     MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes;
+            JoinDialogs(myMainVM);
             IMsgDispenser msg = GetMsgDispener();
             msg.SendMsgEvent += (s, m) => MessageBox.Show(m.msg, "TruePlanningXL");
             msg.ErrorMsgEvent += (s, m) => MessageBox.Show(m.Msg, "TruePlanningXL", MessageBoxButtons.OK, MessageBoxIcon.Error);

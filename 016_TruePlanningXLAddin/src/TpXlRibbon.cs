@@ -116,7 +116,17 @@ namespace TruePlanningXLAddin
             }
         }
 
-        private void btn_Create_Click(object sender, RibbonControlEventArgs e) => VM.CreateProject(WbName);
+        private void btn_Create_Click(object sender, RibbonControlEventArgs e)
+        {
+            using (SaveFileDialog dlg = new SaveFileDialog { Filter = "TruePlanning projects (*.tpprj)|*.tpprj" })
+            {
+                if (dlg.ShowDialog() == DialogResult.OK)
+                {
+                    VM.CreateProject(WbName, fileName: dlg.FileName);
+                }
+            }
+        }
+
         private void btn_Calc_Click(object sender, RibbonControlEventArgs e) => VM.CalculateProject(WbName);
         private void btn_RunCalc_Click(object sender, RibbonControlEventArgs e) => VM.RunCalculators(WbName);
 

@@ -172,6 +172,7 @@ namespace Program.Tests.TruePlanningXL
                     e.VM.IsCanceled = false;
                 };
 
+                DialogTests.Answer(f => { });
                 api.CreateProject(null, null, null, file);
 
                 Assert.Equal("", api.GetAPIMessage());

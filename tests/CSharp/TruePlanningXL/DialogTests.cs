@@ -1,0 +1,191 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Microsoft.Office.Interop.Excel;
+using Microsoft.Office.Tools.Excel;
+using Microsoft.Office.Tools.Ribbon;
+using Microsoft.Win32;
+using TruePlanningXLAddin;
+using TruePlanningXLDomain;
+using TruePlanningXLVM.ViewModels;
+using Xunit;
+using TP = TruePlanningApi_16_2;
+
+namespace Program.Tests.TruePlanningXL
+{
+    /// <summary>
+    /// The add-in's dialogs, opened from the ribbon or the main view model and answered as a user
+    /// would, with the effect each job has after OK.
+    /// </summary>
+    public class DialogTests : IDisposable
+    {
+        readonly string Dir = Path.Combine(Path.GetTempPath(), "tpxl-" + Guid.NewGuid().ToString("N"));
+        const string RegPath = "SOFTWARE\\PRICE Systems";
+        readonly object OldDataPath;
+        readonly ExcelAddInHost Host;
+        readonly ITPXLApi Api;
+
+        /// <summary>The add-in keeps its preferences in the folder that TruePlanning's registry key names; Excel loads it with one workbook open.</summary>
+        public DialogTests()
+        {
+            typeof(ThisAddIn).Assembly.GetType("TruePlanningXLAddin.Globals")
+                .GetField("ribbons", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
+            Directory.CreateDirectory(Dir);
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
+            {
+                OldDataPath = key.GetValue("AppDataPath");
+                key.SetValue("AppDataPath", Dir);
+            }
+            Host = new ExcelAddInHost(typeof(ThisAddIn));
+            Host.NewWorkbook();
+            Api = (ITPXLApi)Host.AutomationObject;
+        }
+
+        public void Dispose()
+        {
+            Host.Dispose();
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
+            {
+                if (OldDataPath == null) key.DeleteValue("AppDataPath", false); else key.SetValue("AppDataPath", OldDataPath);
+            }
+            try { Directory.Delete(Dir, true); } catch (IOException) { }
+        }
+
+        /// <summary>Answers the next dialog once it shows: set does what the user does in it, then OK is pressed.</summary>
+        internal static void Answer(Action<Form> set)
+        {
+            var timer = new Timer { Interval = 50 };
+            timer.Tick += (s, e) =>
+            {
+                Form f = System.Windows.Forms.Application.OpenForms.Cast<Form>().LastOrDefault(o => o.Visible);
+                if (f == null) return;
+                timer.Dispose();
+                try { set(f); } finally { f.DialogResult = DialogResult.OK; }
+            };
+            timer.Start();
+        }
+
+        static T Find<T>(Control c) where T : Control => c.Controls.Cast<Control>().Select(x => x as T ?? Find<T>(x)).FirstOrDefault(x => x != null);
+
+        static void Check(Form f, params string[] items)
+        {
+            CheckedListBox list = Find<CheckedListBox>(f);
+            foreach (string item in items) list.SetItemChecked(list.Items.IndexOf(item), true);
+        }
+
+        /// <summary>A project with an assembly "Array" holding a hardware component "Antenna".</summary>
+        string MakeProject()
+        {
+            TP.Application app = new TP.Application();
+            TP.Project p = app.NewProject("Radar", null, null, Type.Missing, 0);
+            TP.CostObject root = p.CostObjects.Cast<TP.CostObject>().First();
+            root.New(app.CostObjectDefinitions.ItemByName("Assembly"), "Array", TP.InsertAs.Child)
+                .New(app.CostObjectDefinitions.ItemByName("Hardware Component"), "Antenna", TP.InsertAs.Child);
+            p.Export("Radar", Dir);
+            return Path.Combine(Dir, "Radar.tpprj");
+        }
+
+        [Fact]
+        public void PreferencesSetInTheDialogAreKeptForTheNextSession()
+        {
+            Answer(f => ((Preferences)Find<PropertyGrid>(f).SelectedObject).AutoCalc = true);
+            Assert.True(Host.ClickButton("btn_Prefs"));
+            Host.Dispose();
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                host.NewWorkbook();
+                Preferences shown = null;
+                Answer(f => shown = (Preferences)Find<PropertyGrid>(f).SelectedObject);
+                host.ClickButton("btn_Prefs");
+                Assert.True(shown.AutoCalc);
+            }
+        }
+
+        [Fact]
+        public void OpeningWithNothingSelectedAsksForTheColumnsOfTheCostObjectsSheet()
+        {
+            string file = MakeProject();
+            Answer(f => Check(f, "Input~!~Weight", "Metric~!~Estimated Cost"));
+
+            Api.OpenProject(file, false, null, null);
+
+            object[,] sheet = Api.GetSheetData("Cost Objects");
+            Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost" }, new[] { sheet[0, 0], sheet[0, 1], sheet[0, 2] });
+            Assert.Equal("Project: Radar.tpprj", ((RibbonControl)Host.FindControl("grp_Project")).Label);
+        }
+
+        [Fact]
+        public void CreateDialogsCountryAndEscalationMakeTheProject()
+        {
+            string file = Path.Combine(Dir, "Probe.tpprj");
+            Workbook wb = Host.Application.ActiveWorkbook;
+            ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
+            Host.ChangeCells("A1:C3", new object[,] { { "Level", "Name", "Definition Name" }, { 0, "Probe", "System Folder" }, { 1, "Body", "Assembly" } });
+            Answer(f =>
+            {
+                Find<ComboBox>(f).SelectedItem = "United Kingdom";
+                f.Controls[0].Controls.OfType<ComboBox>().Last().SelectedItem = "2015";
+            });
+
+            ((ThisAddIn)Host.AddIn).GetMainVM().CreateProject(wb.Name, fileName: file);
+
+            Assert.Equal(file, Api.GetCurrentProject());
+            TP.Project project = new TP.Application().OpenProject(file, Type.Missing, Type.Missing);
+            Assert.Equal("United Kingdom", project.Country.Name);
+        }
+
+        [Fact]
+        public void CalculatorsAndTemporalsCheckedInTheSelectorsAreStored()
+        {
+            Answer(f => Check(f, "Hardware Component.Weight.Weight Calculator"));
+            Assert.True(Host.ClickButton("btn_SelCalculators"));
+            Api.LaunchTemporalSelector();
+            Api.SelectTemporals_SelectForAdd("Hardware~!~Weight~!~Weight");
+            Api.SelectTemporals_Add();
+            Api.SelectTemporals_OK();
+            bool wasChecked = false;
+            Answer(f =>
+            {
+                CheckedListBox list = Find<CheckedListBox>(f);
+                wasChecked = list.GetItemChecked(list.Items.IndexOf("Hardware~!~Weight~!~Weight"));
+                list.SetItemChecked(0, false);
+            });
+            Assert.True(Host.ClickButton("btn_SelTemporals"));
+
+            Api.LaunchCalculatorSelector();
+            Assert.Equal(new object[,] { { "Hardware Component.Weight.Weight Calculator" } }, Api.SelectCalculators_GetSelectedCalculators());
+            Assert.True(wasChecked);
+            Api.LaunchTemporalSelector();
+            Assert.Empty(Api.SelectTemporals_GetSelectedTemporals());
+        }
+
+        [Fact]
+        public void CalibrationSetupSelectsItsInputAndMetric()
+        {
+            Answer(f =>
+            {
+                var vm = (CalibSetupViewModel)Find<PropertyGrid>(f).SelectedObject;
+                vm.CalibInputA = "Weight";
+                vm.CalibMetric = "Estimated Cost";
+                vm.CreateColumnsClicked = true;
+            });
+
+            Assert.True(Host.ClickButton("btn_SetupCalibration"));
+
+            Api.LaunchInputMetricSelector();
+            Assert.Equal(new object[,] { { "Weight", "Input", "Input~!~Weight" }, { "Estimated Cost", "Metric", "Metric~!~Estimated Cost" } }, Api.SelectInputsMetrics_GetColumnData());
+        }
+
+        [Fact]
+        public void HelpListsTheJobsOfTheRibbon()
+        {
+            string text = null;
+            Answer(f => text = Find<TextBox>(f).Text);
+
+            Host.ClickButton("btn_Help");
+
+            Assert.Contains("Setup: Select Inputs/Metrics, Select Calculators, Select Temporals, Preferences", text);
+        }
+    }
+}
