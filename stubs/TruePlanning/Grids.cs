@@ -24,6 +24,7 @@ namespace TruePlanningStandIn
             {
                 throw new InvalidOperationException("No project is open for the grid " + options.GridType);
             }
+            if (BoeGrids.Serves(options)) return BoeGrids.Make(p, options);
             List<CostObject> cos = p.CostObjects.List;
             DataSet d = new DataSet();
             switch (options.GridType)
@@ -38,16 +39,11 @@ namespace TruePlanningStandIn
                     break;
                 case "CProjectElementActResDetailDataEngine":
                 case "CProjectElementPivotTableDataEngine":
-                case "CProjectResourceMonthlyDataEngine":
-                    bool monthly = options.GridType == "CProjectResourceMonthlyDataEngine";
-                    int months = cos.SelectMany(c => c.Activities.List).SelectMany(a => a.Resources.List).Select(r => r.EstimatedCostVector == null ? 0 : r.EstimatedCostVector.Length).DefaultIfEmpty(0).Max();
-                    d.Columns = new[] { "Element", "Id", "Cost Object Type", "Activity", "Resource", "Resource Type", "Labor Hours", "Cost" }
-                        .Concat(monthly ? Enumerable.Range(0, months).Select(m => p.StartDate.AddMonths(m).ToString("yyyy-MM")) : new string[0]).ToArray();
+                    d.Columns = new[] { "Element", "Id", "Cost Object Type", "Activity", "Resource", "Resource Type", "Labor Hours", "Cost" };
                     foreach (CostObject c in cos)
                         foreach (Activity a in c.Activities.List)
                             foreach (Resource r in a.Resources.List)
-                                d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name, a.Name, r.Name, r.Definition.ResourceType == 0 ? "Labor" : "Material", r.LaborRequirement, r.EstimatedCost }
-                                    .Concat(monthly ? (r.EstimatedCostVector ?? new double[months]).Cast<object>() : new object[0]).ToArray());
+                                d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name, a.Name, r.Name, r.Definition.ResourceType == 0 ? "Labor" : "Material", r.LaborRequirement, r.EstimatedCost });
                     break;
                 case "CProjectElementAttributeDataEngine":
                     string[] attributes = cos.SelectMany(c => c.Attributes.List.Select(a => a.Name)).Distinct().ToArray();

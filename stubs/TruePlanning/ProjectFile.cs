@@ -49,7 +49,7 @@ namespace TruePlanningStandIn
                 s.WorksheetCostObjects.List.Select(c => new XElement("WorksheetCostObject", new XAttribute("Name", c.Name),
                     c.WorksheetActivities.List.Select(a => new XElement("WorksheetActivity", new XAttribute("Name", a.Name), new XAttribute("Multiplier", a.Multiplier),
                         a.WorksheetResources.List.Select(r => new XElement("WorksheetResource", new XAttribute("Name", r.Name),
-                            new XAttribute("UnitCost", r.UnitCost), new XAttribute("Multiplier", r.Multiplier))))))));
+                            new XAttribute("UnitCost", r.UnitCost), new XAttribute("Multiplier", r.Multiplier), BoeGrids.BurdenAttributes(r))))))));
         }
 
         private static XElement CostObject(CostObject co)
@@ -128,6 +128,7 @@ namespace TruePlanningStandIn
                     wa.Multiplier = (double)a.Attribute("Multiplier");
                     wr.UnitCost = (double)r.Attribute("UnitCost");
                     wr.Multiplier = (double)r.Attribute("Multiplier");
+                    BoeGrids.ReadBurdens(wr, r);
                 }
             }
             p.CostObjects.List.Clear();

@@ -111,14 +111,14 @@ namespace TruePlanningStandIn
     /// descriptors (one row per column or row, the name first) and (row, column, value) triples
     /// the callers unpack; SetGrid writes cells back through the view's setter.
     /// </summary>
-    public class DataSet
+    public partial class DataSet
     {
         public string[] Columns;
         public List<object[]> Rows = new List<object[]>();
         public Action<int, string, object> Setter;
 
-        public int GetRowCount(int grid) { return Rows.Count; }
-        public int GetDataGridCount() { return 1; }
+        public int GetRowCount(int grid) { return Grid(grid).Rows.Count; }
+        public int GetDataGridCount() { return 1 + More.Count; }
         public void ClearData() { }
 
         /// <summary>
@@ -126,6 +126,7 @@ namespace TruePlanningStandIn
         /// </summary>
         public object GetColumnDescriptor(int grid)
         {
+            if (grid != 0) return Grid(grid).GetColumnDescriptor(0);
             object[,] d = new object[Columns.Length, 3];
             for (int i = 0; i < Columns.Length; i++) { d[i, 0] = Columns[i]; d[i, 1] = i; d[i, 2] = Rows.Select(r => r[i]).FirstOrDefault(v => v != null) is string ? "Text" : "Number"; }
             return d;
@@ -133,6 +134,7 @@ namespace TruePlanningStandIn
 
         public object GetRowDescriptor(int grid)
         {
+            if (grid != 0) return Grid(grid).GetRowDescriptor(0);
             object[,] d = new object[Rows.Count, 2];
             for (int i = 0; i < Rows.Count; i++) { d[i, 0] = Rows[i][0]; d[i, 1] = i; }
             return d;
@@ -140,6 +142,7 @@ namespace TruePlanningStandIn
 
         public object GetGrid(int grid)
         {
+            if (grid != 0) return Grid(grid).GetGrid(0);
             var cells = Rows.SelectMany((row, r) => row.Select((v, c) => new { r, c, v })).Where(x => x.v != null).ToList();
             object[,] g = new object[cells.Count, 3];
             for (int i = 0; i < cells.Count; i++) { g[i, 0] = cells[i].r; g[i, 1] = cells[i].c; g[i, 2] = cells[i].v; }

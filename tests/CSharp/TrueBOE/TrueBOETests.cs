@@ -1,11 +1,16 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Runtime.Serialization;
 using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
 using SpreadsheetGear;
 using TrueBOE;
 using TrueBOE.Model;
+using TruePlanningStandIn;
 using Xunit;
 
 namespace Program.Tests.TrueBOE
@@ -13,16 +18,46 @@ namespace Program.Tests.TrueBOE
     public class TrueBOETests : IDisposable
     {
         private readonly string _folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
-        private readonly TrueBOEProject _project = new TrueBOEProject();
+        private readonly string _file;
         private readonly ReportDataSource _dataSource = new ReportDataSource();
         private readonly ReportConfiguration _configuration = new ReportConfiguration();
         private readonly DataEngine _engine;
 
+        /// <summary>
+        /// The project the tests open, made and saved by the TruePlanning stand-in for Jan and Feb
+        /// 2024: under the system, hardware components Widget (weight 4, noted), Spare (weight
+        /// 100, the default), Mount (20) and Bracket (50); the widget's development engineer and
+        /// material mapped to element 1.2 "Design" of WBS "M1", and their worksheet burdens
+        /// (labor: overhead 50 %, overtime 10 %, G&amp;A 10 %; material: 20 % burden, G&amp;A 10 %).
+        /// </summary>
         public TrueBOETests()
         {
-            var saved = new UserConfiguration { SelectMappingName = "M1" };
-            _project.BOEConfiguration = JsonConvert.SerializeObject(saved);
-            _engine = _project.Engine(_dataSource, _configuration);
+            Directory.CreateDirectory(_folder);
+            _file = Path.Combine(_folder, "Estimate.tpprj");
+            Project p = new TruePlanning162().Inner.NewProject("Estimate", null, null);
+            p.StartDate = new DateTime(2024, 1, 1);
+            p.EndDate = new DateTime(2024, 2, 29);
+            CostObjectDefinition hardware = Catalog.Definitions.ItemByName("Hardware Component");
+            CostObject widget = p.NewCostObject(hardware, "Widget", p.CostObjects.List[0]);
+            widget.Inputs.ItemByName("Weight").Value = 4.0;
+            widget.Inputs.ItemByName("Weight").Note = "Lighter casing";
+            p.NewCostObject(hardware, "Spare", p.CostObjects.List[0]);
+            p.NewCostObject(hardware, "Mount", p.CostObjects.List[0]).Inputs.ItemByName("Weight").Value = 20.0;
+            p.NewCostObject(hardware, "Bracket", p.CostObjects.List[0]).Inputs.ItemByName("Weight").Value = 50.0;
+            p.Wbs["M1"] = new List<string[]> { new[] { "1", "Program" }, new[] { "1.1", "Management" }, new[] { "1.2", "Design" } };
+            foreach (Resource r in widget.Activities.ItemByName("Development").Resources.List)
+            {
+                r.Mappings.Add(new WbsMapping { NodePath = "1.2", PercentLabor = 100, PercentNonLabor = 100 });
+            }
+            WorksheetResource engineer = p.WorksheetSets.Default.Rate("Hardware Component", "Development", "Engineer", out _);
+            engineer.Overhead = 0.5;
+            engineer.Overtime = 0.1;
+            engineer.GeneralAndAdministrative = 0.1;
+            WorksheetResource material = p.WorksheetSets.Default.Rate("Hardware Component", "Development", "Material", out _);
+            material.MaterialBurden = 0.2;
+            material.GeneralAndAdministrative = 0.1;
+            Configure(new UserConfiguration { SelectMappingName = "M1" }, p);
+            _engine = Engine(_dataSource, _configuration);
         }
 
         public void Dispose()
@@ -33,11 +68,41 @@ namespace Program.Tests.TrueBOE
             }
         }
 
+        /// <summary>Saves the configuration into the project file, as the program's Save does.</summary>
+        private void Configure(UserConfiguration saved, Project project = null)
+        {
+            project = project ?? new StandInApplication().OpenProject(_file);
+            project.BOEConfiguration = JsonConvert.SerializeObject(saved);
+            project.SaveAs(_file);
+        }
+
+        /// <summary>
+        /// The engine as MainWindow builds it, behind its constructor's line that starts
+        /// TruePlanning through COM by the class id of the 16.2 application (which Mono can't):
+        /// that application, the stand-in's, takes its place.
+        /// </summary>
+        private static DataEngine Engine(ReportDataSource dataSource, ReportConfiguration configuration)
+        {
+            var engine = (DataEngine)FormatterServices.GetUninitializedObject(typeof(DataEngine));
+            Set(engine, "_tpApiSupport", new TPApiSupport_16_2.TPApiSupport());
+            Set(engine, "_application", new TruePlanning162());
+            Set(engine, "_projectIds", new HashSet<string>());
+            Set(engine, "_priceChartControl", new PRICEChartLibrary.PRICEChartControl());
+            Set(engine, "_reportDataSource", dataSource);
+            Set(engine, "_reportConfiguration", configuration);
+            return engine;
+        }
+
+        private static void Set(object target, string field, object value)
+        {
+            target.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance).SetValue(target, value);
+        }
+
         /// <summary>Open as DataSourceView and MainWindow run it: open, choose the mapping, load.</summary>
         private void Open()
         {
-            Tuple<string, string> opened = _engine.OpenProject("Estimate.tpprj");
-            Assert.Equal("P1", opened.Item1);
+            Tuple<string, string> opened = _engine.OpenProject(_file);
+            Assert.Equal(string.Empty, opened.Item2);
             Assert.Equal(new[] { "M1" }, _engine.GetMappingNames(opened.Item1));
             _configuration.SelectMappingName = "M1";
             _engine.FillCER(_configuration.SelectMappingName);
@@ -45,24 +110,31 @@ namespace Program.Tests.TrueBOE
             _engine.FillReportData();
         }
 
+        /// <summary>The first main data row of a resource of the widget's development.</summary>
+        private DataRow MainRow(string resource)
+        {
+            return _dataSource.MainDataTable.AsEnumerable().First(r => r[NameDefinition.CostObject].ToString() == "Widget"
+                && r[NameDefinition.Activity].ToString() == "Development" && r[NameDefinition.Resource].ToString() == resource);
+        }
+
         [Fact]
         public void OpenLoadsTheReportDataIntoRateMainMappingAndActivitySheets()
         {
             Open();
 
-            Assert.Equal("M1", _project.Features["MappingName"]);
             IWorksheets sheets = _dataSource.Workbook.Worksheets;
             Assert.NotNull(sheets["Direct Rates"]);
             Assert.NotNull(sheets["Burden Rates"]);
             Assert.NotNull(sheets["Mapping_M1"]);
-            Assert.NotNull(sheets["A1"]);
             IWorksheet main = sheets["Main Data"];
-            // Jan labor: 10 h at 100 = 1000 direct, fringe 300, overhead 650, overtime 195: 2145, G&A 214.5.
+            // Widget: 10 h a unit of its inputs (4 + 5 + 1), 60 % on development: 60 h over two
+            // months. Jan labor: 30 h at 100 = 3000 direct, overhead 1500, overtime 450: 4950, G&A 495.
             int total = _dataSource.MainDataColumnAddressDict[NameDefinition.TotalCost].Index;
-            Assert.Equal(2359.5, Convert.ToDouble(main.Cells[1, total].Value), 6);
-            // Jan material: 500 with a burden of 20 % = 600, G&A 60.
-            Assert.Equal(660.0, Convert.ToDouble(main.Cells[3, total].Value), 6);
-            Assert.Equal(2359.5 * 3 + 660, _dataSource.ActivityIdToRowIndexesDict["A1"].TotalCost, 6);
+            DataRow labor = MainRow("Engineer");
+            Assert.Equal(5445, Convert.ToDouble(main.Cells[_dataSource.MainDataTable.Rows.IndexOf(labor) + 1, total].Value), 6);
+            // Jan material: a quarter of 100 a labor hour, 750, with a burden of 20 % = 900, G&A 90.
+            Assert.Equal(990, Convert.ToDouble(main.Cells[_dataSource.MainDataTable.Rows.IndexOf(MainRow("Material")) + 1, total].Value), 6);
+            Assert.Equal(5445 * 2 + 990 * 2, _dataSource.ActivityIdToRowIndexesDict[labor[NameDefinition.ActivityID].ToString()].TotalCost, 6);
         }
 
         [Fact]
@@ -70,13 +142,13 @@ namespace Program.Tests.TrueBOE
         {
             var saved = new UserConfiguration { SelectMappingName = "M1" };
             saved.Options.WBSActRes = true;
-            _project.BOEConfiguration = JsonConvert.SerializeObject(saved);
+            Configure(saved);
 
             Open();
 
             DataTable perActivity = _dataSource.CERDataSet.Tables[NameDefinition.CERSelectionForCostObjectsJalvelinTableName];
             DataRow row = Assert.Single(perActivity.AsEnumerable());
-            Assert.Equal("1.1", row[NameDefinition.MappingItemID]);
+            Assert.Equal("1.2", row[NameDefinition.MappingItemID]);
             Assert.Equal("1.1", row[NameDefinition.CostObjectID]);
         }
 
@@ -87,16 +159,16 @@ namespace Program.Tests.TrueBOE
             saved.Options.ShowHistoricalDataTable = true;
             saved.Options.IncludeInputDiff = true;
             var selections = new WBSCERSelectionForCostObject { MappingName = "M1" };
-            foreach (string item in new[] { "1.1.1", "1.1.2" })
+            foreach (string item in new[] { "1.2.1", "1.2.2" })
             {
                 selections.CERSelectionForCostObjects.Add(new CERSelectionForCostObject
                 {
                     MappingItemId = item, CostObjectId = "1.1", InputName = "Weight", XAxisItemName = "Weight", XAxisItemShortName = "Weight", XAxisItemGroupShortName = "Inputs",
-                    YAxisItemName = "Engineer", YAxisItemShortName = "ResourceLaborRequirements", YAxisItemGroupShortName = "Resources",
+                    YAxisItemName = "Resource Labor Requirements", YAxisItemShortName = "ResourceLaborRequirements", YAxisItemGroupShortName = "Resources",
                 });
             }
             saved.WBSCERSelectionForCostObjects.Add(selections);
-            _project.BOEConfiguration = JsonConvert.SerializeObject(saved);
+            Configure(saved);
             Open();
             // Create reloads the data with the CER columns, then writes the report.
             _configuration.CalculateCER = true;
@@ -104,7 +176,6 @@ namespace Program.Tests.TrueBOE
             _engine.CreateReportData();
             _engine.FillReportData();
             string folder = _folder;
-            Directory.CreateDirectory(folder);
             _configuration.ReportPath = folder + Path.DirectorySeparatorChar;
             _configuration.ReportName = "BOE";
             var report = new ReportEngine(_dataSource, _configuration);
@@ -130,9 +201,10 @@ namespace Program.Tests.TrueBOE
             Assert.Contains(NameDefinition.SummaryofMapping, text);
             Assert.Contains("Engineer", text);
             Assert.Contains(NameDefinition.APPENDIX, text);
-            Assert.Contains("y = 10x + 5", text);
+            // The engineer's development hours: 10 an input unit, 60 %, as the weight steps: 6 (x + 5 + 1).
+            Assert.Contains("y = 6x + 36", text);
             Assert.Contains(NameDefinition.GoodnessOfFit, text);
-            Assert.Contains("Heavier casing", text);
+            Assert.Contains("Lighter casing", text);
             using (var docx = System.IO.Compression.ZipFile.OpenRead(Path.Combine(folder, "BOE.docx")))
             {
                 Assert.Contains(docx.Entries, e => e.FullName.Contains("media/"));
@@ -197,10 +269,9 @@ namespace Program.Tests.TrueBOE
 
             _engine.SaveUserConfiguration(string.Empty);
 
-            Assert.Equal(1, _project.Saves);
             var reopened = new ReportConfiguration();
-            DataEngine engine = _project.Engine(new ReportDataSource(), reopened);
-            engine.OpenProject("Estimate.tpprj");
+            DataEngine engine = Engine(new ReportDataSource(), reopened);
+            engine.OpenProject(_file);
             engine.FillCER("M1");
             Assert.True(reopened.UserConfiguration.Options.ShowLaborCost);
             Assert.Equal("M1", reopened.UserConfiguration.SelectMappingName);
@@ -210,13 +281,15 @@ namespace Program.Tests.TrueBOE
         public void SaveOfAProjectOfAnUnknownTypeGoesToTheNewFile()
         {
             Open();
+            Assert.True(_engine.IsProjectCurrentVersion());
             _dataSource.ProjectProperties.ProjectType = Global.ProjectTypes.UNKNOWN;
             Assert.False(_engine.IsProjectCurrentVersion());
+            byte[] original = File.ReadAllBytes(_file);
 
-            _engine.SaveUserConfiguration("Estimate 2.tpprj");
+            _engine.SaveUserConfiguration(Path.Combine(_folder, "Estimate 2.tpprj"));
 
-            Assert.Equal("Estimate 2.tpprj", _project.SavedAs);
-            Assert.Equal(0, _project.Saves);
+            Assert.Equal("M1", JsonConvert.DeserializeObject<UserConfiguration>(new StandInApplication().OpenProject(Path.Combine(_folder, "Estimate 2.tpprj")).BOEConfiguration).SelectMappingName);
+            Assert.Equal(original, File.ReadAllBytes(_file));
         }
 
         [Fact]
@@ -224,20 +297,19 @@ namespace Program.Tests.TrueBOE
         {
             Open();
             string folder = _folder;
-            Directory.CreateDirectory(folder);
 
             _engine.ExportProPricerFiles(Path.Combine(folder, "Est.tsk"));
 
-            Assert.Contains("\"1.1\",\"Design\",\"1\"", File.ReadAllLines(Path.Combine(folder, "Est.tsk")));
+            Assert.Contains("\"1.2\",\"Design\",\"1\"", File.ReadAllLines(Path.Combine(folder, "Est.tsk")));
             var resources = System.Xml.Linq.XDocument.Load(Path.Combine(folder, "Est.xml")).Root.Elements("Resource").ToList();
-            Assert.Equal(new[] { "R1:Engineer", "R2:Parts" }, resources.Select(r => r.Attribute("Id").Value + ":" + r.Attribute("Name").Value));
+            Assert.Equal(new[] { "R1:Engineer", "R2:Material" }, resources.Select(r => r.Attribute("Id").Value + ":" + r.Attribute("Name").Value));
             string[] timePhased = File.ReadAllLines(Path.Combine(folder, "Est.csv"));
-            Assert.Contains("\"1.1\",\"R1\",\"02/01/2024\",\"20\",\"0\"", timePhased);
-            Assert.Contains("\"1.1\",\"R2\",\"01/01/2024\",\"0\",\"500\"", timePhased);
-            Assert.Contains("\"WS1_1_Engineer_Burden Pool\",\"Fringe\",\"0.3\"", File.ReadAllLines(Path.Combine(folder, "Est.bur")));
+            Assert.Contains("\"1.2\",\"R1\",\"02/01/2024\",\"30\",\"0\"", timePhased);
+            Assert.Contains("\"1.2\",\"R2\",\"01/01/2024\",\"0\",\"750\"", timePhased);
+            Assert.Contains("\"A_1_Engineer_Burden Pool\",\"Overhead\",\"0.5\"", File.ReadAllLines(Path.Combine(folder, "Est.bur")));
             string[] directRates = File.ReadAllLines(Path.Combine(folder, "Est.ddr"));
-            Assert.StartsWith("\"WS1_1_Engineer\",\"Labor\"", directRates[0]);
-            Assert.EndsWith(",\"100\",\"110\"", directRates[0]);
+            Assert.StartsWith("\"A_1_Engineer\",\"Labor\"", directRates[0]);
+            Assert.EndsWith(",\"2024-01-01\",\"100\"", directRates[0]);
         }
 
         [Fact]
@@ -279,7 +351,13 @@ namespace Program.Tests.TrueBOE
         [Fact]
         public void SensitivityFitsTheChosenEquationAndItsFitToHistoricalData()
         {
-            Sensitivity sensitivity = Sensitivity.FromJson(TrueBOEProject.Sensitivity().ToString());
+            // The engineer's hours of the design grow with the widget's weight as y = 10x + 5.
+            Sensitivity sensitivity = Sensitivity.FromJson(new JObject
+            {
+                ["findingContentId"] = "F1", ["inputName"] = "Weight", ["defaultValue"] = 2.0, ["currentValue"] = new JObject { ["xAxisValue"] = 3.0 },
+                ["xAxisItemName"] = "Weight", ["xAxisItemShortName"] = "Weight", ["yAxisItemName"] = "Design", ["yAxisItemShortName"] = "ResourceLaborRequirements",
+                ["points"] = new JArray(new[] { 1.0, 2.0, 4.0, 5.0 }.Select(x => new JObject { ["xAxisValue"] = x, ["yValues"] = new JObject { ["Design:Engineer"] = 10 * x + 5 } })),
+            }.ToString());
             var options = new Options { EquationType = Global.EquationType.Power, ShowChart = false };
 
             sensitivity.Calculate("[[\"Old 1\",1,16],[\"Old 2\",2,24],[\"Old 3\",4,46]]", options, null);
