@@ -6,7 +6,7 @@ using System.Linq;
 
 namespace TruePlanningStandIn
 {
-    public class StandInApplication
+    public partial class StandInApplication
     {
         public Items<Connection> Connections { get; } = new Items<Connection>(new[] { new Connection { Name = "Local" } });
         public Items<Escalation> GlobalEscalations { get; } = new Items<Escalation>(Catalog.GlobalEscalations);
