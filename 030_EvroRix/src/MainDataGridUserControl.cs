@@ -1275,6 +1275,10 @@ namespace EvroRix
             mnuRemoveSort.Click += new EventHandler(mnuRemoveSort_Click);
             kcmItems.Items.Add(mnuRemoveSort);
 
+            KryptonContextMenuItem mnuHideColumn = new KryptonContextMenuItem("Hide Column");
+            mnuHideColumn.Click += new EventHandler(mnuHideColumn_Click);
+            kcmItems.Items.Add(mnuHideColumn);
+
             if (ApplicationSpace.IsLicensed)
             {
                 string colName = dataGridViewDataTabMainGrid.Columns[columnIndex].Name;

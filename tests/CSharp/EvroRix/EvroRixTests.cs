@@ -66,6 +66,60 @@ namespace Program.Tests.EvroRix
         }
 
         [Fact]
+        public void CalibrationsSavedWithAKnowledgeBaseOpenAgainOnTheNewRowIds()
+        {
+            string root = Path.Combine(Path.GetTempPath(), "calib-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(root);
+            try
+            {
+                // Calibrations.xlsx of a saved knowledge base: row 7 did not converge.
+                DataTable calibrations = CalibrateFindingsForm.CreateNameValueDataTable();
+                calibrations.Rows.Add("Weight-Total Cost", "Hardware Component", "Weight", "Total Cost", "0.5", "30");
+                DataTable statuses = CalibrateFindingsForm.CreateStatusDataTable();
+                statuses.Rows.Add("Weight-Total Cost", "7", "NotFoundValue", "No weight fits");
+                string saved = Path.Combine(root, "Calibrations.xlsx");
+                SpreadsheetGear.IWorkbook book = SpreadsheetGear.Factory.GetWorkbook();
+                book.Worksheets["Sheet1"].Name = "Calibrations";
+                book.Worksheets["Calibrations"].Cells["A1"].CopyFromDataTable(calibrations, SpreadsheetGear.Data.SetDataFlags.None);
+                SpreadsheetGear.IWorksheet status = book.Worksheets.Add();
+                status.Name = "Status";
+                status.Cells["A1"].CopyFromDataTable(statuses, SpreadsheetGear.Data.SetDataFlags.None);
+                book.SaveAs(saved, SpreadsheetGear.FileFormat.Excel8);
+                book.Close();
+
+                // Opened again, the saved row 7 is now row "a1"; then saved and opened once more.
+                CalibrateFindingsForm opened = new CalibrateFindingsForm();
+                opened.AddIdMapEntry("a1", "7");
+                opened.FillFromExcelFile(saved);
+                string resaved = Path.Combine(root, "Resaved.xlsx");
+                book = SpreadsheetGear.Factory.GetWorkbook();
+                book.Worksheets["Sheet1"].Name = "Calibrations";
+                opened.ToExcelWorksheet(book.Worksheets["Calibrations"].Cells["A1"]);
+                status = book.Worksheets.Add();
+                status.Name = "Status";
+                opened.CalibStatusToExcelWorksheet(status.Cells["A1"]);
+                book.SaveAs(resaved, SpreadsheetGear.FileFormat.Excel8);
+                book.Close();
+                CalibrateFindingsForm reopened = new CalibrateFindingsForm();
+                reopened.AddIdMapEntry("b1", "a1");
+                reopened.FillFromExcelFile(resaved);
+
+                FindingCalibrationContent content = reopened.CalibrationContent("Weight-Total Cost");
+                Assert.Equal("Hardware Component", content.CostObjectName);
+                Assert.Equal("Weight", content.InputName);
+                Assert.Equal("Total Cost", content.TargetName);
+                Assert.Equal(0.5, content.Tolerance);
+                Assert.Equal(30, content.Iterations);
+                Assert.Equal(GlobalDefinitions.CalibrationStatus.NotFoundValue, content.DataCalibrationStatus["b1"]);
+                Assert.Equal("No weight fits", content.DataCalibrationStatusDesc["b1"]);
+            }
+            finally
+            {
+                Directory.Delete(root, true);
+            }
+        }
+
+        [Fact]
         public void CsvFieldsWithCommasQuotesAndLineBreaksReadBackWhole()
         {
             string[] fields = { "Pump", "big, \"new\"", "two\nlines" };
