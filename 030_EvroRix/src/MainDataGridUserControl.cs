@@ -891,7 +891,7 @@ namespace EvroRix
                                 {
                                     row.Cells[column.Index].Style.BackColor = Color.OrangeRed;
                                 }
-                                else if (calibrationStatusDict[id] == CalibrationStatus.NotRun)
+                                else if (calibrationStatusDict[id] == CalibrationStatus.NotFoundValue)
                                 {
                                     row.Cells[column.Index].Style.BackColor = Color.Yellow;
                                 }
