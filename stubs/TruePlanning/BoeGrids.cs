@@ -5,14 +5,15 @@
 //   grid of JSON a part, its one column named after the part: Value (cost objects, and each
 //   resource's monthly hours and cost), DirectRates (the worksheet unit costs), BurdenRates (the
 //   worksheet burdens by year; the stand-in's worksheets hold no fringe, so it is 0),
-//   CERSelection, Sensitivity, WorksheetSets, ProjectProperties and Mapping_<name> (the WBS with
-//   the resources mapped to each element as its last children). Cost objects are identified by
-//   their outline numbers (1, 1.1, 1.2, ...), activities and resources by these and their places
-//   (1.2-1, 1.2-1.2), and the months run from the project's start to its
-//   end. With CalculateCER "true", each cost object that the configuration handed in
-//   (UserConfiguration) gives a CER selection of the mapping gets its sensitivity: the selected
-//   input stepped from half to one and a half times its value, the project recalculated at each
-//   step; its historical data ("findings") are the project's other cost objects of its type;
+//   CERSelection (the CER axes each cost object and type offers, and for each mapped resource
+//   the selection the configuration handed in, UserConfiguration, holds for it), Sensitivity,
+//   WorksheetSets, ProjectProperties and Mapping_<name> (the WBS, with the resources mapped to
+//   an element as its last children). Cost objects are identified by their outline numbers (1,
+//   1.1, 1.2, ...), activities and resources by these and their places (1.2-1, 1.2-1.2); the
+//   months run from the project's start to its end. With CalculateCER "true", each cost object
+//   that a selection of the mapping gives an input gets its sensitivity: the input stepped from
+//   half to one and a half times its value, the project recalculated at each step; its
+//   historical data ("findings") are the project's other cost objects of its type;
 // - CProjectElementInputDiffDataEngine with AddCostObjectInfo: the inputs changed from their
 //   defaults, as one grid of JSON (InputDiff).
 using System;
@@ -97,7 +98,6 @@ namespace TruePlanningStandIn
             int years = last.Year - first.Year + 1;
             var resources = (from co in cos from a in co.Activities.List from r in a.Resources.List select (co, a, r)).ToList();
             JArray saved = Saved(configuration, "wbsCERSelectionForCostObjects", mapping, "cerSelectionForCostObjects");
-            JArray savedTypes = Saved(configuration, "cerSelectionsForCostObjectTypes", mapping, "cerSelectionForCostObjectTypes");
 
             // The mapping: each WBS element, then the resources mapped to it, numbered after its own children.
             List<string[]> wbs;
@@ -142,7 +142,6 @@ namespace TruePlanningStandIn
                 if (found.Count > 0) findings.Add(new JObject { ["findingContentId"] = Order(co), ["findingData"] = found.ToString(Formatting.None) });
             }
 
-            string[] definitions = cos.Select(c => c.Definition.Name).Distinct().ToArray();
             var report = new Dictionary<string, JObject>
             {
                 ["Value"] = new JObject
@@ -178,15 +177,9 @@ namespace TruePlanningStandIn
                 },
                 ["CERSelection"] = new JObject
                 {
-                    ["cerInfoForCostObjectTypes"] = new JArray(definitions.SelectMany(name => Items(cos.First(c => c.Definition.Name == name), "costObjectDefinitionName", name))),
+                    ["cerInfoForCostObjectTypes"] = new JArray(cos.GroupBy(c => c.Definition).SelectMany(g => Items(g.First(), "costObjectDefinitionName", g.Key.Name))),
                     ["cerInfoForCostObjects"] = new JArray(cos.SelectMany(co => Items(co, "costObjectId", Order(co)))),
-                    ["cerSelectionForCostObjectTypes"] = new JArray(definitions.Select(name =>
-                    {
-                        JToken choice = savedTypes.FirstOrDefault(s => (string)s["costObjectDefinitionName"] == name);
-                        JObject selection = new JObject { ["costObjectDefinitionName"] = name };
-                        foreach (string field in AxisFields) selection[field] = (string)choice?[field] ?? string.Empty;
-                        return selection;
-                    })),
+                    ["cerSelectionForCostObjectTypes"] = new JArray(),
                     ["cerSelectionsFindingData"] = findings,
                     ["cerSelectionJalvelinForCostObjects"] = new JArray(),
                     ["cerSelectionForCostObjects"] = selections,
