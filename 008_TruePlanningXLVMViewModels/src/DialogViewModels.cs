@@ -537,6 +537,9 @@ namespace TruePlanningXLVM.ViewModels
             myRow = row;
         }
 
+        /// <summary>The row of the Cost Objects sheet whose cost object the report is for.</summary>
+        public int Row => myRow;
+
         public object[,] CreateReportSheet(string favoriteName, int row)
         {
             return myBrain.GetReport(favoriteName, row);

@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using Microsoft.Office.Interop.Excel;
+using Microsoft.Office.Tools.Ribbon;
 using TruePlanningXLDomain;
 using TruePlanningXLVM.ViewModels;
 
@@ -130,12 +131,11 @@ namespace TruePlanningXLAddin
             };
             vm.ReportsEvent += (s, d) =>
             {
-                int row = Application.ActiveCell.Row;
                 using (var f = new TpXlDialog("Favorite Report"))
                 {
-                    TextBox name = f.Add("Favorite report of the cost object on row " + row, new TextBox());
+                    TextBox name = f.Add("Favorite report of the cost object on row " + d.VM.Row, new TextBox());
                     if (!f.Ask()) return;
-                    object[,] data = d.VM.CreateReportSheet(name.Text, row);
+                    object[,] data = d.VM.CreateReportSheet(name.Text, d.VM.Row);
                     Worksheet sheet = Application.ActiveWorkbook.Worksheets.Add();
                     sheet.Name = name.Text;
                     sheet.Range[sheet.Cells[1, 1], sheet.Cells[data.GetLength(0), data.GetLength(1)]].Value2 = data;
@@ -146,7 +146,7 @@ namespace TruePlanningXLAddin
                 using (var f = new TpXlDialog("TruePlanningXL Help"))
                 {
                     f.Add("The jobs of the TruePlanning tab", new TextBox { Multiline = true, ReadOnly = true, Text = string.Join(Environment.NewLine,
-                        Globals.Ribbons.TpXlRibbon.tab_TruePlanning.Groups.Select(g => g.Label + ": " + string.Join(", ", g.Items.Select(i => i.Label)))) }, 200);
+                        Globals.Ribbons.TpXlRibbon.tab_TruePlanning.Groups.Select(g => g.Label + ": " + string.Join(", ", g.Items.Select(i => i is RibbonMenu m ? m.Label + " (" + string.Join(", ", m.Items.Select(mi => mi.Label)) + ")" : i.Label)))) }, 200);
                     f.Ask();
                 }
             };
