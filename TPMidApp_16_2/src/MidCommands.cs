@@ -35,6 +35,13 @@ namespace TPMidApp_16_2
                     return RunCalculators(engine, data[0], data.Skip(1).ToList());
                 case Constants.CmdRunCalibrations:
                     return Calibrate(engine, data, JObject.Parse(line));
+                case Constants.CmdGetMCOptimizerData:
+                    return ElementGrid(engine, data, Constants.TPGridTypeMCOptimizer, null, new Dictionary<string, string>());
+                case Constants.CmdGetReportData:
+                    return ElementGrid(engine, new[] { data[0], data[2] }, Constants.TPGridTypeReports, Constants.TPGridOptionFeatureProjectTokenForFavorites,
+                        new Dictionary<string, string> { [Constants.TPGirdOptionName] = data[1] });
+                case Constants.CmdGetCalcInputDefinitionData:
+                    return CalculatorInputs(data[0].Split('.'));
                 default:
                     return null;
             }
@@ -123,6 +130,35 @@ namespace TPMidApp_16_2
             }
             return failed.Count == 0 ? JsonTools.GenerateSimpleJsonCmdString(Constants.CmdSuccess, data[0])
                 : JsonTools.GenerateSimpleJsonCmdString(Constants.CmdError, "Calibration did not converge for " + string.Join(", ", failed));
+        }
+
+        /// <summary>
+        /// The calculator's inputs with their lookup lists, for a calculator path
+        /// "cost object.input.calculator" (none for a path of another form).
+        /// </summary>
+        private static string CalculatorInputs(string[] path)
+        {
+            Dictionary<string, string> features = path.Length != 3 ? null : new Dictionary<string, string>
+            {
+                [Constants.TPGridOptionCostObjectName] = path[0],
+                [Constants.TPGridOptionInputName] = path[1],
+                [Constants.TPGridOptionCalculatorName] = path[2],
+            };
+            return Grid(new TP.Application(), null, Constants.TPGridTypeCalcInputDefinition, features).ToString(Newtonsoft.Json.Formatting.None);
+        }
+
+        /// <summary>
+        /// A view of the project of file data[0] (its columns alone when no file is named), for
+        /// the cost object at index data[1] when given, with the project named by projectFeature
+        /// too.
+        /// </summary>
+        private static string ElementGrid(TP2016_2 engine, string[] data, string gridType, string projectFeature, Dictionary<string, string> features)
+        {
+            if (data[0] == "") return Grid(new TP.Application(), null, gridType).ToString(Newtonsoft.Json.Formatting.None);
+            TP.Project project = OpenProject(engine, data[0], out TP.Application app);
+            if (projectFeature != null) features[projectFeature] = project.Id;
+            if (data.Length > 1) features[Constants.TPGridOptionFeatureProjectElementToken] = project.CostObjects.Cast<TP.CostObject>().ElementAt(int.Parse(data[1])).Id;
+            return Grid(app, project, gridType, features).ToString(Newtonsoft.Json.Formatting.None);
         }
 
         /// <summary>A grid view of the project of that file.</summary>

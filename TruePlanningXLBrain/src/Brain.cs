@@ -271,11 +271,20 @@ namespace TruePlanningXLBrain
             FillExcelFromProject(true);
         }
 
+        /// <summary>
+        /// The calculator input of a cell of a calculator sheet (the calculator's path in B1, its
+        /// inputs named in row 2): calculator, input, the cell's value, the input's lookup list's
+        /// name (empty when it has none), its description, the entries shown and the values they
+        /// give.
+        /// </summary>
         public Tuple<string, string, string, string, string, List<string>, List<string>> GetCalculatorInputValues(string sheetName, int row, int col)
         {
-            JObject ret = myTP.Send(Mid.CmdGetCalculatorInputData, string.Join(";", myTPFileName, sheetName, row, col));
-            return Tuple.Create((string)ret["CalcName"], (string)ret["InputName"], (string)ret["Value"], (string)ret["LookupName"],
-                (string)ret["Description"], Strings(ret, "Values"), Strings(ret, "FileValues"));
+            ExcelData sheet = GetSheetDataByName(sheetName);
+            string path = Convert.ToString(sheet.Data[0, 1]), input = Convert.ToString(sheet.Data[1, col - 1]);
+            List<object[]> rows = Rows(myTP.Send(Mid.CmdGetCalcInputDefinitionData, path)).Where(r => Convert.ToString(r[0]) == input).ToList();
+            return Tuple.Create(path.Split('.').Last(), input, Convert.ToString(row <= sheet.RowCnt ? sheet.Data[row - 1, col - 1] : null),
+                Convert.ToString(rows.Select(r => r[2]).FirstOrDefault()), Convert.ToString(rows.Select(r => r[1]).FirstOrDefault()),
+                rows.Where(r => r[3] != null).Select(r => Convert.ToString(r[3])).ToList(), rows.Where(r => r[4] != null).Select(r => Convert.ToString(r[4], System.Globalization.CultureInfo.InvariantCulture)).ToList());
         }
         #endregion
 
@@ -364,12 +373,18 @@ namespace TruePlanningXLBrain
             WriteHeaders(Constants.SheetIdTemporalCO, new[] { NameHeader }.Concat(myPrefs.selTemporalInputs.Values.Select(t => t.Name)).ToList());
         }
 
-        /// <summary>One sheet a selected calculator, named after it, with Calculator in A1.</summary>
+        /// <summary>
+        /// One sheet a selected calculator, named after it, with Calculator and its path in row 1
+        /// and Name and its inputs in row 2.
+        /// </summary>
         public void CreateCalculatorSheets()
         {
             foreach (CalculatorSelection calc in myPrefs.selCalculators.Values)
             {
                 WriteHeaders(calc.Name, new List<string> { Constants.SheetIdCalculator, calc.FullPath });
+                List<string> inputs = new[] { NameHeader }.Concat(Rows(myTP.Send(Mid.CmdGetCalcInputDefinitionData, calc.FullPath)).Select(r => Convert.ToString(r[0])).Distinct()).ToList();
+                Worksheet sheet = FindSheet(calc.Name);
+                for (int c = 0; c < inputs.Count; c++) sheet.Cells[2, c + 1].Value2 = inputs[c];
             }
         }
 
@@ -387,6 +402,15 @@ namespace TruePlanningXLBrain
             }
             if (updateInputs) FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeInput).Where(headers.Contains).ToList(), Mid.CmdGetInputSubset);
             FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeMetric).Where(headers.Contains).ToList(), Mid.CmdGetMetricSubset);
+            // The Monte Carlo optimizer's columns: a run of the project's uncertainty.
+            List<string> mc = SelectedNames(Constants.SheetIdMCOptimizerData).Where(headers.Contains).ToList();
+            if (mc.Count == 0) return;
+            JObject results = myTP.Send(Mid.CmdGetMCOptimizerData, myTPFileName);
+            List<string> columns = Strings(results, "Headers");
+            foreach (JToken t in results["Grid"].Where(t => mc.Contains(columns[(int)t[1]])))
+            {
+                sheet.Cells[(int)t[0] + 2, headers.IndexOf(columns[(int)t[1]]) + 1].Value2 = t[2].ToObject<object>();
+            }
         }
 
         public void FillExcelFromPreferences()
@@ -436,14 +460,16 @@ namespace TruePlanningXLBrain
             return Strings(myTP.Send(command, myTPFileName), "Headers");
         }
 
+        /// <summary>The favourite report for the cost object of that row of the Cost Objects sheet: its headers, then its rows.</summary>
         public object[,] GetReport(string favoriteName, int row)
         {
             JObject answer = myTP.Send(Mid.CmdGetReportData, string.Join(";", myTPFileName, favoriteName, row - 2));
             List<string> headers = Strings(answer, "Headers");
-            object[,] ret = new object[(int?)answer["RowCnt"] ?? 0, headers.Count];
+            object[,] ret = new object[((int?)answer["RowCnt"] ?? 0) + 1, headers.Count];
+            for (int c = 0; c < headers.Count; c++) ret[0, c] = headers[c];
             foreach (JToken t in answer["Grid"] ?? new JArray())
             {
-                ret[(int)t[0], (int)t[1]] = t[2].ToObject<object>();
+                ret[(int)t[0] + 1, (int)t[1]] = t[2].ToObject<object>();
             }
             return ret;
         }
@@ -514,6 +540,14 @@ namespace TruePlanningXLBrain
                 for (int c = 0; c < grid.GetLength(1); c++)
                     if (grid[r, c] != null) tuples.Add(new JArray(r, c, JToken.FromObject(grid[r, c])));
             return new JObject { ["RowCnt"] = grid.GetLength(0), ["TupleCnt"] = tuples.Count, ["Grid"] = tuples };
+        }
+
+        /// <summary>The rows of a grid answer, a cell an entry (null where the grid has none).</summary>
+        private static List<object[]> Rows(JObject answer)
+        {
+            List<object[]> rows = Enumerable.Range(0, (int)answer["RowCnt"]).Select(r => new object[answer["Headers"].Count()]).ToList();
+            foreach (JToken t in answer["Grid"]) rows[(int)t[0]][(int)t[1]] = t[2].ToObject<object>();
+            return rows;
         }
 
         private static List<string> Strings(JObject msg, string name) =>

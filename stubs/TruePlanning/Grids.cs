@@ -11,6 +11,9 @@ namespace TruePlanningStandIn
         public static DataSet Make(StandInApplication app, GridOptions options)
         {
             if (ColumnGrids.Serves(options)) return ColumnGrids.Make(app, options);
+            if (options.GridType == MonteCarlo.View) return MonteCarlo.Make(app, options);
+            if (options.GridType == Reports.View || options.GridType == Reports.FavoritesView) return Reports.Make(app, options);
+            if (options.GridType == CalculatorLookups.View) return CalculatorLookups.Make(app, options);
             if (options.GridType == "CGlobalEscalationView")
             {
                 // The application's escalation tables, no project needed.

@@ -164,6 +164,8 @@ namespace TruePlanningStandIn
                     : input.Definition.DataType == Catalog.Number ? (object)double.Parse(value, CultureInfo.InvariantCulture) : value;
                 input.IsInherited = (bool)i.Attribute("IsInherited");
                 input.Note = (string)i.Attribute("Note");
+                foreach (XAttribute u in i.Attributes().Where(a => a.Name.LocalName != "Name" && a.Name.LocalName != "Value" && a.Name.LocalName != "IsInherited" && a.Name.LocalName != "Note"))
+                    input.Uncertainty[u.Name.LocalName] = u.Value;
                 foreach (XElement c in i.Elements("Calculator"))
                     foreach (XElement ci in c.Elements("CalculatorInput"))
                     {

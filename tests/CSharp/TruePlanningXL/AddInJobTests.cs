@@ -16,6 +16,7 @@ namespace Program.Tests.TruePlanningXL
     /// The add-in loaded by Excel's stand-in, doing its jobs on a project made by the TruePlanning
     /// stand-in through TPMidApp_16_2.
     /// </summary>
+    [Collection("TruePlanningXL add-in")]
     public class AddInJobTests : IDisposable
     {
         readonly string Dir = Path.Combine(Path.GetTempPath(), "tpxl-" + Guid.NewGuid().ToString("N"));
