@@ -32,7 +32,7 @@ namespace TPMidApp_16_2
                 case Constants.CmdGetCalcDefData:
                     return CalculatorPaths();
                 case Constants.CmdUpdateCalculatorData:
-                    return RunCalculators(engine, data[0], data.Skip(1).ToList());
+                    return RunCalculators(engine, data[0], data.Skip(1).ToList(), JObject.Parse(line)["Grid"] ?? new JArray());
                 case Constants.CmdRunCalibrations:
                     return Calibrate(engine, data, JObject.Parse(line));
                 case Constants.CmdGetMCOptimizerData:
@@ -76,17 +76,22 @@ namespace TPMidApp_16_2
 
         /// <summary>
         /// Runs each named calculator (a path, or the calculator's name alone for all cost objects
-        /// and inputs) and puts its result into the input it serves.
+        /// and inputs) and puts its result into the input it serves; first the calculator inputs
+        /// that values gives, each (calculator's index, cost object's name, input, value), are set.
         /// </summary>
-        private static string RunCalculators(TP2016_2 engine, string file, List<string> calculators)
+        private static string RunCalculators(TP2016_2 engine, string file, List<string> calculators, JToken values)
         {
             TP.Project project = OpenProject(engine, file, out TP.Application app);
-            foreach (string[] path in calculators.Select(c => c.Split('.')))
+            for (int k = 0; k < calculators.Count; k++)
                 foreach (TP.CostObject co in project.CostObjects)
                     foreach (TP.Input input in co.Inputs)
                         foreach (TP.Calculator calc in input.calculators)
                         {
+                            string[] path = calculators[k].Split('.');
                             if (calc.Name != path.Last() || (path.Length > 2 && (co.Definition.Name != path[0] || input.Name != path[1]))) continue;
+                            foreach (JToken v in values.Where(v => (int)v[0] == k && (string)v[1] == co.Name))
+                                foreach (TP.CalculatorInput ci in calc.CalculatorInputs)
+                                    if (ci.Name == (string)v[2]) ci.Value = v[3].ToObject<object>();
                             calc.Calculate();
                             calc.MapOutputs();
                         }

@@ -224,14 +224,24 @@ namespace TruePlanningXLBrain
         }
 
         /// <summary>
-        /// Runs the calculators marked to run (all selected ones when allCalculators); false when
+        /// Runs the calculators marked to run (all selected ones when allCalculators), with the
+        /// inputs their sheets give each cost object named in column A from row 3 on; false when
         /// there was none to run.
         /// </summary>
         public bool RunCalculators(bool allCalculators)
         {
             List<string> calcs = allCalculators ? myPrefs.selCalculators.Values.Select(c => c.FullPath).ToList() : myCalculatorsToRun.ToList();
             if (calcs.Count == 0) return false;
-            myTP.Send(Mid.CmdUpdateCalculatorData, myTPFileName + ";" + string.Join(";", calcs));
+            JArray values = new JArray();
+            for (int k = 0; k < calcs.Count; k++)
+            {
+                ExcelData sheet = GetSheetDataByName(calcs[k].Split('.').Last());
+                for (int r = 2; r < sheet.RowCnt; r++)
+                    for (int c = 1; c < sheet.ColCnt; c++)
+                        if (Convert.ToString(sheet.Data[r, 0]) != "" && Convert.ToString(sheet.Data[r, c]) != "")
+                            values.Add(new JArray(k, sheet.Data[r, 0], sheet.Data[1, c], JToken.FromObject(sheet.Data[r, c])));
+            }
+            myTP.Send(Mid.CmdUpdateCalculatorData, myTPFileName + ";" + string.Join(";", calcs), new JObject { ["Grid"] = values });
             myCalculatorsToRun.Clear();
             return true;
         }

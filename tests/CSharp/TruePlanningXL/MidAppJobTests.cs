@@ -172,7 +172,14 @@ namespace Program.Tests.TruePlanningXL
                 Assert.Equal(new[] { "Aluminum", "Steel", "Titanium" }, shown.Values);
                 Assert.Equal("7.85", Convert.ToString(api.GetSheetData("Weight Calculator")[2, 1]));
                 Assert.Null(api.GetSheetData("Weight Calculator")[2, 2]);
+
+                host.ChangeCells("C3", 2.0);
+                api.RunCalculators();
+                api.SaveProject(false);
+                Assert.Equal("", api.GetAPIMessage());
             }
+            string weight = new TrueViewerLib.TP2016_2().ProcessCommand(TrueViewerLib.JsonTools.GenerateSimpleJsonCmdString("GetInputSubset", file + ";Weight"));
+            Assert.Contains("[2,0,15.7", weight);
         }
     }
 }
