@@ -454,9 +454,10 @@ namespace TruePlanningXLBrain
         public List<int> FindMCOptimizerColumnsInInpMetData() =>
             myPrefs.selectedImpMet.Values.Select((s, i) => new { s, i }).Where(x => x.s.Type == Constants.SheetIdMCOptimizerData).Select(x => x.i).ToList();
 
+        /// <summary>The input and metric columns followed by the MC optimizer's (its view's columns, which need no project).</summary>
         public List<List<string>> AddMCOptimizerColumnstoInpMetData(List<List<string>> inpMetData)
         {
-            List<string> names = Strings(myTP.Send(Mid.CmdGetMCOptimizerData, myTPFileName), "Headers");
+            List<string> names = Strings(myTP.Send(Mid.CmdGetMCOptimizerData, ""), "Headers");
             return inpMetData.Concat(names.Select(n => new List<string> { n, Constants.SheetIdMCOptimizerData, n })).ToList();
         }
 

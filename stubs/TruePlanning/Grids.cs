@@ -12,7 +12,7 @@ namespace TruePlanningStandIn
         {
             if (ColumnGrids.Serves(options)) return ColumnGrids.Make(app, options);
             if (options.GridType == MonteCarlo.View) return MonteCarlo.Make(app, options);
-            if (options.GridType == Reports.View || options.GridType == Reports.FavoritesView) return Reports.Make(app, options);
+            if (options.GridType == Reports.View) return Reports.Make(app, options);
             if (options.GridType == CalculatorLookups.View) return CalculatorLookups.Make(app, options);
             if (options.GridType == "CGlobalEscalationView")
             {
