@@ -290,9 +290,10 @@ namespace TruePlanningXLBrain
         public Tuple<string, string, string, string, string, List<string>, List<string>> GetCalculatorInputValues(string sheetName, int row, int col)
         {
             ExcelData sheet = GetSheetDataByName(sheetName);
-            string path = Convert.ToString(sheet.Data[0, 1]), input = Convert.ToString(sheet.Data[1, col - 1]);
+            bool inGrid = sheet.RowCnt > 1 && col <= sheet.ColCnt;
+            string path = inGrid ? Convert.ToString(sheet.Data[0, 1]) : "", input = inGrid ? Convert.ToString(sheet.Data[1, col - 1]) : "";
             List<object[]> rows = Rows(myTP.Send(Mid.CmdGetCalcInputDefinitionData, path)).Where(r => Convert.ToString(r[0]) == input).ToList();
-            return Tuple.Create(path.Split('.').Last(), input, Convert.ToString(row <= sheet.RowCnt ? sheet.Data[row - 1, col - 1] : null),
+            return Tuple.Create(path.Split('.').Last(), input, Convert.ToString(inGrid && row <= sheet.RowCnt ? sheet.Data[row - 1, col - 1] : null),
                 Convert.ToString(rows.Select(r => r[2]).FirstOrDefault()), Convert.ToString(rows.Select(r => r[1]).FirstOrDefault()),
                 rows.Where(r => r[3] != null).Select(r => Convert.ToString(r[3])).ToList(), rows.Where(r => r[4] != null).Select(r => Convert.ToString(r[4], System.Globalization.CultureInfo.InvariantCulture)).ToList());
         }

@@ -129,7 +129,9 @@ namespace Program.Tests.TruePlanningXL
                 object[,] report = api.GetReport(wb.Name, 3, "Cost by Activity");
 
                 Assert.Equal("", api.GetAPIMessage());
+                Assert.Equal(new object[] { "Name", "Estimated Cost" }, Row(sheet, 0));
                 Assert.Equal(new object[] { "Activity", "Labor Hours", "Cost" }, Row(report, 0));
+                Assert.Equal(4, report.GetLength(0));
                 Assert.Equal(new object[] { "Development", "Production", "Operation and Support" }, Enumerable.Range(1, 3).Select(r => report[r, 0]));
                 Assert.Equal((double)sheet[2, 1], Enumerable.Range(1, 3).Sum(r => (double)report[r, 2]), 6);
 
