@@ -407,7 +407,8 @@ namespace TruePlanningXLBrain
             ExcelData current = GetSheetDataByName(Constants.SheetIdCostObject);
             List<string> headers = Enumerable.Range(0, current.ColCnt).Select(c => Convert.ToString(current.Data[0, c])).ToList();
             JObject names = myTP.Send(Mid.CmdGetAttributeData, myTPFileName);
-            foreach (JToken t in names["Grid"].Where(t => (int)t[1] == 0))
+            int nameCol = Strings(names, "Headers").IndexOf(NameHeader);
+            foreach (JToken t in names["Grid"].Where(t => (int)t[1] == nameCol))
             {
                 sheet.Cells[(int)t[0] + 2, headers.IndexOf(NameHeader) + 1].Value2 = (string)t[2];
             }

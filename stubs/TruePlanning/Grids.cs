@@ -50,10 +50,10 @@ namespace TruePlanningStandIn
                     break;
                 case "CProjectElementAttributeDataEngine":
                     string[] attributes = cos.SelectMany(c => c.Attributes.List.Select(a => a.Name)).Distinct().ToArray();
-                    d.Columns = new[] { "Element", "Id", "Cost Object Type" }.Concat(attributes).ToArray();
+                    d.Columns = Identity.Take(4).Concat(attributes).ToArray();
                     foreach (CostObject c in cos)
-                        d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name }.Concat(attributes.Select(n => (object)c.Attributes.ItemByName(n)?.Value)).ToArray());
-                    d.Setter = (row, column, value) => cos[row].Attributes.Add(column).Value = Convert.ToString(value);
+                        d.Rows.Add(Identify(c, 4).Concat(attributes.Select(n => (object)c.Attributes.ItemByName(n)?.Value)).ToArray());
+                    d.Setter = (row, column, value) => { if (!Identity.Contains(column)) cos[row].Attributes.Add(column).Value = Convert.ToString(value); };
                     break;
                 case "CProjectElementInputDiffDataEngine":
                     // Each input whose value differs from its definition's default.

@@ -140,6 +140,29 @@ namespace Program.Tests.TruePlanningXL
             }
         }
 
+        /// <summary>TP2016_2, the middle program's engine, reads the attribute view's columns after the cost object's four.</summary>
+        [Fact]
+        public void FindingsHoldEveryAttributeOfTheCostObjects()
+        {
+            string file = MakeProject();
+            TP.Application app = new TP.Application();
+            TP.Project p = app.OpenProject(file, Type.Missing, Type.Missing);
+            p.CostObjects[2].Attributes.New("Contract Type", "Text", "");
+            p.CostObjects[2].Attributes.New("Vendor", "Text", "");
+            TP.GridOptions options = app.NewGridOptions("CProjectElementAttributeDataEngine");
+            options.SetFeatureValue("ProjectToken", p.Id);
+            options.SetFeatureList("ColumnInfo", "Contract Type;Vendor");
+            app.GetDataSet(options).SetGrid(0, options, new object[,] { { 2, 0, "FFP" }, { 2, 1, "Acme" } });
+            p.Export("Radar", Dir);
+
+            global::TrueViewerDomain.ExcelData findings = new TrueViewerLib.TP2016_2().GenerateFindingsFile(
+                new List<global::TrueViewerDomain.DirFileElement> { new global::TrueViewerDomain.DirFileElement { Path = Dir, FileName = "Radar", Extension = ".tpprj" } });
+
+            List<object> headers = Enumerable.Range(0, findings.ColCnt).Select(c => findings.Data[0, c]).ToList();
+            Assert.Equal(new object[] { "Contract Type (Text)", "Vendor (Text)" }, headers.Skip(headers.Count - 2));
+            Assert.Equal(new object[] { "Antenna", "FFP", "Acme" }, new[] { findings.Data[3, 2], findings.Data[3, headers.Count - 2], findings.Data[3, headers.Count - 1] });
+        }
+
         [Fact]
         public void LookupPutsTheChosenEntrysValueIntoTheCalculatorCell()
         {

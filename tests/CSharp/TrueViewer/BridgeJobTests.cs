@@ -61,7 +61,7 @@ namespace Program.Tests.TrueViewer
             Assert.Contains("Estimated Cost", JObject.Parse(Run(tp, "GetAllMetricHeaders", file))["Headers"].Values<string>());
             Assert.Contains("Weight", JObject.Parse(Run(tp, "GetAllInputHeaders", file))["Headers"].Values<string>());
             Assert.Contains("Unit Cost", JObject.Parse(Run(tp, "CmdGetWorksheetSetData", file))["Headers"].Values<string>());
-            Assert.Equal("Antenna", (string)Cell(Run(tp, "CmdGetAttributeData", file), 2, 0));
+            Assert.Equal("Antenna", (string)Cell(Run(tp, "CmdGetAttributeData", file), 2, 2));
             Assert.Equal("Success", (string)JObject.Parse(Run(tp, "CalculateProject", file))["Command"]);
             double before = (double)Cell(Run(tp, "GetMetricSubset", file + ";Estimated Cost"), 2, 0);
 
