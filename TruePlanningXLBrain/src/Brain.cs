@@ -224,14 +224,24 @@ namespace TruePlanningXLBrain
         }
 
         /// <summary>
-        /// Runs the calculators marked to run (all selected ones when allCalculators); false when
+        /// Runs the calculators marked to run (all selected ones when allCalculators), with the
+        /// inputs their sheets give each cost object named in column A from row 3 on; false when
         /// there was none to run.
         /// </summary>
         public bool RunCalculators(bool allCalculators)
         {
             List<string> calcs = allCalculators ? myPrefs.selCalculators.Values.Select(c => c.FullPath).ToList() : myCalculatorsToRun.ToList();
             if (calcs.Count == 0) return false;
-            myTP.Send(Mid.CmdUpdateCalculatorData, myTPFileName + ";" + string.Join(";", calcs));
+            JArray values = new JArray();
+            for (int k = 0; k < calcs.Count; k++)
+            {
+                ExcelData sheet = GetSheetDataByName(calcs[k].Split('.').Last());
+                for (int r = 2; r < sheet.RowCnt; r++)
+                    for (int c = 1; c < sheet.ColCnt; c++)
+                        if (Convert.ToString(sheet.Data[r, 0]) != "" && Convert.ToString(sheet.Data[r, c]) != "")
+                            values.Add(new JArray(k, sheet.Data[r, 0], sheet.Data[1, c], JToken.FromObject(sheet.Data[r, c])));
+            }
+            myTP.Send(Mid.CmdUpdateCalculatorData, myTPFileName + ";" + string.Join(";", calcs), new JObject { ["Grid"] = values });
             myCalculatorsToRun.Clear();
             return true;
         }
@@ -271,11 +281,21 @@ namespace TruePlanningXLBrain
             FillExcelFromProject(true);
         }
 
+        /// <summary>
+        /// The calculator input of a cell of a calculator sheet (the calculator's path in B1, its
+        /// inputs named in row 2): calculator, input, the cell's value, the input's lookup list's
+        /// name (empty when it has none), its description, the entries shown and the values they
+        /// give.
+        /// </summary>
         public Tuple<string, string, string, string, string, List<string>, List<string>> GetCalculatorInputValues(string sheetName, int row, int col)
         {
-            JObject ret = myTP.Send(Mid.CmdGetCalculatorInputData, string.Join(";", myTPFileName, sheetName, row, col));
-            return Tuple.Create((string)ret["CalcName"], (string)ret["InputName"], (string)ret["Value"], (string)ret["LookupName"],
-                (string)ret["Description"], Strings(ret, "Values"), Strings(ret, "FileValues"));
+            ExcelData sheet = GetSheetDataByName(sheetName);
+            bool inGrid = sheet.RowCnt > 1 && col <= sheet.ColCnt;
+            string path = inGrid ? Convert.ToString(sheet.Data[0, 1]) : "", input = inGrid ? Convert.ToString(sheet.Data[1, col - 1]) : "";
+            List<object[]> rows = Rows(myTP.Send(Mid.CmdGetCalcInputDefinitionData, path)).Where(r => Convert.ToString(r[0]) == input).ToList();
+            return Tuple.Create(path.Split('.').Last(), input, Convert.ToString(inGrid && row <= sheet.RowCnt ? sheet.Data[row - 1, col - 1] : null),
+                Convert.ToString(rows.Select(r => r[2]).FirstOrDefault()), Convert.ToString(rows.Select(r => r[1]).FirstOrDefault()),
+                rows.Where(r => r[3] != null).Select(r => Convert.ToString(r[3])).ToList(), rows.Where(r => r[4] != null).Select(r => Convert.ToString(r[4], System.Globalization.CultureInfo.InvariantCulture)).ToList());
         }
         #endregion
 
@@ -364,12 +384,18 @@ namespace TruePlanningXLBrain
             WriteHeaders(Constants.SheetIdTemporalCO, new[] { NameHeader }.Concat(myPrefs.selTemporalInputs.Values.Select(t => t.Name)).ToList());
         }
 
-        /// <summary>One sheet a selected calculator, named after it, with Calculator in A1.</summary>
+        /// <summary>
+        /// One sheet a selected calculator, named after it, with Calculator and its path in row 1
+        /// and Name and its inputs in row 2.
+        /// </summary>
         public void CreateCalculatorSheets()
         {
             foreach (CalculatorSelection calc in myPrefs.selCalculators.Values)
             {
                 WriteHeaders(calc.Name, new List<string> { Constants.SheetIdCalculator, calc.FullPath });
+                List<string> inputs = new[] { NameHeader }.Concat(Rows(myTP.Send(Mid.CmdGetCalcInputDefinitionData, calc.FullPath)).Select(r => Convert.ToString(r[0])).Distinct()).ToList();
+                Worksheet sheet = FindSheet(calc.Name);
+                for (int c = 0; c < inputs.Count; c++) sheet.Cells[2, c + 1].Value2 = inputs[c];
             }
         }
 
@@ -381,12 +407,22 @@ namespace TruePlanningXLBrain
             ExcelData current = GetSheetDataByName(Constants.SheetIdCostObject);
             List<string> headers = Enumerable.Range(0, current.ColCnt).Select(c => Convert.ToString(current.Data[0, c])).ToList();
             JObject names = myTP.Send(Mid.CmdGetAttributeData, myTPFileName);
-            foreach (JToken t in names["Grid"].Where(t => (int)t[1] == 0))
+            int nameCol = Strings(names, "Headers").IndexOf(NameHeader);
+            foreach (JToken t in names["Grid"].Where(t => (int)t[1] == nameCol))
             {
                 sheet.Cells[(int)t[0] + 2, headers.IndexOf(NameHeader) + 1].Value2 = (string)t[2];
             }
             if (updateInputs) FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeInput).Where(headers.Contains).ToList(), Mid.CmdGetInputSubset);
             FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeMetric).Where(headers.Contains).ToList(), Mid.CmdGetMetricSubset);
+            // The Monte Carlo optimizer's columns: a run of the project's uncertainty.
+            List<string> mc = SelectedNames(Constants.SheetIdMCOptimizerData).Where(headers.Contains).ToList();
+            if (mc.Count == 0) return;
+            JObject results = myTP.Send(Mid.CmdGetMCOptimizerData, myTPFileName);
+            List<string> columns = Strings(results, "Headers");
+            foreach (JToken t in results["Grid"].Where(t => mc.Contains(columns[(int)t[1]])))
+            {
+                sheet.Cells[(int)t[0] + 2, headers.IndexOf(columns[(int)t[1]]) + 1].Value2 = t[2].ToObject<object>();
+            }
         }
 
         public void FillExcelFromPreferences()
@@ -420,9 +456,10 @@ namespace TruePlanningXLBrain
         public List<int> FindMCOptimizerColumnsInInpMetData() =>
             myPrefs.selectedImpMet.Values.Select((s, i) => new { s, i }).Where(x => x.s.Type == Constants.SheetIdMCOptimizerData).Select(x => x.i).ToList();
 
+        /// <summary>The input and metric columns followed by the MC optimizer's (its view's columns, which need no project).</summary>
         public List<List<string>> AddMCOptimizerColumnstoInpMetData(List<List<string>> inpMetData)
         {
-            List<string> names = Strings(myTP.Send(Mid.CmdGetMCOptimizerData, myTPFileName), "Headers");
+            List<string> names = Strings(myTP.Send(Mid.CmdGetMCOptimizerData, ""), "Headers");
             return inpMetData.Concat(names.Select(n => new List<string> { n, Constants.SheetIdMCOptimizerData, n })).ToList();
         }
 
@@ -436,14 +473,16 @@ namespace TruePlanningXLBrain
             return Strings(myTP.Send(command, myTPFileName), "Headers");
         }
 
+        /// <summary>The favourite report for the cost object of that row of the Cost Objects sheet: its headers, then its rows.</summary>
         public object[,] GetReport(string favoriteName, int row)
         {
             JObject answer = myTP.Send(Mid.CmdGetReportData, string.Join(";", myTPFileName, favoriteName, row - 2));
             List<string> headers = Strings(answer, "Headers");
-            object[,] ret = new object[(int?)answer["RowCnt"] ?? 0, headers.Count];
+            object[,] ret = new object[((int?)answer["RowCnt"] ?? 0) + 1, headers.Count];
+            for (int c = 0; c < headers.Count; c++) ret[0, c] = headers[c];
             foreach (JToken t in answer["Grid"] ?? new JArray())
             {
-                ret[(int)t[0], (int)t[1]] = t[2].ToObject<object>();
+                ret[(int)t[0] + 1, (int)t[1]] = t[2].ToObject<object>();
             }
             return ret;
         }
@@ -514,6 +553,14 @@ namespace TruePlanningXLBrain
                 for (int c = 0; c < grid.GetLength(1); c++)
                     if (grid[r, c] != null) tuples.Add(new JArray(r, c, JToken.FromObject(grid[r, c])));
             return new JObject { ["RowCnt"] = grid.GetLength(0), ["TupleCnt"] = tuples.Count, ["Grid"] = tuples };
+        }
+
+        /// <summary>The rows of a grid answer, a cell an entry (null where the grid has none).</summary>
+        private static List<object[]> Rows(JObject answer)
+        {
+            List<object[]> rows = Enumerable.Range(0, (int)answer["RowCnt"]).Select(r => new object[answer["Headers"].Count()]).ToList();
+            foreach (JToken t in answer["Grid"]) rows[(int)t[0]][(int)t[1]] = t[2].ToObject<object>();
+            return rows;
         }
 
         private static List<string> Strings(JObject msg, string name) =>
