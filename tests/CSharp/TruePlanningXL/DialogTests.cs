@@ -136,10 +136,25 @@ namespace Program.Tests.TruePlanningXL
         }
 
         [Fact]
-        public void CalculatorsAndTemporalsCheckedInTheSelectorsAreStored()
+        public void CheckedCalculatorGetsItsSheetWhereLookupPutsTheChosenValue()
         {
             Answer(f => Check(f, "Hardware Component.Weight.Weight Calculator"));
             Assert.True(Host.ClickButton("btn_SelCalculators"));
+            Answer(f => Check(f, "Input~!~Weight"));
+            Api.OpenProject(MakeProject(), false, null, null);
+            ((Worksheet)Host.Application.ActiveWorkbook.Worksheets["Weight Calculator"]).Activate();
+            Host.ChangeCells("A3", "Antenna");
+            ((Worksheet)Host.Application.ActiveSheet).Range["B3"].Select();
+            Answer(f => Find<ComboBox>(f).SelectedItem = "Steel");
+
+            Assert.True(Host.ClickButton("btn_calcLookup"));
+
+            Assert.Equal("7.85", Convert.ToString(Api.GetSheetData("Weight Calculator")[2, 1]));
+        }
+
+        [Fact]
+        public void TemporalUncheckedInTheSelectorIsDropped()
+        {
             Api.LaunchTemporalSelector();
             Api.SelectTemporals_SelectForAdd("Hardware~!~Weight~!~Weight");
             Api.SelectTemporals_Add();
@@ -151,13 +166,27 @@ namespace Program.Tests.TruePlanningXL
                 wasChecked = list.GetItemChecked(list.Items.IndexOf("Hardware~!~Weight~!~Weight"));
                 list.SetItemChecked(0, false);
             });
+
             Assert.True(Host.ClickButton("btn_SelTemporals"));
 
-            Api.LaunchCalculatorSelector();
-            Assert.Equal(new object[,] { { "Hardware Component.Weight.Weight Calculator" } }, Api.SelectCalculators_GetSelectedCalculators());
             Assert.True(wasChecked);
             Api.LaunchTemporalSelector();
             Assert.Empty(Api.SelectTemporals_GetSelectedTemporals());
+        }
+
+        [Fact]
+        public void FavoriteReportNamedInTheDialogGetsItsOwnSheet()
+        {
+            Answer(f => Check(f, "Metric~!~Estimated Cost"));
+            Api.OpenProject(MakeProject(), false, null, null);
+            Api.Calculate();
+            Answer(f => Find<TextBox>(f).Text = "Cost by Activity");
+
+            ((ThisAddIn)Host.AddIn).GetMainVM().FavoritesReport(Host.Application.ActiveWorkbook.Name, 3);
+
+            object[,] report = Api.GetSheetData("Cost by Activity");
+            Assert.Equal(new object[] { "Activity", "Labor Hours", "Cost" }, new[] { report[0, 0], report[0, 1], report[0, 2] });
+            Assert.Equal(4, report.GetLength(0));
         }
 
         [Fact]

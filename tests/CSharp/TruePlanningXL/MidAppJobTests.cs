@@ -188,6 +188,7 @@ namespace Program.Tests.TruePlanningXL
                 host.ChangeCells("A3", "Antenna");
 
                 vm.SetIsAPI(true);
+                DialogTests.Answer(f => { });
                 vm.LookupCalcValues(wb.Name, "Weight Calculator", 3, 2);
                 vm.LookupCalcValues(wb.Name, "Weight Calculator", 3, 3);
 
