@@ -373,7 +373,7 @@ namespace TruePlanningXLBrain
         /// <summary>As CreateCOSheets with every input of the project before the selected metrics.</summary>
         public void CreateCOSheetAllInputs()
         {
-            List<string> all = Strings(myTP.Send(Mid.CmdGetAllInputHeaders, myTPFileName), "Headers");
+            List<string> all = GetCatalog(TPXLConstants.InputTypeInput);
             WriteCostObjectHeaders(all.Concat(SelectedNames(TPXLConstants.InputTypeMetric)).ToList());
         }
 
@@ -470,8 +470,14 @@ namespace TruePlanningXLBrain
         {
             string command = type == TPXLConstants.InputTypeMetric ? Mid.CmdGetAllMetricHeaders
                 : type == TPXLConstants.CalculatorType ? Mid.CmdGetCalcDefData : Mid.CmdGetAllInputHeaders;
-            return Strings(myTP.Send(command, myTPFileName), "Headers");
+            List<string> names = Strings(myTP.Send(command, myTPFileName), "Headers").Except(IdentityColumns).ToList();
+            return type == TPXLConstants.InputTypeTemporal
+                ? names.Select(n => string.Join("~!~", TPXLConstants.InputTypeTemporal, TPXLConstants.InputTypeInput, n)).ToList()
+                : names;
         }
+
+        /// <summary>The columns that start TruePlanning's input and metric views: they name the cost object, they aren't inputs or metrics.</summary>
+        private static readonly string[] IdentityColumns = { "Indent", "Row", "Name", "Cost Object Name", "WorksheetSetName" };
 
         /// <summary>The favourite report for the cost object of that row of the Cost Objects sheet: its headers, then its rows.</summary>
         public object[,] GetReport(string favoriteName, int row)

@@ -153,25 +153,28 @@ namespace Program.Tests.TruePlanningXL
         }
 
         [Fact]
-        public void TemporalUncheckedInTheSelectorIsDropped()
+        public void TemporalCheckedFromTheCatalogIsKeptAndUncheckedIsDropped()
         {
             Api.LaunchTemporalSelector();
             Api.SelectTemporals_SelectForAdd("Hardware~!~Weight~!~Weight");
             Api.SelectTemporals_Add();
             Api.SelectTemporals_OK();
+            Api.OpenProject(MakeProject(), false, null, null);
             bool wasChecked = false;
             Answer(f =>
             {
                 CheckedListBox list = Find<CheckedListBox>(f);
                 wasChecked = list.GetItemChecked(list.Items.IndexOf("Hardware~!~Weight~!~Weight"));
                 list.SetItemChecked(0, false);
+                Assert.DoesNotContain("Temporal~!~Input~!~Row", list.Items.Cast<string>());
+                Check(f, "Temporal~!~Input~!~Quantity");
             });
 
             Assert.True(Host.ClickButton("btn_SelTemporals"));
 
             Assert.True(wasChecked);
             Api.LaunchTemporalSelector();
-            Assert.Empty(Api.SelectTemporals_GetSelectedTemporals());
+            Assert.Equal(new object[,] { { "Temporal~!~Input~!~Quantity" } }, Api.SelectTemporals_GetSelectedTemporals());
         }
 
         [Fact]
