@@ -4,7 +4,6 @@ using System.IO;
 using System.Linq;
 using Microsoft.Office.Interop.Excel;
 using Microsoft.Office.Tools.Excel;
-using Microsoft.Win32;
 using TruePlanningXLAddin;
 using TrueViewerLib;
 using Xunit;
@@ -17,35 +16,8 @@ namespace Program.Tests.TruePlanningXL
     /// stand-in through TPMidApp_16_2.
     /// </summary>
     [Collection("TruePlanningXL add-in")]
-    public class AddInJobTests : IDisposable
+    public class AddInJobTests : AddInTests
     {
-        readonly string Dir = Path.Combine(Path.GetTempPath(), "tpxl-" + Guid.NewGuid().ToString("N"));
-        const string RegPath = "SOFTWARE\\PRICE Systems";
-        readonly object OldDataPath;
-
-        /// <summary>The add-in keeps its preferences in the folder that TruePlanning's registry key names.</summary>
-        public AddInJobTests()
-        {
-            // Excel loads the add-in once a process, each test anew: the ribbons kept of the last one go.
-            typeof(ThisAddIn).Assembly.GetType("TruePlanningXLAddin.Globals")
-                .GetField("ribbons", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
-            Directory.CreateDirectory(Dir);
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
-            {
-                OldDataPath = key.GetValue("AppDataPath");
-                key.SetValue("AppDataPath", Dir);
-            }
-        }
-
-        public void Dispose()
-        {
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
-            {
-                if (OldDataPath == null) key.DeleteValue("AppDataPath", false); else key.SetValue("AppDataPath", OldDataPath);
-            }
-            try { Directory.Delete(Dir, true); } catch (IOException) { }
-        }
-
         /// <summary>A project with an assembly "Array" holding a hardware component "Antenna" of that weight.</summary>
         string MakeProject(string name, double weight)
         {

@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using Microsoft.Office.Interop.Excel;
 using Microsoft.Office.Tools.Excel;
 using Microsoft.Office.Tools.Ribbon;
-using Microsoft.Win32;
 using TruePlanningXLAddin;
 using TruePlanningXLDomain;
 using TruePlanningXLVM.ViewModels;
@@ -18,38 +17,23 @@ namespace Program.Tests.TruePlanningXL
     /// The add-in's dialogs, opened from the ribbon or the main view model and answered as a user
     /// would, with the effect each job has after OK.
     /// </summary>
-    public class DialogTests : IDisposable
+    public class DialogTests : AddInTests
     {
-        readonly string Dir = Path.Combine(Path.GetTempPath(), "tpxl-" + Guid.NewGuid().ToString("N"));
-        const string RegPath = "SOFTWARE\\PRICE Systems";
-        readonly object OldDataPath;
         readonly ExcelAddInHost Host;
         readonly ITPXLApi Api;
 
-        /// <summary>The add-in keeps its preferences in the folder that TruePlanning's registry key names; Excel loads it with one workbook open.</summary>
+        /// <summary>Excel loads the add-in with one workbook open.</summary>
         public DialogTests()
         {
-            typeof(ThisAddIn).Assembly.GetType("TruePlanningXLAddin.Globals")
-                .GetField("ribbons", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
-            Directory.CreateDirectory(Dir);
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
-            {
-                OldDataPath = key.GetValue("AppDataPath");
-                key.SetValue("AppDataPath", Dir);
-            }
             Host = new ExcelAddInHost(typeof(ThisAddIn));
             Host.NewWorkbook();
             Api = (ITPXLApi)Host.AutomationObject;
         }
 
-        public void Dispose()
+        public override void Dispose()
         {
             Host.Dispose();
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
-            {
-                if (OldDataPath == null) key.DeleteValue("AppDataPath", false); else key.SetValue("AppDataPath", OldDataPath);
-            }
-            try { Directory.Delete(Dir, true); } catch (IOException) { }
+            base.Dispose();
         }
 
         /// <summary>Answers the next dialog once it shows: set does what the user does in it, then OK is pressed.</summary>

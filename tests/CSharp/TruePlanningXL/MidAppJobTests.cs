@@ -4,7 +4,6 @@ using System.IO;
 using System.Linq;
 using Microsoft.Office.Interop.Excel;
 using Microsoft.Office.Tools.Excel;
-using Microsoft.Win32;
 using TruePlanningXLAddin;
 using TruePlanningXLVM.ViewModels;
 using Xunit;
@@ -17,33 +16,8 @@ namespace Program.Tests.TruePlanningXL
     /// calculator lookup views, done through MainViewModel as the add-in joins it.
     /// </summary>
     [Collection("TruePlanningXL add-in")]
-    public class MidAppJobTests : IDisposable
+    public class MidAppJobTests : AddInTests
     {
-        readonly string Dir = Path.Combine(Path.GetTempPath(), "tpxl-" + Guid.NewGuid().ToString("N"));
-        const string RegPath = "SOFTWARE\\PRICE Systems";
-        readonly object OldDataPath;
-
-        public MidAppJobTests()
-        {
-            typeof(ThisAddIn).Assembly.GetType("TruePlanningXLAddin.Globals")
-                .GetField("ribbons", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
-            Directory.CreateDirectory(Dir);
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
-            {
-                OldDataPath = key.GetValue("AppDataPath");
-                key.SetValue("AppDataPath", Dir);
-            }
-        }
-
-        public void Dispose()
-        {
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(RegPath))
-            {
-                if (OldDataPath == null) key.DeleteValue("AppDataPath", false); else key.SetValue("AppDataPath", OldDataPath);
-            }
-            try { Directory.Delete(Dir, true); } catch (IOException) { }
-        }
-
         /// <summary>A project "Radar": assembly "Array" holding hardware "Antenna" of weight 100, up to 50 % heavier.</summary>
         string MakeProject()
         {
