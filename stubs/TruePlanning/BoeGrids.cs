@@ -75,7 +75,7 @@ namespace TruePlanningStandIn
                         ["InputDiff"] = new JObject
                         {
                             ["inputDiffData"] = new JArray(from co in cos from i in co.Inputs.List
-                                                           where !i.Definition.IsTemporal && Convert.ToString(i.Value) != Convert.ToString(i.DefaultValue)
+                                                           where i.IsChanged
                                                            select new JObject
                                                            {
                                                                ["row"] = (cos.IndexOf(co) + 1).ToString(CultureInfo.InvariantCulture), ["costObjectName"] = co.Name, ["inputName"] = i.Name,

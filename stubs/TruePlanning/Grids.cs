@@ -59,7 +59,7 @@ namespace TruePlanningStandIn
                     // Each input whose value differs from its definition's default.
                     d.Columns = new[] { "Element", "Id", "Cost Object Type", "Input", "Value", "Default Value" };
                     foreach (CostObject c in cos)
-                        foreach (Input i in c.Inputs.List.Where(i => !i.Definition.IsTemporal && Convert.ToString(i.Value) != Convert.ToString(i.DefaultValue)))
+                        foreach (Input i in c.Inputs.List.Where(i => i.IsChanged))
                             d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name, i.Name, i.Value, i.DefaultValue });
                     break;
                 case "CProjectEscalationDataEngine":

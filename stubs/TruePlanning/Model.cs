@@ -162,6 +162,8 @@ namespace TruePlanningStandIn
         /// <summary>Over-time values come out as COM hands arrays over: object[].</summary>
         public object Value { get { return value is Array ? ((Array)value).Cast<object>().ToArray() : value; } set { this.value = value; } }
         public object DefaultValue { get { return Definition.DefaultValue; } }
+        /// <summary>A value set apart from the definition's default (the input diff views list these).</summary>
+        public bool IsChanged { get { return !Definition.IsTemporal && Convert.ToString(Value) != Convert.ToString(DefaultValue); } }
         public bool IsInherited { get; set; }
         public bool IsInheritanceAvailable { get { return true; } }
         public string Note { get; set; }
