@@ -93,7 +93,9 @@ Namespace WorkspaceSuite
                 End SyncLock
                 Thread.Sleep(100)
             Next
-            Assert.Contains(100D, listener.Percents)
+            SyncLock listener.Percents
+                Assert.Contains(100D, listener.Percents)
+            End SyncLock
         End Sub
 
         <Fact>
