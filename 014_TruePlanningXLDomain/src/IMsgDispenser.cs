@@ -19,8 +19,8 @@ namespace TruePlanningXLDomain
         void LogMsg(string msg);
         void SendErrMsg(string inMsg, string inDetail);
         /// <summary>
-        /// True when the handler of AskYesNoEvent answered yes.
+        /// Returns nothing, so no yes/no answer is available from the call itself.
         /// </summary>
-        bool AskYesNo(String inMsg);
+        void AskYesNo(String inMsg);
     }
 }

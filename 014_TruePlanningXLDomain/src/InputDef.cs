@@ -50,7 +50,6 @@ namespace TruePlanningXLDomain {
             foreach(string s in iV.Units) {
                 Units.Add(s);
             }
-            Calculators = new List<string>(iV.Calculators);
         }
 
         public int AllowZero { get; set; }

@@ -40,15 +40,12 @@ namespace TruePlanningXLDomain {
                 ErrorMsgEvent(this, new MsgDispencer_DisplayTwoPartMsgEventArgs(inMsg, inDetail));
             }
         }
-        public bool AskYesNo(string inMsg) {
-            // Reset before every prompt; the handler answers through the event's IsYes.
+        public void AskYesNo(string inMsg) {
+            // Reset before every prompt. Nothing in this class sets it to true.
             isYes = false;
             if(AskYesNoEvent != null) {
-                MsgDispenser_DisplayMsgEventArgs e = new MsgDispenser_DisplayMsgEventArgs(inMsg);
-                AskYesNoEvent(this, e);
-                isYes = e.IsYes;
+                AskYesNoEvent(this, new MsgDispenser_DisplayMsgEventArgs(inMsg));
             }
-            return isYes;
         }
     }
 }

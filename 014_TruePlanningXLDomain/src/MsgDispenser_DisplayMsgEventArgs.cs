@@ -6,8 +6,6 @@ namespace TruePlanningXLDomain {
     /// </summary>
     public class MsgDispenser_DisplayMsgEventArgs : EventArgs {
         public string msg;
-        /// <summary>The answer of an AskYesNoEvent handler.</summary>
-        public bool IsYes;
         public MsgDispenser_DisplayMsgEventArgs(string inMsg) {
             msg = inMsg;
         }

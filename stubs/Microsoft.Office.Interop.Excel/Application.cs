@@ -20,8 +20,6 @@ namespace Microsoft.Office.Interop.Excel
         dynamic Selection { get; }
         int SheetsInNewWorkbook { get; set; }
         bool Visible { get; set; }
-        bool DisplayAlerts { get; set; }
-        bool ScreenUpdating { get; set; }
         string Path { get; }
         void Quit();
     }
@@ -63,8 +61,6 @@ namespace Microsoft.Office.Interop.Excel
         public Range ActiveCell => ((WorksheetClass)(object)ActiveSheet)?.SelectionOrA1().TopLeft;
         public int SheetsInNewWorkbook { get; set; } = 1;
         public bool Visible { get; set; }
-        public bool DisplayAlerts { get; set; } = true;
-        public bool ScreenUpdating { get; set; } = true;
 
         /// <summary>The folder of the running program stands for Excel's install folder.</summary>
         public string Path => AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/', '\\');

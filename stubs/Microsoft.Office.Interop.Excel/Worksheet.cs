@@ -32,7 +32,6 @@ namespace Microsoft.Office.Interop.Excel
             object AllowFormattingRows = null, object AllowInsertingColumns = null, object AllowInsertingRows = null,
             object AllowInsertingHyperlinks = null, object AllowDeletingColumns = null, object AllowDeletingRows = null,
             object AllowSorting = null, object AllowFiltering = null, object AllowUsingPivotTables = null);
-        void Unprotect(object Password = null);
     }
 
     public interface Worksheet : _Worksheet
@@ -146,18 +145,6 @@ namespace Microsoft.Office.Interop.Excel
             else
             {
                 Xl.Protect();
-            }
-        }
-
-        public void Unprotect(object Password = null)
-        {
-            if (Password is string password)
-            {
-                Xl.Unprotect(password);
-            }
-            else
-            {
-                Xl.Unprotect();
             }
         }
 

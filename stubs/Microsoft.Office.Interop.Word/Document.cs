@@ -21,8 +21,7 @@ namespace Microsoft.Office.Interop.Word
 
         public string Name => "Microsoft Word";
         public Documents Documents => documents;
-        public Document ActiveDocument => documents.List.LastOrDefault();
-        public Window ActiveWindow => ((DocumentClass)ActiveDocument)?.Window;
+        public Window ActiveWindow => ((DocumentClass)documents.List.LastOrDefault())?.Window;
         public bool Visible { get; set; }
 
         public void Quit([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument)
@@ -63,7 +62,6 @@ namespace Microsoft.Office.Interop.Word
         {
             this.app = app;
             FullName = name;
-            Bookmarks = new BookmarksClass(this);
             Window = new WindowClass(this);
             Body.Blocks.Add(new Para());
         }
@@ -87,7 +85,6 @@ namespace Microsoft.Office.Interop.Word
         public Paragraphs Paragraphs => new ParagraphsClass(this, Body);
         public Tables Tables => new TablesClass(this, Body);
         public TablesOfContents TablesOfContents => new TablesOfContentsClass(this);
-        public Bookmarks Bookmarks { get; }
         public PageSetup PageSetup { get; } = new PageSetupClass();
 
         public Range Range([Optional] ref object Start, [Optional] ref object End) => Content;

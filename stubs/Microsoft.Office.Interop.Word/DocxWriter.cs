@@ -138,12 +138,6 @@ namespace Microsoft.Office.Interop.Word
             }
 
             var para = new W.Paragraph(props);
-            int id = 0;
-            foreach (var name in p.Bookmarks)
-            {
-                para.Append(new BookmarkStart { Name = name, Id = (++id + p.GetHashCode() % 100000).ToString() });
-            }
-
             OpenXmlElement target = para;
             if (p.Link != null)
             {
@@ -167,12 +161,6 @@ namespace Microsoft.Office.Interop.Word
                 {
                     target.Append(r);
                 }
-            }
-
-            id = 0;
-            foreach (var name in p.Bookmarks)
-            {
-                para.Append(new BookmarkEnd { Id = (++id + p.GetHashCode() % 100000).ToString() });
             }
 
             return para;

@@ -39,7 +39,6 @@ namespace Microsoft.Office.Interop.Word
     {
         string Name { get; }
         Documents Documents { get; }
-        Document ActiveDocument { get; }
         Window ActiveWindow { get; }
         bool Visible { get; set; }
         void Quit([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
@@ -69,7 +68,6 @@ namespace Microsoft.Office.Interop.Word
         Paragraphs Paragraphs { get; }
         Tables Tables { get; }
         TablesOfContents TablesOfContents { get; }
-        Bookmarks Bookmarks { get; }
         PageSetup PageSetup { get; }
         Range Range([Optional] ref object Start, [Optional] ref object End);
         void SaveAs([Optional] ref object FileName, [Optional] ref object FileFormat, [Optional] ref object LockComments, [Optional] ref object Password,
@@ -100,12 +98,10 @@ namespace Microsoft.Office.Interop.Word
         InlineShapes InlineShapes { get; }
         Tables Tables { get; }
         Hyperlinks Hyperlinks { get; }
-        Bookmarks Bookmarks { get; }
         Shading Shading { get; }
         object Style { get; set; }
         void InsertBreak([Optional] ref object Type);
         void InsertParagraphAfter();
-        void InsertAfter(string Text);
     }
 
     [ComImport, Guid("00020957-0000-0000-C000-000000000046")]
@@ -233,21 +229,6 @@ namespace Microsoft.Office.Interop.Word
     {
         Range Range { get; }
         void Update();
-    }
-
-    [ComImport, Guid("00020967-0000-0000-C000-000000000046")]
-    public interface Bookmarks : IEnumerable
-    {
-        int Count { get; }
-        bool Exists(string Name);
-        Bookmark Add(string Name, [Optional] ref object Range);
-    }
-
-    [ComImport, Guid("00020968-0000-0000-C000-000000000046")]
-    public interface Bookmark
-    {
-        string Name { get; }
-        Range Range { get; }
     }
 
     [ComImport, Guid("0002099C-0000-0000-C000-000000000046")]

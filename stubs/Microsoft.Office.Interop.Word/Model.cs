@@ -28,7 +28,6 @@ namespace Microsoft.Office.Interop.Word
         public float? SpaceBefore;
         public WdLineSpacing? LineSpacing;
         public WdColor? Shading;
-        public readonly List<string> Bookmarks = new List<string>();
         public HyperlinkClass Link;
 
         public string Text => string.Concat(Runs.Select(r => r.Text));
@@ -162,7 +161,6 @@ namespace Microsoft.Office.Interop.Word
         public InlineShapes InlineShapes => new InlineShapesClass(this);
         public Tables Tables => new TablesClass(doc, story);
         public Hyperlinks Hyperlinks => new HyperlinksClass(this);
-        public Bookmarks Bookmarks => doc.Bookmarks;
         public Shading Shading => new ShadingClass(Covered);
 
         public object Style
@@ -188,12 +186,6 @@ namespace Microsoft.Office.Interop.Word
         public void InsertParagraphAfter()
         {
             story.Blocks.Insert(InsertIndex(), new Para());
-        }
-
-        public void InsertAfter(string Text)
-        {
-            var p = para ?? story.LastPara();
-            p.Runs.Add(new Run { Text = Text });
         }
 
         private int InsertIndex() => para != null && !cell ? story.IndexAfter(para) : table != null ? story.IndexAfter(null) : story.Blocks.Count;
@@ -647,38 +639,6 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public IEnumerator GetEnumerator() => doc.Tocs.ToList().GetEnumerator();
-    }
-
-    internal sealed class BookmarkClass : Bookmark
-    {
-        public string Name { get; set; }
-        public Range Range { get; set; }
-    }
-
-    internal sealed class BookmarksClass : Bookmarks
-    {
-        private readonly List<BookmarkClass> list = new List<BookmarkClass>();
-        private readonly DocumentClass doc;
-
-        public BookmarksClass(DocumentClass doc)
-        {
-            this.doc = doc;
-        }
-
-        public int Count => list.Count;
-        public bool Exists(string Name) => list.Any(b => b.Name == Name);
-
-        public Bookmark Add(string Name, [Optional] ref object Range)
-        {
-            var r = Range as RangeClass ?? (RangeClass)doc.Content;
-            var p = r.Anchor ?? r.Covered.First();
-            p.Bookmarks.Add(Name);
-            var b = new BookmarkClass { Name = Name, Range = r };
-            list.Add(b);
-            return b;
-        }
-
-        public IEnumerator GetEnumerator() => list.ToList().GetEnumerator();
     }
 
     internal sealed class HyperlinkClass : Hyperlink

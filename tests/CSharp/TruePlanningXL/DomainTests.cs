@@ -89,27 +89,5 @@ namespace Program.Tests.TruePlanningXL
             var input = new InputDef { Name = name, DataTypeString = type, IsTemporal = temporal };
             Assert.Equal(header, input.GetFindingsHeader());
         }
-
-        [Fact]
-        public void CopiedInputKeepsItsOwnCalculators()
-        {
-            var input = new InputDef { Name = "Weight" };
-            input.Calculators.Add("Mass Calculator");
-            var copy = new InputDef(input);
-            copy.Calculators.Add("Other");
-
-            Assert.Equal(new List<string> { "Mass Calculator", "Other" }, copy.Calculators);
-            Assert.Single(input.Calculators);
-        }
-
-        [Fact]
-        public void AskYesNoReturnsTheHandlersAnswer()
-        {
-            var msg = new MsgDispenser();
-            Assert.False(msg.AskYesNo("Save?"));
-            msg.AskYesNoEvent += (s, e) => e.IsYes = e.msg == "Save?";
-            Assert.True(msg.AskYesNo("Save?"));
-            Assert.False(msg.AskYesNo("Quit?"));
-        }
     }
 }
