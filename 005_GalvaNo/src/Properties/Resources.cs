@@ -5,7 +5,7 @@ namespace GalvaNo.Properties
     /// <summary>
     /// The part's images. The first commit ships none of them, so each is a blank placeholder of
     /// its kind: the template preview and the searching animation are plain bitmaps, the search
-    /// and stop-search buttons take a transparent icon (Blank.ico).
+    /// and stop-search buttons take a plain filled square (Blank.ico), so the buttons are seen.
     /// </summary>
     internal static class Resources
     {
