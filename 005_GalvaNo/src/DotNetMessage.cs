@@ -6,7 +6,7 @@ namespace GalvaNo
     /// <summary>
     /// Messages from the control back to its native host. The host hands in, through
     /// SetAdapterDllPtr, the address of its callback: void __stdcall (int message, int param,
-    /// const wchar_t* templatePath).
+    /// const wchar_t* path).
     /// </summary>
     public static class DotNetMessage
     {
@@ -14,9 +14,16 @@ namespace GalvaNo
         public const int DOTNETMESSAGE_CANCEL = 1;
         public const int DOTNETMESSAGE_NEW_USELOCAL = 2;
         public const int DOTNETMESSAGE_NEW_USEDOWNLOADED = 3;
+        /// <summary>
+        /// A project chosen on the File page's Open page: param is the Globals.PLACESWITCH it
+        /// was chosen from, path the place string of Globals.ConstructComputerPlaceString for a
+        /// recent project or a file on the computer, the connection's name for the database,
+        /// and "" for adding a place.
+        /// </summary>
+        public const int DOTNETMESSAGE_OPEN = 4;
 
         [UnmanagedFunctionPointer(CallingConvention.StdCall, CharSet = CharSet.Unicode)]
-        public delegate void MessageBackCallback(int message, int param, string templatePath);
+        public delegate void MessageBackCallback(int message, int param, string path);
 
         public delegate void DisposeResourceHandler();
 
@@ -33,12 +40,17 @@ namespace GalvaNo
         /// </summary>
         public static void SendMessageBack(int message, int param, Template template)
         {
-            Globals.MasterControlMessage = new MasterControlMessage() { Message = message, Param = param, Template = template };
+            SendMessageBack(message, param, template == null ? "" : template.LocalPath ?? "", template);
+        }
+
+        public static void SendMessageBack(int message, int param, string path, Template template)
+        {
+            Globals.MasterControlMessage = new MasterControlMessage() { Message = message, Param = param, Path = path, Template = template };
 
             if (AdapterDllPtr != IntPtr.Zero)
             {
                 MessageBackCallback callback = (MessageBackCallback)Marshal.GetDelegateForFunctionPointer(AdapterDllPtr, typeof(MessageBackCallback));
-                callback(message, param, template == null ? "" : template.LocalPath ?? "");
+                callback(message, param, path);
             }
         }
 

@@ -44,10 +44,14 @@ namespace GalvaNoHost
             MasterControl control = new MasterControl();
             HostForm form = new HostForm(control);
 
-            _callback = (message, param, templatePath) =>
+            _callback = (message, param, path) =>
             {
-                Console.WriteLine("Message back: " + message + " " + templatePath);
-                form.Close();
+                Console.WriteLine("Message back: " + message + " " + param + " " + path);
+                // A project chosen to open comes as a place string, whose fields the client splits.
+                if (message == DotNetMessage.DOTNETMESSAGE_OPEN && path.Contains(Globals.PlaceSeparator))
+                    Console.WriteLine("Open: " + String.Join(" | ", path.Split(new[] { Globals.PlaceSeparator }, StringSplitOptions.None)));
+                // Closed once the control's own click is done, as the client does after the call returns.
+                form.BeginInvoke((Action)form.Close);
             };
             control.SetAdapterDllPtr(Marshal.GetFunctionPointerForDelegate(_callback));
             // The client hands in its resource DLL; this host's module has no string table, so the

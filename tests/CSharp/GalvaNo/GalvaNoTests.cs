@@ -324,6 +324,61 @@ namespace Program.Tests.GalvaNo
         }
 
         [Fact]
+        public void OpenPageListsTheRecentProjectsAndConnectionsAndHandsTheChosenOneBack()
+        {
+            string truePlanningKey = ClientKey.Substring(0, ClientKey.IndexOf(@"\Client"));
+            string recentKey = ClientKey + @"\Workspace\MRU_List\Recent_Projects";
+            string cost = Path.Combine(Folder, "Bids", "Cost Study.tpprj");
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(recentKey))
+            {
+                key.SetValue("File1", Path.Combine(Folder, "Radar.tpprj"));
+                key.SetValue("File2", cost);
+            }
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(truePlanningKey + @"\Connections\A"))
+                key.SetValue("ConnectionName", "Estimates Server");
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(truePlanningKey + @"\Connections\B"))
+                key.SetValue("ConnectionName", "");
+            try
+            {
+                using (Form form = Host("FileMasterControl"))
+                {
+                    ListView list = Find<ListView>(form).Single();
+                    Assert.Equal(new[] { "Cost Study", "Radar" }, list.Items.Cast<ListViewItem>().Select(i => i.Text).OrderBy(t => t));
+                    list.Items.Cast<ListViewItem>().Single(i => i.Text == "Cost Study").Selected = true;
+                    MasterOf(form).EnterKeyPressed();
+                    Assert.Equal(new[] { DotNetMessage.DOTNETMESSAGE_OPEN + " " + cost + Globals.PlaceSeparator + "Computer" + Globals.PlaceSeparator + Path.Combine(Folder, "Bids") + Globals.PlaceSeparator + "Cost Study.tpprj" }, Messages);
+
+                    // The database place lists the named connections.
+                    Messages.Clear();
+                    Find<Button>(form).Single(b => b.Text == "Database").PerformClick();
+                    Assert.Equal(new[] { "Estimates Server" }, list.Items.Cast<ListViewItem>().Select(i => i.Text));
+                    list.Items[0].Selected = true;
+                    MasterOf(form).EnterKeyPressed();
+                    Assert.Equal(new[] { DotNetMessage.DOTNETMESSAGE_OPEN + " Estimates Server" }, Messages);
+                }
+            }
+            finally
+            {
+                Registry.CurrentUser.DeleteSubKeyTree(recentKey, false);
+                Registry.CurrentUser.DeleteSubKeyTree(truePlanningKey + @"\Connections", false);
+            }
+        }
+
+        [Fact]
+        public void SearchButtonsShowAVisibleImage()
+        {
+            using (Form form = Host("StartMasterControl"))
+            {
+                Button start = Find<Button>(Find<StartControl>(form).Single()).Single(b => b.Name == "buttonSearch");
+                Button search = Find<Button>(Search(form, new Selection("Aircraft", ""))).Single(b => b.Name == "buttonSearch");
+                foreach (Button button in new[] { start, search })
+                {
+                    Assert.Equal(255, new System.Drawing.Bitmap(button.Image).GetPixel(button.Image.Width / 2, button.Image.Height / 2).A);
+                }
+            }
+        }
+
+        [Fact]
         public void CheckForUpdatesNamesTheNewerUpdateAndRelease()
         {
             string list = Path.Combine(S3StandIn.Bucket("ustemplates"), "UpdateAndReleaseInfo.txt");
