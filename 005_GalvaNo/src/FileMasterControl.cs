@@ -161,7 +161,6 @@ namespace GalvaNo
             _buttonBrowse.Visible = place == Globals.PLACESWITCH.COMPUTER;
             _listViewOpen.Items.Clear();
 
-            List<string> folders = new List<string>();
             if (place == Globals.PLACESWITCH.DATABASE)
             {
                 foreach (string connectionName in Globals.GetConnectionNameList())
@@ -170,6 +169,7 @@ namespace GalvaNo
                 }
                 return;
             }
+            List<string> folders = new List<string>();
             foreach (string path in Globals.GetRecentProjects())
             {
                 if (place == Globals.PLACESWITCH.RECENTPROJECTS)
