@@ -152,8 +152,9 @@ Friend Class FileWrapper
         mZip.Save()
     End Sub
 
-    ''' <summary>The items in the folder or archive; with recursive, those of its subfolders too.</summary>
+    ''' <summary>The items in the folder or archive (a file holds none); with recursive, those of its subfolders too.</summary>
     Public Function GetFileSystemItems(ByVal recursive As Boolean) As FileSystemItem()
+        If Not HasWorkingFolder Then Return New FileSystemItem() {}
         Return Folder.GetItems(recursive)
     End Function
 

@@ -162,6 +162,8 @@ Public Class Packager
 		If source Is Nothing Then
 			If type = SourceTypeEnum.File Then
 				source = New FileSource(path, name)
+				' Nothing on disk to tell the type from: a new file, made when it is committed.
+				If Not Util.[Enum].IsDefined(source.Type) Then source = New FileSource(path, name, type)
 			Else
 				source = New FileSource(path, name, type)
 			End If

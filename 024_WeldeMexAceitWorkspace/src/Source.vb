@@ -81,11 +81,11 @@ Public Enum SourceTypeEnum
 
     File = 3
 
-    ''' <summary>The names Librarian uses: a library package is an archive, a directory a folder, a text file a file.</summary>
+    ''' <summary>The names Librarian uses: a library package is an archive, a directory (or the folder an inflation library keeps its sets in) a folder, a text file a file.</summary>
     Package = Archive
     Library = Archive
     Executable = Archive
-    PathTypePair = Archive
+    PathTypePair = Folder
     Directory = Folder
     TextFile = File
     Path = File
@@ -441,12 +441,13 @@ Partial Public Class FileSource
         Set(ByVal value As KeyBase)
             If TypeOf value Is PasswordKey Then
                 ' Passwords reach the wrapper only for archives and archived files. Other key
-                ' types are only stored.
-                If mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived) Then
+                ' types are only stored, and so is any key of a source not bound yet: binding
+                ' hands an archive its stored keys.
+                If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
                     mFileWrapper.ZipDecryptionPassword = CType(value, PasswordKey).Password
                 End If
             ElseIf value Is Nothing Then
-                If mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived) Then
+                If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
                     mFileWrapper.ZipDecryptionPassword = String.Empty
                 End If
             End If
@@ -475,7 +476,7 @@ Partial Public Class FileSource
                 mEncryptionDisabled = False
 
                 If TypeOf value Is PasswordKey Then
-                    If mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived) Then
+                    If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
                         mFileWrapper.ZipEncryptionPassword = CType(value, PasswordKey).Password
                     End If
                 End If
@@ -492,7 +493,7 @@ Partial Public Class FileSource
                 mEncryptionDisabled = True
                 mEncryptionKey = Nothing
 
-                If mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived) Then
+                If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
                     mFileWrapper.ZipEncryptionPassword = String.Empty
                 End If
             End If

@@ -411,6 +411,7 @@ Public Class AcesFile
                     newEntry.CatalogID = oldEntry.CatalogID
                     newEntry.Size = oldEntry.Size
                     newEntry.Status = FileStatusEnum.NewFile
+                    newEntry.HasModified = True
                     ' [get associated entry raw bytes and store it in modified folder] //
                     Dim SourceStream As New FileStream(mWorkingFilePath, FileMode.Open, FileAccess.Read)
                     ' A packet stored in the container is copied byte for byte, still encoded,

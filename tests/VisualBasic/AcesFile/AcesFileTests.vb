@@ -54,6 +54,20 @@ Namespace AcesFile
         End Sub
 
         <Fact>
+        Public Sub AFileRenamedAfterItWasSavedIsKeptByTheNextSave()
+            Dim sessionPath As String = MakeSession("renamed.aces", "")
+            Dim session = mLibrary.Open(sessionPath, "")
+            Assert.True(session.RenameFile("readme.txt", "history.txt"))
+            Assert.True(session.Save())
+            mLibrary.Close(sessionPath)
+
+            Dim reopened = mLibrary.Open(sessionPath, "")
+            Assert.Equal(New String() {"history.txt", "model.xml"}, reopened.FileList.OrderBy(Function(n) n).ToArray())
+            Assert.Equal("attached notes", Encoding.UTF8.GetString(reopened.GetData("history.txt")))
+            mLibrary.Close(sessionPath)
+        End Sub
+
+        <Fact>
         Public Sub RefusesAWrongPassword()
             Dim sessionPath As String = MakeSession("locked.aces", "secret")
             Dim reopened = mLibrary.Open(sessionPath, "guess")

@@ -52,6 +52,30 @@ Namespace LibrarianSuite
         End Sub
 
         <Fact>
+        Public Sub ANewInflationSetAddedToTheUsersLibraryIsSavedIntoCustomZip()
+            Dim user As String = Path.Combine(mFolder, "User")
+            Directory.CreateDirectory(user)
+            Using zip As New Ionic.Zip.ZipFile()
+                zip.AddEntry("Inflation/Mine.appropriations", Text.Encoding.UTF8.GetBytes(MakeSetXml(1804, "OMN")))
+                zip.Save(Path.Combine(user, "Custom.zip"))
+            End Using
+            Dim inflation = DirectCast(New AceitLibrarian(New Packager(), Nothing, user).Libraries(0).Libraries(0).Libraries(0), InflationLibrary)
+            Dim army As New AppropriationSet() With {.Name = "Army", .Table = "Army Indices"}
+            Dim rdt As New Appropriation(army.Appropriations) With {.Name = "RDT&E", .Code = 2040, .Term = "RDTE", .BaseYear = 2022}
+            rdt.InflationRates.Add(New InflationRates(2022) With {.Compound = 1.0, .Composite = 1.01})
+            rdt.InflationRates.Add(New InflationRates(2023) With {.Compound = 1.04, .Composite = 1.05})
+            army.Appropriations.Add(rdt)
+            inflation.InflationSets.Add(army)
+            inflation.Commit()
+
+            Dim reloaded = DirectCast(New AceitLibrarian(New Packager(), Nothing, user).Libraries(0).Libraries(0).Libraries(0), InflationLibrary)
+            Dim names = reloaded.InflationSets.Cast(Of InflationSet)().Select(Function(s) s.Name).OrderBy(Function(n) n).ToArray()
+            Assert.Equal(New String() {"Army", "Mine"}, names)
+            Dim saved = DirectCast(reloaded.InflationSets.Cast(Of InflationSet)().First(Function(s) s.Name = "Army"), AppropriationSet)
+            Assert.Equal(104.0, saved.Appropriations(0).Inflate(100, 2022, 2023, InflationMethodEnum.ByToBy), 6)
+        End Sub
+
+        <Fact>
         Public Sub InflatesThroughTheActiveInflationTablesOfTheLibraries()
             Dim system As String = Path.Combine(mFolder, "System")
             Directory.CreateDirectory(Path.Combine(system, "Inflation"))

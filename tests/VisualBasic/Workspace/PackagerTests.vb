@@ -114,10 +114,33 @@ Namespace WorkspaceSuite
         End Sub
 
         <Fact>
-        Public Sub AMissingSourceHasNoData()
+        Public Sub TakesAPasswordBeforeAnythingIsRead()
+            Dim zipPath As String = MakeZip("vault.zip", "open sesame")
+            Dim archive As FileSource = mPackager.Open(zipPath, SourceTypeEnum.Archive)
+            archive.DecryptionKey = New PasswordKey("user", Date.Now, "open sesame")
+            Assert.Equal("launch codes", Child(archive, "secret.txt").GetData(TextEncodingEnum.UTF8))
+        End Sub
+
+        <Fact>
+        Public Sub CreatesANewFile()
+            Dim fullName As String = Path.Combine(mFolder, "estimate.txt")
+            Dim created As FileSource = mPackager.Open(fullName)
+            created.SetData("radar 125.5", TextEncodingEnum.UTF8)
+            created.Commit(False)
+            Assert.Equal("radar 125.5", New Packager().Open(fullName).GetData(TextEncodingEnum.UTF8))
+        End Sub
+
+        <Fact>
+        Public Sub AFileHasNoChildren()
+            File.WriteAllText(Path.Combine(mFolder, "notes.txt"), "notes")
+            Assert.Empty(mPackager.Open(Path.Combine(mFolder, "notes.txt")).Children)
+        End Sub
+
+        <Fact>
+        Public Sub AMissingFileCannotBeReadAndAFolderHasNoDataOfItsOwn()
             Dim missing As FileSource = mPackager.Open(Path.Combine(mFolder, "missing.txt"))
             Assert.Equal(TriState.UseDefault, missing.IsArchived)
-            Assert.Equal(DataStatusEnum.NotApplicable, missing.GetDataStatus())
+            Assert.Equal(DataStatusEnum.Error, missing.GetDataStatus())
             Assert.Equal(DataStatusEnum.NotApplicable, mPackager.Open(mFolder, SourceTypeEnum.Folder).GetDataStatus())
         End Sub
 
