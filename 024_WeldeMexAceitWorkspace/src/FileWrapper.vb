@@ -102,8 +102,12 @@ Friend Class FileWrapper
         file.WriteAllBytes(bytes)
     End Sub
 
-    ''' <summary>The file's bytes; a wrong password for a file inside an archive is refused.</summary>
+    ''' <summary>
+    ''' The file's bytes, Nothing for a file not there yet (a new one); a wrong password for a file
+    ''' inside an archive is refused.
+    ''' </summary>
     Public Function ReadFileBytes() As Byte()
+        If Not mItem.Exists Then Return Nothing
         Try
             Return ReadFileBytes(CType(mItem, AbstractFile))
         Catch ex As InvalidDecryptionPasswordException

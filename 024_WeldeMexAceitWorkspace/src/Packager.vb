@@ -162,8 +162,9 @@ Public Class Packager
 		If source Is Nothing Then
 			If type = SourceTypeEnum.File Then
 				source = New FileSource(path, name)
-				' Nothing on disk to tell the type from: a new file, made when it is committed.
-				If Not Util.[Enum].IsDefined(source.Type) Then source = New FileSource(path, name, type)
+				' Nothing on disk to tell the type from: a new file, typed by its extension as it will
+				' be once it is there, and made when it is committed.
+				If Not Util.[Enum].IsDefined(source.Type) Then source = New FileSource(path, name, FileSource.GetFileType(Util.Files.GetExtension(name)))
 			Else
 				source = New FileSource(path, name, type)
 			End If

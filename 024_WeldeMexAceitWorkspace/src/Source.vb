@@ -236,7 +236,7 @@ Partial Public Class FileSource
     ''' Option Compare Text makes these comparisons ignore case, so "Data.ZIP" yields Archive.
     ''' Any other extension is treated as a plain file.
     ''' </summary>
-    Private Shared Function GetFileType(ByVal extension As String) As SourceTypeEnum
+    Friend Shared Function GetFileType(ByVal extension As String) As SourceTypeEnum
         If extension = "aceit" OrElse extension = "zip" OrElse _
             extension = "definitions" OrElse extension = "archive" OrElse extension = "attachments" Then
             Return SourceTypeEnum.Archive
@@ -562,7 +562,8 @@ Partial Public Class FileSource
     ''' </summary>
     Public Function GetDataStatus() As DataStatusEnum Implements IFileSource.GetDataStatus
         Try
-            GetData()
+            Dim data As Byte() = GetData()
+            If data Is Nothing OrElse data.Length = 0 Then Return DataStatusEnum.None
             Return DataStatusEnum.HasData
         Catch ex As InvalidPasswordException
             Return DataStatusEnum.PasswordRequired
@@ -575,7 +576,7 @@ Partial Public Class FileSource
 
     ''' <summary>
     ''' The first read is cached. Later calls return the same array until Revert or SetData
-    ''' replaces it. Returns Nothing when no wrapper can be bound.
+    ''' replaces it. Returns Nothing when no wrapper can be bound or the file is not there yet.
     ''' </summary>
     Public Overrides Function GetData() As Byte() Implements IFileSource.GetBytes
         If mType = SourceTypeEnum.File Then

@@ -70,11 +70,10 @@ Module Program
         Dim zipPath As String = Path.Combine(folder, "library.zip")
         Dim packager As New Packager()
         Dim archive As FileSource = packager.Open(zipPath, SourceTypeEnum.Archive)
-        ' The archive takes its key once it is bound to its file, which reading its children does.
-        Console.WriteLine("New archive {0}: {1} files", Path.GetFileName(zipPath), archive.Children.Count)
         archive.EncryptionKey = New PasswordKey("example", Date.Now, "open sesame")
         archive.Open("rates.xml", SourceTypeEnum.File).SetData("<rates year=""2024"" />", TextEncodingEnum.UTF8)
         archive.Commit(False)
+        Console.WriteLine("New archive {0}: {1} files", Path.GetFileName(zipPath), archive.Children.Count)
 
         Dim reopened As FileSource = New Packager().Open(zipPath, SourceTypeEnum.Archive)
         Dim rates As FileSource = FileSource.FindFileSource(reopened.Children, "rates.xml", SourceTypeEnum.File)

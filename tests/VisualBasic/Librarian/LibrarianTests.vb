@@ -52,25 +52,24 @@ Namespace LibrarianSuite
         End Sub
 
         <Fact>
-        Public Sub ANewInflationSetAddedToTheUsersLibraryIsSavedIntoCustomZip()
-            Dim user As String = Path.Combine(mFolder, "User")
-            Directory.CreateDirectory(user)
-            Using zip As New Ionic.Zip.ZipFile()
-                zip.AddEntry("Inflation/Mine.appropriations", Text.Encoding.UTF8.GetBytes(MakeSetXml(1804, "OMN")))
-                zip.Save(Path.Combine(user, "Custom.zip"))
-            End Using
-            Dim inflation = DirectCast(New AceitLibrarian(New Packager(), Nothing, user).Libraries(0).Libraries(0).Libraries(0), InflationLibrary)
+        Public Sub NewInflationSetsAddedToALibraryAreSaved()
+            Dim folder As String = Path.Combine(mFolder, "Shared")
+            Directory.CreateDirectory(Path.Combine(folder, "Inflation"))
+            File.WriteAllText(Path.Combine(folder, "Inflation", "Navy.appropriations"), MakeSetXml(1506, "APN"))
+            Dim inflation = DirectCast(New AceitLibrarian(New Packager(), folder).Libraries(0).Libraries(0), InflationLibrary)
             Dim army As New AppropriationSet() With {.Name = "Army", .Table = "Army Indices"}
             Dim rdt As New Appropriation(army.Appropriations) With {.Name = "RDT&E", .Code = 2040, .Term = "RDTE", .BaseYear = 2022}
             rdt.InflationRates.Add(New InflationRates(2022) With {.Compound = 1.0, .Composite = 1.01})
             rdt.InflationRates.Add(New InflationRates(2023) With {.Compound = 1.04, .Composite = 1.05})
             army.Appropriations.Add(rdt)
             inflation.InflationSets.Add(army)
+            ' A set still empty has no file to read yet.
+            inflation.InflationSets.Add(New DiscountSet("Rates to come", Nothing, Nothing))
             inflation.Commit()
 
-            Dim reloaded = DirectCast(New AceitLibrarian(New Packager(), Nothing, user).Libraries(0).Libraries(0).Libraries(0), InflationLibrary)
+            Dim reloaded = DirectCast(New AceitLibrarian(New Packager(), folder).Libraries(0).Libraries(0), InflationLibrary)
             Dim names = reloaded.InflationSets.Cast(Of InflationSet)().Select(Function(s) s.Name).OrderBy(Function(n) n).ToArray()
-            Assert.Equal(New String() {"Army", "Mine"}, names)
+            Assert.Equal(New String() {"Army", "Navy", "Rates to come"}, names)
             Dim saved = DirectCast(reloaded.InflationSets.Cast(Of InflationSet)().First(Function(s) s.Name = "Army"), AppropriationSet)
             Assert.Equal(104.0, saved.Appropriations(0).Inflate(100, 2022, 2023, InflationMethodEnum.ByToBy), 6)
         End Sub

@@ -137,10 +137,10 @@ Namespace WorkspaceSuite
         End Sub
 
         <Fact>
-        Public Sub AMissingFileCannotBeReadAndAFolderHasNoDataOfItsOwn()
+        Public Sub AMissingFileIsEmptyAndAFolderHasNoDataOfItsOwn()
             Dim missing As FileSource = mPackager.Open(Path.Combine(mFolder, "missing.txt"))
             Assert.Equal(TriState.UseDefault, missing.IsArchived)
-            Assert.Equal(DataStatusEnum.Error, missing.GetDataStatus())
+            Assert.Equal(DataStatusEnum.None, missing.GetDataStatus())
             Assert.Equal(DataStatusEnum.NotApplicable, mPackager.Open(mFolder, SourceTypeEnum.Folder).GetDataStatus())
         End Sub
 
