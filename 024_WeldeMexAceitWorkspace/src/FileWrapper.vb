@@ -102,8 +102,12 @@ Friend Class FileWrapper
         file.WriteAllBytes(bytes)
     End Sub
 
-    ''' <summary>The file's bytes; a wrong password for a file inside an archive is refused.</summary>
+    ''' <summary>
+    ''' The file's bytes, Nothing for a file not there yet (a new one); a wrong password for a file
+    ''' inside an archive is refused.
+    ''' </summary>
     Public Function ReadFileBytes() As Byte()
+        If Not mItem.Exists Then Return Nothing
         Try
             Return ReadFileBytes(CType(mItem, AbstractFile))
         Catch ex As InvalidDecryptionPasswordException
@@ -152,8 +156,9 @@ Friend Class FileWrapper
         mZip.Save()
     End Sub
 
-    ''' <summary>The items in the folder or archive; with recursive, those of its subfolders too.</summary>
+    ''' <summary>The items in the folder or archive (a file holds none); with recursive, those of its subfolders too.</summary>
     Public Function GetFileSystemItems(ByVal recursive As Boolean) As FileSystemItem()
+        If Not HasWorkingFolder Then Return New FileSystemItem() {}
         Return Folder.GetItems(recursive)
     End Function
 

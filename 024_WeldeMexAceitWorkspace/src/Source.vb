@@ -81,11 +81,11 @@ Public Enum SourceTypeEnum
 
     File = 3
 
-    ''' <summary>The names Librarian uses: a library package is an archive, a directory a folder, a text file a file.</summary>
+    ''' <summary>The names Librarian uses: a library package is an archive, a directory (or the folder an inflation library keeps its sets in) a folder, a text file a file.</summary>
     Package = Archive
     Library = Archive
     Executable = Archive
-    PathTypePair = Archive
+    PathTypePair = Folder
     Directory = Folder
     TextFile = File
     Path = File
@@ -236,7 +236,7 @@ Partial Public Class FileSource
     ''' Option Compare Text makes these comparisons ignore case, so "Data.ZIP" yields Archive.
     ''' Any other extension is treated as a plain file.
     ''' </summary>
-    Private Shared Function GetFileType(ByVal extension As String) As SourceTypeEnum
+    Friend Shared Function GetFileType(ByVal extension As String) As SourceTypeEnum
         If extension = "aceit" OrElse extension = "zip" OrElse _
             extension = "definitions" OrElse extension = "archive" OrElse extension = "attachments" Then
             Return SourceTypeEnum.Archive
@@ -441,12 +441,13 @@ Partial Public Class FileSource
         Set(ByVal value As KeyBase)
             If TypeOf value Is PasswordKey Then
                 ' Passwords reach the wrapper only for archives and archived files. Other key
-                ' types are only stored.
-                If mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived) Then
+                ' types are only stored, and so is any key of a source not bound yet: binding
+                ' hands an archive its stored keys.
+                If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
                     mFileWrapper.ZipDecryptionPassword = CType(value, PasswordKey).Password
                 End If
             ElseIf value Is Nothing Then
-                If mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived) Then
+                If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
                     mFileWrapper.ZipDecryptionPassword = String.Empty
                 End If
             End If
@@ -475,7 +476,7 @@ Partial Public Class FileSource
                 mEncryptionDisabled = False
 
                 If TypeOf value Is PasswordKey Then
-                    If mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived) Then
+                    If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
                         mFileWrapper.ZipEncryptionPassword = CType(value, PasswordKey).Password
                     End If
                 End If
@@ -492,7 +493,7 @@ Partial Public Class FileSource
                 mEncryptionDisabled = True
                 mEncryptionKey = Nothing
 
-                If mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived) Then
+                If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
                     mFileWrapper.ZipEncryptionPassword = String.Empty
                 End If
             End If
@@ -561,7 +562,8 @@ Partial Public Class FileSource
     ''' </summary>
     Public Function GetDataStatus() As DataStatusEnum Implements IFileSource.GetDataStatus
         Try
-            GetData()
+            Dim data As Byte() = GetData()
+            If data Is Nothing OrElse data.Length = 0 Then Return DataStatusEnum.None
             Return DataStatusEnum.HasData
         Catch ex As InvalidPasswordException
             Return DataStatusEnum.PasswordRequired
@@ -574,7 +576,7 @@ Partial Public Class FileSource
 
     ''' <summary>
     ''' The first read is cached. Later calls return the same array until Revert or SetData
-    ''' replaces it. Returns Nothing when no wrapper can be bound.
+    ''' replaces it. Returns Nothing when no wrapper can be bound or the file is not there yet.
     ''' </summary>
     Public Overrides Function GetData() As Byte() Implements IFileSource.GetBytes
         If mType = SourceTypeEnum.File Then
