@@ -191,6 +191,8 @@ namespace ValvoVex.Engine.SQLite
                 return;
             }
 
+            // The database's folder may not exist yet, as the dataset folder on a new machine.
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath((string)new SQLiteConnectionStringBuilder(connectionString)["DataSource"])));
             SQLiteConnection connection = new SQLiteConnection(connectionString);
 
             connection.Open();
