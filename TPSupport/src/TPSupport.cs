@@ -1,6 +1,8 @@
 using System;
 using System.Data.SQLite;
+using System.Globalization;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using Microsoft.Win32;
 
@@ -54,8 +56,61 @@ namespace TPSupport
                 using (SQLiteCommand command = new SQLiteCommand(Schema, connection, transaction))
                 {
                     command.ExecuteNonQuery();
+                    AddReferenceData(connection, transaction);
                     transaction.Commit();
                 }
+            }
+        }
+
+        /// <summary>
+        /// Fills the exchange rates, conversion factors and escalations from ReferenceData.csv, one
+        /// Country,Year,ExchangeRate,PriceIndex a line for every year of each country: the rate is
+        /// the currency's units per US dollar, and is the country's conversion factor too; a year's
+        /// escalation is the rise of the price index to the next year, so escalating between two
+        /// years gives the ratio of their indices. The figures are published yearly averages: the
+        /// Federal Reserve's dollars per pound and per euro (G.5A), inverted, and the consumer price
+        /// indices of the BLS (CPI-U, 1982-84 = 100), the ONS (CPI, 2015 = 100) and Destatis (VPI,
+        /// 2020 = 100).
+        /// </summary>
+        private static void AddReferenceData(SQLiteConnection connection, SQLiteTransaction transaction)
+        {
+            string[][] rows;
+            using (StreamReader reader = new StreamReader(typeof(TPSupport).Assembly.GetManifestResourceStream("TPSupport.ReferenceData.csv")))
+            {
+                rows = reader.ReadToEnd().Split(new[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries).Skip(1).Select(line => line.Split(',')).ToArray();
+            }
+            foreach (string[] row in rows)
+            {
+                foreach (string table in new[] { "GlobalExchangeRates", "GlobalCVFactors" })
+                {
+                    Execute(connection, transaction, "INSERT INTO " + table + " SELECT CountryId, $year, $rate FROM Countries WHERE CountryCode = $country",
+                        "$country", row[0], "$year", int.Parse(row[1]), "$rate", double.Parse(row[2], CultureInfo.InvariantCulture));
+                }
+            }
+
+            int[] years = rows.Select(row => int.Parse(row[1])).Distinct().OrderBy(year => year).ToArray();
+            Execute(connection, transaction, "CREATE TABLE GlobalEscalations (EscalationId TEXT, Name TEXT, EnglishName TEXT, CountryId INT, EconomicYear INT, UseAsDefault INT, ReadOnly INT, FiscalStart INT, Source TEXT" +
+                string.Concat(years.Take(years.Length - 1).Select(year => ", Year" + year + " REAL")) + ")");
+            foreach (IGrouping<string, string[]> country in rows.GroupBy(row => row[0]))
+            {
+                double[] index = years.Select(year => double.Parse(country.Single(row => int.Parse(row[1]) == year)[3], CultureInfo.InvariantCulture)).ToArray();
+                object[] parameters = new object[] { "$id", Guid.NewGuid().ToString(), "$country", country.Key, "$year", years[0] }
+                    .Concat(Enumerable.Range(0, years.Length - 1).SelectMany(i => new object[] { "$y" + i, index[i + 1] / index[i] - 1 })).ToArray();
+                Execute(connection, transaction, "INSERT INTO GlobalEscalations SELECT $id, 'Default', 'Default', CountryId, $year, 1, 1, 1, ''" +
+                    string.Concat(Enumerable.Range(0, years.Length - 1).Select(i => ", $y" + i)) + " FROM Countries WHERE CountryCode = $country", parameters);
+            }
+        }
+
+        /// <summary>Runs a statement with its parameters, given as name, value, name, value...</summary>
+        private static void Execute(SQLiteConnection connection, SQLiteTransaction transaction, string sql, params object[] parameters)
+        {
+            using (SQLiteCommand command = new SQLiteCommand(sql, connection, transaction))
+            {
+                for (int i = 0; i < parameters.Length; i += 2)
+                {
+                    command.Parameters.AddWithValue((string)parameters[i], parameters[i + 1]);
+                }
+                command.ExecuteNonQuery();
             }
         }
 
@@ -63,8 +118,8 @@ namespace TPSupport
         {
         }
 
-        // INT columns read back as Int32, which the readers' Field<int> needs. Rates, factors and
-        // escalations are neutral (1, 1, 0): the user's own data replace them.
+        // INT columns read back as Int32, which the readers' Field<int> needs. AddReferenceData
+        // fills the rates, factors and escalations.
         private const string Schema = @"
 CREATE TABLE Countries (CountryId INT PRIMARY KEY, CountryCode TEXT, CountryName TEXT, MSCode INT, CurrencyCode TEXT, CurrencyName TEXT, CurrencySymbol TEXT);
 INSERT INTO Countries VALUES (1, 'US', 'United States', 840, 'USD', 'US Dollar', '$');
@@ -88,13 +143,7 @@ INSERT INTO DataUnitConversions VALUES (7, 1, 'm', 1, '', 1, 'Length');
 INSERT INTO DataUnitConversions VALUES (7, 2, 'ft', 0.3048, '', 0, 'Length');
 INSERT INTO DataUnitConversions VALUES (7, 3, 'km', 1000, '', 0, 'Length');
 CREATE TABLE GlobalExchangeRates (CountryId INT, EconomicYear INT, ExchangeRate REAL);
-INSERT INTO GlobalExchangeRates VALUES (1, 2000, 1), (2, 2000, 1), (3, 2000, 1);
 CREATE TABLE GlobalCVFactors (CountryId INT, EconomicYear INT, CVFactor REAL);
-INSERT INTO GlobalCVFactors VALUES (1, 2000, 1), (2, 2000, 1), (3, 2000, 1);
-CREATE TABLE GlobalEscalations (EscalationId TEXT, Name TEXT, EnglishName TEXT, CountryId INT, EconomicYear INT, UseAsDefault INT, ReadOnly INT, FiscalStart INT, Source TEXT, Year2000 REAL);
-INSERT INTO GlobalEscalations VALUES ('7d3f1b8e-0c52-4c1e-9a55-2f4e8b6a1c01', 'Default', 'Default', 1, 2000, 1, 1, 1, '', 0);
-INSERT INTO GlobalEscalations VALUES ('7d3f1b8e-0c52-4c1e-9a55-2f4e8b6a1c02', 'Default', 'Default', 2, 2000, 1, 1, 1, '', 0);
-INSERT INTO GlobalEscalations VALUES ('7d3f1b8e-0c52-4c1e-9a55-2f4e8b6a1c03', 'Default', 'Default', 3, 2000, 1, 1, 1, '', 0);
 ";
     }
 }

@@ -33,11 +33,6 @@ namespace Program.Tests.EvroRix
             Assert.Equal("", new TPSupport.TPSupport().ConfigureEnvironment("EvroRix"));
             m_connection = new SQLiteConnection("DataSource = " + Path.Combine(m_folder, info.GetTruePlanningName(), "Cache", "Cache"));
             m_connection.Open();
-            // The test's own rates: a pound sterling is 0.8 dollars' worth, UK prices rise 2 % a year.
-            using (SQLiteCommand command = new SQLiteCommand("UPDATE GlobalExchangeRates SET ExchangeRate = 0.8 WHERE CountryId = 2; UPDATE GlobalEscalations SET Year2000 = 0.02 WHERE CountryId = 2", m_connection))
-            {
-                command.ExecuteNonQuery();
-            }
             Connections connections = (Connections)FormatterServices.GetUninitializedObject(typeof(Connections));
             typeof(Connections).GetField("m_sqliteConnection", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(connections, m_connection);
 
@@ -73,10 +68,11 @@ namespace Program.Tests.EvroRix
         [Fact]
         public void CurrencyTakesTheExchangeRateThenTheDestinationEscalation()
         {
-            UnitConversion pounds = Unc("Currency", "$", null, "UK", 2002);
+            UnitConversion pounds = Unc("Currency", "$", null, "UK", 2010);
             m_engine.ConvertUnits(Unc("Currency", "$", 100.0, "US", 2000), pounds);
 
-            Assert.Equal(100 * 0.8 * 1.02 * 1.02, (double)pounds.Value, 9);
+            // ReferenceData.csv: 0.6598 pounds to the dollar in 2000; UK price index 72.6 in 2000, 89.4 in 2010.
+            Assert.Equal(100 * 0.6598 * 89.4 / 72.6, (double)pounds.Value, 9);
         }
 
         [Fact]
