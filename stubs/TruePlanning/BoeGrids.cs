@@ -110,9 +110,10 @@ namespace TruePlanningStandIn
                 int indent = item[0].Count(c => c == '.');
                 nodes.Add(Node(item[0], item[1], indent));
                 int n = wbs.Count(x => x[0].StartsWith(item[0] + ".") && x[0].Count(c => c == '.') == indent + 1);
+                string path = NodePath(mapping, wbs, wbs.IndexOf(item));
                 foreach (var (co, a, r) in resources)
                 {
-                    foreach (WbsMapping m in r.Mappings.Where(m => m.NodePath == item[0]))
+                    foreach (WbsMapping m in r.Mappings.Where(m => m.NodePath == item[0] || m.NodePath == path))
                     {
                         if (!mappedTo.ContainsKey(r)) mappedTo[r] = item[0];
                         JObject node = Node(item[0] + "." + ++n, r.Name, indent + 1);
@@ -273,6 +274,25 @@ namespace TruePlanningStandIn
         private static void Fill(JObject node, params object[] values)
         {
             for (int i = 0; i < MappingFields.Length; i++) node[MappingFields[i]] = values[i] == null ? JValue.CreateNull() : JToken.FromObject(values[i]);
+        }
+
+        /// <summary>
+        /// A WBS element's path as a resource's mapping names it: the WBS, then each level from
+        /// the top down to the element, its id and description, the dots within them escaped
+        /// ("Contract.1 Craft.1\.2 Bus"). A mapping may name the element by its id alone.
+        /// </summary>
+        private static string NodePath(string mapping, List<string[]> wbs, int index)
+        {
+            var levels = new List<string>();
+            int level = int.MaxValue;
+            for (int i = index; i >= 0 && level > 0; i--)
+            {
+                int l = wbs[i][0].Count(c => c == '.');
+                if (l >= level) continue;
+                level = l;
+                levels.Insert(0, (wbs[i][0] + " " + wbs[i][1]).Replace(".", "\\."));
+            }
+            return mapping + "." + string.Join(".", levels);
         }
 
         /// <summary>The cost object's outline number: 1 for the system, 1.2 for its second child.</summary>

@@ -64,7 +64,7 @@ namespace TruePlanningStandIn
         public Items<InputDefinition> GlobalDefinitions { get; set; } = new Items<InputDefinition>();
         public Items<ActivityDefinition> ActivityDefinitions { get; set; }
         /// <summary>The definitions that hold other cost objects.</summary>
-        public bool IsParent { get { return Name == "System Folder" || Name == "Folder" || Name == "Assembly"; } }
+        public bool IsParent { get { return Name == "System Folder" || Name == "Folder" || Name == "Assembly" || Name == "Space System"; } }
     }
 
     public static class Catalog
@@ -77,7 +77,7 @@ namespace TruePlanningStandIn
             new ResourceDefinition { Name = "Material", ResourceType = 1, UnitCost = 0.25 },
         };
 
-        public static readonly string[] MetricNames = { "Total Labor Hours", "Total Cost", "Estimated Cost", "Labor Requirement" };
+        public static readonly string[] MetricNames = { "Total Labor Hours", "Total Cost", "Estimated Cost", "Labor Requirement", "Total Weight" };
 
         public static readonly List<Country> Countries = new List<Country>
         {
@@ -95,6 +95,17 @@ namespace TruePlanningStandIn
             { "Operation and Support", new ActivityDefinition { Name = "Operation and Support", ActivityType = 2, Share = 0.1 } },
         };
 
+        /// <summary>
+        /// The inputs every cost object has ahead of its own: where it operates and its schedule
+        /// dates (empty until set).
+        /// </summary>
+        private static readonly InputDefinition[] Shared =
+        {
+            Choice("Operating Platform", "Ground", "Ground", "Airborne", "Space"),
+            new InputDefinition { Name = "Year of Technology", Id = Id("Year of Technology"), DataType = Date, DefaultValue = string.Empty, Unit = "" },
+            new InputDefinition { Name = "Start Date", Id = Id("Start Date"), DataType = Date, DefaultValue = string.Empty, Unit = "" },
+        };
+
         public static readonly Items<CostObjectDefinition> Definitions = new Items<CostObjectDefinition>(new[]
         {
             Definition("System Folder", new[] { "Development", "Production" },
@@ -110,7 +121,10 @@ namespace TruePlanningStandIn
                 Numeric("New Code Size", 1000, 0, 10000000, "Size Calculator", "Function Points", "Lines Per Point"), Numeric("Adapted Code Size", 0, 0, 10000000),
                 Numeric("Reused Code Size", 0, 0, 10000000), Numeric("Deleted Code Size", 0, 0, 10000000), Numeric("Functional Complexity", 5, 0.5, 50),
                 Choice("Language", "C#", "C#", "C++", "Java")),
+            Definition("Space System", new[] { "Development", "Production", "Operation and Support" },
+                Numeric("Integration Complexity", 1, 0.1, 10)),
         });
+
 
         private static CostObjectDefinition Definition(string name, string[] activities, params InputDefinition[] inputs)
         {
@@ -118,7 +132,7 @@ namespace TruePlanningStandIn
             {
                 Name = name,
                 InternalName = name,
-                InputDefinitions = new Items<InputDefinition>(inputs),
+                InputDefinitions = new Items<InputDefinition>(Shared.Concat(inputs)),
                 ActivityDefinitions = new Items<ActivityDefinition>(activities.Select(a => Activities[a])),
             };
         }

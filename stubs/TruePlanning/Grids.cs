@@ -33,14 +33,48 @@ namespace TruePlanningStandIn
             switch (options.GridType)
             {
                 case "CWorksheetDataViewLogic":
-                    d.Columns = new[] { "Worksheet Set", "Cost Object", "Activity", "Resource", "Resource Type", "Unit Cost", "Activity Multiplier", "Resource Multiplier", "Country" };
+                    // A row per worksheet resource. The labour fields (rate, its unit, fringe,
+                    // overhead, overtime, time worked, availability) are left empty for material,
+                    // and the material burden for labour; the economic base year reads
+                    // month/day/year.
+                    d.Columns = new[] { "Worksheet Set", "Cost Object", "Activity", "Resource", "Resource Type", "Activity Multiplier", "Unit Cost", "Unit Cost Unit",
+                        "Economic Base Year", "Fringe", "Overhead", "Overtime", "Cost Of Money", "Fee Or Profit", "Time Worked", "Time Worked Unit", "Availability",
+                        "Availability Unit", "Resource Multiplier", "Distribution", "General And Administrative", "Material Burden", "Escalation", "Country" };
                     foreach (WorksheetSet s in p.WorksheetSets.List)
                         foreach (WorksheetCostObject c in s.WorksheetCostObjects.List)
                             foreach (WorksheetActivity a in c.WorksheetActivities.List)
                                 foreach (WorksheetResource r in a.WorksheetResources.List)
-                                    d.Rows.Add(new object[] { s.Name, c.Name, a.Name, r.Name, r.ResourceType == 0 ? "Labor" : "Material", r.UnitCost, a.Multiplier, r.Multiplier, s.Country.Name });
+                                {
+                                    bool labor = r.ResourceType == 0;
+                                    Escalation e = r.Escalation ?? s.Escalation;
+                                    DateTime eby = r.EconomicBaseYear != default(DateTime) ? r.EconomicBaseYear : new DateTime(e?.YearOfEconomics ?? p.StartDate.Year, 1, 1);
+                                    object[] row = { s.Name, c.Name, a.Name, r.Name, labor ? "Labor" : "Material", a.Multiplier, r.UnitCost, s.Country.CurrencySymbol + (r.UnitCostUnit == 1 ? "/Year" : "/Hour"),
+                                        eby.ToString("M/d/yyyy", System.Globalization.CultureInfo.InvariantCulture), 0.0, r.Overhead, r.Overtime, r.CostOfMoney, r.FeeOrProfit,
+                                        r.TimeWorked, r.TimeWorkedUnit == 1 ? "Hours Per Week" : "Hours Per Year", r.Availability, r.AvailabilityUnit, r.Multiplier, r.Distribution,
+                                        r.GeneralAndAdministrative, r.MaterialBurden, e?.Name, s.Country.Name };
+                                    foreach (int i in labor ? new[] { 21 } : new[] { 6, 7, 9, 10, 11, 14, 15, 16, 17 }) row[i] = null;
+                                    d.Rows.Add(row);
+                                }
                     break;
                 case "CProjectElementActResDetailDataEngine":
+                    // A row per cost object (its level, row, name and type), then a row per
+                    // activity (name, type, dates) and per resource below it (name, type), each
+                    // with its cost and hours.
+                    d.Columns = new[] { "Indent", "Row", "Name", "Cost Object Name", "Activity Name", "Activity Definition Name", "Activity Type", "Resource Name",
+                        "Resource Definition Name", "Resource Type", "Estimated Cost", "Labor Requirement", "Start Date", "End Date", "Calculated Start Date", "Calculated End Date" };
+                    foreach (CostObject c in cos)
+                    {
+                        d.Rows.Add(Identify(c, 4).Concat(new object[] { null, null, null, null, null, null, c.EstimatedCost, c.LaborRequirement, null, null, null, null }).ToArray());
+                        foreach (Activity a in c.Activities.List)
+                        {
+                            d.Rows.Add(new object[] { null, null, null, null, a.Name, a.Definition.Name, a.Definition.ActivityType, null, null, null, a.EstimatedCost, a.LaborRequirement,
+                                a.StartDate, a.EndDate, a.CalculatedStartDate, a.CalculatedEndDate });
+                            foreach (Resource r in a.Resources.List)
+                                d.Rows.Add(new object[] { null, null, null, null, null, null, null, r.Name, r.Definition.Name, r.Definition.ResourceType == 0 ? "Labor" : "Material",
+                                    r.EstimatedCost, r.LaborRequirement, null, null, null, null });
+                        }
+                    }
+                    break;
                 case "CProjectElementPivotTableDataEngine":
                     d.Columns = new[] { "Element", "Id", "Cost Object Type", "Activity", "Resource", "Resource Type", "Labor Hours", "Cost" };
                     foreach (CostObject c in cos)
@@ -63,9 +97,12 @@ namespace TruePlanningStandIn
                             d.Rows.Add(new object[] { c.Name, c.Id, c.Definition.Name, i.Name, i.Value, i.DefaultValue });
                     break;
                 case "CProjectEscalationDataEngine":
-                    d.Columns = new[] { "Name", "Country", "Year Of Economics", "Start Of Fiscal Year" };
+                    // Then a column per year from 2000 to 2050, headed by the year: the rate of
+                    // escalation from the year before.
+                    int[] years = Enumerable.Range(2000, 51).ToArray();
+                    d.Columns = new[] { "Name", "Country", "Year Of Economics", "Start Of Fiscal Year" }.Concat(years.Select(y => y.ToString())).ToArray();
                     foreach (Escalation e in p.Escalations.List)
-                        d.Rows.Add(new object[] { e.Name, e.Country.Name, e.YearOfEconomics, e.StartOfFiscalYear });
+                        d.Rows.Add(new object[] { e.Name, e.Country.Name, e.YearOfEconomics, e.StartOfFiscalYear }.Concat(years.Select(y => (object)(e.Value(y) / e.Value(y - 1) - 1))).ToArray());
                     break;
                 case "CProjectNoteDataEngine":
                 case "CProjectElementNotesViewEngine":

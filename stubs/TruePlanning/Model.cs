@@ -238,6 +238,7 @@ namespace TruePlanningStandIn
         public int Level { get { return Parent == null ? 0 : Parent.Level + 1; } }
         public double EstimatedCost { get { return Activities.List.Sum(a => a.EstimatedCost) + Children.Sum(c => c.EstimatedCost); } }
         public double LaborRequirement { get { return Activities.List.Sum(a => a.LaborRequirement) + Children.Sum(c => c.LaborRequirement); } }
+        public double TotalWeight { get { return Project.ToDouble(Inputs.ItemByName("Weight")?.Value) * (Inputs.ItemByName("Quantity") == null ? 1 : Project.ToDouble(Inputs.ItemByName("Quantity").Value)) + Children.Sum(c => c.TotalWeight); } }
 
         /// <summary>
         /// Adds a cost object of that definition as the last child (or the next sibling).

@@ -124,12 +124,22 @@ namespace TruePlanningStandIn
                     }
                 }
             }
+            SetMetrics();
+        }
+
+        /// <summary>
+        /// Each cost object's metrics from its resources' results, and its weight: each weight
+        /// times its quantity, its own and those of the cost objects below it.
+        /// </summary>
+        public void SetMetrics()
+        {
             foreach (CostObject co in CostObjects.List)
             {
                 co.Metrics.ItemByName("Total Labor Hours").Value = co.LaborRequirement;
                 co.Metrics.ItemByName("Total Cost").Value = co.EstimatedCost;
                 co.Metrics.ItemByName("Estimated Cost").Value = co.EstimatedCost;
                 co.Metrics.ItemByName("Labor Requirement").Value = co.LaborRequirement;
+                co.Metrics.ItemByName("Total Weight").Value = co.TotalWeight;
             }
         }
 

@@ -1,8 +1,9 @@
 // Stand-in for the TruePlanning application's project file: a .tpprj zip holding XmlProject.xml
 // (project, escalations, worksheet sets, and the cost object tree with its inputs, notes,
-// attributes, activities and resources with their WBS mappings, nested as the tree is; the
-// Project element is the system folder, named by its CustomName, its children the CostObjects),
-// ResourceResults.xlsx (monthly resource costs and hours) and wbsData.xlsx (one sheet per WBS).
+// attributes, activities and resources with their WBS mappings and calculated monthly costs and
+// hours, nested as the tree is; the Project element is the system folder, named by its
+// CustomName, its children the CostObjects), ResourceResults.xlsx (monthly resource costs and
+// hours) and, for a project mapped to WBSs, wbsData.xlsx (one sheet per WBS).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -38,7 +39,7 @@ namespace TruePlanningStandIn
             {
                 zip.AddEntry(XmlName, new XDocument(root).ToString());
                 zip.AddEntry("ResourceResults.xlsx", Results(p));
-                zip.AddEntry("wbsData.xlsx", WbsBook(p));
+                if (p.Wbs.Count > 0) zip.AddEntry("wbsData.xlsx", WbsBook(p));
                 zip.Save(path);
             }
         }
@@ -79,6 +80,8 @@ namespace TruePlanningStandIn
             return new XElement("Activity", new XElement("Name", a.Name),
                 new XElement("ResourcePools", a.Resources.List.Select(r => new XElement("ResourcePool", new XElement("Resources", new XElement("Resource",
                     new XElement("Name", r.Name),
+                    r.EstimatedCostVector == null ? null : new XElement("CostVector", Text(r.EstimatedCostVector)),
+                    r.LaborRequirementVector == null ? null : new XElement("LaborVector", Text(r.LaborRequirementVector)),
                     new XElement("MappingAssignments", r.Mappings.Select(m => new XElement("MappingAssignment", new XElement("MappingNodePath", m.NodePath),
                         new XElement("PercentLabor", m.PercentLabor), new XElement("PercentNonLabor", m.PercentNonLabor))))))))));
         }
@@ -141,9 +144,10 @@ namespace TruePlanningStandIn
                     zip["wbsData.xlsx"].Extract(stream);
                     using (XLWorkbook book = new XLWorkbook(stream))
                         foreach (IXLWorksheet sheet in book.Worksheets)
-                            p.Wbs[sheet.Name] = sheet.RowsUsed().Select(r => new[] { r.Cell(1).GetString(), r.Cell(2).GetString() }).ToList();
+                            p.Wbs[sheet.Name] = sheet.RowsUsed().Skip(1).Select(r => new[] { r.Cell(1).GetString(), r.Cell(2).GetString() }).ToList();
                 }
             }
+            p.SetMetrics();
             return p;
         }
 
@@ -161,7 +165,7 @@ namespace TruePlanningStandIn
                 Input input = co.Inputs.ItemByName((string)i.Attribute("Name"));
                 if (input == null) continue;
                 string value = (string)i.Attribute("Value");
-                input.Value = input.Definition.IsTemporal ? value.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).Select(v => double.Parse(v, CultureInfo.InvariantCulture)).ToArray()
+                input.Value = input.Definition.IsTemporal ? Doubles(value)
                     : input.Definition.DataType == Catalog.Number ? (object)double.Parse(value, CultureInfo.InvariantCulture) : value;
                 input.IsInherited = (bool)i.Attribute("IsInherited");
                 input.Note = (string)i.Attribute("Note");
@@ -190,6 +194,11 @@ namespace TruePlanningStandIn
                         PercentLabor = (double)m.Element("PercentLabor"),
                         PercentNonLabor = (double)m.Element("PercentNonLabor"),
                     }));
+                    if (res == null || r.Element("CostVector") == null) continue;
+                    res.EstimatedCostVector = Doubles((string)r.Element("CostVector"));
+                    res.LaborRequirementVector = Doubles((string)r.Element("LaborVector"));
+                    res.EstimatedCost = res.EstimatedCostVector.Sum();
+                    res.LaborRequirement = res.LaborRequirementVector.Sum();
                 }
             }
             foreach (XElement child in e.Elements("CostObject"))
@@ -200,9 +209,9 @@ namespace TruePlanningStandIn
 
         /// <summary>
         /// Monthly resource costs (sheet ResCosts) and hours (ResLaborRequirements): a row per
-        /// cost object (name in B), per activity (name in C) and per resource (name in D, type in
-        /// G, months from H on under their dates in row 1). Its cost objects are those of the XML,
-        /// counted alike: the system folder's are left out.
+        /// cost object (its level in the tree in A, the system's 0, name in B), per activity (name
+        /// in C) and per resource (name in D, type in G, months from H on under their dates in row
+        /// 1), the system first.
         /// </summary>
         private static byte[] Results(Project p)
         {
@@ -216,8 +225,9 @@ namespace TruePlanningStandIn
                     for (int m = 0; m < months; m++)
                         sheet.Cell(1, 8 + m).Value = p.StartDate.AddMonths(m).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture);
                     int row = 2;
-                    foreach (CostObject co in p.CostObjects.List.Skip(1))
+                    foreach (CostObject co in p.CostObjects.List)
                     {
+                        sheet.Cell(row, 1).Value = co.Level;
                         sheet.Cell(row++, 2).Value = co.Name;
                         foreach (Activity a in co.Activities.List)
                         {
@@ -242,7 +252,7 @@ namespace TruePlanningStandIn
         }
 
         /// <summary>
-        /// One sheet per WBS, ids in column A and descriptions in B.
+        /// One sheet per WBS: a header row, then ids in column A and descriptions in B.
         /// </summary>
         private static byte[] WbsBook(Project p)
         {
@@ -251,13 +261,14 @@ namespace TruePlanningStandIn
                 foreach (KeyValuePair<string, List<string[]>> wbs in p.Wbs)
                 {
                     IXLWorksheet sheet = book.Worksheets.Add(wbs.Key);
+                    sheet.Cell(1, 1).Value = "Id";
+                    sheet.Cell(1, 2).Value = "Description";
                     for (int i = 0; i < wbs.Value.Count; i++)
                     {
-                        sheet.Cell(i + 1, 1).Value = wbs.Value[i][0];
-                        sheet.Cell(i + 1, 2).Value = wbs.Value[i][1];
+                        sheet.Cell(i + 2, 1).Value = wbs.Value[i][0];
+                        sheet.Cell(i + 2, 2).Value = wbs.Value[i][1];
                     }
                 }
-                if (p.Wbs.Count == 0) book.Worksheets.Add("WBS");
                 return Bytes(book);
             }
         }
@@ -280,6 +291,11 @@ namespace TruePlanningStandIn
         {
             if (value is Array) return string.Join(" ", ((Array)value).Cast<object>().Select(d => Convert.ToDouble(d).ToString("R", CultureInfo.InvariantCulture)));
             return Convert.ToString(value, CultureInfo.InvariantCulture);
+        }
+
+        private static double[] Doubles(string text)
+        {
+            return text.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).Select(v => double.Parse(v, CultureInfo.InvariantCulture)).ToArray();
         }
 
         private static string Date(DateTime d)
