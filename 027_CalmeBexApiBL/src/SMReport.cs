@@ -64,74 +64,7 @@ namespace CalmeBexApiBL
             {
                 excelApp = (Excel.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("00024500-0000-0000-C000-000000000046")));
                 if (excelApp == null) throw new Exception("Excel COM object not found or Excel could not be started");
-                excelApp.SheetsInNewWorkbook = 1;
-                xlWorkBook = excelApp.Workbooks.Add(Type.Missing);
-                Excel.Worksheet xlWorkSheet1 = xlWorkBook.Worksheets[1] as Excel.Worksheet;
-                xlWorkSheet1.Name = "Cost Objects";
-                Excel.Worksheet xlWorkSheet = xlWorkBook.ActiveSheet as Excel.Worksheet;
-                Excel.Range oCel = xlWorkSheet.Cells[1, 1] as Excel.Range;
-                Excel.Range oCel1 = xlWorkSheet.Cells[xlWorkSheet.Rows.Count, xlWorkSheet.Columns.Count] as Excel.Range;
-                Excel.Range oRng = xlWorkSheet.get_Range(oCel, oCel1);
-                oRng.Clear();
-                // Rows may differ in length; the widest row sets the width of the block written to
-                // the sheet.
-                int colCount = 0;
-                foreach (List<string> detail in eData)
-                {
-                    if (detail.Count() > colCount) colCount = detail.Count();
-                }
-                int r1 = eData.Count();
-                int c1 = colCount;
-                // The caller always supplies at least the header row, so r1 and c1 are at least 1
-                // here.
-                object[,] data = new object[r1, c1];
-                for (int i = 0; i < r1; i++)
-                {
-                    int x = 0;
-                    while (x < eData[i].Count)
-                    {
-                        data[i, x] = eData[i][x];
-                        x += 1;
-                    }
-                    // Short rows are padded with empty strings so the block is rectangular.
-                    // Example: rows of 3 and 5 cells give a 2x5 array, and the first row gets 2
-                    // empty cells.
-                    int y = 0;
-                    while (y < c1 - eData[i].Count())
-                    {
-                        data[i, eData[i].Count + y] = string.Empty;
-                        y += 1;
-                    }
-                }
-                oCel = xlWorkSheet.Cells[1, 1] as Excel.Range;
-                oCel1 = xlWorkSheet.Cells[r1, c1] as Excel.Range;
-                oRng = xlWorkSheet.get_Range(oCel, oCel1);
-                // The whole block is written in one assignment rather than cell by cell.
-                oRng.Value2 = data;
-                oRng.Columns.AutoFit();
-                // File-time ticks make each run's name unique, so earlier reports are not
-                // overwritten.
-                string timeStamp = DateTime.Now.ToFileTimeUtc().ToString();
-                string fPath = Path.GetDirectoryName(fileName);
-                // The extension is always .xlsx, whatever fileName carried. Example:
-                // C:\out\rep.xls becomes C:\out\rep_<ticks>.xlsx.
-                newFile = fPath + @"\" + Path.GetFileNameWithoutExtension(fileName) + "_" + timeStamp + ".xlsx";
-                // Saves to newFile while closing the workbook.
-                xlWorkBook.Close(true, newFile, missing);
-                if (xlWorkBook != null && Marshal.IsComObject(xlWorkBook))
-                {
-                    Marshal.ReleaseComObject(xlWorkBook);
-                    Marshal.FinalReleaseComObject(xlWorkBook);
-                }
-                if (excelApp != null)
-                {
-                    excelApp.Quit();
-                    if (excelApp != null && Marshal.IsComObject(excelApp))
-                    {
-                        Marshal.ReleaseComObject(excelApp);
-                        Marshal.FinalReleaseComObject(excelApp);
-                    }
-                }
+                newFile = ProcessExcelData(excelApp, eData, fileName, ref xlWorkBook);
             }
             catch (Exception ex)
             {
@@ -155,6 +88,84 @@ namespace CalmeBexApiBL
                     }
                 }
                 throw;
+            }
+            return newFile;
+        }
+
+        /// <summary>
+        /// ProcessExcelData's steps in the Excel application it started: the workbook it adds is
+        /// handed back through xlWorkBook, so that a failure can close it.
+        /// </summary>
+        private string ProcessExcelData(Excel.Application excelApp, List<List<string>> eData, string fileName, ref Excel.Workbook xlWorkBook)
+        {
+            string newFile;
+            excelApp.SheetsInNewWorkbook = 1;
+            xlWorkBook = excelApp.Workbooks.Add(Type.Missing);
+            Excel.Worksheet xlWorkSheet1 = xlWorkBook.Worksheets[1] as Excel.Worksheet;
+            xlWorkSheet1.Name = "Cost Objects";
+            Excel.Worksheet xlWorkSheet = xlWorkBook.ActiveSheet as Excel.Worksheet;
+            Excel.Range oCel = xlWorkSheet.Cells[1, 1] as Excel.Range;
+            Excel.Range oCel1 = xlWorkSheet.Cells[xlWorkSheet.Rows.Count, xlWorkSheet.Columns.Count] as Excel.Range;
+            Excel.Range oRng = xlWorkSheet.get_Range(oCel, oCel1);
+            oRng.Clear();
+            // Rows may differ in length; the widest row sets the width of the block written to
+            // the sheet.
+            int colCount = 0;
+            foreach (List<string> detail in eData)
+            {
+                if (detail.Count() > colCount) colCount = detail.Count();
+            }
+            int r1 = eData.Count();
+            int c1 = colCount;
+            // The caller always supplies at least the header row, so r1 and c1 are at least 1
+            // here.
+            object[,] data = new object[r1, c1];
+            for (int i = 0; i < r1; i++)
+            {
+                int x = 0;
+                while (x < eData[i].Count)
+                {
+                    data[i, x] = eData[i][x];
+                    x += 1;
+                }
+                // Short rows are padded with empty strings so the block is rectangular.
+                // Example: rows of 3 and 5 cells give a 2x5 array, and the first row gets 2
+                // empty cells.
+                int y = 0;
+                while (y < c1 - eData[i].Count())
+                {
+                    data[i, eData[i].Count + y] = string.Empty;
+                    y += 1;
+                }
+            }
+            oCel = xlWorkSheet.Cells[1, 1] as Excel.Range;
+            oCel1 = xlWorkSheet.Cells[r1, c1] as Excel.Range;
+            oRng = xlWorkSheet.get_Range(oCel, oCel1);
+            // The whole block is written in one assignment rather than cell by cell.
+            oRng.Value2 = data;
+            oRng.Columns.AutoFit();
+            // File-time ticks make each run's name unique, so earlier reports are not
+            // overwritten.
+            string timeStamp = DateTime.Now.ToFileTimeUtc().ToString();
+            string fPath = Path.GetDirectoryName(fileName);
+            // The extension is always .xlsx, whatever fileName carried. Example:
+            // C:\out\rep.xls becomes C:\out\rep_<ticks>.xlsx.
+            newFile = fPath + @"\" + Path.GetFileNameWithoutExtension(fileName) + "_" + timeStamp + ".xlsx";
+            // Saves to newFile while closing the workbook.
+            xlWorkBook.Close(true, newFile, missing);
+            if (xlWorkBook != null && Marshal.IsComObject(xlWorkBook))
+            {
+                Marshal.ReleaseComObject(xlWorkBook);
+                Marshal.FinalReleaseComObject(xlWorkBook);
+            }
+            if (excelApp != null)
+            {
+                excelApp.Quit();
+                if (excelApp != null && Marshal.IsComObject(excelApp))
+                {
+                    Marshal.ReleaseComObject(excelApp);
+                    Marshal.FinalReleaseComObject(excelApp);
+                }
             }
             return newFile;
         }

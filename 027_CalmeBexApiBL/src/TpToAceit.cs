@@ -85,9 +85,19 @@ namespace CalmeBexApiBL
         /// </summary>
         public void Run(string tpFileName, string excelOutputFile)
         {
+            ITruePlanningBridge tp = TPBridgeFactory.GetTPBridge(TPBridgeIds.GetCurrentVersion());
+            Run(tpFileName, excelOutputFile, tp.GetWorksheetData(tpFileName));
+        }
+
+        /// <summary>
+        /// Run on the worksheet view that the bridge has read from the project: its rows, columns
+        /// and grid.
+        /// </summary>
+        private void Run(string tpFileName, string excelOutputFile, Tuple<object[,], object[,], object[,]> rawData)
+        {
             GenStatus myStatus = new GenStatus();
             myStatus.GenStatEvent += GenStatusEventHandler;                        
-            ExcelData wsData = GetWorksheetInfo(tpFileName);
+            ExcelData wsData = GetWorksheetInfo(rawData);
             AceitPreferences myAP = new AceitPreferences();
 
             bool bContinueProcessing = true;
@@ -205,9 +215,9 @@ namespace CalmeBexApiBL
             wbsTree.CalcCostResults(allCostData, allCols, D);
             SetStatus("Calculating Hours");
             wbsTree.CalcHoursResults(allHoursData, allCols, D);
-            int totalRows = 0;
-            // The count includes row 0, which is filled with the header below. FillData starts
+            // Row 0 holds the header, filled below, so the count starts at 1: FillData starts
             // writing at row 1.
+            int totalRows = 1;
             wbsTree.GetRowCnt(ref totalRows);
             int keyWordCols = 3; //Name, Total, 
             // Three leading text columns followed by one column per year; for example, 4 years
@@ -423,12 +433,19 @@ namespace CalmeBexApiBL
         /// <summary>
         /// Variant of GenResoureLoadedReport that also writes a summary line for each cost object.
         /// Lines are buffered per cost object, and each buffer is written when the next cost object
-        /// row arrives.
+        /// row arrives, the last one at the end.
         /// </summary>
         public void GenResoureLoadedReportFancy(string tpFileName, string excelOutputFile)
         {
             ITPData tp = new TPData2016SR2();
-            object[,] resTaskData = tp.GetActResData(tpFileName);
+            GenResoureLoadedReportFancy(tp.GetActResData(tpFileName), excelOutputFile);
+        }
+
+        /// <summary>
+        /// The report from the activity/resource grid read from the project, its header in row 0.
+        /// </summary>
+        private void GenResoureLoadedReportFancy(object[,] resTaskData, string excelOutputFile)
+        {
 
             int rowCnt = resTaskData.GetLength(0);
             int colCnt = resTaskData.GetLength(1);
@@ -462,12 +479,21 @@ namespace CalmeBexApiBL
                 DateTime minDate = DateTime.MaxValue;
                 DateTime maxDate = DateTime.MinValue;
              
-                //now iterate through the data
-                for (int curRow = 1; curRow < rowCnt; curRow++)
+                //now iterate through the data; the row past the last closes the last cost object
+                for (int curRow = 1; curRow <= rowCnt; curRow++)
                 {
                     // Row 0 is skipped as the header of the grid.
-                    string val = CO2S(resTaskData, curRow, colCo);
-                    if (!string.IsNullOrEmpty(val))
+                    string val = curRow < rowCnt ? CO2S(resTaskData, curRow, colCo) : null;
+                    // A cost object, an activity or the end closes the activity before it: its
+                    // line takes that activity's dates and the resources gathered under it.
+                    if (!string.IsNullOrEmpty(currentAct) && (curRow == rowCnt || !string.IsNullOrEmpty(val) || !string.IsNullOrEmpty(CO2S(resTaskData, curRow, colAct))))
+                    {
+                        string fancyActName = currentAct.Replace('"', '-');
+                        lines.Add(string.Format("\"{0}\",\"{1}\",\"{2}\",\"{3}\",\"{4}\",\"{5}\",\"Manually Scheduled\"", seqID, currentOutline, fancyActName, actStart, actEnd, currentRes));
+                        seqID++;
+                        currentAct = string.Empty;
+                    }
+                    if (!string.IsNullOrEmpty(val) || curRow == rowCnt)
                     {
                         //we have a CO
                         if (lines.Count() > 0)
@@ -494,6 +520,7 @@ namespace CalmeBexApiBL
                             file.Flush();
                             lines.Clear();
                         }
+                        if (curRow == rowCnt) break;
                         currentCO = val;
                         currentOutline = CO2I(resTaskData, curRow, colOutline);
                         // Recorded before the increment below, so it holds the cost object's own
@@ -519,21 +546,12 @@ namespace CalmeBexApiBL
                             string tStart = GetJustDate(CO2S(resTaskData, curRow, colStart));
                             string tEnd = GetJustDate(CO2S(resTaskData, curRow, colEnd));
                            
-                            // Kept so the enclosing cost object's summary line can reuse the
-                            // latest activity dates.
+                            // Kept for this activity's line, and so the enclosing cost object's
+                            // summary line can reuse the latest activity dates.
                             actStart = tStart;
                             actEnd = tEnd;
 
-                            //stuff out the previous activity, and reset the current res
-                            if (!string.IsNullOrEmpty(currentAct))
-                            {
-                                string fancyActName = currentAct ?? "";
-                                fancyActName = fancyActName.Replace('"', '-');
-                                string theOL = seqToHier[currentOutline - 1].ToString();
-                                string res = string.Format("\"{0}\",\"{1}\",\"{2}\",\"{3}\",\"{4}\",\"{5}\",\"Manually Scheduled\"", seqID, currentOutline, fancyActName, tStart, tEnd, currentRes);
-                                lines.Add(res);
-                                seqID++;
-                            }
+                            //reset the current res
                             currentAct = val;
                             currentRes = string.Empty;
                         }
@@ -580,71 +598,7 @@ namespace CalmeBexApiBL
                 // data.
                 List<TPBOEAct> BOEData = BuildBOEData(attrData, localTempFile);
                 tp.GetInputNoteDescriptionData(tpFileName, ref BOEData, myStatus);
-
-
-                string docDirName = System.IO.Path.GetDirectoryName(excelOutputFile);
-
-                //now build the files -------------------
-                List<string> chartFileNames = new List<string>();
-                int totalChartCnt = BOEData.Count();
-                int chartDex = 0;
-                foreach (TPBOEAct item in BOEData) 
-                {
-                    //first do the condition, if there are no charts, skip it
-                    if (item.ChartInfoList.Count() == 0) continue;
-                    foreach (ChartData item2 in item.ChartInfoList)
-                    {
-                        if (item2.HasData() <= 0) continue;
-                        //get the filename -- notice that the file has # and things that are probably not allowed as a file name, 
-                        //so scrub them out first using .GetInvalidFileNameChars and GetInvalidPathChars()
-                        string invalid = new string(Path.GetInvalidFileNameChars()) + new string(Path.GetInvalidPathChars());
-
-                        foreach(char c in invalid)
-                        {
-                            item2.fileName = item2.fileName.Replace(c.ToString(), "");
-                        }
-
-                        // Rewrites item2.fileName to the full scrubbed path, so later users of the
-                        // chart see the name of the file actually written.
-                        string fileName = Path.Combine(docDirName, item2.fileName);
-                        item2.fileName = fileName;
-                        //make sure if the file exists, we delete it first
-                        if (System.IO.File.Exists(fileName)) System.IO.File.Delete(fileName);
-                        //always add the filename to the list of files created.. that way, when we delete we can use the same list
-                        chartFileNames.Add(fileName);
-                        mySD.CreateChart((object[,])item2.DataPoints, fileName, item2.ChartName, item2.XAxisName, item2.YAxisName);
-                        myMsg.SetStatus("Creating Image: " + fileName);
-                        myStatus.SendStatus(string.Format("Creating Image: {0} {1}/{2}", fileName, chartDex, totalChartCnt));
-                        item2.trendLine = mySD.GetTrendLineEquation((object[,])item2.DataPoints, 2);
-                        chartDex++;
-
-                    }
-                }
-
-                //now that we have everything, we simply need to process the COs
-                WordBridge wb = new WordBridge();
-                List<string> coNames = BOEData.Select(z => z.COName).Distinct().ToList();
-
-                int cnt = 0;
-                int total = coNames.Count();
-                //foreach every CO
-                foreach (string coName in coNames)
-                {
-                    List<TPBOEAct> boeData = BOEData.Where(z => z.COName == coName).ToList();
-
-                    //now we have the items we need, we can gen the file
-                    string fName = cnt.ToString() + ".docx";
-                    string fileName = Path.Combine(docDirName, fName);
-                    myMsg.SetStatus("Creating file: " + fileName);
-                    myStatus.SendStatus(string.Format("Creating file: {0} {1}/{2}", fileName, cnt, total));
-                    
-                    wb.CreateBOE(boeData, fileName);
-                    cnt++;
-                }
-
-
-                myMsg.SetStatus("Processing Complete");
-                myStatus.SendStatus("Processing Complete");
+                WriteBOEReport(BOEData, excelOutputFile, myStatus);
             }
             catch (Exception err)
             {
@@ -655,6 +609,77 @@ namespace CalmeBexApiBL
                 if (!string.IsNullOrEmpty(localTempFile)) DeleteFile(localTempFile);
             }
         } //end GenBOEReport
+
+        /// <summary>
+        /// The BOE report's files from its activity data: a chart image for each chart with data,
+        /// and one .docx per cost object, in the folder of excelOutputFile.
+        /// </summary>
+        private void WriteBOEReport(List<TPBOEAct> BOEData, string excelOutputFile, GenStatus myStatus)
+        {
+            string docDirName = System.IO.Path.GetDirectoryName(excelOutputFile);
+
+            //now build the files -------------------
+            List<string> chartFileNames = new List<string>();
+            int totalChartCnt = BOEData.Count();
+            int chartDex = 0;
+            foreach (TPBOEAct item in BOEData) 
+            {
+                //first do the condition, if there are no charts, skip it
+                if (item.ChartInfoList.Count() == 0) continue;
+                foreach (ChartData item2 in item.ChartInfoList)
+                {
+                    if (item2.HasData() <= 0) continue;
+                    //get the filename -- notice that the file has # and things that are probably not allowed as a file name, 
+                    //so scrub them out first using .GetInvalidFileNameChars and GetInvalidPathChars()
+                    string invalid = new string(Path.GetInvalidFileNameChars()) + new string(Path.GetInvalidPathChars());
+
+                    foreach(char c in invalid)
+                    {
+                        item2.fileName = item2.fileName.Replace(c.ToString(), "");
+                    }
+
+                    // Rewrites item2.fileName to the full scrubbed path, so later users of the
+                    // chart see the name of the file actually written.
+                    string fileName = Path.Combine(docDirName, item2.fileName);
+                    item2.fileName = fileName;
+                    //make sure if the file exists, we delete it first
+                    if (System.IO.File.Exists(fileName)) System.IO.File.Delete(fileName);
+                    //always add the filename to the list of files created.. that way, when we delete we can use the same list
+                    chartFileNames.Add(fileName);
+                    mySD.CreateChart((object[,])item2.DataPoints, fileName, item2.ChartName, item2.XAxisName, item2.YAxisName);
+                    myMsg.SetStatus("Creating Image: " + fileName);
+                    myStatus.SendStatus(string.Format("Creating Image: {0} {1}/{2}", fileName, chartDex, totalChartCnt));
+                    item2.trendLine = mySD.GetTrendLineEquation((object[,])item2.DataPoints, 2);
+                    chartDex++;
+
+                }
+            }
+
+            //now that we have everything, we simply need to process the COs
+            WordBridge wb = new WordBridge();
+            List<string> coNames = BOEData.Select(z => z.COName).Distinct().ToList();
+
+            int cnt = 0;
+            int total = coNames.Count();
+            //foreach every CO
+            foreach (string coName in coNames)
+            {
+                List<TPBOEAct> boeData = BOEData.Where(z => z.COName == coName).ToList();
+
+                //now we have the items we need, we can gen the file
+                string fName = cnt.ToString() + ".docx";
+                string fileName = Path.Combine(docDirName, fName);
+                myMsg.SetStatus("Creating file: " + fileName);
+                myStatus.SendStatus(string.Format("Creating file: {0} {1}/{2}", fileName, cnt, total));
+                
+                wb.CreateBOE(boeData, fileName);
+                cnt++;
+            }
+
+
+            myMsg.SetStatus("Processing Complete");
+            myStatus.SendStatus("Processing Complete");
+        } //end WriteBOEReport
 
         /// <summary>
         /// Reads the fiscal month and the WBS mappings from the project XML. It returns: the summed
@@ -1310,9 +1335,10 @@ namespace CalmeBexApiBL
                                 string dateAsSTr = rawData[dateRow, i].ToString();
                                 if (!DateTime.TryParse(dateAsSTr, out d)) continue;
 
-                                // Month keys look like "2017~!~3". Values falling in the same
+                                // Month keys look like "2017~!~03", the month in two digits so
+                                // that the keys sort in time order. Values falling in the same
                                 // month add up.
-                                string myKey = string.Format("{0}{1}{2}", d.Year, D, d.Month);
+                                string myKey = string.Format("{0}{1}{2:00}", d.Year, D, d.Month);
                                 if (!curRes.Data.ContainsKey(myKey)) curRes.Data.Add(myKey, 0);
                                 curRes.Data[myKey] += dataVal;
                             }
@@ -1798,10 +1824,8 @@ namespace CalmeBexApiBL
         /// entry is a (row, column, value) triple placed one row down. An "Hourly Rate" column is
         /// inserted at index 8, and the listed columns are then dropped.
         /// </summary>
-        private ExcelData GetWorksheetInfo(string tpFileName)
+        private ExcelData GetWorksheetInfo(Tuple<object[,], object[,], object[,]> rawData)
         {
-            ITruePlanningBridge tp = TPBridgeFactory.GetTPBridge(TPBridgeIds.GetCurrentVersion());
-            Tuple<object[,], object[,], object[,]> rawData = tp.GetWorksheetData(tpFileName);
             object[,] labRates = rawData.Item1;
             object[,] nonLabRates = rawData.Item2;
             object[,] rateBridge = rawData.Item3;

@@ -33,7 +33,8 @@ namespace TruePlanningStandIn
             switch (options.GridType)
             {
                 case "CWorksheetDataViewLogic":
-                    // A row per worksheet resource. The labour fields (rate, its unit, fringe,
+                    // A row per worksheet set (its name, escalation and country), then a row per
+                    // worksheet resource of the set. The labour fields (rate, its unit, fringe,
                     // overhead, overtime, time worked, availability) are left empty for material,
                     // and the material burden for labour; the economic base year reads
                     // month/day/year.
@@ -41,6 +42,8 @@ namespace TruePlanningStandIn
                         "Economic Base Year", "Fringe", "Overhead", "Overtime", "Cost Of Money", "Fee Or Profit", "Time Worked", "Time Worked Unit", "Availability",
                         "Availability Unit", "Resource Multiplier", "Distribution", "General And Administrative", "Material Burden", "Escalation", "Country" };
                     foreach (WorksheetSet s in p.WorksheetSets.List)
+                    {
+                        d.Rows.Add(new object[] { s.Name }.Concat(new object[21]).Concat(new object[] { s.Escalation?.Name, s.Country.Name }).ToArray());
                         foreach (WorksheetCostObject c in s.WorksheetCostObjects.List)
                             foreach (WorksheetActivity a in c.WorksheetActivities.List)
                                 foreach (WorksheetResource r in a.WorksheetResources.List)
@@ -55,6 +58,7 @@ namespace TruePlanningStandIn
                                     foreach (int i in labor ? new[] { 21 } : new[] { 6, 7, 9, 10, 11, 14, 15, 16, 17 }) row[i] = null;
                                     d.Rows.Add(row);
                                 }
+                    }
                     break;
                 case "CProjectElementActResDetailDataEngine":
                     // A row per cost object (its level, row, name and type), then a row per

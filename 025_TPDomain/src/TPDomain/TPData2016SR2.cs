@@ -1104,6 +1104,11 @@ namespace TPDomain
             // Uses its own application and project, independent of myApp and myProj, and closes
             // both before returning.
             IApplication appFromFile = (IApplication)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("975FB53E-09B1-46AF-9102-2665275F1BAC")));
+            return GetActResData(appFromFile, fileName);
+        }
+
+        private object[,] GetActResData(IApplication appFromFile, string fileName)
+        {
             Project projFromFile = appFromFile.OpenProject(fileName, Type.Missing, Type.Missing);
             projFromFile.Calculate();
 
@@ -1197,6 +1202,14 @@ namespace TPDomain
         public void GetInputNoteDescriptionData(string fileName, ref List<TPBOEAct> actList, GenStatus inGS)
         {
             myApp = (IApplication)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("975FB53E-09B1-46AF-9102-2665275F1BAC")));
+            GetInputNoteDescriptionDataFromApp(fileName, actList, inGS);
+        }
+
+        /// <summary>
+        /// GetInputNoteDescriptionData in the application that myApp holds.
+        /// </summary>
+        private void GetInputNoteDescriptionDataFromApp(string fileName, List<TPBOEAct> actList, GenStatus inGS)
+        {
             myProj = myApp.OpenProject(fileName, Type.Missing, Type.Missing);
 
             try
@@ -2781,6 +2794,14 @@ namespace TPDomain
         public void CreateAttribute(string fileName, string attrName, string attrType, string attrUnit, string attrValue)
         {
             myApp = (IApplication)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("975FB53E-09B1-46AF-9102-2665275F1BAC")));
+            CreateAttributeInApp(fileName, attrName);
+        }
+
+        /// <summary>
+        /// CreateAttribute in the application that myApp holds.
+        /// </summary>
+        private void CreateAttributeInApp(string fileName, string attrName)
+        {
             myProj = myApp.OpenProject(fileName, Type.Missing, Type.Missing);
 
             //The attribute is created on the first cost Object in the collection - which is the system cost object - and added to the others

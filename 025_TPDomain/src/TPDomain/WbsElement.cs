@@ -269,10 +269,11 @@ namespace TPDomain {
             Level = CalcLevelFromId(Id);
 
             //While this element has children WBS element in the data structure
-            //Add those elements to the children list
-            while(curIndex + 1 < allIds.Count() && CalcLevelFromId(allIds[curIndex + 1]) > this.Level) {
+            //Add those elements to the children list; the top element also takes the top-level
+            //elements after it, each with a path of its own, so that none is left out
+            while(curIndex + 1 < allIds.Count() && (CalcLevelFromId(allIds[curIndex + 1]) > this.Level || (curPath.Length == 0 && CalcLevelFromId(allIds[curIndex + 1]) == this.Level))) {
                 WbsElement child = new WbsElement(inWbsName, myGS);
-                Tuple<WbsElement, int> info = child.BuildTree(data, Path, curIndex, inWbsName);
+                Tuple<WbsElement, int> info = child.BuildTree(data, CalcLevelFromId(allIds[curIndex + 1]) > this.Level ? Path : string.Empty, curIndex, inWbsName);
                 //Next element should be a child WBS Element
                 children.Add(child);
                 
@@ -1039,7 +1040,7 @@ namespace TPDomain {
                             if (r.MonthLabHours.Count() > 0) {
                                 KeyValuePair<string, double> firstElement = r.MonthLabHours.First();
                                 // The start month comes from the first key in the list's sort
-                                // order, e.g. "2024~!~3" becomes "2024-Mar".
+                                // order, e.g. "2024~!~03" becomes "2024-Mar".
                                 string month = this.GetMonthByMonthNum(firstElement.Key);
                           
                                 // Labor rows carry "H" where cost rows leave that field empty.
@@ -1409,15 +1410,15 @@ namespace TPDomain {
         }
 
         /// <summary>
-        /// Key is year, D, month. Example: "2024~!~3" gives "2024-Mar". A month part other than "1"
-        /// to "12", such as "03", leaves the name empty and gives "2024-".
+        /// Key is year, D, month. Example: "2024~!~03" (or "2024~!~3") gives "2024-Mar". A month
+        /// part other than 1 to 12 leaves the name empty and gives "2024-".
         /// </summary>
         private string GetMonthByMonthNum(string inNumbFull) {
             string[] temp = Regex.Split(inNumbFull, D);
             string inNumb = temp[1];
             string res = string.Empty;
             
-            switch (inNumb) {
+            switch (inNumb.TrimStart('0')) {
                 case "1":
                     res = "Jan";
                     break;

@@ -20,8 +20,9 @@ namespace TrueConverter.Engines
             BuildChartXML();
         }
         /// <summary>
-        /// data holds rows of (x, y). Writes an 800 by 800 image to fileName, then appends the
-        /// filled XML and a separator comment to a fixed dump file that grows with every chart.
+        /// data holds rows of (x, y). Writes an 800 by 800 image to fileName, then, where the
+        /// folder C:\ChartOutput is, appends the filled XML and a separator comment to a dump file
+        /// there that grows with every chart.
         /// </summary>
         public void CreateChart(object[,] data, String fileName, String inputName, String xAxisName, String yAxisName)
         {
@@ -30,8 +31,7 @@ namespace TrueConverter.Engines
             string xml = UpdateXML(inputName, xAxisName, yAxisName, data); 
             new PRICEChartLibrary.PRICEChartControl().ExportChartImage(xml, fileName, 800, 800);
 
-            // Throws DirectoryNotFoundException when C:\ChartOutput does not exist, and by then
-            // the image has already been written.
+            if (!Directory.Exists(@"C:\ChartOutput")) return;
             StreamWriter dump = new StreamWriter(@"C:\ChartOutput\xmlDump.xml", true);
             dump.WriteLine(xml);
             dump.WriteLine("<!--***************************************************-->");
