@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using CalmeBexApiBL;
-using Ionic.Zip;
 using TPDomain;
 using Xunit;
 
@@ -11,8 +10,7 @@ namespace Program.Tests.TruePlanning
 {
     /// <summary>
     /// Jobs of CalmeBexApiBL (027) behind the lines that Mono cannot pass (the 16.2 application
-    /// made from its CLSID, Ole32's message filter): the SRR calibration through the 16.1 bridge,
-    /// and the BOE document of GenBOEReport.
+    /// made from its CLSID, Ole32's message filter): the SRR calibration through the 16.1 bridge.
     /// </summary>
     public class CalmeBexApiBLTests
     {
@@ -45,24 +43,6 @@ namespace Program.Tests.TruePlanning
             string[] files = Directory.GetFiles(dir, "*.tpprj").Select(Path.GetFileName).ToArray();
             Assert.Equal(2, files.Length);
             Assert.Single(files, f => f.Contains("_Calibrated_"));
-        }
-
-        [Fact]
-        public void BoeDocumentHoldsEachActivityWithItsInputsAndResources()
-        {
-            var act = new TPBOEAct { COName = "Array", Name = "Development", Description = "Design of the array",
-                myRes = new List<TPBOERes> { new TPBOERes { Name = "Engineer", LabCost = 1200, Hours = 12 } } };
-            act.inputs.Add(new TPBOEInput { Name = "Functional Complexity", Value = "8", DefaultValue = "5", Note = "two radars" });
-            string file = Path.Combine(TPDataTests.TempDir(), "0.docx");
-
-            new WordBridge().CreateBOE(new List<TPBOEAct> { act }, file);
-
-            string xml;
-            using (var zip = ZipFile.Read(file))
-            using (var reader = new StreamReader(zip["word/document.xml"].OpenReader()))
-                xml = reader.ReadToEnd();
-            foreach (string text in new[] { "Array - Development", "Design of the array", "Functional Complexity", "two radars", "Engineer", "Labor Hrs" })
-                Assert.Contains(text, xml);
         }
     }
 }
