@@ -634,8 +634,16 @@ namespace TrueViewerViewModels
         }
         void worker_BulkImportComplete(object sender, RunWorkerCompletedEventArgs e)
         {            
-            this.myEng.SetTaskComplete(true, "Bulk Import Complete");
-            this.myEng.SetStatusMsg("Bulk File Import complete");
+            if (e.Error != null)
+            {
+                this.myEng.LogMsg(string.Format("Error in Bulk Import: {0}", e.Error.ToString()));
+                this.myEng.SetTaskComplete(true, string.Format("Error in Bulk Import: {0}", e.Error.ToString()));
+            }
+            else
+            {
+                this.myEng.SetTaskComplete(true, "Bulk Import Complete");
+                this.myEng.SetStatusMsg("Bulk File Import complete");
+            }
 
             // deregister these so that we don't get duplications of call
             this.worker.DoWork -= new DoWorkEventHandler(this.worker_BulkImport);

@@ -61,6 +61,15 @@ namespace Program.Tests.TrueViewer
         }
 
         [Fact]
+        public void BulkImportOfAMissingFolderIsReportedAsNotFound()
+        {
+            string missing = Path.Combine(Dir, "no such folder");
+            Vm.BulkImport(missing);
+            Gui.WaitForTask();
+            Assert.Contains(missing + " was not found", Gui.CompleteMsg);
+        }
+
+        [Fact]
         public void DatabaseIsDumpedToAFileAndCleared()
         {
             Vm.SingleImport(MakeProjectFile("rover.tpprj", RoverCostObjects));
