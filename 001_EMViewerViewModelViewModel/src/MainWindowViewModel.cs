@@ -325,14 +325,21 @@ namespace EMViewerViewModel.ViewModel
         /// </summary>
         public void ImportWbs(string fileName, bool withMappings)
         {
-            if (withMappings)
+            try
             {
-                string err = project.ValidateMappingFile(fileName);
-                if (err.Length > 0) { DisplayMessage(err); return; }
+                if (withMappings)
+                {
+                    string err = project.ValidateMappingFile(fileName);
+                    if (err.Length > 0) { DisplayMessage(err); return; }
+                }
+                project.NewWBSFileOpened(fileName, withMappings);
+                Done(withMappings ? Commands.ImportWbsWithMappingsFromExcel : Commands.ImportWbsFromExcel);
+                RefreshTrees();
             }
-            project.NewWBSFileOpened(fileName, withMappings);
-            Done(withMappings ? Commands.ImportWbsWithMappingsFromExcel : Commands.ImportWbsFromExcel);
-            RefreshTrees();
+            catch (Exception e)
+            {
+                DisplayMessage("Cannot import " + fileName + ": " + e.Message);
+            }
         }
 
         public void ExportResults(string fileName) { project.ExportAllData(fileName, showZeroActs); }
@@ -346,17 +353,21 @@ namespace EMViewerViewModel.ViewModel
         /// </summary>
         public void ExportToProduct(ExternalProduct ep, string fileName)
         {
-            if (ep.Name == "ProPricer") { project.ExportProPricer(fileName); return; }
-            if (ep.Name == "BOEMax") { project.ExportBOEMax(); return; }
-            LaunchInfo li = new LaunchInfo(launchInfo);
-            li.curLaunchMode = LaunchInfo.LaunchMode.LaunchTE;
-            li.LaunchFileName = project.CreateTempTPMapFile();
-            li.TargetFile = fileName;
-            li.CurExternalProduct = ep;
-            project.SetLaunchInfo(li);
             try
             {
+                if (ep.Name == "ProPricer") { project.ExportProPricer(fileName); return; }
+                if (ep.Name == "BOEMax") { project.ExportBOEMax(); return; }
+                LaunchInfo li = new LaunchInfo(launchInfo);
+                li.curLaunchMode = LaunchInfo.LaunchMode.LaunchTE;
+                li.LaunchFileName = project.CreateTempTPMapFile();
+                li.TargetFile = fileName;
+                li.CurExternalProduct = ep;
+                project.SetLaunchInfo(li);
                 project.SaveToExternalProduct();
+            }
+            catch (Exception e)
+            {
+                DisplayMessage("Cannot export to " + ep.Name + " (" + fileName + "): " + e.Message);
             }
             finally
             {
@@ -370,11 +381,18 @@ namespace EMViewerViewModel.ViewModel
         /// </summary>
         public void ImportFromProduct(ExternalProduct ep, string fileName)
         {
-            if (ep.Name == "ProPricer") project.GetWBSfromProPricer();
-            else if (ep.Name == "BOEMax") project.GetWBSfromBOEMax();
-            else project.FillPBSAssignmentsAndWbsFromFile(project.ProcessExternalFile(ep, fileName));
-            Done(ep.Name == "TPQDV" ? Commands.ImportWbsFromQDV : Commands.ImportWbsFromExcel);
-            RefreshTrees();
+            try
+            {
+                if (ep.Name == "ProPricer") project.GetWBSfromProPricer();
+                else if (ep.Name == "BOEMax") project.GetWBSfromBOEMax();
+                else project.FillPBSAssignmentsAndWbsFromFile(project.ProcessExternalFile(ep, fileName));
+                Done(ep.Name == "TPQDV" ? Commands.ImportWbsFromQDV : Commands.ImportWbsFromExcel);
+                RefreshTrees();
+            }
+            catch (Exception e)
+            {
+                DisplayMessage("Cannot import from " + ep.Name + " (" + fileName + "): " + e.Message);
+            }
         }
         #endregion
 

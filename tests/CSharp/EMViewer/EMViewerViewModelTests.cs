@@ -72,6 +72,29 @@ namespace Program.Tests.EMViewer
         }
 
         [Fact]
+        public void FailedWbsImportsAndProductRunsAreShownAndTheMapStaysOpen()
+        {
+            MainWindowViewModel vm = new MainWindowViewModel(dir, new LaunchInfo(), new List<ExternalProduct>(), true);
+            vm.OpenTPMap(SavedMap());
+            List<string> shown = new List<string>();
+            vm.DisplayMsgEvent += (s, e) => shown.Add(e.Msg);
+            string bad = Path.Combine(dir, "bad.csv");
+            File.WriteAllLines(bad, new[] { "1,Air Vehicle", "1.1,Design,phase 1" });
+            ExternalProduct absent = new ExternalProduct { Name = "TPGen", DefaultName = "TPGen", ExePath = "absent.exe", Extension = "tpg" };
+
+            vm.ImportWbs(bad, false);
+            vm.ImportWbs(Path.Combine(dir, "none.csv"), false);
+            vm.ImportFromProduct(absent, Path.Combine(dir, "in.tpg"));
+            vm.ExportToProduct(absent, Path.Combine(dir, "out.tpg"));
+
+            Assert.Equal(4, shown.Count);
+            Assert.EndsWith("WBS CSV file malformed at line: 2", shown[0]);
+            Assert.Contains("none.csv", shown[1]);
+            Assert.All(shown.Skip(2), m => Assert.StartsWith("Cannot", m));
+            Assert.True(TPProject.Instance.IsProjectOpen());
+        }
+
+        [Fact]
         public void DroppingAResourceAsksForThePercentageAndRecordsIt()
         {
             string map = SavedMap();
