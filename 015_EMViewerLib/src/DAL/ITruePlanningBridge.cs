@@ -25,6 +25,7 @@ namespace EMViewerLib.DAL
         void CloseProject();
         string GetOpenProjectName();
         Guid GetOpenProjectdId();
+        string GetOpenProjectCurrencySymbol();
         void FillPbsTreeList(ref PBSTreeList pbsTreeList, string appPath, LifeCylcleList lcList);
         void FillGlobalCOTree(ref GCOTreeCostObject gcoNode);
         string GetCOName(Guid Id);

@@ -309,6 +309,7 @@ namespace EMViewerLib.Domain
                 try
                 { 
                     _tpBridge.OpenProject(td);
+                    projCurrencySymbol = _tpBridge.GetOpenProjectCurrencySymbol();
                     // fire off the event
                     if (ProjectOpenEvent != null)
                     {
@@ -349,6 +350,7 @@ namespace EMViewerLib.Domain
                 try
                 {
                     _tpBridge.OpenProjectFromFile(td);
+                    projCurrencySymbol = _tpBridge.GetOpenProjectCurrencySymbol();
                     // fire off the event
                     if (ProjectOpenEvent != null)
                     {

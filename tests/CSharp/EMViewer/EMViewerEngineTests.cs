@@ -278,6 +278,32 @@ namespace Program.Tests.EMViewer
         }
 
         /// <summary>
+        /// Opens a TruePlanning project file through the bridge of the version, as the program does
+        /// once the user picks the file, and fills the trees.
+        /// </summary>
+        private TPProject OpenThroughBridge(string version, string file)
+        {
+            File.WriteAllText(Path.Combine(dir, "LCInputList.txt"), string.Empty);
+            File.WriteAllText(Path.Combine(dir, "LCMetricList.txt"), string.Empty);
+            TPProject p = TPProject.Instance;
+            p.SetLog(new NullLog());
+            p.SetStringMapper(StringMapperFactory.GetCurrentMapper());
+            p.SetAppPath(dir + Path.DirectorySeparatorChar);
+            p.SetLifeCycle();
+            p.OpenProject(new TPProjectDetails { Name = "Radar", TPVersion = version, FileName = file });
+            p.FillTrees();
+            return p;
+        }
+
+        private static void CloseBridge(TPProject p)
+        {
+            p.CloseTruePlanning();
+            p.SetAppPath(string.Empty);
+            // the other tests open maps alone, which the engine does only while no bridge was made
+            typeof(TPProject).GetField("_tpBridge", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
+        }
+
+        /// <summary>
         /// Opens a TruePlanning project file through each bridge that reaches the stand-in application
         /// and fills the PBS and the global cost object trees, over-time inputs included.
         /// </summary>
@@ -288,17 +314,10 @@ namespace Program.Tests.EMViewer
         public void OpeningATruePlanningProjectFillsThePbsAndGlobalCostObjectTrees(string version)
         {
             string file = Program.Tests.TruePlanning.TPDataTests.MakeProject(TPDomain.TPUtility.TP2016SR1Name, dir);
-            File.WriteAllText(Path.Combine(dir, "LCInputList.txt"), string.Empty);
-            File.WriteAllText(Path.Combine(dir, "LCMetricList.txt"), string.Empty);
             TPProject p = TPProject.Instance;
-            p.SetLog(new NullLog());
-            p.SetStringMapper(StringMapperFactory.GetCurrentMapper());
-            p.SetAppPath(dir + Path.DirectorySeparatorChar);
-            p.SetLifeCycle();
             try
             {
-                p.OpenProject(new TPProjectDetails { Name = "Radar", TPVersion = version, FileName = file });
-                p.FillTrees();
+                OpenThroughBridge(version, file);
 
                 PBSTreeBase array = p.GetPbsTreeBase().GetChildren().Single();
                 Assert.Equal("Array", array.Name);
@@ -308,10 +327,31 @@ namespace Program.Tests.EMViewer
             }
             finally
             {
-                p.CloseTruePlanning();
-                p.SetAppPath(string.Empty);
-                // the other tests open maps alone, which the engine does only while no bridge was made
-                typeof(TPProject).GetField("_tpBridge", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
+                CloseBridge(p);
+            }
+        }
+
+        [Fact]
+        public void AProjectOpenedThroughABridgeShowsItsCurrencyInTheCostsAndTheSavedMap()
+        {
+            TruePlanningStandIn.Project made = new TruePlanningStandIn.StandInApplication().NewProject("Radar", TruePlanningStandIn.Catalog.Countries.Single(c => c.Name == "United Kingdom"), null);
+            made.NewCostObject(TruePlanningStandIn.Catalog.Definitions.ItemByName("Hardware Component"), "Antenna", made.CostObjects.List[0]);
+            string file = Path.Combine(dir, "Radar.tpprj");
+            made.SaveAs(file);
+            TPProject p = TPProject.Instance;
+            try
+            {
+                OpenThroughBridge(TPProject.TP2016SR2Name, file);
+
+                List<TPActivityDetails> costs = p.GetActivityInfo(p.GetPbsTreeBase().GetChildren().Single().Id);
+                Assert.All(costs, a => Assert.StartsWith("\u00a3", a.EstimatedCost));
+                string map = Path.Combine(dir, "radar.tpmap");
+                p.StoreMappingXml(map);
+                Assert.Contains("CurrencySymbol=\"\u00a3\"", File.ReadAllText(map));
+            }
+            finally
+            {
+                CloseBridge(p);
             }
         }
     }
