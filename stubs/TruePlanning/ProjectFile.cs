@@ -106,7 +106,8 @@ namespace TruePlanningStandIn
                 OutputYear = ParseDate(root.Attribute("OutputYear")),
                 ExchangeRateYear = ParseDate(root.Attribute("ExchangeRateYear")),
                 OwnerName = (string)root.Attribute("OwnerName"),
-                BOEConfiguration = (string)root.Element("BOEConfiguration"),
+                // a project that TrueBOE never configured holds an empty configuration
+                BOEConfiguration = (string)root.Element("BOEConfiguration") ?? "{}",
                 FilePath = path,
             };
             p.Name = (string)root.Attribute("Name");

@@ -23,17 +23,25 @@ namespace Program.Tests.TrueBOE
         private readonly ReportConfiguration _configuration = new ReportConfiguration();
         private readonly DataEngine _engine;
 
+        /// <summary>The project the tests open, saved by the TruePlanning stand-in with a configuration choosing WBS "M1".</summary>
+        public TrueBOETests()
+        {
+            Directory.CreateDirectory(_folder);
+            _file = Path.Combine(_folder, "Estimate.tpprj");
+            Configure(new UserConfiguration { SelectMappingName = "M1" }, MakeProject());
+            _engine = Engine(_dataSource, _configuration);
+        }
+
         /// <summary>
         /// The project the tests open, made and saved by the TruePlanning stand-in for Jan and Feb
         /// 2024: under the system, hardware components Widget (weight 4, noted), Spare (weight
         /// 100, the default), Mount (20) and Bracket (50); the widget's development engineer and
         /// material mapped to element 1.2 "Design" of WBS "M1", and their worksheet burdens
         /// (labor: overhead 50 %, overtime 10 %, G&amp;A 10 %; material: 20 % burden, G&amp;A 10 %).
+        /// No configuration is saved in it yet.
         /// </summary>
-        public TrueBOETests()
+        private static Project MakeProject()
         {
-            Directory.CreateDirectory(_folder);
-            _file = Path.Combine(_folder, "Estimate.tpprj");
             Project p = new TruePlanning162().Inner.NewProject("Estimate", null, null);
             p.StartDate = new DateTime(2024, 1, 1);
             p.EndDate = new DateTime(2024, 2, 29);
@@ -56,8 +64,7 @@ namespace Program.Tests.TrueBOE
             WorksheetResource material = p.WorksheetSets.Default.Rate("Hardware Component", "Development", "Material", out _);
             material.MaterialBurden = 0.2;
             material.GeneralAndAdministrative = 0.1;
-            Configure(new UserConfiguration { SelectMappingName = "M1" }, p);
-            _engine = Engine(_dataSource, _configuration);
+            return p;
         }
 
         public void Dispose()
@@ -259,6 +266,21 @@ namespace Program.Tests.TrueBOE
             {
                 return document.MainDocumentPart.Document.Body.InnerText;
             }
+        }
+
+        [Fact]
+        public void AProjectNeverConfiguredOpensWithTheDefaultConfiguration()
+        {
+            string fresh = Path.Combine(_folder, "Fresh.tpprj");
+            MakeProject().SaveAs(fresh);
+
+            Assert.Equal(string.Empty, _engine.OpenProject(fresh).Item2);
+            _engine.FillCER("M1");
+            Assert.Equal(JsonConvert.SerializeObject(new UserConfiguration { SelectMappingName = "M1" }), JsonConvert.SerializeObject(_configuration.UserConfiguration));
+            _configuration.SelectMappingName = "M1";
+            _engine.CreateReportData();
+            _engine.FillReportData();
+            Assert.NotNull(MainRow("Engineer"));
         }
 
         [Fact]
