@@ -14,6 +14,7 @@ namespace TruePlanningStandIn
             if (options.GridType == MonteCarlo.View) return MonteCarlo.Make(app, options);
             if (options.GridType == Reports.View) return Reports.Make(app, options);
             if (options.GridType == CalculatorLookups.View) return CalculatorLookups.Make(app, options);
+            if (options.GridType == GlobalEscalationData.View) return GlobalEscalationData.Make(app, options);
             if (options.GridType == "CGlobalEscalationView")
             {
                 // The application's escalation tables, no project needed.

@@ -136,7 +136,7 @@ namespace TruePlanningStandIn
         {
             if (grid != 0) return Grid(grid).GetRowDescriptor(0);
             object[,] d = new object[Rows.Count, 2];
-            for (int i = 0; i < Rows.Count; i++) { d[i, 0] = Rows[i][0]; d[i, 1] = i; }
+            for (int i = 0; i < Rows.Count; i++) { d[i, 0] = Rows[i].FirstOrDefault(); d[i, 1] = i; }
             return d;
         }
 
@@ -155,7 +155,7 @@ namespace TruePlanningStandIn
         public void SetGrid(int grid, object options, object values)
         {
             object[,] v = (object[,])values;
-            bool triples = v.GetLength(1) == 3 && Columns.Length != 3;
+            bool triples = v.GetLength(1) == 3;
             for (int i = 0; i < v.GetLength(0); i++)
             {
                 if (triples)
