@@ -370,7 +370,10 @@ namespace TruePlanningXLVM.ViewModels
             myColumns = inpMetData.Select(c => new InputMetricSelection { Name = c[0], Type = c[1], FullPath = c[2] }).ToList();
         }
 
-        /// <summary>Stores the columns, in their order, as the selected inputs and metrics, with the three choices.</summary>
+        /// <summary>
+        /// Stores the columns, in their order, as the selected inputs and metrics, with the three
+        /// choices, and adds those the Cost Objects sheet lacks to it.
+        /// </summary>
         public void OKClicked()
         {
             Preferences prefs = myBrain.GetPreferences();
@@ -385,6 +388,7 @@ namespace TruePlanningXLVM.ViewModels
             prefs.OnlyUpdateOutputsOnOpen = onlyOnOpen;
             myBrain.UpdatePreferences(prefs);
             myBrain.SavePreferenceData();
+            myBrain.FillExcelFromPreferences();
             IsCancled = false;
         }
 

@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -33,9 +32,7 @@ namespace TruePlanningXLAddin
                 using (var f = new TpXlDialog("Select Inputs/Metrics"))
                 {
                     if (d.VM.DisplayEmptyInpMetMsg) f.Note("No inputs or metrics are selected: check those the Cost Objects sheet shows.");
-                    // TruePlanning names its inputs and metrics for an open project.
-                    var catalog = !ProjectOpen(vm) ? Enumerable.Empty<string>()
-                        : TpXlDialog.Column(d.VM.GetTreeData("")).SelectMany(type => TpXlDialog.Column(d.VM.GetTreeData(type)).Select(name => type + Constants.Delimiter + name));
+                    var catalog = TpXlDialog.Column(d.VM.GetTreeData("")).SelectMany(type => TpXlDialog.Column(d.VM.GetTreeData(type)).Select(name => type + Constants.Delimiter + name));
                     CheckedListBox list = f.Checks("Columns of the Cost Objects sheet, in order", d.VM.GetSetInpMetData().Select(c => c[2]).Where(p => p != ""), catalog);
                     if (!f.Ask())
                     {
@@ -56,8 +53,7 @@ namespace TruePlanningXLAddin
                 if (!d.ShowDialog) return;
                 using (var f = new TpXlDialog("Select Temporals"))
                 {
-                    CheckedListBox list = f.Checks("Temporal inputs of the Temporals sheet", d.VM.SelectedTemporals.ToList(),
-                        ProjectOpen(vm) ? TpXlDialog.Column(d.VM.GetTreeData("")) : new List<string>());
+                    CheckedListBox list = f.Checks("Temporal inputs of the Temporals sheet", d.VM.SelectedTemporals.ToList(), TpXlDialog.Column(d.VM.GetTreeData("")));
                     if (!f.Ask())
                     {
                         d.VM.CancleClicked();
@@ -152,8 +148,6 @@ namespace TruePlanningXLAddin
             };
             vm.SetMenuStatusEvent += (s, d) => SetMenuStatus(d.Msg);
         }
-
-        private static bool ProjectOpen(MainViewModel vm) => !string.IsNullOrEmpty(vm.GetCurrentProject());
 
         /// <summary>
         /// Shows the view model's status on the ribbon: the project in the Project group's label,

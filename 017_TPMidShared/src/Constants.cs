@@ -76,6 +76,7 @@ namespace TPMidShared
         
         public const string CmdUpdateProject = "UpdateProject";
         public const string CmdUpdateProjectTemporals = "UpdateProjectTemporals";
+        public const string CmdGetProjectTemporals = "GetProjectTemporals";
         public const string CmdUpdateWorksheetSetData = "CmdUpdateWorksheetSetData";
         public const string CmdUpdateAttributeData = "CmdUpdateAttributeData";
         public const string CmdUpdateEscData = "CmdUpdateEscData";

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using Newtonsoft.Json.Linq;
@@ -42,6 +43,21 @@ namespace TPMidApp_16_2
                         new Dictionary<string, string> { [Constants.TPGirdOptionName] = data[1] });
                 case Constants.CmdGetCalcInputDefinitionData:
                     return CalculatorInputs(data[0].Split('.'));
+                case Constants.CmdSaveAsProject:
+                    return SaveAs(engine, data[0], data[1]);
+                case Constants.CmdGetAllInputHeaders:
+                case Constants.CmdGetAllMetricHeaders:
+                    return data[0] != "" ? null : CatalogColumns(cmd[0] == Constants.CmdGetAllInputHeaders ? Constants.TPGridTypeInputs : Constants.TPGridTypeMetrics);
+                case Constants.CmdGetCOInputDefinitionData:
+                    return InputDefinitions();
+                case Constants.CmdGetProjectTemporals:
+                    return Temporals(engine, data[0], data.Skip(1).ToList());
+                case Constants.CmdUpdateProjectTemporals:
+                    return UpdateTemporals(engine, data[0], JObject.Parse(line)["Grid"] ?? new JArray());
+                case Constants.CmdAddGlobalEsc:
+                    return SetGlobalEscalation(data[0], new object[] { data[0], data[1], data[2] });
+                case Constants.CmdRemoveGlobalEsc:
+                    return SetGlobalEscalation(data[0], new object[] { "" });
                 default:
                     return null;
             }
@@ -75,9 +91,10 @@ namespace TPMidApp_16_2
         }
 
         /// <summary>
-        /// Runs each named calculator (a path, or the calculator's name alone for all cost objects
-        /// and inputs) and puts its result into the input it serves; first the calculator inputs
-        /// that values gives, each (calculator's index, cost object's name, input, value), are set.
+        /// Runs each named calculator (a path, or the calculator's name alone for all inputs of
+        /// that name) for the cost objects that values names, and puts its result into the input
+        /// it serves; first the calculator inputs that values gives, each (calculator's index, cost
+        /// object's name, input, value) where a row's Name column comes as its first, are set.
         /// </summary>
         private static string RunCalculators(TP2016_2 engine, string file, List<string> calculators, JToken values)
         {
@@ -88,8 +105,9 @@ namespace TPMidApp_16_2
                         foreach (TP.Calculator calc in input.calculators)
                         {
                             string[] path = calculators[k].Split('.');
-                            if (calc.Name != path.Last() || (path.Length > 2 && (co.Definition.Name != path[0] || input.Name != path[1]))) continue;
-                            foreach (JToken v in values.Where(v => (int)v[0] == k && (string)v[1] == co.Name))
+                            List<JToken> given = values.Where(v => (int)v[0] == k && (string)v[1] == co.Name).ToList();
+                            if (given.Count == 0 || calc.Name != path.Last() || (path.Length > 2 && (co.Definition.Name != path[0] || input.Name != path[1]))) continue;
+                            foreach (JToken v in given)
                                 foreach (TP.CalculatorInput ci in calc.CalculatorInputs)
                                     if (ci.Name == (string)v[2]) ci.Value = v[3].ToObject<object>();
                             calc.Calculate();
@@ -152,6 +170,96 @@ namespace TPMidApp_16_2
             return Grid(new TP.Application(), null, Constants.TPGridTypeCalcInputDefinition, features).ToString(Newtonsoft.Json.Formatting.None);
         }
 
+        /// <summary>The open project saved under the new file's name; the file it was opened from stays as it is.</summary>
+        private static string SaveAs(TP2016_2 engine, string file, string newFile)
+        {
+            OpenProject(engine, file, out TP.Application app).Export(Path.GetFileNameWithoutExtension(newFile), Path.GetDirectoryName(newFile));
+            return JsonTools.GenerateSimpleJsonCmdString(Constants.CmdSuccess, newFile);
+        }
+
+        /// <summary>
+        /// The columns of the input or metric view without a project: the view of a scratch
+        /// project holding a cost object of each definition of the catalog.
+        /// </summary>
+        private static string CatalogColumns(string gridType)
+        {
+            TP.Application app = new TP.Application();
+            TP.Project project = app.NewProject("Catalog", null, null, Type.Missing, 0);
+            TP.CostObject top = project.CostObjects.Cast<TP.CostObject>().First();
+            foreach (TP.CostObjectDefinition definition in app.CostObjectDefinitions) top.New(definition, definition.Name, TP.InsertAs.Child);
+            return new JObject { ["Command"] = Constants.CmdNoCommand, ["Headers"] = Grid(app, project, gridType)["Headers"] }.ToString(Newtonsoft.Json.Formatting.None);
+        }
+
+        /// <summary>Each input definition of the catalog: its cost object, its name and whether it holds values over time.</summary>
+        private static string InputDefinitions()
+        {
+            List<object[]> rows = new List<object[]>();
+            foreach (TP.CostObjectDefinition co in new TP.Application().CostObjectDefinitions)
+                foreach (TP.InputDefinition input in co.InputDefinitions)
+                    rows.Add(new object[] { co.Name, input.Name, input.IsTemporal });
+            return GridAnswer(new[] { "Cost Object", "Input", "Temporal" }, rows);
+        }
+
+        /// <summary>
+        /// The values over time of the named temporal inputs of the project of that file: a row a
+        /// cost object and input (the cost object's row in the project counted from 1, its name, the
+        /// input), then a value a year.
+        /// </summary>
+        private static string Temporals(TP2016_2 engine, string file, List<string> names)
+        {
+            List<TP.CostObject> cos = OpenProject(engine, file, out TP.Application app).CostObjects.Cast<TP.CostObject>().ToList();
+            List<object[]> rows = new List<object[]>();
+            for (int r = 0; r < cos.Count; r++)
+                foreach (string name in names)
+                {
+                    TP.Input input = cos[r].Inputs.ItemByName(name);
+                    if (input == null || !input.Definition.IsTemporal) continue;
+                    object value = input.Value;
+                    rows.Add(new object[] { r + 1, cos[r].Name, name }.Concat(value is Array values ? values.Cast<object>() : new[] { value }).ToArray());
+                }
+            int years = rows.Select(row => row.Length - 3).DefaultIfEmpty(1).Max();
+            return GridAnswer(new[] { "Row", "Name", "Input" }.Concat(Enumerable.Range(1, years).Select(y => "Year " + y)), rows);
+        }
+
+        /// <summary>Sets the temporal inputs of the project that values gives, each (the cost object's row counted from 1, the input, its values a year).</summary>
+        private static string UpdateTemporals(TP2016_2 engine, string file, JToken values)
+        {
+            List<TP.CostObject> cos = OpenProject(engine, file, out TP.Application app).CostObjects.Cast<TP.CostObject>().ToList();
+            foreach (JToken v in values)
+            {
+                cos[(int)v[0] - 1].Inputs.ItemByName((string)v[1]).Value = v[2].Select(y => (double)y).ToArray();
+            }
+            return JsonTools.GenerateSimpleJsonCmdString(Constants.CmdSuccess, file);
+        }
+
+        /// <summary>
+        /// Writes a row of TruePlanning's global escalation sets (name, country, year of
+        /// economics): the set of that name, or a new one after the others; a set whose name is
+        /// made empty is removed.
+        /// </summary>
+        private static string SetGlobalEscalation(string name, object[] cells)
+        {
+            TP.Application app = new TP.Application();
+            TP.GridOptions options = app.NewGridOptions(Constants.TPGridTypeGlobalEscalationData);
+            app.GetGridOptions(options);
+            TP.DataSet ds = app.GetDataSet(options);
+            object[,] sets = ds.GetGrid(0);
+            int row = ds.GetRowCount(0);
+            for (int i = 0; i < sets.GetLength(0); i++)
+            {
+                if (Convert.ToInt32(sets[i, 1]) == 0 && Convert.ToString(sets[i, 2]) == name) row = Convert.ToInt32(sets[i, 0]);
+            }
+            object[,] grid = new object[cells.Length, 3];
+            for (int c = 0; c < cells.Length; c++)
+            {
+                grid[c, 0] = row;
+                grid[c, 1] = c;
+                grid[c, 2] = cells[c];
+            }
+            ds.SetGrid(0, options, grid);
+            return JsonTools.GenerateSimpleJsonCmdString(Constants.CmdSuccess, name);
+        }
+
         /// <summary>
         /// A view of the project of file data[0] (its columns alone when no file is named), for
         /// the cost object at index data[1] when given, with the project named by projectFeature
@@ -190,6 +298,18 @@ namespace TPMidApp_16_2
                 ["TupleCnt"] = cells.GetLength(0),
                 ["Grid"] = new JArray(Enumerable.Range(0, cells.GetLength(0)).Select(i => new JArray(cells[i, 0], cells[i, 1], JToken.FromObject(cells[i, 2])))),
             };
+        }
+
+        /// <summary>A grid answer of these columns and rows.</summary>
+        private static string GridAnswer(IEnumerable<string> headers, List<object[]> rows)
+        {
+            return new JObject
+            {
+                ["Command"] = Constants.CmdNoCommand,
+                ["Headers"] = new JArray(headers),
+                ["RowCnt"] = rows.Count,
+                ["Grid"] = new JArray(rows.SelectMany((row, r) => row.Select((v, c) => v == null ? null : new JArray(r, c, JToken.FromObject(v))).Where(t => t != null))),
+            }.ToString(Newtonsoft.Json.Formatting.None);
         }
 
         /// <summary>

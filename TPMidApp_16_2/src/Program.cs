@@ -53,7 +53,8 @@ namespace TPMidApp_16_2
             }
             catch (Exception ex)
             {
-                return JsonTools.GenerateSimpleJsonCmdString(Constants.CmdError, ex.ToString());
+                Log(ex.ToString());
+                return JsonTools.GenerateSimpleJsonCmdString(Constants.CmdError, ex.GetBaseException().Message);
             }
         }
 

@@ -11,7 +11,7 @@ namespace TPMidApp_16_2
     /// <summary>
     /// Makes a new project file for CreateProject, which TP2016_2 does not answer: CmdData holds
     /// "file;country;escalation;year;metric default", the grid the add-in's Cost Objects sheet
-    /// with the headers Level, Name and Definition Name in row 0. The row of level 0 is the
+    /// with the headers Level, Name and Definition Name in row 0. The row of level 0 names the
     /// project's own top cost object; each other row goes under the last row one level up.
     /// </summary>
     public static class ProjectCreator
@@ -55,7 +55,11 @@ namespace TPMidApp_16_2
             foreach (int row in rows.Keys.Where(r => r > 0).OrderBy(r => r))
             {
                 int level = Convert.ToInt32(rows[row].TryGetValue(levelCol, out object l) ? l : 0);
-                if (level <= 0) continue;
+                if (level <= 0)
+                {
+                    parents[0].Name = Convert.ToString(rows[row][nameCol]);
+                    continue;
+                }
                 TP.CostObject parent = parents[level - 1];
                 TP.CostObject co = parent.New(app.CostObjectDefinitions.ItemByName(Convert.ToString(rows[row][defCol])), Convert.ToString(rows[row][nameCol]), TP.InsertAs.Child);
                 parents.RemoveRange(level, parents.Count - level);

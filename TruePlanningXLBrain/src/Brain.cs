@@ -160,7 +160,19 @@ namespace TruePlanningXLBrain
             projectDirty = true;
         }
 
-        public void AddGlobalEscalationSet(string escName, string fileName) => myTP.Send(Mid.CmdAddGlobalEsc, escName + ";" + fileName);
+        /// <summary>
+        /// Adds the set of that name of the Escalations sheet to TruePlanning's global escalation
+        /// sets, with its country and year of economics; the sheet holds its id in row 1, the
+        /// headers Name, Country and Year of Economics in row 2 and a set a row below.
+        /// </summary>
+        public void AddGlobalEscalationSet(string escName, string fileName)
+        {
+            object[,] sheet = GetSheetDataByName(Constants.SheetIdEscalations).Data;
+            List<string> headers = Enumerable.Range(0, sheet.GetLength(1)).Select(c => Convert.ToString(sheet[1, c])).ToList();
+            int row = Enumerable.Range(2, sheet.GetLength(0) - 2).First(r => Convert.ToString(sheet[r, headers.IndexOf("Name")]) == escName);
+            myTP.Send(Mid.CmdAddGlobalEsc, string.Join(";", escName, sheet[row, headers.IndexOf("Country")], sheet[row, headers.IndexOf("Year of Economics")]));
+        }
+
         public void RemoveGlobalEscalation(string escName) => myTP.Send(Mid.CmdRemoveGlobalEsc, escName);
 
         public void SaveTruePlanningProject()
@@ -170,14 +182,13 @@ namespace TruePlanningXLBrain
         }
 
         /// <summary>
-        /// Saves the project and goes on with a copy of it under the new name; false when no name
-        /// is given.
+        /// Saves the project under the new name, leaving its own file as it is, and goes on with
+        /// the new file; false when no name is given.
         /// </summary>
         public bool SaveAsTruePlanningProject(string fileName)
         {
             if (string.IsNullOrEmpty(fileName)) return false;
-            SaveTruePlanningProject();
-            myFiles.CopyFile(myTPFileName, fileName);
+            myTP.Send(Mid.CmdSaveAsProject, myTPFileName + ";" + fileName);
             return OpenTruePlanningProject(fileName);
         }
 
@@ -190,8 +201,9 @@ namespace TruePlanningXLBrain
         }
 
         /// <summary>
-        /// Sends the inputs of the Cost Objects sheet to the project, calculates it and fills the
-        /// sheet from it again (only the metrics when the preferences say so).
+        /// Sends the inputs of the Cost Objects sheet and the values of the Temporal Cost Object
+        /// sheet to the project, calculates it and fills the sheets from it again (only the
+        /// metrics when the preferences say so).
         /// </summary>
         public void CalculateProject(bool fillExcel, bool isCreate, bool updateClones)
         {
@@ -215,6 +227,18 @@ namespace TruePlanningXLBrain
             {
                 myTP.Send(Mid.CmdUpdateProject, Subset(inputs), new JObject { ["TupleCnt"] = grid.Count, ["Grid"] = grid });
             }
+            // A row of the temporal sheet: the cost object's row in the project, its name, the input, then a value a year.
+            ExcelData temporals = GetSheetDataByName(Constants.SheetIdTemporalCO);
+            JArray series = new JArray();
+            for (int r = 1; r < temporals.RowCnt; r++)
+            {
+                List<object> years = Enumerable.Range(3, Math.Max(0, temporals.ColCnt - 3)).Select(c => temporals.Data[r, c]).TakeWhile(v => Convert.ToString(v) != "").ToList();
+                if (temporals.Data[r, 0] != null && years.Count > 0) series.Add(new JArray(temporals.Data[r, 0], temporals.Data[r, 2], new JArray(years)));
+            }
+            if (series.Count > 0)
+            {
+                myTP.Send(Mid.CmdUpdateProjectTemporals, myTPFileName, new JObject { ["Grid"] = series });
+            }
             SendStatus("Calculating project");
             myTP.Send(Mid.CmdCalculateProject, myTPFileName);
             projectDirty = true;
@@ -224,9 +248,10 @@ namespace TruePlanningXLBrain
         }
 
         /// <summary>
-        /// Runs the calculators marked to run (all selected ones when allCalculators), with the
-        /// inputs their sheets give each cost object named in column A from row 3 on; false when
-        /// there was none to run.
+        /// Runs the calculators marked to run (all selected ones when allCalculators) for each cost
+        /// object named in column A of their sheets from row 3 on, with the inputs its row gives,
+        /// and shows the inputs they set on the Cost Objects sheet; false when there was none to
+        /// run.
         /// </summary>
         public bool RunCalculators(bool allCalculators)
         {
@@ -237,12 +262,14 @@ namespace TruePlanningXLBrain
             {
                 ExcelData sheet = GetSheetDataByName(calcs[k].Split('.').Last());
                 for (int r = 2; r < sheet.RowCnt; r++)
-                    for (int c = 1; c < sheet.ColCnt; c++)
+                    for (int c = 0; c < sheet.ColCnt; c++)
                         if (Convert.ToString(sheet.Data[r, 0]) != "" && Convert.ToString(sheet.Data[r, c]) != "")
                             values.Add(new JArray(k, sheet.Data[r, 0], sheet.Data[1, c], JToken.FromObject(sheet.Data[r, c])));
             }
             myTP.Send(Mid.CmdUpdateCalculatorData, myTPFileName + ";" + string.Join(";", calcs), new JObject { ["Grid"] = values });
             myCalculatorsToRun.Clear();
+            projectDirty = true;
+            FillExcelFromProject(true);
             return true;
         }
 
@@ -377,11 +404,15 @@ namespace TruePlanningXLBrain
             WriteCostObjectHeaders(all.Concat(SelectedNames(TPXLConstants.InputTypeMetric)).ToList());
         }
 
-        /// <summary>The Temporal Cost Object sheet, headed by the selected temporal inputs, when any are selected.</summary>
+        /// <summary>
+        /// The Temporal Cost Object sheet, when temporal inputs are selected: a row a cost object
+        /// and selected temporal input of the project (its row in the project, its name, the
+        /// input), then its values, a column a year.
+        /// </summary>
         public void CreateTemporalSheets()
         {
             if (myPrefs.selTemporalInputs.Count == 0) return;
-            WriteHeaders(Constants.SheetIdTemporalCO, new[] { NameHeader }.Concat(myPrefs.selTemporalInputs.Values.Select(t => t.Name)).ToList());
+            WriteGrid(Constants.SheetIdTemporalCO, myTP.Send(Mid.CmdGetProjectTemporals, Subset(myPrefs.selTemporalInputs.Values.Select(t => t.Name).ToList())));
         }
 
         /// <summary>
@@ -399,23 +430,33 @@ namespace TruePlanningXLBrain
             }
         }
 
-        /// <summary>Writes the names and the selected inputs (when updateInputs) and metrics of each cost object.</summary>
+        /// <summary>
+        /// Writes the names and the selected inputs (when updateInputs, with the temporal sheet
+        /// when there is one) and metrics of each cost object.
+        /// </summary>
         public void FillExcelFromProject(bool updateInputs)
+        {
+            List<string> inputs = SelectedNames(TPXLConstants.InputTypeInput);
+            FillCostObjects(n => updateInputs || !inputs.Contains(n));
+            if (updateInputs && IsProjectOpen() && SheetExistsByID(Constants.SheetIdTemporalCO)) CreateTemporalSheets();
+        }
+
+        /// <summary>Writes the names of the cost objects and their values of the selected columns that fill takes.</summary>
+        private void FillCostObjects(Func<string, bool> fill)
         {
             Worksheet sheet = FindSheet(Constants.SheetIdCostObject);
             if (sheet == null || !IsProjectOpen()) return;
-            ExcelData current = GetSheetDataByName(Constants.SheetIdCostObject);
-            List<string> headers = Enumerable.Range(0, current.ColCnt).Select(c => Convert.ToString(current.Data[0, c])).ToList();
+            List<string> headers = Headers(GetSheetDataByName(Constants.SheetIdCostObject));
             JObject names = myTP.Send(Mid.CmdGetAttributeData, myTPFileName);
             int nameCol = Strings(names, "Headers").IndexOf(NameHeader);
             foreach (JToken t in names["Grid"].Where(t => (int)t[1] == nameCol))
             {
                 sheet.Cells[(int)t[0] + 2, headers.IndexOf(NameHeader) + 1].Value2 = (string)t[2];
             }
-            if (updateInputs) FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeInput).Where(headers.Contains).ToList(), Mid.CmdGetInputSubset);
-            FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeMetric).Where(headers.Contains).ToList(), Mid.CmdGetMetricSubset);
+            FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeInput).Where(headers.Contains).Where(fill).ToList(), Mid.CmdGetInputSubset);
+            FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeMetric).Where(headers.Contains).Where(fill).ToList(), Mid.CmdGetMetricSubset);
             // The Monte Carlo optimizer's columns: a run of the project's uncertainty.
-            List<string> mc = SelectedNames(Constants.SheetIdMCOptimizerData).Where(headers.Contains).ToList();
+            List<string> mc = SelectedNames(Constants.SheetIdMCOptimizerData).Where(headers.Contains).Where(fill).ToList();
             if (mc.Count == 0) return;
             JObject results = myTP.Send(Mid.CmdGetMCOptimizerData, myTPFileName);
             List<string> columns = Strings(results, "Headers");
@@ -425,27 +466,31 @@ namespace TruePlanningXLBrain
             }
         }
 
+        /// <summary>
+        /// Adds the selected inputs and metrics that the Cost Objects sheet (made headed by Name
+        /// when there is none) lacks right of its columns, keeping its data, and fills them from
+        /// the open project.
+        /// </summary>
         public void FillExcelFromPreferences()
         {
-            CreateCOSheets();
-            FillExcelFromProject(true);
+            if (myExcel.ActiveWorkbook == null) return;
+            if (FindSheet(Constants.SheetIdCostObject) == null) WriteCostObjectHeaders(new List<string>());
+            List<string> added = AddColumns(FindSheet(Constants.SheetIdCostObject), Headers(GetSheetDataByName(Constants.SheetIdCostObject)), SelectedNames(null));
+            FillCostObjects(added.Contains);
         }
 
         public void FillPBSSheet() => FillExcelFromProject(false);
 
-        /// <summary>Every metric of the project, right of the Cost Objects sheet's columns.</summary>
+        /// <summary>Every metric of the project on the Cost Objects sheet: in its column, or in a new one right of the sheet's columns.</summary>
         public void FindingsFullLoad()
         {
             Worksheet sheet = FindSheet(Constants.SheetIdCostObject);
-            ExcelData current = GetSheetDataByName(Constants.SheetIdCostObject);
+            List<string> headers = Headers(GetSheetDataByName(Constants.SheetIdCostObject));
             List<string> metrics = Strings(myTP.Send(Mid.CmdGetAllMetricHeaders, myTPFileName), "Headers");
-            for (int i = 0; i < metrics.Count; i++)
+            AddColumns(sheet, headers, metrics.Except(IdentityColumns));
+            foreach (JToken t in myTP.Send(Mid.CmdGetMetricData, myTPFileName)["Grid"].Where(t => !IdentityColumns.Contains(metrics[(int)t[1]])))
             {
-                sheet.Cells[1, current.ColCnt + i + 1].Value2 = metrics[i];
-            }
-            foreach (JToken t in myTP.Send(Mid.CmdGetMetricData, myTPFileName)["Grid"])
-            {
-                sheet.Cells[(int)t[0] + 2, current.ColCnt + (int)t[1] + 1].Value2 = t[2].ToObject<object>();
+                sheet.Cells[(int)t[0] + 2, headers.IndexOf(metrics[(int)t[1]]) + 1].Value2 = t[2].ToObject<object>();
             }
         }
 
@@ -468,12 +513,15 @@ namespace TruePlanningXLBrain
 
         public List<string> GetCatalog(string type)
         {
+            if (type == TPXLConstants.InputTypeTemporal)
+            {
+                // The catalog's inputs that hold values over time, as the three-part paths the preferences keep.
+                return Rows(myTP.Send(Mid.CmdGetCOInputDefinitionData, "")).Where(r => true.Equals(r[2]))
+                    .Select(r => string.Join(Constants.Delimiter, TPXLConstants.InputTypeTemporal, TPXLConstants.InputTypeInput, r[1])).Distinct().ToList();
+            }
             string command = type == TPXLConstants.InputTypeMetric ? Mid.CmdGetAllMetricHeaders
                 : type == TPXLConstants.CalculatorType ? Mid.CmdGetCalcDefData : Mid.CmdGetAllInputHeaders;
-            List<string> names = Strings(myTP.Send(command, myTPFileName), "Headers").Except(IdentityColumns).ToList();
-            return type == TPXLConstants.InputTypeTemporal
-                ? names.Select(n => string.Join("~!~", TPXLConstants.InputTypeTemporal, TPXLConstants.InputTypeInput, n)).ToList()
-                : names;
+            return Strings(myTP.Send(command, myTPFileName), "Headers").Except(IdentityColumns).ToList();
         }
 
         /// <summary>The columns that start TruePlanning's input and metric views: they name the cost object, they aren't inputs or metrics.</summary>
@@ -531,6 +579,22 @@ namespace TruePlanningXLBrain
                 sheet.Cells[1, c + 1].Value2 = headers[c];
             }
         }
+
+        /// <summary>Writes the names that the headers lack right of the last header, adding them to the headers; the names written.</summary>
+        private static List<string> AddColumns(Worksheet sheet, List<string> headers, IEnumerable<string> names)
+        {
+            List<string> added = names.Where(n => !headers.Contains(n)).Distinct().ToList();
+            int last = headers.FindLastIndex(h => h != "");
+            headers.RemoveRange(last + 1, headers.Count - last - 1);
+            foreach (string name in added)
+            {
+                headers.Add(name);
+                sheet.Cells[1, headers.Count].Value2 = name;
+            }
+            return added;
+        }
+
+        private static List<string> Headers(ExcelData sheet) => Enumerable.Range(0, sheet.ColCnt).Select(c => Convert.ToString(sheet.Data[0, c])).ToList();
 
         private void FillColumns(Worksheet sheet, List<string> headers, List<string> names, string command)
         {

@@ -8,7 +8,6 @@ namespace TruePlanningXLDAL
     public interface IFileBridge
     {
         bool FileExists(string path);
-        void CopyFile(string from, string to);
     }
 
     /// <summary>The XML documents the add-in keeps, such as its preferences.</summary>
@@ -36,11 +35,6 @@ namespace TruePlanningXLDAL
         public bool FileExists(string path)
         {
             return File.Exists(path);
-        }
-
-        public void CopyFile(string from, string to)
-        {
-            File.Copy(from, to, true);
         }
     }
 

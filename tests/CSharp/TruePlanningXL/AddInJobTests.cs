@@ -91,7 +91,7 @@ namespace Program.Tests.TruePlanningXL
         [Fact]
         public void CreateProjectFromTheCostObjectsSheetWithAnEscalationSet()
         {
-            string file = Path.Combine(Dir, "Rover.tpprj");
+            string file = Path.Combine(Dir, "Rover Study.tpprj");
             using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
             {
                 Workbook wb = host.NewWorkbook();
@@ -122,6 +122,7 @@ namespace Program.Tests.TruePlanningXL
             }
             string weight = new TP2016_2().ProcessCommand(JsonTools.GenerateSimpleJsonCmdString("GetInputSubset", file + ";Weight"));
             Assert.Contains("[2,0,40", weight.Replace(".0", ""));
+            Assert.Equal("Rover", new TP.Application().OpenProject(file, Type.Missing, Type.Missing).CostObjects[0].Name);
         }
 
         [Fact]
@@ -287,10 +288,11 @@ namespace Program.Tests.TruePlanningXL
                 api.SelectCalculators_OK();
 
                 api.GenerateFindingsSheet();
+                api.GenerateFindingsSheet();
                 object[,] sheet = api.GetSheetData("Cost Objects");
                 List<object> headers = Enumerable.Range(0, sheet.GetLength(1)).Select(c => sheet[0, c]).ToList();
-                Assert.Equal(2, headers.Count(h => (string)h == "Estimated Cost"));
-                Assert.Equal(sheet[3, 2], sheet[3, headers.LastIndexOf("Estimated Cost")]);
+                Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost", "Total Labor Hours", "Total Cost", "Labor Requirement" }, headers);
+                Assert.NotNull(sheet[3, 3]);
 
                 host.CloseWorkbook(wb);
             }

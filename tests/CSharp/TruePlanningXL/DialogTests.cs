@@ -36,13 +36,13 @@ namespace Program.Tests.TruePlanningXL
             base.Dispose();
         }
 
-        /// <summary>Answers the next dialog once it shows: set does what the user does in it, then OK is pressed.</summary>
-        internal static void Answer(Action<Form> set)
+        /// <summary>Answers the next dialog (of that title when given) once it shows: set does what the user does in it, then OK is pressed.</summary>
+        internal static void Answer(Action<Form> set, string title = null)
         {
             var timer = new Timer { Interval = 50 };
             timer.Tick += (s, e) =>
             {
-                Form f = System.Windows.Forms.Application.OpenForms.Cast<Form>().LastOrDefault(o => o.Visible);
+                Form f = System.Windows.Forms.Application.OpenForms.Cast<Form>().LastOrDefault(o => o.Visible && (title == null || o.Text == title));
                 if (f == null) return;
                 timer.Dispose();
                 try { set(f); } finally { f.DialogResult = DialogResult.OK; }
@@ -52,7 +52,7 @@ namespace Program.Tests.TruePlanningXL
 
         static T Find<T>(Control c) where T : Control => c.Controls.Cast<Control>().Select(x => x as T ?? Find<T>(x)).FirstOrDefault(x => x != null);
 
-        static void Check(Form f, params string[] items)
+        internal static void Check(Form f, params string[] items)
         {
             CheckedListBox list = Find<CheckedListBox>(f);
             foreach (string item in items) list.SetItemChecked(list.Items.IndexOf(item), true);
@@ -150,15 +150,15 @@ namespace Program.Tests.TruePlanningXL
                 CheckedListBox list = Find<CheckedListBox>(f);
                 wasChecked = list.GetItemChecked(list.Items.IndexOf("Hardware~!~Weight~!~Weight"));
                 list.SetItemChecked(0, false);
-                Assert.DoesNotContain("Temporal~!~Input~!~Row", list.Items.Cast<string>());
-                Check(f, "Temporal~!~Input~!~Quantity");
+                Assert.DoesNotContain("Temporal~!~Input~!~Weight", list.Items.Cast<string>());
+                Check(f, "Temporal~!~Input~!~Production Quantity");
             });
 
             Assert.True(Host.ClickButton("btn_SelTemporals"));
 
             Assert.True(wasChecked);
             Api.LaunchTemporalSelector();
-            Assert.Equal(new object[,] { { "Temporal~!~Input~!~Quantity" } }, Api.SelectTemporals_GetSelectedTemporals());
+            Assert.Equal(new object[,] { { "Temporal~!~Input~!~Production Quantity" } }, Api.SelectTemporals_GetSelectedTemporals());
         }
 
         [Fact]

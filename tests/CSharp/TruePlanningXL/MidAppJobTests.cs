@@ -110,7 +110,7 @@ namespace Program.Tests.TruePlanningXL
                 Assert.Equal((double)sheet[2, 1], Enumerable.Range(1, 3).Sum(r => (double)report[r, 2]), 6);
 
                 api.GetReport(wb.Name, 3, "Cost by Month");
-                Assert.Contains("No favorite report Cost by Month", api.GetAPIMessage());
+                Assert.Equal("No favorite report Cost by Month", api.GetAPIMessage());
             }
         }
 
