@@ -227,13 +227,14 @@ namespace TruePlanningXLBrain
             {
                 myTP.Send(Mid.CmdUpdateProject, Subset(inputs), new JObject { ["TupleCnt"] = grid.Count, ["Grid"] = grid });
             }
-            // A row of the temporal sheet: the cost object's row in the project, its name, the input, then a value a year.
+            // A row of the temporal sheet: the cost object's row in the project, its name, a selected temporal input, then a value a year.
             ExcelData temporals = GetSheetDataByName(Constants.SheetIdTemporalCO);
+            List<string> selected = myPrefs.selTemporalInputs.Values.Select(t => t.Name).ToList();
             JArray series = new JArray();
             for (int r = 1; r < temporals.RowCnt; r++)
             {
                 List<object> years = Enumerable.Range(3, Math.Max(0, temporals.ColCnt - 3)).Select(c => temporals.Data[r, c]).TakeWhile(v => Convert.ToString(v) != "").ToList();
-                if (temporals.Data[r, 0] != null && years.Count > 0) series.Add(new JArray(temporals.Data[r, 0], temporals.Data[r, 2], new JArray(years)));
+                if (temporals.Data[r, 0] != null && selected.Contains(Convert.ToString(temporals.Data[r, 2])) && years.Count > 0) series.Add(new JArray(temporals.Data[r, 0], temporals.Data[r, 2], new JArray(years)));
             }
             if (series.Count > 0)
             {
