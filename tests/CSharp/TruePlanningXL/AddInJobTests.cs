@@ -291,7 +291,7 @@ namespace Program.Tests.TruePlanningXL
                 api.GenerateFindingsSheet();
                 object[,] sheet = api.GetSheetData("Cost Objects");
                 List<object> headers = Enumerable.Range(0, sheet.GetLength(1)).Select(c => sheet[0, c]).ToList();
-                Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost", "Total Labor Hours", "Total Cost", "Labor Requirement" }, headers);
+                Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost", "Total Labor Hours", "Total Cost", "Labor Requirement", "Total Weight" }, headers);
                 Assert.NotNull(sheet[3, 3]);
 
                 host.CloseWorkbook(wb);
