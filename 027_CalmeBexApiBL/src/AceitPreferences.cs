@@ -103,8 +103,8 @@ namespace CalmeBexApiBL
 
         public List<TPCostObjectLeaf> GetStoredPreferences()
         {
-            // When the registry value is missing this path is under the user's application data
-            // folder.
+            // When the registry value is missing this path is empty, and the file name then
+            // resolves against the current directory.
             string prefPath = this.GetPrefFilePath();
 
             prefPath = Path.Combine(prefPath, AceitPreferences.prefFileName);
@@ -210,6 +210,7 @@ namespace CalmeBexApiBL
             }
 
             string prefPath = this.GetPrefFilePath();
+            // With an empty path from GetPrefFilePath, CreateDirectory throws ArgumentException.
             if (!Directory.Exists(prefPath))
                 Directory.CreateDirectory(prefPath);
 
@@ -460,9 +461,9 @@ namespace CalmeBexApiBL
         private string GetRegValueCU(string keyName, string keyId)
         {
             var fullName = CUHive + keyName;
-            // Without the key or the value (TruePlanning not installed for this user), the user's
-            // application data folder.
-            var val = Registry.GetValue(fullName, keyId, null) ?? Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
+            // Registry.GetValue returns the default only when the key exists without this value;
+            // if the key itself is missing it returns null.
+            var val = Registry.GetValue(fullName, keyId, AceitPreferences.regNoVal);
 
             return val.ToString();
         }
