@@ -75,187 +75,11 @@ namespace CalmeBexApiBL
                 SortedDictionary<string, SortedDictionary<string, object>> configLogData = GetConfigurationData(targetSRR);
 
                 ITruePlanningBridge myBridge = TPBridgeFactory.GetTPBridge(TPVersion);
-                // capData is passed by ref, and the table below is built from its state after this
-                // call.
+                // capData is passed by ref, and WriteSrrWorkbooks builds the table from its state
+                // after this call.
                 calData = myBridge.CreateTPProjectForCap(outputFolder, workbookName, ref capData, configLogData,
                                                             calEngine, devAct);
-                // Construct TP Evrorix
-                SortedDictionary<int, string> TFHeaders = GetEvroRixHeaders();
-                AddLanguagesToEvroRixHeaders(ref TFHeaders, capData);
-                AddActivitiesToHeaders(ref TFHeaders, devAct, maintAct, crossAct);
-
-                List<List<object>> workingData = new List<List<object>>();
-                foreach (KeyValuePair<string, Capability> kvp in capData)
-                {
-                    List<object> tmpData = kvp.Value.GetCapDataList(TFHeaders);
-                    workingData.Add(tmpData);
-                }
-
-                // Row 0 holds the headers and each capability takes one row. Header keys run
-                // contiguously from 1, so key k lands in column k-1. With 3 capabilities and 40
-                // headers the array is 4 by 40 and fills A1:AN4.
-                object[,] output = new object[capData.Count() + 1, TFHeaders.Count()];
-                int i = 0;
-                foreach (KeyValuePair<int, string> kvp in TFHeaders)
-                {
-                    output[0, i] = kvp.Value;
-                    i++;
-                }
-                int j = 1;
-                foreach (List<object> data in workingData)
-                {
-                    i = 0;
-                    // Each GetCapDataList result must have no more entries than there are headers,
-                    // or the index runs past the array. Null entries leave the cell empty.
-                    foreach (object d in data)
-                    {
-                        if (d != null)
-                        {
-                            output[j, i] = d;
-                        }
-                        i++;
-                    }
-                    j++;
-                }
-
-                // The source was opened read-only, so it is closed without saving, and its Excel
-                // instance is shut down before a fresh instance builds the output.
-                if (targetSRR != null)
-                {
-                    targetSRR.Close(false, missing, missing);
-                    if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
-                    {
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
-                        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
-                    }
-                }
-                if (xlApp != null)
-                {
-                    xlApp.Quit();
-                    if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
-                    {
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
-                        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);
-                    }
-                }
-
-                xlApp = new Microsoft.Office.Interop.Excel.Application();
-                if (xlApp == null)
-                {
-                    throw new Exception("Excel COM object not found or Excel could not be started");
-                }
-                // With one sheet per new workbook, Worksheets[1] is the only sheet and is the
-                // active one used below.
-                xlApp.SheetsInNewWorkbook = 1;
-                targetSRR = xlApp.Workbooks.Add(Type.Missing);
-                Worksheet ws = targetSRR.Worksheets[1];
-
-                ws.Name = "Cost Objects";
-                Worksheet myActiveSheet = targetSRR.ActiveSheet;
-                Range csRange1 = myActiveSheet.Cells[1, 1];
-                Range csRange2 = myActiveSheet.Cells[myActiveSheet.Rows.Count, myActiveSheet.Columns.Count];
-                Range modifyRange = myActiveSheet.Range[csRange1, csRange2];
-                modifyRange.Clear();
-
-                csRange1 = myActiveSheet.Cells[1, 1];
-                // The target range is sized from the same counts as the output array, so Value2
-                // writes it cell for cell.
-                csRange2 = myActiveSheet.Cells[capData.Count() + 1, TFHeaders.Count()];
-                modifyRange = myActiveSheet.Range[csRange1, csRange2];
-                modifyRange.Value2 = output;
-                modifyRange.Columns.AutoFit();
-
-                targetSRR.Close(true, outputFileName);
-                if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
-                {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
-                }
-                if (xlApp != null)
-                {
-                    xlApp.Quit();
-                    if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
-                    {
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
-                        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);
-                    }
-                }
-
-                // Print out Calibration Data to file                
-
-                xlApp = new Microsoft.Office.Interop.Excel.Application();
-                if (xlApp == null)
-                {
-                    throw new Exception("Excel COM object not found or Excel could not be started");
-                }
-                xlApp.SheetsInNewWorkbook = 1;
-                targetSRR = xlApp.Workbooks.Add(Type.Missing);
-                ws = targetSRR.Worksheets[1];
-
-                ws.Name = "Calibration Results";
-                myActiveSheet = targetSRR.ActiveSheet;
-                csRange1 = myActiveSheet.Cells[1, 1];
-                csRange2 = myActiveSheet.Cells[myActiveSheet.Rows.Count, myActiveSheet.Columns.Count];
-                modifyRange = myActiveSheet.Range[csRange1, csRange2];
-                modifyRange.Clear();
-
-                int rows = 0;
-                foreach (KeyValuePair<string, List<CalibrationAttemptData>> calDetails in calData)
-                {
-                    rows += calDetails.Value.Count();
-                }
-                rows += 1;
-                // Fill in banner
-                List<string> bannerData = CalibrationAttemptData.GetHeaders();
-                int cols = bannerData.Count();
-                int cwk = 0;
-                int rwk = 0;
-                // cwk indexes rows and rwk indexes columns. The array holds one banner row plus
-                // one row per calibration attempt, so two capabilities with 3 and 2 attempts give
-                // 6 rows.
-                object[,] fileData = new object[rows, cols];
-                foreach (string cell in bannerData)
-                    fileData[cwk, rwk++] = cell;
-                cwk++;
-                foreach (KeyValuePair<string, List<CalibrationAttemptData>> calDetails in calData)
-                {
-                    foreach (CalibrationAttemptData details in calDetails.Value)
-                    {
-                        rwk = 0;
-                        // GetAllValues must return no more values than GetHeaders has columns.
-                        List<string> outputVals = details.GetAllValues();
-                        foreach (string val in outputVals)
-                        {
-                            fileData[cwk, rwk++] = val;
-                        }
-                        cwk++;
-                    }
-                }
-
-                csRange1 = myActiveSheet.Cells[1, 1];
-                csRange2 = myActiveSheet.Cells[rows, cols];
-                modifyRange = myActiveSheet.Range[csRange1, csRange2];
-                modifyRange.Value2 = fileData;
-                modifyRange.Columns.AutoFit();
-                
-                // Replace changes every ".xlsx" in the path, and leaves the name as it is when
-                // none is present.
-                string newCalFileName = outputFileName.Replace(".xlsx", "_Calibration.xlsx");
-                targetSRR.Close(true, newCalFileName);
-                if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
-                {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
-                }
-                if (xlApp != null)
-                {
-                    xlApp.Quit();
-                    if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
-                    {
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
-                        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);
-                    }
-                }
+                WriteSrrWorkbooks(capData, devAct, maintAct, crossAct, calData, outputFileName, ref xlApp, ref targetSRR);
                 MessageFilter.Revoke();
             }
 
@@ -292,6 +116,195 @@ namespace CalmeBexApiBL
             finally
             {
                 MessageFilter.Revoke();
+            }
+        }
+
+        /// <summary>
+        /// GetSrrData's steps after the project is made: the summary table from the capabilities
+        /// and activities, the source closed, then the summary workbook ("Cost Objects") saved at
+        /// outputFileName and the calibration workbook ("Calibration Results") beside it, each in
+        /// an Excel instance of its own, handed back through xlApp and targetSRR so that a failure
+        /// can close them.
+        /// </summary>
+        private void WriteSrrWorkbooks(SortedDictionary<string, Capability> capData, List<SrrTPActivity> devAct, List<SrrTPActivity> maintAct, List<SrrTPActivity> crossAct,
+            SortedDictionary<string, List<CalibrationAttemptData>> calData, string outputFileName, ref Microsoft.Office.Interop.Excel.Application xlApp, ref Workbook targetSRR)
+        {
+            // Construct TP Evrorix
+            SortedDictionary<int, string> TFHeaders = GetEvroRixHeaders();
+            AddLanguagesToEvroRixHeaders(ref TFHeaders, capData);
+            AddActivitiesToHeaders(ref TFHeaders, devAct, maintAct, crossAct);
+
+            List<List<object>> workingData = new List<List<object>>();
+            foreach (KeyValuePair<string, Capability> kvp in capData)
+            {
+                List<object> tmpData = kvp.Value.GetCapDataList(TFHeaders);
+                workingData.Add(tmpData);
+            }
+
+            // Row 0 holds the headers and each capability takes one row. Header keys run
+            // contiguously from 1, so key k lands in column k-1. With 3 capabilities and 40
+            // headers the array is 4 by 40 and fills A1:AN4.
+            object[,] output = new object[capData.Count() + 1, TFHeaders.Count()];
+            int i = 0;
+            foreach (KeyValuePair<int, string> kvp in TFHeaders)
+            {
+                output[0, i] = kvp.Value;
+                i++;
+            }
+            int j = 1;
+            foreach (List<object> data in workingData)
+            {
+                i = 0;
+                // Each GetCapDataList result must have no more entries than there are headers,
+                // or the index runs past the array. Null entries leave the cell empty.
+                foreach (object d in data)
+                {
+                    if (d != null)
+                    {
+                        output[j, i] = d;
+                    }
+                    i++;
+                }
+                j++;
+            }
+
+            // The source was opened read-only, so it is closed without saving, and its Excel
+            // instance is shut down before a fresh instance builds the output.
+            if (targetSRR != null)
+            {
+                targetSRR.Close(false, missing, missing);
+                if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
+                {
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
+                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
+                }
+            }
+            if (xlApp != null)
+            {
+                xlApp.Quit();
+                if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
+                {
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
+                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);
+                }
+            }
+
+            xlApp = new Microsoft.Office.Interop.Excel.Application();
+            if (xlApp == null)
+            {
+                throw new Exception("Excel COM object not found or Excel could not be started");
+            }
+            // With one sheet per new workbook, Worksheets[1] is the only sheet and is the
+            // active one used below.
+            xlApp.SheetsInNewWorkbook = 1;
+            targetSRR = xlApp.Workbooks.Add(Type.Missing);
+            Worksheet ws = targetSRR.Worksheets[1];
+
+            ws.Name = "Cost Objects";
+            Worksheet myActiveSheet = targetSRR.ActiveSheet;
+            Range csRange1 = myActiveSheet.Cells[1, 1];
+            Range csRange2 = myActiveSheet.Cells[myActiveSheet.Rows.Count, myActiveSheet.Columns.Count];
+            Range modifyRange = myActiveSheet.Range[csRange1, csRange2];
+            modifyRange.Clear();
+
+            csRange1 = myActiveSheet.Cells[1, 1];
+            // The target range is sized from the same counts as the output array, so Value2
+            // writes it cell for cell.
+            csRange2 = myActiveSheet.Cells[capData.Count() + 1, TFHeaders.Count()];
+            modifyRange = myActiveSheet.Range[csRange1, csRange2];
+            modifyRange.Value2 = output;
+            modifyRange.Columns.AutoFit();
+
+            targetSRR.Close(true, outputFileName);
+            if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
+            {
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
+            }
+            if (xlApp != null)
+            {
+                xlApp.Quit();
+                if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
+                {
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
+                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);
+                }
+            }
+
+            // Print out Calibration Data to file                
+
+            xlApp = new Microsoft.Office.Interop.Excel.Application();
+            if (xlApp == null)
+            {
+                throw new Exception("Excel COM object not found or Excel could not be started");
+            }
+            xlApp.SheetsInNewWorkbook = 1;
+            targetSRR = xlApp.Workbooks.Add(Type.Missing);
+            ws = targetSRR.Worksheets[1];
+
+            ws.Name = "Calibration Results";
+            myActiveSheet = targetSRR.ActiveSheet;
+            csRange1 = myActiveSheet.Cells[1, 1];
+            csRange2 = myActiveSheet.Cells[myActiveSheet.Rows.Count, myActiveSheet.Columns.Count];
+            modifyRange = myActiveSheet.Range[csRange1, csRange2];
+            modifyRange.Clear();
+
+            int rows = 0;
+            foreach (KeyValuePair<string, List<CalibrationAttemptData>> calDetails in calData)
+            {
+                rows += calDetails.Value.Count();
+            }
+            rows += 1;
+            // Fill in banner
+            List<string> bannerData = CalibrationAttemptData.GetHeaders();
+            int cols = bannerData.Count();
+            int cwk = 0;
+            int rwk = 0;
+            // cwk indexes rows and rwk indexes columns. The array holds one banner row plus
+            // one row per calibration attempt, so two capabilities with 3 and 2 attempts give
+            // 6 rows.
+            object[,] fileData = new object[rows, cols];
+            foreach (string cell in bannerData)
+                fileData[cwk, rwk++] = cell;
+            cwk++;
+            foreach (KeyValuePair<string, List<CalibrationAttemptData>> calDetails in calData)
+            {
+                foreach (CalibrationAttemptData details in calDetails.Value)
+                {
+                    rwk = 0;
+                    // GetAllValues must return no more values than GetHeaders has columns.
+                    List<string> outputVals = details.GetAllValues();
+                    foreach (string val in outputVals)
+                    {
+                        fileData[cwk, rwk++] = val;
+                    }
+                    cwk++;
+                }
+            }
+
+            csRange1 = myActiveSheet.Cells[1, 1];
+            csRange2 = myActiveSheet.Cells[rows, cols];
+            modifyRange = myActiveSheet.Range[csRange1, csRange2];
+            modifyRange.Value2 = fileData;
+            modifyRange.Columns.AutoFit();
+            
+            // Replace changes every ".xlsx" in the path, and leaves the name as it is when
+            // none is present.
+            string newCalFileName = outputFileName.Replace(".xlsx", "_Calibration.xlsx");
+            targetSRR.Close(true, newCalFileName);
+            if (targetSRR != null && System.Runtime.InteropServices.Marshal.IsComObject(targetSRR))
+            {
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(targetSRR);
+                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(targetSRR);
+            }
+            if (xlApp != null)
+            {
+                xlApp.Quit();
+                if (xlApp != null && System.Runtime.InteropServices.Marshal.IsComObject(xlApp))
+                {
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(xlApp);
+                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(xlApp);
+                }
             }
         }
 

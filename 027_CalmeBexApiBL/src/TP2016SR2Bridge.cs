@@ -10,10 +10,18 @@ namespace CalmeBexApiBL
     {
         public SortedDictionary<string, List<CalibrationAttemptData>> CreateTPProjectForCap(string fileSavePath, string projName, ref SortedDictionary<string, Capability> caps, SortedDictionary<string, SortedDictionary<string, object>> inputData, ISrrCailbrationEngine calibrationEngine, List<SrrTPActivity> devActs)
         {
-            // Creates the TruePlanning application through COM by class id. The escalation table
-            // and country are looked up by exact display name.
+            // Creates the TruePlanning application through COM by class id.
             Type TPAppType = Type.GetTypeFromCLSID(new Guid("975FB53E-09B1-46AF-9102-2665275F1BAC"));
             Application TPApp = (Application)Activator.CreateInstance(TPAppType) as Application;
+            return CreateTPProjectForCap(TPApp, fileSavePath, projName, ref caps, inputData, calibrationEngine, devActs);
+        }
+
+        /// <summary>
+        /// CreateTPProjectForCap's steps in the TruePlanning application it started.
+        /// </summary>
+        private SortedDictionary<string, List<CalibrationAttemptData>> CreateTPProjectForCap(Application TPApp, string fileSavePath, string projName, ref SortedDictionary<string, Capability> caps, SortedDictionary<string, SortedDictionary<string, object>> inputData, ISrrCailbrationEngine calibrationEngine, List<SrrTPActivity> devActs)
+        {
+            // The escalation table and country are looked up by exact display name.
             GlobalEscalation ge = TPApp.GlobalEscalations.ItemByName("United States Escalation Table (2013)");
             Country c = TPApp.Countries.ItemByName("United States");
             Project p = TPApp.NewProject(projName, c, ge);

@@ -187,6 +187,90 @@ namespace Program.Tests.TrueConverter
                 Assert.Contains(text, chassis);
         }
 
+        private static void Put(IXLWorksheet sheet, string at, params object[] values)
+        {
+            for (int i = 0; i < values.Length; i++)
+                sheet.Cell(at).CellRight(i).Value = XLCellValue.FromObject(values[i]);
+        }
+
+        /// <summary>
+        /// An SRR of release R5: Track Fusion in C++ (56 new lines, 40 % of the build) and Java (25,
+        /// 20 %), Display in C# (26, 40 %); 2000 development hours (design 1200, code 800), 100 of
+        /// maintenance, 100 cross-project; the Configuration gives assemblies integration
+        /// complexity 5 and both assemblies and components the worksheet set "SRR Rates", whose
+        /// software development multiplier is 1.5.
+        /// </summary>
+        private string MakeSrr()
+        {
+            string file = Path.Combine(dir, "SRR.xlsx");
+            using (var book = new XLWorkbook())
+            {
+                IXLWorksheet report = book.AddWorksheet("Build Report");
+                Put(report, "A1", "Software Resources Report");
+                Put(report, "A12", "DEVELOPMENT RESOURCE EFFORT & CAPABILITY - SECTION 2.3.2");
+                Put(report, "B13", "SOFTWARE ACTIVITY", "Section 2.3.2.1 Hours", "Section 2.3.2.2 Total FTE's", "Section 2.3.2.3 Duration (days)", "Section 2.3.2.4 Resource Capability");
+                string[] blocks = { "SOFTWARE DESIGN", "SOFTWARE ENGINEERING", "Senior Engineer", "CODE AND UNIT TEST", "PROGRAMMER", "Developer",
+                    "MAINTENANCE RESOURCES - SECTION 2.3.3", "SOFTWARE MAINTENANCE", "PROGRAMMER", "Maintainer",
+                    "CROSS PROJECT RESOURCES - SECTION 2.3.4", "DOCUMENTATION", "TECHNICAL WRITER", "Writer", "Section 2.4 REQUIREMENTS REPORTING" };
+                var hours = new Dictionary<string, int> { { "Senior Engineer", 1200 }, { "Developer", 800 }, { "Maintainer", 100 }, { "Writer", 100 } };
+                for (int i = 0; i < blocks.Length; i++)
+                {
+                    if (blocks[i].Contains("SECTION")) Put(report, "A" + (14 + i), blocks[i]);
+                    else if (hours.ContainsKey(blocks[i])) Put(report, "B" + (14 + i), blocks[i], hours[blocks[i]], 1, 60, "Nominal");
+                    else Put(report, "B" + (14 + i), blocks[i]);
+                }
+                Put(report, "B30", "SECTION 2.5.1 Capability Requirement Name", "SECTION 2.5.2 Standardized Capability Name", "SECTION 2.5.3 Language",
+                    "SECTION 2.5.4 % Auto Generated", "SECTION 2.5.5 New Code", "SECTION 2.5.6 Deleted Code", "SECTION 2.5.7 Modified Code",
+                    "SECTION 2.5.8 Unmodified Code", "SECTION 2.5.9 Application Type", "SECTION 2.5.10 Estimated % of Total Effort (Build)",
+                    "SECTION 2.5.11 Total Labor Hours per Size Unit", "SECTION 2.5.12 Size Units this Capability",
+                    "SECTION 2.5.13 Total Labor Hours this Capability", "SECTION 2.5.14 Percent of Total Labor (Build)");
+                Put(report, "B31", "Track Fusion", "Fusion", "C++", 0, 56, 0, 0, 0, "Real Time", 0.4);
+                Put(report, "B32", "Track Fusion", "Fusion", "Java", 0, 25, 0, 0, 0, "Real Time", 0.2);
+                Put(report, "B33", "Display", "HMI", "C#", 0, 26, 0, 0, 0, "Interactive", 0.4);
+                Put(report, "B34", "Total Counts for all Capabilities Delivered in the Build");
+                Put(book.AddWorksheet("Global Inputs"), "L7", "R5");
+                IXLWorksheet config = book.AddWorksheet("Configuration");
+                Put(config, "A1", "Assembly", "Integration Complexity", 5);
+                Put(config, "A2", "Assembly", "WorksheetSet Name", "SRR Rates");
+                Put(config, "A3", "Software Component", "WorksheetSet Name", "SRR Rates");
+                Put(config, "A4", "Software Component", "Development", 1.5);
+                book.SaveAs(file);
+            }
+            return file;
+        }
+
+        /// <summary>
+        /// Each capability's summary row, and a calibration row per assembly and component: its
+        /// share of the capability's SRR hours met by moving its functional complexity.
+        /// </summary>
+        [Fact]
+        public void SrrExportWritesEachCapabilitysSummaryAndCalibration()
+        {
+            string output = Path.Combine(dir, "Summary.xlsx");
+            ConverterJobs.SrrExport(MakeSrr(), output);
+
+            using (var book = new XLWorkbook(output))
+            {
+                IXLWorksheet sheet = book.Worksheet("Cost Objects");
+                Assert.Equal(new[] { "Display", "Track Fusion" }, new[] { 2, 3 }.Select(r => sheet.Cell(r, 1).GetString()));
+                // Track Fusion's 60 % of the build's 2000 + 100 + 100 hours.
+                Assert.Equal(1320, sheet.Cell(3, 26).GetDouble(), 6);
+            }
+            using (var book = new XLWorkbook(Path.Combine(dir, "Summary_Calibration.xlsx")))
+            {
+                IXLWorksheet sheet = book.Worksheet("Calibration Results");
+                Assert.Equal(6, sheet.LastRowUsed().RowNumber());
+                IXLRangeRow cpp = sheet.RangeUsed().Rows().Single(r => r.Cell(2).GetString() == "Track Fusion C++");
+                // 60 % of 2000 h is 1200; the C++ component's 10 h a unit of its inputs (56 + complexity
+                // 5), development at 1.5, is 610 of the assembly's 1000 (Java 300, its own 90), so
+                // its target is 61 % of 1200.
+                Assert.Equal(new[] { 1200.0, 1000, 610, 732 }, new[] { 7, 8, 9, 11 }.Select(c => double.Parse(cpp.Cell(c).GetString())));
+                Assert.InRange(double.Parse(cpp.Cell(12).GetString()), 732 * 0.995, 732 * 1.005);
+                Assert.Equal("OK", cpp.Cell(15).GetString());
+            }
+            Assert.Equal(2, Directory.GetFiles(dir, "SRR_*.tpprj").Length);
+        }
+
         [Fact]
         public void SpaceMissionReportGivesEachResourceAndCostObjectItsCostByActivity()
         {

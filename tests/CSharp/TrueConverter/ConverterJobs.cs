@@ -7,6 +7,7 @@ using LanviNia;
 using TPDomain;
 using TruePlanningStandIn;
 using Api = TruePlanningApi_16_2;
+using Excel = Microsoft.Office.Interop.Excel;
 
 namespace Program.Tests.TrueConverter
 {
@@ -124,6 +125,31 @@ namespace Program.Tests.TrueConverter
             var status = new GenStatus();
             Call(tp, "GetInputNoteDescriptionDataFromApp", file, acts, status);
             Call(converter, "WriteBOEReport", acts, workbook, status);
+        }
+
+        /// <summary>
+        /// The SRR export to TruePlanning 16.2: GetSrrData's steps behind MessageFilter.Register in
+        /// Excel's stand-in, the bridge's project in the application handed in, then the two
+        /// workbooks.
+        /// </summary>
+        internal static void SrrExport(string srr, string output)
+        {
+            var bridge = new SrrDataBridge();
+            Set(bridge, "myMsg", new CalmeBexGenMsg());
+            var xlApp = new Excel.Application();
+            Excel.Workbook source = xlApp.Workbooks.Open(srr, false, true);
+            var caps = (SortedDictionary<string, Capability>)Call(bridge, "GetCapabilitiesData2", source);
+            Call(bridge, "GetCrossCapabilityData2", caps, source);
+            foreach (Excel.Worksheet sheet in source.Sheets)
+                if (sheet.Name == "Build Report") sheet.Select(Type.Missing);
+            object[] acts = { source, null, null, null };
+            Call(bridge, "GetHourData", acts);
+            Call(bridge, "CalculateResourceTimeValues", caps, acts[1], acts[2], acts[3]);
+            Call(bridge, "CalculateTotalCodeCounts", caps);
+            object config = Call(bridge, "GetConfigurationData", source);
+            object calData = Call(new TP2016SR2Bridge(), "CreateTPProjectForCap", (Api.Application)new TruePlanning162(), System.IO.Path.GetDirectoryName(output),
+                System.IO.Path.GetFileNameWithoutExtension(srr), caps, config, new SrrCalibrationEngine(), acts[1]);
+            Call(bridge, "WriteSrrWorkbooks", caps, acts[1], acts[2], acts[3], calData, output, xlApp, source);
         }
 
         /// <summary>
