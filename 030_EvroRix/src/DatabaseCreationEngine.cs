@@ -175,7 +175,7 @@ namespace EvroRix
                 // DisplayOrder starts at 0 and restarts for each finding, following the order of
                 // FindingContents.
                 var findingContentCounter = 0;
-                foreach (FindingContent findingContent in finding.FindingContents)
+                foreach (FindingContent findingContent in finding.FindingContents.Values)
                 {
                     var findingContentRow = findingContentsTable.NewRow();
                     findingContentRow["FindingContentId"] = Guid.NewGuid().ToString();

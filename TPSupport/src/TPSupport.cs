@@ -122,9 +122,9 @@ namespace TPSupport
         // fills the rates, factors and escalations.
         private const string Schema = @"
 CREATE TABLE Countries (CountryId INT PRIMARY KEY, CountryCode TEXT, CountryName TEXT, MSCode INT, CurrencyCode TEXT, CurrencyName TEXT, CurrencySymbol TEXT);
-INSERT INTO Countries VALUES (1, 'US', 'United States', 840, 'USD', 'US Dollar', '$');
-INSERT INTO Countries VALUES (2, 'UK', 'United Kingdom', 826, 'GBP', 'Pound Sterling', '£');
-INSERT INTO Countries VALUES (3, 'DE', 'Germany', 276, 'EUR', 'Euro', '€');
+INSERT INTO Countries VALUES (1, 'USA', 'United States', 840, 'USD', 'US Dollar', '$');
+INSERT INTO Countries VALUES (2, 'GBR', 'United Kingdom', 826, 'GBP', 'Pound Sterling', '£');
+INSERT INTO Countries VALUES (3, 'DEU', 'Germany', 276, 'EUR', 'Euro', '€');
 CREATE TABLE DataTypes (ValueType INT PRIMARY KEY, ShortName TEXT, IntrinsicType INT, IsRate BIT, Numerator INT, Denominator INT, IsCurrency BIT, IsSelectable BIT, NeedsConversion BIT, VisibleInAnalyst BIT, VisibleInPlannerOptions BIT, VisibleAttribute BIT, IsCustomizable BIT);
 INSERT INTO DataTypes VALUES (1, 'Text', 8, 0, 1, NULL, 0, 1, 0, 1, 1, 1, 0);
 INSERT INTO DataTypes VALUES (2, 'Number', 5, 0, 2, NULL, 0, 1, 0, 1, 1, 1, 0);

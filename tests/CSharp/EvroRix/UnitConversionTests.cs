@@ -21,6 +21,7 @@ namespace Program.Tests.EvroRix
         private readonly string m_keyPath;
         private readonly SQLiteConnection m_connection;
         private readonly DataUnitConversionEngine m_engine;
+        private readonly Countries m_countries;
 
         public UnitConversionTests()
         {
@@ -38,7 +39,8 @@ namespace Program.Tests.EvroRix
 
             CVFactors cvFactors = new CVFactors(connections) { ProjectId = Guid.Empty };
             Escalations escalations = new Escalations(connections) { ProjectId = Guid.Empty };
-            m_engine = new DataUnitConversionEngine(new DataTypes(connections), new DataUnitConversions(connections), new Countries(connections),
+            m_countries = new Countries(connections);
+            m_engine = new DataUnitConversionEngine(new DataTypes(connections), new DataUnitConversions(connections), m_countries,
                 cvFactors, new ExchangeRates(connections), escalations);
         }
 
@@ -68,17 +70,24 @@ namespace Program.Tests.EvroRix
         [Fact]
         public void CurrencyTakesTheExchangeRateThenTheDestinationEscalation()
         {
-            UnitConversion pounds = Unc("Currency", "$", null, "UK", 2010);
-            m_engine.ConvertUnits(Unc("Currency", "$", 100.0, "US", 2000), pounds);
+            UnitConversion pounds = Unc("Currency", "$", null, "GBR", 2010);
+            m_engine.ConvertUnits(Unc("Currency", "$", 100.0, "USA", 2000), pounds);
 
             // ReferenceData.csv: 0.6598 pounds to the dollar in 2000; UK price index 72.6 in 2000, 89.4 in 2010.
             Assert.Equal(100 * 0.6598 * 89.4 / 72.6, (double)pounds.Value, 9);
         }
 
         [Fact]
+        public void TheProgramsDefaultCountryIsOneOfTheCountries()
+        {
+            // An input, metric or attribute without a country takes the project's default country.
+            Assert.Equal("USD", m_countries.GetCountry(new Project().DefaultCountryCode).CurrencyCode);
+        }
+
+        [Fact]
         public void CurrencyWithoutADestinationYearIsRefused()
         {
-            Assert.Throws<Exception>(() => m_engine.ConvertUnits(Unc("Currency", "$", 100.0, "US", 2000), Unc("Currency", "$", null, "UK")));
+            Assert.Throws<Exception>(() => m_engine.ConvertUnits(Unc("Currency", "$", 100.0, "USA", 2000), Unc("Currency", "$", null, "GBR")));
         }
     }
 }
