@@ -13,12 +13,13 @@ namespace TruePlanningXLBrain
     /// <summary>
     /// The add-in's model: the TruePlanning project, reached through TPMidApp_16_2, and the
     /// active workbook's sheets. The Cost Objects sheet holds one row per cost object of the
-    /// project (row 2 on, in project order) and one column per selected input or metric, named in
-    /// row 1 after the Name column.
+    /// project (row 2 on, in project order): its level, name and cost object type under 014's PBS
+    /// sheet headers, then a column per selected input or metric, each named in row 1.
     /// </summary>
     public class Brain : IBrain
     {
-        private const string NameHeader = "Name";
+        /// <summary>The headers of the Cost Objects sheet that Create needs, before the chosen columns.</summary>
+        private static readonly string[] PBSHeaders = { Constants.Level, Constants.CostObjectName, Constants.CostObjectDefName };
 
         private static readonly Dictionary<string, string> Resources = new Dictionary<string, string>
         {
@@ -345,12 +346,11 @@ namespace TruePlanningXLBrain
             myCalculatorsToRun.Add(sheetName);
         }
 
-        /// <summary>A Cost Objects sheet whose first row names the cost objects' column.</summary>
+        /// <summary>A Cost Objects sheet whose first row holds the headers Create needs: level, name and cost object type.</summary>
         public bool ValidPBSSheetExists()
         {
             if (!SheetExistsByID(Constants.SheetIdCostObject)) return false;
-            ExcelData sheet = GetSheetDataByName(Constants.SheetIdCostObject);
-            return Enumerable.Range(0, sheet.ColCnt).Any(c => Convert.ToString(sheet.Data[0, c]) == NameHeader);
+            return PBSHeaders.All(Headers(GetSheetDataByName(Constants.SheetIdCostObject)).Contains);
         }
 
         public bool SheetExistsByID(string sheetId) => GetListOfSheets().Contains(sheetId);
@@ -395,7 +395,7 @@ namespace TruePlanningXLBrain
             FindSheet(sheetName).Cells[row, col].Value2 = value;
         }
 
-        /// <summary>A Cost Objects sheet headed by Name and the selected inputs and metrics.</summary>
+        /// <summary>A Cost Objects sheet headed by Level, Name, Cost Object Type and the selected inputs and metrics.</summary>
         public void CreateCOSheets() => WriteCostObjectHeaders(SelectedNames(null));
 
         /// <summary>As CreateCOSheets with every input of the project before the selected metrics.</summary>
@@ -425,7 +425,7 @@ namespace TruePlanningXLBrain
             foreach (CalculatorSelection calc in myPrefs.selCalculators.Values)
             {
                 WriteHeaders(calc.Name, new List<string> { Constants.SheetIdCalculator, calc.FullPath });
-                List<string> inputs = new[] { NameHeader }.Concat(Rows(myTP.Send(Mid.CmdGetCalcInputDefinitionData, calc.FullPath)).Select(r => Convert.ToString(r[0])).Distinct()).ToList();
+                List<string> inputs = new[] { Constants.CostObjectName }.Concat(Rows(myTP.Send(Mid.CmdGetCalcInputDefinitionData, calc.FullPath)).Select(r => Convert.ToString(r[0])).Distinct()).ToList();
                 Worksheet sheet = FindSheet(calc.Name);
                 for (int c = 0; c < inputs.Count; c++) sheet.Cells[2, c + 1].Value2 = inputs[c];
             }
@@ -442,17 +442,23 @@ namespace TruePlanningXLBrain
             if (updateInputs && IsProjectOpen() && SheetExistsByID(Constants.SheetIdTemporalCO)) CreateTemporalSheets();
         }
 
-        /// <summary>Writes the names of the cost objects and their values of the selected columns that fill takes.</summary>
+        /// <summary>
+        /// Writes the level, name and type of the cost objects (TruePlanning's Indent, Name and
+        /// Cost Object Name) under the sheet's headers of them, and their values of the selected
+        /// columns that fill takes.
+        /// </summary>
         private void FillCostObjects(Func<string, bool> fill)
         {
             Worksheet sheet = FindSheet(Constants.SheetIdCostObject);
             if (sheet == null || !IsProjectOpen()) return;
             List<string> headers = Headers(GetSheetDataByName(Constants.SheetIdCostObject));
             JObject names = myTP.Send(Mid.CmdGetAttributeData, myTPFileName);
-            int nameCol = Strings(names, "Headers").IndexOf(NameHeader);
-            foreach (JToken t in names["Grid"].Where(t => (int)t[1] == nameCol))
+            List<string> attributeColumns = Strings(names, "Headers");
+            string[] from = { "Indent", "Name", "Cost Object Name" };
+            foreach (JToken t in names["Grid"])
             {
-                sheet.Cells[(int)t[0] + 2, headers.IndexOf(NameHeader) + 1].Value2 = (string)t[2];
+                int i = Array.IndexOf(from, attributeColumns[(int)t[1]]);
+                if (i >= 0 && headers.Contains(PBSHeaders[i])) sheet.Cells[(int)t[0] + 2, headers.IndexOf(PBSHeaders[i]) + 1].Value2 = (string)t[2];
             }
             FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeInput).Where(headers.Contains).Where(fill).ToList(), Mid.CmdGetInputSubset);
             FillColumns(sheet, headers, SelectedNames(TPXLConstants.InputTypeMetric).Where(headers.Contains).Where(fill).ToList(), Mid.CmdGetMetricSubset);
@@ -468,9 +474,9 @@ namespace TruePlanningXLBrain
         }
 
         /// <summary>
-        /// Adds the selected inputs and metrics that the Cost Objects sheet (made headed by Name
-        /// when there is none) lacks right of its columns, keeping its data, and fills them from
-        /// the open project.
+        /// Adds the selected inputs and metrics that the Cost Objects sheet (made headed by Level,
+        /// Name and Cost Object Type when there is none) lacks right of its columns, keeping its
+        /// data, and fills them from the open project.
         /// </summary>
         public void FillExcelFromPreferences()
         {
@@ -562,7 +568,7 @@ namespace TruePlanningXLBrain
 
         private void WriteCostObjectHeaders(List<string> names)
         {
-            WriteHeaders(Constants.SheetIdCostObject, new[] { NameHeader }.Concat(names).ToList());
+            WriteHeaders(Constants.SheetIdCostObject, PBSHeaders.Concat(names).ToList());
         }
 
         /// <summary>Empties the sheet (made when missing) and writes the headers into row 1.</summary>

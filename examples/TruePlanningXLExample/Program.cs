@@ -1,7 +1,8 @@
 // Example program that does Excel's part for the TruePlanningXL add-in: it loads the add-in through
-// the host stand-in, lays out a Cost Objects sheet, selects its input and metric and creates the
-// TruePlanning project through the add-in's automation object, then changes the wheel's weight as
-// a user would and clicks Calculate and Save on the ribbon, printing the sheet after each step.
+// the host stand-in and, on a blank workbook, selects an input and a metric, which makes the Cost
+// Objects sheet, fills its rows and creates the TruePlanning project through the add-in's
+// automation object, then changes the wheel's weight as a user would and clicks Calculate and Save
+// on the ribbon, printing the sheet after each step.
 //   TruePlanningXLExample.exe <new project.tpprj>
 using System;
 using System.IO;
@@ -24,14 +25,6 @@ namespace TruePlanningXLExample
             using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
             {
                 Workbook wb = host.NewWorkbook();
-                ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
-                host.ChangeCells("A1:E4", new object[,]
-                {
-                    { "Level", "Name", "Definition Name", "Weight", "Estimated Cost" },
-                    { 0, "Rover", "System Folder", null, null },
-                    { 1, "Chassis", "Assembly", null, null },
-                    { 2, "Wheel", "Hardware Component", 40.0, null },
-                });
                 var api = (ITPXLApi)host.AutomationObject;
                 api.LaunchInputMetricSelector();
                 api.SelectInputsMetrics_RemoveAllColumns();
@@ -40,9 +33,19 @@ namespace TruePlanningXLExample
                 api.SelectInputsMetrics_AddColumn();
                 api.SelectInputsMetrics_SetColumnData("Metric~!~Estimated Cost", "PBS");
                 api.SelectInputsMetrics_OK();
+                Report(api, "Made by Select Inputs/Metrics");
+
+                ((Worksheet)wb.Worksheets["Cost Objects"]).Activate();
+                host.ChangeCells("A2:D4", new object[,]
+                {
+                    { 0, "Rover", "System Folder", null },
+                    { 1, "Chassis", "Assembly", null },
+                    { 2, "Wheel", "Hardware Component", 40.0 },
+                });
 
                 api.CreateProject("United States", "United States Escalation Table (2015)", "2015", file);
-                Report(api, "Created " + api.GetCurrentProject() + " " + api.GetAPIMessage());
+                string message = api.GetAPIMessage();
+                Report(api, "Created " + api.GetCurrentProject() + " " + message);
 
                 host.ChangeCells("D4", 120.0);
                 Console.WriteLine("Wheel weight set to 120; sheets changed since calculation: " + api.GetCalculatedFlag());

@@ -59,17 +59,17 @@ namespace Program.Tests.TruePlanningXL
                 api.OpenProject(file, false, null, null);
                 Assert.Equal("", api.GetAPIMessage());
                 object[,] sheet = api.GetSheetData("Cost Objects");
-                Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost" }, new[] { sheet[0, 0], sheet[0, 1], sheet[0, 2] });
-                Assert.Equal("Antenna", sheet[3, 0]);
-                Assert.Equal(100.0, sheet[3, 1]);
+                Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost" }, new[] { sheet[0, 1], sheet[0, 3], sheet[0, 4] });
+                Assert.Equal("Antenna", sheet[3, 1]);
+                Assert.Equal(100.0, sheet[3, 3]);
 
                 Assert.True(host.ClickButton("btn_Calc"));
-                double before = (double)api.GetSheetData("Cost Objects")[3, 2];
-                host.ChangeCells("B4", 250.0);
+                double before = (double)api.GetSheetData("Cost Objects")[3, 4];
+                host.ChangeCells("D4", 250.0);
                 Assert.True(api.GetCalculatedFlag());
                 Assert.True(host.ClickButton("btn_Calc"));
                 Assert.False(api.GetCalculatedFlag());
-                Assert.True((double)api.GetSheetData("Cost Objects")[3, 2] > before);
+                Assert.True((double)api.GetSheetData("Cost Objects")[3, 4] > before);
 
                 Assert.True(host.ClickButton("btn_Save"));
                 Assert.False(api.GetProjectSavedFlag());
@@ -88,23 +88,27 @@ namespace Program.Tests.TruePlanningXL
             Assert.Contains("[2,0,250", weight.Replace(".0", ""));
         }
 
+        /// <summary>
+        /// A blank workbook: Select Inputs/Metrics makes the Cost Objects sheet with the headers
+        /// Create needs, whose rows (one cost object's name left blank) become the project.
+        /// </summary>
         [Fact]
-        public void CreateProjectFromTheCostObjectsSheetWithAnEscalationSet()
+        public void CreateProjectFromABlankWorkbookFormattedBySelectInputsMetrics()
         {
             string file = Path.Combine(Dir, "Rover Study.tpprj");
             using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
             {
                 Workbook wb = host.NewWorkbook();
-                ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
-                host.ChangeCells("A1:E4", new object[,]
-                {
-                    { "Level", "Name", "Definition Name", "Weight", "Estimated Cost" },
-                    { 0, "Rover", "System Folder", null, null },
-                    { 1, "Chassis", "Assembly", null, null },
-                    { 2, "Wheel", "Hardware Component", 40.0, null },
-                });
                 var api = (ITPXLApi)host.AutomationObject;
                 SelectWeightAndCost(api);
+                ((Worksheet)wb.Worksheets["Cost Objects"]).Activate();
+                host.ChangeCells("A2:D5", new object[,]
+                {
+                    { 0, "Rover", "System Folder", null },
+                    { 1, "Chassis", "Assembly", null },
+                    { 2, "Wheel", "Hardware Component", 40.0 },
+                    { 1, null, "Hardware Component", 5.0 },
+                });
 
                 api.CreateProject("United States", "United States Escalation Table (2015)", "2015", file);
 
@@ -122,7 +126,28 @@ namespace Program.Tests.TruePlanningXL
             }
             string weight = new TP2016_2().ProcessCommand(JsonTools.GenerateSimpleJsonCmdString("GetInputSubset", file + ";Weight"));
             Assert.Contains("[2,0,40", weight.Replace(".0", ""));
-            Assert.Equal("Rover", new TP.Application().OpenProject(file, Type.Missing, Type.Missing).CostObjects[0].Name);
+            Assert.Equal(new[] { "0 Rover System Folder", "1 Chassis Assembly", "2 Wheel Hardware Component", "1  Hardware Component" },
+                new TP.Application().OpenProject(file, Type.Missing, Type.Missing).CostObjects.Cast<TP.CostObject>().Select(c => c.Level + " " + c.Name + " " + c.Definition.Name));
+        }
+
+        /// <summary>A Cost Objects sheet without the headers Create needs (here the old "Definition Name") makes no project and says where to get them.</summary>
+        [Fact]
+        public void CreateWithoutTheHeadersItNeedsSaysHowToGetThem()
+        {
+            string file = Path.Combine(Dir, "Probe.tpprj");
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                Workbook wb = host.NewWorkbook();
+                ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
+                host.ChangeCells("A1:C3", new object[,] { { "Level", "Name", "Definition Name" }, { 0, "Probe", "System Folder" }, { 1, "Body", "Assembly" } });
+                var api = (ITPXLApi)host.AutomationObject;
+
+                api.CreateProject("United States", "United States Escalation Table (2015)", "2015", file);
+
+                Assert.StartsWith("Cannot create project because a valid Excel sheet with the minimum required headers was not found.", api.GetAPIMessage());
+                Assert.Equal("", api.GetCurrentProject());
+                Assert.False(File.Exists(file));
+            }
         }
 
         [Fact]
@@ -133,7 +158,7 @@ namespace Program.Tests.TruePlanningXL
             {
                 Workbook wb = host.NewWorkbook();
                 ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
-                host.ChangeCells("A1:C3", new object[,] { { "Level", "Name", "Definition Name" }, { 0, "Probe", "System Folder" }, { 1, "Body", "Assembly" } });
+                host.ChangeCells("A1:C3", new object[,] { { "Level", "Name", "Cost Object Type" }, { 0, "Probe", "System Folder" }, { 1, "Body", "Assembly" } });
                 var api = (ITPXLApi)host.AutomationObject;
                 SelectWeightAndCost(api);
                 TruePlanningXLVM.ViewModels.CreateProjectInfoViewModel shown = null;
@@ -256,15 +281,15 @@ namespace Program.Tests.TruePlanningXL
                 api.SetupCalibration("", "Weight", "", "Estimated Cost", 0.001, 50, false, false, false, true);
                 api.OpenProject(file, false, null, null);
                 api.Calculate();
-                double cost = (double)api.GetSheetData("Cost Objects")[3, 2];
-                host.ChangeCells("C4", cost * 3);
+                double cost = (double)api.GetSheetData("Cost Objects")[3, 4];
+                host.ChangeCells("E4", cost * 3);
 
                 api.RunCalibration();
 
                 Assert.Equal("", api.GetAPIMessage());
                 object[,] sheet = api.GetSheetData("Cost Objects");
-                Assert.InRange((double)sheet[3, 2], cost * 3 * 0.999, cost * 3 * 1.001);
-                Assert.True((double)sheet[3, 1] > 200);
+                Assert.InRange((double)sheet[3, 4], cost * 3 * 0.999, cost * 3 * 1.001);
+                Assert.True((double)sheet[3, 3] > 200);
             }
         }
 
@@ -291,8 +316,8 @@ namespace Program.Tests.TruePlanningXL
                 api.GenerateFindingsSheet();
                 object[,] sheet = api.GetSheetData("Cost Objects");
                 List<object> headers = Enumerable.Range(0, sheet.GetLength(1)).Select(c => sheet[0, c]).ToList();
-                Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost", "Total Labor Hours", "Total Cost", "Labor Requirement", "Total Weight" }, headers);
-                Assert.NotNull(sheet[3, 3]);
+                Assert.Equal(new object[] { "Level", "Name", "Cost Object Type", "Weight", "Estimated Cost", "Total Labor Hours", "Total Cost", "Labor Requirement", "Total Weight" }, headers);
+                Assert.NotNull(sheet[3, 5]);
 
                 host.CloseWorkbook(wb);
             }

@@ -95,7 +95,7 @@ namespace Program.Tests.TruePlanningXL
             Api.OpenProject(file, false, null, null);
 
             object[,] sheet = Api.GetSheetData("Cost Objects");
-            Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost" }, new[] { sheet[0, 0], sheet[0, 1], sheet[0, 2] });
+            Assert.Equal(new object[] { "Level", "Name", "Cost Object Type", "Weight", "Estimated Cost" }, new[] { sheet[0, 0], sheet[0, 1], sheet[0, 2], sheet[0, 3], sheet[0, 4] });
             Assert.Equal("Project: Radar.tpprj", ((RibbonControl)Host.FindControl("grp_Project")).Label);
         }
 
@@ -105,7 +105,7 @@ namespace Program.Tests.TruePlanningXL
             string file = Path.Combine(Dir, "Probe.tpprj");
             Workbook wb = Host.Application.ActiveWorkbook;
             ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
-            Host.ChangeCells("A1:C3", new object[,] { { "Level", "Name", "Definition Name" }, { 0, "Probe", "System Folder" }, { 1, "Body", "Assembly" } });
+            Host.ChangeCells("A1:C3", new object[,] { { "Level", "Name", "Cost Object Type" }, { 0, "Probe", "System Folder" }, { 1, "Body", "Assembly" } });
             Answer(f =>
             {
                 Find<ComboBox>(f).SelectedItem = "United Kingdom";

@@ -68,11 +68,11 @@ namespace Program.Tests.TruePlanningXL
                 object[,] sheet = api.GetSheetData("Cost Objects");
                 List<object> headers = Row(sheet, 0), antenna = Row(sheet, 3);
                 Assert.Equal("", api.GetAPIMessage());
-                Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost", "MC Mean", "MC Std Dev", "MC 10%", "MC 50%", "MC 90%" }, headers);
-                Assert.Equal("Antenna", antenna[0]);
-                double cost = (double)antenna[2];
-                Assert.True(cost < (double)antenna[5] && (double)antenna[5] < (double)antenna[6] && (double)antenna[6] < (double)antenna[7]);
-                Assert.True((double)antenna[4] > 0);
+                Assert.Equal(new object[] { "Level", "Name", "Cost Object Type", "Weight", "Estimated Cost", "MC Mean", "MC Std Dev", "MC 10%", "MC 50%", "MC 90%" }, headers);
+                Assert.Equal("Antenna", antenna[1]);
+                double cost = (double)antenna[4];
+                Assert.True(cost < (double)antenna[7] && (double)antenna[7] < (double)antenna[8] && (double)antenna[8] < (double)antenna[9]);
+                Assert.True((double)antenna[6] > 0);
 
                 Worksheet pbs = (Worksheet)wb.Worksheets.Add();
                 pbs.Name = "PBS";
@@ -84,7 +84,7 @@ namespace Program.Tests.TruePlanningXL
                 object[,] detail = api.GetSheetData("MC Optimizer Data");
                 Assert.Equal(new object[] { "Confidence Level", "Estimated Cost", "Total Labor Hours" }, Row(detail, 0));
                 Assert.Equal(20, detail.GetLength(0));
-                Assert.Equal(new object[] { 50.0, antenna[6] }, Row(detail, 10).Take(2));
+                Assert.Equal(new object[] { 50.0, antenna[8] }, Row(detail, 10).Take(2));
             }
         }
 
@@ -103,11 +103,11 @@ namespace Program.Tests.TruePlanningXL
                 object[,] report = api.GetReport(wb.Name, 3, "Cost by Activity");
 
                 Assert.Equal("", api.GetAPIMessage());
-                Assert.Equal(new object[] { "Name", "Estimated Cost" }, Row(sheet, 0));
+                Assert.Equal(new object[] { "Level", "Name", "Cost Object Type", "Estimated Cost" }, Row(sheet, 0));
                 Assert.Equal(new object[] { "Activity", "Labor Hours", "Cost" }, Row(report, 0));
                 Assert.Equal(4, report.GetLength(0));
                 Assert.Equal(new object[] { "Development", "Production", "Operation and Support" }, Enumerable.Range(1, 3).Select(r => report[r, 0]));
-                Assert.Equal((double)sheet[2, 1], Enumerable.Range(1, 3).Sum(r => (double)report[r, 2]), 6);
+                Assert.Equal((double)sheet[2, 3], Enumerable.Range(1, 3).Sum(r => (double)report[r, 2]), 6);
 
                 api.GetReport(wb.Name, 3, "Cost by Month");
                 Assert.Equal("No favorite report Cost by Month", api.GetAPIMessage());

@@ -77,7 +77,7 @@ namespace Program.Tests.TruePlanningXL
             string file = MakeProject(), copy = Path.Combine(Dir, "Lander 2.tpprj");
             Select("Input~!~Weight");
             Api.OpenProject(file, false, null, null);
-            Host.ChangeCells("B4", 35.0);
+            Host.ChangeCells("D4", 35.0);
             Host.ClickButton("btn_Calc");
             SaveFileAs(copy);
 
@@ -103,7 +103,7 @@ namespace Program.Tests.TruePlanningXL
 
             Assert.True(Host.ClickButton("btn_RunCalc"));
 
-            Assert.Equal(20.0, Api.GetSheetData("Cost Objects")[3, 1]);
+            Assert.Equal(20.0, Api.GetSheetData("Cost Objects")[3, 3]);
             Host.ClickButton("btn_Calc");
             Host.ClickButton("btn_Save");
             TP.Project saved = Read(file);
@@ -138,7 +138,7 @@ namespace Program.Tests.TruePlanningXL
             string file = Path.Combine(Dir, "Lander.tpprj");
             Workbook wb = Host.Application.ActiveWorkbook;
             ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
-            Host.ChangeCells("A1:C2", new object[,] { { "Level", "Name", "Definition Name" }, { 0, "Lander", "System Folder" } });
+            Host.ChangeCells("A1:C2", new object[,] { { "Level", "Name", "Cost Object Type" }, { 0, "Lander", "System Folder" } });
             Worksheet escalations = (Worksheet)wb.Worksheets.Add();
             escalations.Name = "Escalations";
             escalations.Activate();
@@ -159,7 +159,7 @@ namespace Program.Tests.TruePlanningXL
         {
             Workbook wb = Host.Application.ActiveWorkbook;
             ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
-            Host.ChangeCells("A1:D3", new object[,] { { "Level", "Name", "Definition Name", "Weight" }, { 0, "Lander", "System Folder", null }, { 1, "Leg", "Hardware Component", 45.0 } });
+            Host.ChangeCells("A1:D3", new object[,] { { "Level", "Name", "Cost Object Type", "Weight" }, { 0, "Lander", "System Folder", null }, { 1, "Leg", "Hardware Component", 45.0 } });
             Select("Input~!~Weight", "Input~!~Quantity", "Input~!~Manufacturing Complexity");
             Api.CreateProject("United States", "United States Escalation Table (2015)", "2015", Path.Combine(Dir, "Lander.tpprj"));
             Host.ChangeCells("D3", 55.0);
@@ -168,7 +168,7 @@ namespace Program.Tests.TruePlanningXL
             Assert.True(Host.ClickButton("btn_MCOptimizer"));
 
             object[,] sheet = Api.GetSheetData("Cost Objects");
-            Assert.Equal(new object[] { "Level", "Name", "Definition Name", "Weight", "Manufacturing Complexity", "Quantity", "Estimated Cost", "MC Mean" }, Row(sheet, 0).Take(8));
+            Assert.Equal(new object[] { "Level", "Name", "Cost Object Type", "Weight", "Manufacturing Complexity", "Quantity", "Estimated Cost", "MC Mean" }, Row(sheet, 0).Take(8));
             Assert.Equal(new object[] { 55.0, 5.0, 1.0 }, Row(sheet, 2).Skip(3).Take(3));
             Assert.True((double)sheet[2, 6] > 0 && (double)sheet[2, 7] > 0);
             Assert.Equal(45.0, Value(Read(Path.Combine(Dir, "Lander.tpprj")), "Leg", "Weight"));
