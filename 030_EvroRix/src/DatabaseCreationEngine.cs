@@ -189,17 +189,18 @@ namespace EvroRix
                     findingContentRow["Value"] = findingContent.Value;
                     // Statistics are looked up by label in the distribution table, so these labels
                     // must match the labels in that table exactly.
-                    findingContentRow["Min"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Min");
-                    findingContentRow["Max"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Max");
-                    findingContentRow["25Percent"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "25%");
-                    findingContentRow["75Percent"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "75%");
-                    findingContentRow["Mean"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Mean");
-                    findingContentRow["Median"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Median");
-                    findingContentRow["Mode"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Mode");
-                    findingContentRow["StandardDev"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Standard Deviation");
-                    findingContentRow["CV"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Coefficient of Variation"); 
-                    // Null statistics are not assigned, so those cells keep the column's default
-                    // value.
+                    findingContentRow["Min"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Min") ?? (object)DBNull.Value;
+                    findingContentRow["Max"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Max") ?? (object)DBNull.Value;
+                    findingContentRow["25Percent"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "25%") ?? (object)DBNull.Value;
+                    findingContentRow["75Percent"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "75%") ?? (object)DBNull.Value;
+                    findingContentRow["Mean"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Mean") ?? (object)DBNull.Value;
+                    findingContentRow["Median"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Median") ?? (object)DBNull.Value;
+                    findingContentRow["Mode"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Mode") ?? (object)DBNull.Value;
+                    findingContentRow["StandardDev"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Standard Deviation") ?? (object)DBNull.Value;
+                    findingContentRow["CV"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Coefficient of Variation") ?? (object)DBNull.Value;
+                    // A statistic the distribution table lacks is stored as DBNull, an empty cell;
+                    // the null values below are not assigned, so those cells keep the column's
+                    // default value.
                     if (findingContent.RSquare != null) findingContentRow["RSquare"] = (double)findingContent.RSquare;
                     if (findingContent.StdEOrStdD != null) findingContentRow["StandardError"] = (double)findingContent.StdEOrStdD;
                     if (findingContent.Optimistic != null) findingContentRow["Optimistic"] = (double)findingContent.Optimistic;

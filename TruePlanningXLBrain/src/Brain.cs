@@ -474,15 +474,15 @@ namespace TruePlanningXLBrain
         }
 
         /// <summary>
-        /// Adds the selected inputs and metrics that the Cost Objects sheet (made headed by Level,
-        /// Name and Cost Object Type when there is none) lacks right of its columns, keeping its
-        /// data, and fills them from the open project.
+        /// Adds Level, Name, Cost Object Type and the selected inputs and metrics that the Cost
+        /// Objects sheet (made headed by the first three when there is none) lacks right of its
+        /// columns, keeping its data, and fills them from the open project.
         /// </summary>
         public void FillExcelFromPreferences()
         {
             if (myExcel.ActiveWorkbook == null) return;
             if (FindSheet(Constants.SheetIdCostObject) == null) WriteCostObjectHeaders(new List<string>());
-            List<string> added = AddColumns(FindSheet(Constants.SheetIdCostObject), Headers(GetSheetDataByName(Constants.SheetIdCostObject)), SelectedNames(null));
+            List<string> added = AddColumns(FindSheet(Constants.SheetIdCostObject), Headers(GetSheetDataByName(Constants.SheetIdCostObject)), PBSHeaders.Concat(SelectedNames(null)));
             FillCostObjects(added.Contains);
         }
 

@@ -60,7 +60,7 @@ namespace Program.Tests.TruePlanningXL
                 Assert.Equal("", api.GetAPIMessage());
                 object[,] sheet = api.GetSheetData("Cost Objects");
                 Assert.Equal(new object[] { "Name", "Weight", "Estimated Cost" }, new[] { sheet[0, 1], sheet[0, 3], sheet[0, 4] });
-                Assert.Equal("Antenna", sheet[3, 1]);
+                Assert.Equal(new object[] { 2.0, "Antenna", "Hardware Component" }, new[] { sheet[3, 0], sheet[3, 1], sheet[3, 2] });
                 Assert.Equal(100.0, sheet[3, 3]);
 
                 Assert.True(host.ClickButton("btn_Calc"));
@@ -130,7 +130,11 @@ namespace Program.Tests.TruePlanningXL
                 new TP.Application().OpenProject(file, Type.Missing, Type.Missing).CostObjects.Cast<TP.CostObject>().Select(c => c.Level + " " + c.Name + " " + c.Definition.Name));
         }
 
-        /// <summary>A Cost Objects sheet without the headers Create needs (here the old "Definition Name") makes no project and says where to get them.</summary>
+        /// <summary>
+        /// A Cost Objects sheet without the headers Create needs (here the old "Definition Name")
+        /// makes no project and says where to get them; Select Inputs/Metrics adds the missing one,
+        /// and once its cells are filled Create makes the project.
+        /// </summary>
         [Fact]
         public void CreateWithoutTheHeadersItNeedsSaysHowToGetThem()
         {
@@ -147,7 +151,18 @@ namespace Program.Tests.TruePlanningXL
                 Assert.StartsWith("Cannot create project because a valid Excel sheet with the minimum required headers was not found.", api.GetAPIMessage());
                 Assert.Equal("", api.GetCurrentProject());
                 Assert.False(File.Exists(file));
+
+                SelectWeightAndCost(api);
+                object[,] sheet = api.GetSheetData("Cost Objects");
+                Assert.Equal(new object[] { "Level", "Name", "Definition Name", "Cost Object Type", "Weight", "Estimated Cost", "Body" },
+                    new[] { sheet[0, 0], sheet[0, 1], sheet[0, 2], sheet[0, 3], sheet[0, 4], sheet[0, 5], sheet[2, 1] });
+                host.ChangeCells("D2:D3", new object[,] { { "System Folder" }, { "Assembly" } });
+                api.CreateProject("United States", "United States Escalation Table (2015)", "2015", file);
+                Assert.Equal("", api.GetAPIMessage());
+                Assert.Equal(file, api.GetCurrentProject());
             }
+            Assert.Equal(new[] { "0 Probe System Folder", "1 Body Assembly" },
+                new TP.Application().OpenProject(file, Type.Missing, Type.Missing).CostObjects.Cast<TP.CostObject>().Select(c => c.Level + " " + c.Name + " " + c.Definition.Name));
         }
 
         [Fact]
