@@ -172,14 +172,15 @@ namespace GalvaNo
             List<string> folders = new List<string>();
             foreach (string path in Globals.GetRecentProjects())
             {
+                string folder = Path.GetDirectoryName(path);
                 if (place == Globals.PLACESWITCH.RECENTPROJECTS)
                 {
                     _listViewOpen.Items.Add(new ListViewItem(new string[] { Path.GetFileNameWithoutExtension(path), Globals.GenerateDisplayPath(path, Globals.PLACE_TYPE.COMPUTER) }) { Tag = Globals.ConstructComputerPlaceString(path) });
                 }
-                else if (!folders.Contains(Path.GetDirectoryName(path)))
+                else if (!folders.Contains(folder))
                 {
-                    folders.Add(Path.GetDirectoryName(path));
-                    _listViewOpen.Items.Add(new ListViewItem(new string[] { Path.GetFileName(Path.GetDirectoryName(path)), Path.GetDirectoryName(path) }) { Tag = Path.GetDirectoryName(path) });
+                    folders.Add(folder);
+                    _listViewOpen.Items.Add(new ListViewItem(new string[] { Path.GetFileName(folder), folder }) { Tag = folder });
                 }
             }
         }

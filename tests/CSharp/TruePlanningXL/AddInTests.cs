@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using Microsoft.Office.Tools.Excel;
 using Microsoft.Win32;
 using TruePlanningXLAddin;
 
@@ -35,6 +36,26 @@ namespace Program.Tests.TruePlanningXL
                 if (OldDataPath == null) key.DeleteValue("AppDataPath", false); else key.SetValue("AppDataPath", OldDataPath);
             }
             try { Directory.Delete(Dir, true); } catch (IOException) { }
+        }
+    }
+
+    /// <summary>Excel loads the add-in with one workbook open.</summary>
+    public abstract class OpenWorkbookTests : AddInTests
+    {
+        protected readonly ExcelAddInHost Host;
+        protected readonly ITPXLApi Api;
+
+        protected OpenWorkbookTests()
+        {
+            Host = new ExcelAddInHost(typeof(ThisAddIn));
+            Host.NewWorkbook();
+            Api = (ITPXLApi)Host.AutomationObject;
+        }
+
+        public override void Dispose()
+        {
+            Host.Dispose();
+            base.Dispose();
         }
     }
 }

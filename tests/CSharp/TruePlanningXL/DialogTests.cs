@@ -17,25 +17,8 @@ namespace Program.Tests.TruePlanningXL
     /// The add-in's dialogs, opened from the ribbon or the main view model and answered as a user
     /// would, with the effect each job has after OK.
     /// </summary>
-    public class DialogTests : AddInTests
+    public class DialogTests : OpenWorkbookTests
     {
-        readonly ExcelAddInHost Host;
-        readonly ITPXLApi Api;
-
-        /// <summary>Excel loads the add-in with one workbook open.</summary>
-        public DialogTests()
-        {
-            Host = new ExcelAddInHost(typeof(ThisAddIn));
-            Host.NewWorkbook();
-            Api = (ITPXLApi)Host.AutomationObject;
-        }
-
-        public override void Dispose()
-        {
-            Host.Dispose();
-            base.Dispose();
-        }
-
         /// <summary>Answers the next dialog (of that title when given) once it shows: set does what the user does in it, then OK is pressed.</summary>
         internal static void Answer(Action<Form> set, string title = null)
         {

@@ -16,24 +16,8 @@ namespace Program.Tests.TruePlanningXL
     /// checked by reading the project file and the sheets back.
     /// </summary>
     [Collection("TruePlanningXL add-in")]
-    public class RibbonJobTests : AddInTests
+    public class RibbonJobTests : OpenWorkbookTests
     {
-        readonly ExcelAddInHost Host;
-        readonly ITPXLApi Api;
-
-        public RibbonJobTests()
-        {
-            Host = new ExcelAddInHost(typeof(ThisAddIn));
-            Host.NewWorkbook();
-            Api = (ITPXLApi)Host.AutomationObject;
-        }
-
-        public override void Dispose()
-        {
-            Host.Dispose();
-            base.Dispose();
-        }
-
         /// <summary>
         /// A project "Lander": assembly "Deck" holding hardware "Leg" (weight 30, produced 2, 4
         /// and 6 a year) and "Engine" (weight 50).
