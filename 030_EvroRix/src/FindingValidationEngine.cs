@@ -361,8 +361,9 @@ namespace EvroRix
 
         /// <summary>
         /// Returns null when the table, either column or a matching label is missing, or when the
-        /// cell is DBNull. The cast expects the double column built by
-        /// GenerateDistributionStatisticsTable.
+        /// cell is DBNull. The cell holds a double in the column built by
+        /// GenerateDistributionStatisticsTable, or its shown text in a table read back from a
+        /// findings workbook; either turns into the number.
         /// </summary>
         public static double? GetStatisticValue(DataTable dt, string statisticsName)
         {
@@ -378,7 +379,7 @@ namespace EvroRix
             {
                 if (dr["Statistics"].ToString() == statisticsName)
                 {
-                    return dr["Data"] == DBNull.Value ? null : (double?)(double)dr["Data"];
+                    return dr["Data"] == DBNull.Value ? null : (double?)Convert.ToDouble(dr["Data"]);
                 }
             }
             return null;

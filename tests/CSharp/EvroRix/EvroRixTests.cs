@@ -155,6 +155,49 @@ namespace Program.Tests.EvroRix
         }
 
         [Fact]
+        public void StatisticsReadBackFromAFindingsWorkbookAreNumbersAgain()
+        {
+            DataTable table = new DataTable();
+            table.Columns.Add("Power", typeof(double));
+            foreach (double value in new[] { 120.0, 150.0, 135.0, 165.0 })
+            {
+                table.Rows.Add(value);
+            }
+            FindingContent content = new FindingContent(Guid.NewGuid());
+            content.DistributionDataTable = new DistributionEngine().GenerateDistributionStatisticsTable(table, "Power");
+            string file = Path.Combine(Path.GetTempPath(), "finding-" + Guid.NewGuid().ToString("N") + ".xls");
+            try
+            {
+                // Finding.ToExcelFile and FindingContent.ToExcelWorksheet's steps for the Distribution
+                // range, and FromExcelWorksheet's parser for it: the methods themselves reach
+                // ApplicationSpace, which Mono can't load.
+                SpreadsheetGear.IWorkbook workbook = SpreadsheetGear.Factory.GetWorkbook();
+                SpreadsheetGear.IWorksheet worksheet = workbook.Worksheets.Add();
+                worksheet.Name = "FindingContent_1";
+                worksheet.Cells["A2"].CopyFromDataTable(content.DistributionDataTable, SpreadsheetGear.Data.SetDataFlags.None);
+                workbook.Names.Add(GlobalDefinitions.GetDefinedName(worksheet, "Distribution"), GlobalDefinitions.GetDefineNameString(worksheet.Cells["A2"]));
+                workbook.SaveAs(file, SpreadsheetGear.FileFormat.Excel8);
+                workbook.Close();
+                workbook = SpreadsheetGear.Factory.GetWorkbook(file);
+                FindingContent opened = new FindingContent(Guid.NewGuid());
+                typeof(FindingContent).GetMethod("ParseDistributionTable", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                    .Invoke(opened, new object[] { workbook.Names["FindingContent_1_Distribution"].RefersToRange });
+                workbook.Close();
+
+                Assert.Equal(typeof(string), opened.DistributionDataTable.Columns["Data"].DataType);
+                foreach (string statistic in new[] { "Min", "Mean", "Standard Deviation" })
+                {
+                    Assert.Equal(FindingValidationEngine.GetStatisticValue(content.DistributionDataTable, statistic).Value,
+                        FindingValidationEngine.GetStatisticValue(opened.DistributionDataTable, statistic).Value, 9);
+                }
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        [Fact]
         public void MultiCurveFitGivesTheDependentValueOfNewIndependentValues()
         {
             DataTable table = new DataTable();
