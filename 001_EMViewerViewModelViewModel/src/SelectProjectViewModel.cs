@@ -45,7 +45,8 @@ namespace EMViewerViewModel.ViewModel
             mainWinVM.LogMessage("About to get TPVersion");
             _TPVersions = new ObservableCollection<String>(mainWinVM.GetAvailableTPVersions());
             _selectedTPVersion = mainWinVM.GetLastUsedVersion();
-            _selectedTPVersion = mainWinVM.GetDefaultTPVersion();
+            if (!_TPVersions.Contains(_selectedTPVersion))
+                _selectedTPVersion = mainWinVM.GetDefaultTPVersion();
             // A version missing from the list falls back to the last listed one, which is then
             // saved as last used. Last() throws InvalidOperationException if no versions are
             // available.
