@@ -553,6 +553,10 @@ namespace GalvaNo
         {
             RegistryKey templateLocationKey = Registry.CurrentUser.OpenSubKey(Globals.TruePlanningRegistryPath, false);
             string strDefault = "";
+            if (templateLocationKey == null)
+            {
+                return strDefault;
+            }
             return templateLocationKey.GetValue("AppDataPath", strDefault).ToString();
         }
 
@@ -560,6 +564,10 @@ namespace GalvaNo
         {
             RegistryKey templateLocationKey = Registry.CurrentUser.OpenSubKey(Globals.TruePlanningRegistryPath, false);
             string strDefault = "";
+            if (templateLocationKey == null)
+            {
+                return strDefault;
+            }
             return templateLocationKey.GetValue("InstallDir", strDefault).ToString();
         }
 
@@ -1143,6 +1151,10 @@ namespace GalvaNo
         {
             // The base handler is not called, so each mouse down toggles only this row's selection
             // and replaces the grid's default click selection.
+            if (e.RowIndex < 0)
+            {
+                return;
+            }
             Rows[e.RowIndex].Selected = !Rows[e.RowIndex].Selected;
         }
     }
