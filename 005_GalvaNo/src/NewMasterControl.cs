@@ -77,7 +77,13 @@ namespace GalvaNo
             // The selected template title is cleared on every switch, so a title from the previous
             // page does not carry over.
             Globals.CurrentlySelectedTemplateTitle = "";
+            Control[] oldControls = new Control[panelNewMasterControl.Controls.Count];
+            panelNewMasterControl.Controls.CopyTo(oldControls, 0);
             panelNewMasterControl.Controls.Clear();
+            foreach (Control oldControl in oldControls)
+            {
+                oldControl.Dispose();
+            }
 
             // A null selection shows the start page. Any other selection opens the search page
             // with it.
