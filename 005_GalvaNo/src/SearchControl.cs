@@ -533,7 +533,7 @@ namespace GalvaNo
 
         public void dataGridViewCategory_CellMouseUp(object sender, DataGridViewCellMouseEventArgs e)
         {
-            if (e.Button == MouseButtons.Left)
+            if (e.Button == MouseButtons.Left && e.RowIndex >= 0)
             {
                 var category = dataGridViewCategory.Rows[e.RowIndex].Cells["Name"].Value.ToString();
                 var keywords = textBoxSearch.Text;
