@@ -256,7 +256,11 @@ namespace GalvaNo
                                     else
                                     {
                                         Stream thumbnailEntryStream = thumbnailEntry.Open();
-                                        template.Image = System.Drawing.Image.FromStream(thumbnailEntryStream);
+                                        MemoryStream thumbnailMemoryStream = new MemoryStream();
+                                        thumbnailEntryStream.CopyTo(thumbnailMemoryStream);
+                                        thumbnailEntryStream.Dispose();
+                                        thumbnailMemoryStream.Position = 0;
+                                        template.Image = System.Drawing.Image.FromStream(thumbnailMemoryStream);
                                     }
 
                                     // Duplicates are matched on Title plus Version, and the first
