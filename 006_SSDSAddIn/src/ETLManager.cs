@@ -227,9 +227,10 @@ namespace SSDSAddIn
 
                 // Every sheet that passes validation is used. worksheets, XLStartRowList and
                 // XLNumRowsList share one index.
-                foreach (Excel.Worksheet ws in Globals.ThisAddIn.Application.ActiveWorkbook.Sheets)
+                foreach (object sheet in Globals.ThisAddIn.Application.ActiveWorkbook.Sheets)
                 {
-                    if (Utils.ValidDataSheetSoftware(ws, out startRow, out numRows))
+                    Excel.Worksheet ws = sheet as Excel.Worksheet;
+                    if (ws != null && Utils.ValidDataSheetSoftware(ws, out startRow, out numRows))
                     {
                         worksheets.Add(ws);
                         XLStartRowList.Add(startRow);
