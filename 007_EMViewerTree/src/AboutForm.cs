@@ -166,7 +166,7 @@ namespace EMViewerTree
                         // "C:\Tools\MSInfo".
                         int i = isPath.LastIndexOf("\\");
                         isPath = isPath.Substring(0, i);
-                        RunShell(isPath, "MSInfo32.exe", true, "-d");
+                        RunShell(isPath, infoFile.FullName, true, "-d");
                     }
                 }
                 catch (System.ArgumentException)
