@@ -917,8 +917,8 @@ namespace TruePlanningXLVM.ViewModels
                 if (escalationAdded)
                     myBrain.RemoveGlobalEscalation(escName);
                 // Deletes whatever file the brain now reports as the project file, if that file
-                // exists.
-                if (File.Exists(myBrain.GetTPFileName())) { File.Delete(myBrain.GetTPFileName()); }
+                // exists and is not the project that was open before.
+                if (myBrain.GetTPFileName() != currentFilename && File.Exists(myBrain.GetTPFileName())) { File.Delete(myBrain.GetTPFileName()); }
 
                 myBrain.LogMsg(string.Format("MainViewModel.OpenProject - Error: {0}", ex.ToString()));
                 myBrain.SendErrMsg(ex.Message, ex.ToString());
@@ -1005,10 +1005,10 @@ namespace TruePlanningXLVM.ViewModels
             List<string> returnedColumn = new List<string>();
             int columnIndex = 0;
             // If the header is not found, columnIndex stays 0 and the first column is returned.
-            // Every cell read must be non-null, because ToString is called on each one.
+            // A null cell is read as an empty string.
             for (int i = 0; i < values.GetLength(1); i++)
             {
-                if (values[headerRow, i].ToString() == columnHeader)
+                if (CO2S(values[headerRow, i]) == columnHeader)
                 {
                     columnIndex = i;
                     break;
@@ -1019,7 +1019,7 @@ namespace TruePlanningXLVM.ViewModels
             // first dimension of 5 returns rows 2, 3 and 4.
             for (int j = headerRow + 1; j < values.GetLength(0); j++)
             {
-                returnedColumn.Add(values[j, columnIndex].ToString());
+                returnedColumn.Add(CO2S(values[j, columnIndex]));
             }
 
             return returnedColumn;
@@ -1249,7 +1249,7 @@ namespace TruePlanningXLVM.ViewModels
                 CalibSetupViewModel calibSetupVM = new CalibSetupViewModel(prefs, myBrain);
 
                 //Set all the API Data
-                LaunchSetupCalibrationEvent.Invoke(this, new MainViewModel_SetupCalibrationEventArgs(calibSetupVM, true));
+                LaunchSetupCalibrationEvent?.Invoke(this, new MainViewModel_SetupCalibrationEventArgs(calibSetupVM, true));
                 // SetDataFromAPI runs after the event handler has returned, and the preferences
                 // below are copied from the view model after both. The B-side fields are not
                 // parameters, so they keep whatever the view model holds.
