@@ -1606,6 +1606,8 @@ namespace TrueViewerLib
                 {
                     LogMsg("Closing TP.Application");
                     tpApp.CloseApplication();
+                    tpApp = null;
+                    tpProj = null;
                     LogMsg("Closed TP.Application");
                 }
                 throw;
@@ -2302,7 +2304,7 @@ namespace TrueViewerLib
             // findings grid.
             for (int cc = 4; cc < inData.ColCnt; cc++)
             {
-                if (tData[0, 1] != null)
+                if (tData[0, cc] != null)
                 {
                     string txt = tData[0, cc].ToString();
 
@@ -2551,7 +2553,7 @@ namespace TrueViewerLib
             bool found = false;
             int compareRow = testRow;
 
-            row = startRow + 1;
+            row = startRow;
 
             for (int ii = startRow + 1; ii < eData.RowCnt; ii++)
             {
