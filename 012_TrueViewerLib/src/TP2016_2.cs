@@ -1430,6 +1430,9 @@ namespace TrueViewerLib
                 {
                     LogMsg("Closing TP.Application");
                     tpApp.CloseApplication();
+                    tpApp = null;
+                    tpProj = null;
+                    ProjectOpen = false;
                     LogMsg("Closed TP.Application");
                 }
                 throw;
@@ -2005,7 +2008,7 @@ namespace TrueViewerLib
             // retyped.
             for (int col = 4; col < inData.ColCnt; col++)
             {
-                if (data[0, 1] != null)
+                if (data[0, col] != null)
                 {
                     var colHeader = data[0, col].ToString();
                     // "Number of System Deployments" columns keep their text type even when every
