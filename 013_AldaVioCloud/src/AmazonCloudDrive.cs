@@ -276,7 +276,7 @@ namespace AldaVio.Cloud
 								// Example: key "docs/report.pdf" with ".pdf" gives the name
 								// "docs/report". Replace removes every occurrence, not only the
 								// suffix.
-								cloudObject.Name = key.Replace(fileExtension, "");
+								cloudObject.Name = string.IsNullOrEmpty(fileExtension) ? key : key.Replace(fileExtension, "");
 								cloudObject.Path = key;
 								cloudObject.FileByteSize = responseDown.ContentLength;
 
@@ -288,7 +288,7 @@ namespace AldaVio.Cloud
 								// The preview key swaps the extension, e.g. "docs/report.pdf"
 								// becomes "docs/report.png" for ".png". Objects without such a key
 								// keep a null Image.
-								request.Key = key.Replace(fileExtension, imageExtension);
+								request.Key = string.IsNullOrEmpty(fileExtension) ? Path.ChangeExtension(key, imageExtension) : key.Replace(fileExtension, imageExtension);
 								// Exists queries S3, which adds one request per listed object.
 								S3FileInfo s3FileInfo = new S3FileInfo(client, BucketName, request.Key);
 								if (s3FileInfo.Exists)
@@ -296,7 +296,10 @@ namespace AldaVio.Cloud
 									using (GetObjectResponse responseDown2 = client.GetObject(request))
 									using (Stream responseStream = responseDown2.ResponseStream)
 									{
-										Image image = Image.FromStream(responseStream);
+										MemoryStream imageStream = new MemoryStream();
+										responseStream.CopyTo(imageStream);
+										imageStream.Position = 0;
+										Image image = Image.FromStream(imageStream);
 										cloudObject.Image = image;
 									}
 								}
