@@ -153,7 +153,7 @@ namespace EMViewerLib.BL
 			string tempFile = System.IO.Path.GetTempFileName();
 			// Only the label text changes. The writer below re-encodes the content as UTF-8 with a
 			// byte-order mark, so the label matches the bytes.
-			id = id.Replace("utf-16", "utf-8");
+			id = id.Replace("utf-16le", "utf-16").Replace("utf-16", "utf-8");
 			System.IO.StreamWriter sw = new System.IO.StreamWriter(tempFile, false, System.Text.Encoding.UTF8);
 			sw.WriteLine(id);
 
@@ -174,8 +174,7 @@ namespace EMViewerLib.BL
 				}
 				else
 				{
-					// Checked in the order 1.0, 1.1, 1.2. A line holding 1.3 or 1.4 keeps
-					// TPWbs.xsd unchanged.
+					// Checked in the order 1.0, 1.1, 1.2, 1.3, 1.4.
 					if (versionNode.Contains("1.0"))
 					{
 						fixedXRef = XRef.Replace("TPWbs.xsd", "TPWbsV1_0.xsd");
@@ -187,6 +186,14 @@ namespace EMViewerLib.BL
 					else if (versionNode.Contains("1.2"))
 					{
 						fixedXRef = XRef.Replace("TPWbs.xsd", "TPWbsV1_2.xsd");
+					}
+					else if (versionNode.Contains("1.3"))
+					{
+						fixedXRef = XRef.Replace("TPWbs.xsd", "TPWbsV1_3.xsd");
+					}
+					else if (versionNode.Contains("1.4"))
+					{
+						fixedXRef = XRef.Replace("TPWbs.xsd", "TPWbsV1_4.xsd");
 					}
 				}
 			}
