@@ -963,6 +963,12 @@ namespace EMViewerLib.DAL
 
 
             // handle the last if needed
+            if (treeAct != null)
+            {
+                treeAct.EstimatedCost = actRunCost;
+                treeAct.EstimatedCostLabor = actRunLabor;
+                treeAct.LaborRequirement = actRunLaborReq;
+            }
             if (actList != null)
             {
                 if (treeCO != null)
