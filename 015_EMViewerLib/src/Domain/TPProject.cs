@@ -300,11 +300,11 @@ namespace EMViewerLib.Domain
                     }
                 }
 
+                OpenTruePlanning(td.TPVersion);
                 // The open and dirty flags are set before the back end opens the project, so
                 // handlers of the dirty event already see the project as open.
                 projectOpenFlag = true;
                 ProjectDirtyStatusChanged(true);
-                OpenTruePlanning(td.TPVersion);
 
                 try
                 { 
@@ -343,9 +343,9 @@ namespace EMViewerLib.Domain
                 projName = string.Empty;
                 projOwner = string.Empty;
 
+                OpenTruePlanningForFile(td.TPVersion);
                 projectOpenFlag = true;
                 ProjectDirtyStatusChanged(true);
-                OpenTruePlanningForFile(td.TPVersion);
 
                 try
                 {
@@ -1239,6 +1239,7 @@ namespace EMViewerLib.Domain
                 {
                     IXmlHandler xh = XmlHandlerFactory.GetCurrentHandler(myStringMapper);
                     xml = xh.GetEmptyPbsWbsXml(Path.GetFileNameWithoutExtension(fileName));
+                    SaveXMLToFile(fileName, xml);
                 }
             }
             else
@@ -1282,6 +1283,7 @@ namespace EMViewerLib.Domain
                 {
                     IXmlHandler xh = XmlHandlerFactory.GetCurrentHandler(myStringMapper);
                     xml = xh.GetEmptyPbsWbsXml(Path.GetFileNameWithoutExtension(myLaunchInfo.TargetFile));
+                    SaveXMLToFile(myLaunchInfo.LaunchFileName, xml);
                 }
             }
             else
@@ -2975,6 +2977,7 @@ namespace EMViewerLib.Domain
         {
             string connectionsPath = @"Software\PRICE Systems\" + dbVersion + @"\Connections";
             RegistryKey software = Registry.CurrentUser.OpenSubKey(connectionsPath);
+            if (software == null) return "NOTFOUND";
             // "NOTFOUND" is returned when the version has no default connection value.
             string retString = software.GetValue("DefaultConnectionName", "NOTFOUND").ToString();
             return retString;
