@@ -291,7 +291,7 @@ namespace TrueViewerDomain
                             if (reader.NodeType == XmlNodeType.Element && reader.Name == "Notes")
                             {
                                 reader.Read();
-                                if (reader.NodeType == XmlNodeType.Text)
+                                if (reader.NodeType == XmlNodeType.Text || reader.NodeType == XmlNodeType.CDATA)
                                 {
                                     // Each note adds a leading space: a null Note plus "abc"
                                     // becomes " abc".
@@ -308,7 +308,7 @@ namespace TrueViewerDomain
                                 // Reads through to the Attribute end tag itself, so the outer loop
                                 // resumes after it. Before the first CostObject these values land
                                 // on the root's Note.
-                                bool eaIter = true;
+                                bool eaIter = !reader.IsEmptyElement;
                                 while (eaIter)
                                 {
                                     reader.Read();
