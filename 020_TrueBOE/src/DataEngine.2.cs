@@ -225,9 +225,9 @@ namespace TrueBOE
                     {
                         burdenPoolRateType = "Hours";
                     }
-                    // This is a sum over all months, not an average. Twelve labor months at 100
-                    // give 1200, and a non-labor resource gives its month count.
-                    var baseYearRate = burdenPercents.Sum();
+                    // This is an average over all months. Twelve labor months at 100 give 100,
+                    // and a non-labor resource gives 1.
+                    var baseYearRate = burdenPercents.Average();
                     var bpName = "";
                     // Keys of a SortedDictionary ascend, so this is the earliest month collected.
                     // The dictionary is never empty here, because only non-empty ones were added.
