@@ -429,8 +429,9 @@ namespace TrueBOE
                 return;
             }
 
-            // ResourceIdToRowAddressDict and CostObjectToSensitivitiesDict are not cleared here.
-            // Entries from an earlier call stay, and a resource keeps its earlier address.
+            // CostObjectToSensitivitiesDict is not cleared here.
+            // Its entries from an earlier call stay.
+            _reportDataSource.ResourceIdToRowAddressDict.Clear();
             _reportDataSource.RowAddressToSumRangeDict.Clear();
             _reportDataSource.ResIdToActIdDict.Clear();
             _reportDataSource.ActIdToCoIdNameDict.Clear();
