@@ -349,6 +349,8 @@ namespace TrueBOE
             catch (Exception ex)
             {
                 MessageBox.Show("Error: " + ex.ToString());
+                this.EnableDisableControls(false);
+                this.Cursor = Cursors.Arrow;
             }
         }
 
@@ -610,6 +612,8 @@ namespace TrueBOE
             if (e.Error != null)
             {
                 this.ReportError(e.Error.Message);
+                this.EnableDisableControls(false);
+                _createButtonClicked = false;
                 this.Cursor = Cursors.Arrow;
             }
             else
