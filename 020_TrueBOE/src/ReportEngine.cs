@@ -831,7 +831,10 @@ namespace TrueBOE
                 var summaryList = groupByNameDataTable.AsEnumerable()
                     .Where(row => row.Field<string>(actColName) == activityName);
 
-                double totalCostValue = Convert.ToDouble(summaryList.FirstOrDefault()[costColName]);
+                var summaryRow = summaryList.FirstOrDefault();
+                double totalCostValue = summaryRow != null
+                    ? Convert.ToDouble(summaryRow[costColName])
+                    : actReportDataTableForThisItem.AsEnumerable().Where(row => row.Field<string>(actColName) == activityName).Sum(row => row.Field<double?>(costColName) ?? 0);
                 r[NameDefinition.PercentageOfTotal] = cost / totalCostValue;
             }
 
@@ -870,6 +873,10 @@ namespace TrueBOE
                         row[costColName] = g.Sum(r => r.Field<double?>(costColName));
                         return row;
                     }).CopyToDataTable();
+            }
+            else
+            {
+                resourceSummaryDataTable = resReportDataForThisItem.Copy();
             }
 
             CommonUtilities.AdjustColumns(resourceSummaryDataTable, columnMap);
@@ -1938,7 +1945,7 @@ namespace TrueBOE
 
                 if (targetTable.Rows.Count == 0)
                 {
-                    return;
+                    continue;
                 }
 
                 CommonUtilities.AdjustColumns(targetTable, resourceByYearColumnMap);
