@@ -401,6 +401,7 @@ namespace TrueBOE.Views
             }
 
             // The saved selections are rebuilt entirely from the grid rows below.
+            var previousSelections = cerSelections.CERSelectionForCostObjectTypes.ToList();
             cerSelections.CERSelectionForCostObjectTypes.Clear();
 
             this.wbViewCERForCoTypesSelection.GetLock();
@@ -457,6 +458,15 @@ namespace TrueBOE.Views
                 _reportEngine.UpdateCERSelectionForCostObjects();
                 DialogResult = true;
                 this.Close();
+            }
+            catch (System.Exception ex)
+            {
+                cerSelections.CERSelectionForCostObjectTypes.Clear();
+                foreach (var previousSelection in previousSelections)
+                {
+                    cerSelections.CERSelectionForCostObjectTypes.Add(previousSelection);
+                }
+                MessageBox.Show(ex.Message);
             }
             finally
             {
