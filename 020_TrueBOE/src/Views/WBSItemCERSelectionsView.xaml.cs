@@ -93,9 +93,8 @@ namespace TrueBOE.Views
 
             var cerInfoTable = _reportEngine.ReportDataSource.CERDataSet.Tables[NameDefinition.CERInfoForCostObjectsTableName];
             var cerInfoSelected = cerInfoTable.Clone();
-            // The kept input is taken from the selection list read with wbsActRes false, whatever
-            // the option says.
-            var cerSelections = GetCERSelectionForCostObjects(false);
+            // The kept input is taken from the selection list that the WBSActRes option selects.
+            var cerSelections = GetCERSelectionForCostObjects(_reportEngine.ReportConfiguration.UserConfiguration.Options.WBSActRes);
             if (cerSelections == null || cerSelections.Count == 0)
             {
                 return;
