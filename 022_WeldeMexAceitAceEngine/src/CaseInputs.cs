@@ -66,6 +66,7 @@ namespace WeldeMex.Aceit.AceEngine {
 
         if (THIS != null) {
           Module1.DeleteEntry(THIS, 1U);
+          m_Entry = null;
         }
       }
 
