@@ -180,12 +180,12 @@ namespace WeldeMex.Aceit.AceEngine
         #region Find
 
         /// <summary>
-        /// Returns null whenever the engine gives no column pointer for ColID.
+        /// Returns null whenever the engine gives no valid column for ColID.
         /// </summary>
         unsafe public Column Find(int ColID)
         {
             TColumn* pColumn = m_Columns->TColumnManager_RefColumn(ColID);
-            if ((pColumn != null) && !Module1.IsColumnValid(pColumn))
+            if ((pColumn != null) && Module1.IsColumnValid(pColumn))
             {
                 return new Column(pColumn);
             }
