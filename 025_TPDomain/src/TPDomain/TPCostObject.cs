@@ -77,6 +77,7 @@ namespace TPDomain
             myParent = parent;
             myScheduleData = new ScheduleData();
             mySpreadInputData = new List<SpreadInputData>();
+            myWorksheetSetData = new WorksheetSetData();
             myProjectProperties = new ProjectProperties();
             myEscalationData = new EscalationData();
 
