@@ -853,6 +853,9 @@ namespace TPDomain
                                     //Availability - empty
                                     ret.Add(string.Empty);
 
+                                    //Availability Unit - empty
+                                    ret.Add(string.Empty);
+
                                     //Time Worked - empty
                                     ret.Add(string.Empty);
 
@@ -1942,7 +1945,7 @@ namespace TPDomain
                             }                            
                         }
                     }
-                    else if (SysFolderInputs == null || SysFolderInputs.Contains(inputList[kvp.Key]))
+                    else if (SysFolderInputs == null || SysFolderInputs.Contains(inputList[kvp.Key].Split('.')[0]))
                     {
                         // split[0] is the input name. The suffix is not checked.
                         string[] split = inputList[kvp.Key].Split('.');
