@@ -1054,6 +1054,7 @@ namespace TPDomain
             string viewName = "CWorksheetDataViewLogic";
 
             TruePlanningApi_16_1.GridOptions options = myApp.NewGridOptions(viewName);
+            options.SetFeatureValue("ProjectToken", myProj.Id);
             myApp.GetGridOptions(options);
             TruePlanningApi_16_1.DataSet rawData = myApp.GetDataSet(options);
             object[,] colheaders = (object[,])rawData.GetRowDescriptor(0);
