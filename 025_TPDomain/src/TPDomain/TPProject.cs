@@ -143,6 +143,8 @@ namespace TPDomain
                 }
             }
 
+            data.CloseProject();
+            data.CloseSessionAndApp();
             return ret;
         }
     }
