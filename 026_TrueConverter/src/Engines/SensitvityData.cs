@@ -76,9 +76,9 @@ namespace TrueConverter.Engines
         /// </summary>
         private String UpdateXML(String inputName, String xaxisTitle, String yaxisTitle, object[,] data)
         {
-            String retString = this.xmlString.Replace(@"~!~XAXISTITLE~!~", xaxisTitle);
-            retString = retString.Replace(@"~!~YAXISTITLE~!~", yaxisTitle);
-            retString = retString.Replace(@"~!~INPUTNAME~!~", inputName);
+            String retString = this.xmlString.Replace(@"~!~XAXISTITLE~!~", System.Security.SecurityElement.Escape(xaxisTitle));
+            retString = retString.Replace(@"~!~YAXISTITLE~!~", System.Security.SecurityElement.Escape(yaxisTitle));
+            retString = retString.Replace(@"~!~INPUTNAME~!~", System.Security.SecurityElement.Escape(inputName));
             String xmlDP = String.Empty;
 
             // Each row becomes one element, and the x value also serves as the axis label. Values
