@@ -37,7 +37,8 @@ namespace TrueConverter
             // With no subscriber the status is dropped.
             if(SetStatusEvent != null)
             {
-                SetStatusEvent(this, new IGuiEngine_SetStatus(inMsg));
+                EventHandler<IGuiEngine_SetStatus> handler = SetStatusEvent;
+                myMW.Dispatcher.Invoke(new Action(() => handler(this, new IGuiEngine_SetStatus(inMsg))), System.Windows.Threading.DispatcherPriority.Normal);
             }
         }
 
