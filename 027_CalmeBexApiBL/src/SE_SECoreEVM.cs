@@ -198,6 +198,7 @@ namespace CalmeBexApiBL
                         {
                             Marshal.ReleaseComObject(xlWorkbook);
                             Marshal.FinalReleaseComObject(xlWorkbook); ;
+                            xlWorkbook = null;
                         }
 
                     }
@@ -209,6 +210,7 @@ namespace CalmeBexApiBL
                         {
                             Marshal.ReleaseComObject(xlApp);
                             Marshal.FinalReleaseComObject(xlApp); ;
+                            xlApp = null;
                         }
 
                     }
