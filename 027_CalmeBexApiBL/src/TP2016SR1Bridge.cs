@@ -18,6 +18,8 @@ namespace CalmeBexApiBL
 			GlobalEscalation e = app.GlobalEscalations.ItemByName("United States Escalation Table (2013)");
 			Country c = app.Countries.ItemByName("United States");
 			Project p = app.NewProject(projName, c, e);
+			try
+			{
 
 			SortedDictionary<string, List<CostObject>> capCosts = new SortedDictionary<string, List<CostObject>>();
 			SortedDictionary<string, List<CalibrationAttemptData>> retObj = new SortedDictionary<string, List<CalibrationAttemptData>>();
@@ -191,10 +193,11 @@ namespace CalmeBexApiBL
 						{ 
 							// A value such as "3%; 5% (C, Java)" becomes "3%; 5% ;C, Java" after
 							// this and the next line. Split gives the default "3", the value "5"
-							// for the listed languages, and the list "C, Java". Fewer than three
-							// parts makes the index on splitStr[2] throw.
+							// for the listed languages, and the list "C, Java". Without a
+							// language list the default applies to every language.
+							bool hasLangList = taVal.Contains('(');
 							taVal = taVal.Replace('(',';');
-							taVal = taVal.Remove(taVal.Length-1);
+							if (hasLangList) taVal = taVal.Remove(taVal.Length-1);
 							string[] splitStr = taVal.Split(';');
 							taVal = splitStr[0].Trim();
 							string taVal2 = splitStr[1].Trim();
@@ -204,7 +207,7 @@ namespace CalmeBexApiBL
 							if (taVal2.Contains("%")) taVal2 = taVal2.Remove(taVal2.Length - 1);
 
 
-							string langz = splitStr[2].Trim();
+							string langz = splitStr.Length > 2 ? splitStr[2].Trim() : string.Empty;
 							List<string> langz2 = langz.Split(',').ToList();
 							for(int i = 0 ; i <= langz2.Count() - 1; i++)
 							{
@@ -421,9 +424,14 @@ namespace CalmeBexApiBL
 			p.CostObjects[1].Name = assemblyName;
 
 			p.Export(folderstr, fileSavePath);
-			p.Close();
 
 			return retObj;
+			}
+			finally
+			{
+				p.Close();
+				app.CloseApplication();
+			}
 		}
 
 
