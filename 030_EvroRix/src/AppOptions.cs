@@ -1218,11 +1218,11 @@ namespace EvroRix
 
             if (form.Name == "MainForm")
             {
-                m_formSizeAndPositionDict[FormSizeAndPositionEnum.MainFormCurrent].Position = form.Location;
+                m_formSizeAndPositionDict[FormSizeAndPositionEnum.MainFormCurrent].Position = (normal) ? form.Location : form.RestoreBounds.Location;
                 // When the form is maximized or minimized, its restore bounds are stored instead
                 // of its current size, so the next start opens at the normal size. Example: a 1327
                 // x 745 window that is maximized on a 1920 x 1080 screen still saves 1327 x 745.
-                // The location is taken from the form as it is.
+                // The location likewise comes from the restore bounds in that case.
                 m_formSizeAndPositionDict[FormSizeAndPositionEnum.MainFormCurrent].Size = (normal) ? form.Size : form.RestoreBounds.Size;
             }
             else if (form.Name == "OptionsForm")
