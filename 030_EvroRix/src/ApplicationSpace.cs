@@ -1169,7 +1169,14 @@ namespace EvroRix
                 // Failures use the plain WinForms MessageBox. Clear then runs, and false tells the
                 // caller that start-up did not complete.
                 MessageBox.Show(ex.Message);
-                Clear();
+                try
+                {
+                    Clear();
+                }
+                catch (Exception)
+                {
+                    // Objects not yet created when Initialize failed cannot be reset.
+                }
                 return false;
             }
         }
