@@ -46,9 +46,9 @@ namespace EvroRix
         public Guid ProjectId
         {
             get { return m_projectId; }
-            // Setting the id loads factors only if none are loaded yet. Changing the project later
-            // keeps the factors already loaded.
-            set { m_projectId = value; Initialize(); }
+            // Setting the id loads factors only if none are loaded yet. Changing the project
+            // drops the factors already loaded so that the new project's factors are read.
+            set { if (value != m_projectId) m_cvFactorDict.Clear(); m_projectId = value; Initialize(); }
         }
 
         public CVFactors(Connections connections)
