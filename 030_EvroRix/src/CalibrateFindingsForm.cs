@@ -887,9 +887,9 @@ namespace EvroRix
 
         private void textBoxIterations_KeyPress(object sender, KeyPressEventArgs e)
         {
-            // Lets through control keys, digits and at most one '.'. Only typed keys are filtered;
+            // Lets through control keys and digits only. Only typed keys are filtered;
             // the value is still parsed as an integer on Run.
-            if (!char.IsControl(e.KeyChar) && !char.IsDigit(e.KeyChar) && e.KeyChar != '.')
+            if (!char.IsControl(e.KeyChar) && !char.IsDigit(e.KeyChar))
             {
                 e.Handled = true;
             }
