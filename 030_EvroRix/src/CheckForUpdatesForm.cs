@@ -35,13 +35,16 @@ namespace EvroRix
         }
 
         /// <summary>
-        /// Closing is cancelled and the form hidden, so the same instance and its hosted control
+        /// A user close is cancelled and the form hidden, so the same instance and its hosted control
         /// can be shown again.
         /// </summary>
         private void CheckForUpdatesForm_FormClosing(object sender, System.Windows.Forms.FormClosingEventArgs e)
         {
-            this.Hide();
-            e.Cancel = true;
+            if (e.CloseReason == CloseReason.UserClosing)
+            {
+                this.Hide();
+                e.Cancel = true;
+            }
         }
 
         protected override void Dispose(bool disposing)
