@@ -175,7 +175,12 @@ namespace EvroRix
 			// code. This must run after DataType, Units and Country have been read.
 			if (ApplicationSpace.Workspace.DataTypes.IsCurrency(m_dataType))
 			{
-				Country country = ApplicationSpace.Workspace.Countries.GetCountry(System.Convert.ToInt32(m_country));
+				Country country = null;
+				int countryId;
+				if (int.TryParse(m_country, out countryId))
+				{
+					country = ApplicationSpace.Workspace.Countries.GetCountry(countryId);
+				}
 				if (country == null)
 				{
 					country = ApplicationSpace.Workspace.Countries.GetCountry(ApplicationSpace.Workspace.Project.DefaultCountryCode);
