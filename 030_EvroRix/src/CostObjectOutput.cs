@@ -96,7 +96,8 @@ namespace EvroRix
             // code. The stored id is replaced so the next save writes the resolved country.
             if (ApplicationSpace.Workspace.DataTypes.IsCurrency(m_dataType))
             {
-                Country country = ApplicationSpace.Workspace.Countries.GetCountry(System.Convert.ToInt32(m_country));
+                int countryId;
+                Country country = int.TryParse(m_country, out countryId) ? ApplicationSpace.Workspace.Countries.GetCountry(countryId) : null;
                 if (country == null)
                 {
                     country = ApplicationSpace.Workspace.Countries.GetCountry(ApplicationSpace.Workspace.Project.DefaultCountryCode);
