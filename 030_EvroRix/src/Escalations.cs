@@ -100,7 +100,7 @@ namespace EvroRix
                     {
                         escalation.Name = Convert.ToString(escalationRow[colName]);
                     }
-                    else if (colName == "EnglishName")
+                    else if (colName == "EnglishName" || colName == "ProjectId")
                     {
                         continue;
                     }
