@@ -215,9 +215,9 @@ namespace EvroRix
                                 {
                                     int iValueType = ApplicationSpace.Workspace.DataTypes.ShortNameToValueTypeDict[shortName];
                                     columnType = ApplicationSpace.Workspace.DataTypes.ValueTypeToDataTypeDict[iValueType];
-                                    // The column keeps the full header token as its name, so the
-                                    // header written by DataTableToCSVFile reads back unchanged.
-                                    dt.Columns.Add(aToken, columnType);
+                                    // The column takes the parsed raw name, as in the untyped
+                                    // branch; DataTableToCSVFile adds the type and unit again.
+                                    dt.Columns.Add(rawHeader, columnType);
                                 }
                             }
                             else
