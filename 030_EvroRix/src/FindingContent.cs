@@ -1047,7 +1047,7 @@ namespace EvroRix
                     }
                     else if (name == "Value")
                     {
-                        Value = Convert.ToDouble(objValue);
+                        Value = Convert.ToDouble(objValue, CultureInfo.InvariantCulture);
                     }
                     else if (name == "Method")
                     {
@@ -1059,19 +1059,19 @@ namespace EvroRix
                     }
                     else if (name == "RSquare")
                     {
-                        RSquare = Convert.ToDouble(objValue);
+                        RSquare = Convert.ToDouble(objValue, CultureInfo.InvariantCulture);
                     }
                     else if (name == "StandardError")
                     {
-                        StdEOrStdD = Convert.ToDouble(objValue);
+                        StdEOrStdD = Convert.ToDouble(objValue, CultureInfo.InvariantCulture);
                     }
                     else if (name == "Optimistic")
                     {
-                        Optimistic = Convert.ToDouble(objValue);
+                        Optimistic = Convert.ToDouble(objValue, CultureInfo.InvariantCulture);
                     }
                     else if (name == "Pessimistic")
                     {
-                        Pessimistic = Convert.ToDouble(objValue);
+                        Pessimistic = Convert.ToDouble(objValue, CultureInfo.InvariantCulture);
                     }
                 }
             }
