@@ -318,6 +318,8 @@ namespace EvroRix
                     // header row with empty coordinates.
                     m_headerTable.Rows.Add("", "", e.Message, "Please follow the instruction to fix your file first, then reimport it.");
                     ValidationAction = GlobalDefinitions.ValidationAction.FixHeaders;
+                    UpdateDataSource();
+                    EnableDisableControls();
                 }
             }
         }
@@ -896,7 +898,8 @@ namespace EvroRix
                 {
                     sameColumnNameAlreadyExistsInTempContainer = true;
                 }
-                else if (ApplicationSpace.Workspace.Project.TempAttributeLongNameLowerCaseToUNCDict.ContainsKey(lowerCaseNonMangledName))
+                else if (destUNC.Kind != Kind.Input && destUNC.Kind != Kind.CalibratedInput && destUNC.Kind != Kind.Metric &&
+                    ApplicationSpace.Workspace.Project.TempAttributeLongNameLowerCaseToUNCDict.ContainsKey(lowerCaseNonMangledName))
                 {
                     sameColumnNameAlreadyExistsInTempContainer = true;
                 }
@@ -1072,7 +1075,7 @@ namespace EvroRix
                 return;
             }
 
-            IRange id = range[0, 0, 0, range.ColumnCount - 1].Find("Id", null, FindLookIn.Values, LookAt.Part, SearchOrder.ByRows, SearchDirection.Next, false);
+            IRange id = range[0, 0, 0, range.ColumnCount - 1].Find("Id", null, FindLookIn.Values, LookAt.Whole, SearchOrder.ByRows, SearchDirection.Next, true);
             if (id == null)
             {
                 range.Cells["A:A"].Insert();
@@ -1537,7 +1540,7 @@ namespace EvroRix
             }
             else
             {
-                IRange id = m_costObjectsWS.Cells.CurrentRegion[0, 0, 0, m_costObjectsWS.Cells.CurrentRegion.ColumnCount - 1].Find("Id", null, FindLookIn.Values, LookAt.Part, SearchOrder.ByRows, SearchDirection.Next, false);
+                IRange id = m_costObjectsWS.Cells.CurrentRegion[0, 0, 0, m_costObjectsWS.Cells.CurrentRegion.ColumnCount - 1].Find("Id", null, FindLookIn.Values, LookAt.Whole, SearchOrder.ByRows, SearchDirection.Next, true);
                 if (id != null)
                 {
                     idColumnIndex = id.Column;
@@ -1549,6 +1552,7 @@ namespace EvroRix
                 throw new System.Exception("Missing Id Column!");
             }
 
+            m_IdToRowIndexDict.Clear();
             IRange currentRegion = m_costObjectsWS.Cells.CurrentRegion;
             // A header-only region leaves the map empty.
             if (currentRegion.Rows.RowCount <= 1)
@@ -1686,7 +1690,10 @@ namespace EvroRix
                             {
                                 //types are compatible, don't need ask user
                                 UpdateTempContainersAndModel(destinationInfo.PropertyName, destinationInfo.UNC);
-                                UpdateDataGridColumn(aColumnHeader.Column, destinationInfo.PropertyName);
+                                if (ApplicationSpace.Workspace.Project.TempNormalizeDict.ContainsKey(destinationInfo.PropertyName.ToLower()))
+                                {
+                                    UpdateDataGridColumn(aColumnHeader.Column, destinationInfo.PropertyName);
+                                }
                                 // The cached definition is dropped so the same change is not
                                 // applied again on the next validation.
                                 m_propertyNameToUNCDict.Remove(destinationInfo.PropertyName);
@@ -3075,11 +3082,18 @@ namespace EvroRix
         }
 
         /// <summary>
-        /// The close is always cancelled and the window hidden instead, so the form and its loaded
-        /// workbook outlive every close. CloseLogic still runs for each attempt.
+        /// Except at application exit or system shutdown, the close is cancelled and the window
+        /// hidden instead, so the form and its loaded workbook outlive the close. CloseLogic still
+        /// runs for each such attempt.
         /// </summary>
         private void ImportValidation_FormClosing(object sender, FormClosingEventArgs e)
         {
+            if (e.CloseReason == CloseReason.ApplicationExitCall ||
+                e.CloseReason == CloseReason.WindowsShutDown ||
+                e.CloseReason == CloseReason.TaskManagerClosing)
+            {
+                return;
+            }
             CloseLogic();
             this.Hide();
             e.Cancel = true;
