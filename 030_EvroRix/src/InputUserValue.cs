@@ -101,7 +101,7 @@ namespace EvroRix
 			}
 
 			double totalAsDouble = 0;
-			if (double.TryParse(m_total, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.CurrentCulture, out totalAsDouble))
+			if (double.TryParse(m_total, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out totalAsDouble))
 			{
 				temporalDataString = temporalDataString + ";" + totalAsDouble.ToString("R", System.Globalization.CultureInfo.InvariantCulture) + ";";
 				temporalDataString += String.Join(";", tdv.ToArray());
