@@ -90,7 +90,7 @@ namespace EvroRix
 
                         foreach (var searchString in m_filterConditions.SearchStringList)
                         {
-                            string searchQuery = "[" + GlobalDefinitions.EscapeSpecialCharacters(column.ColumnName) + "] LIKE '%" + searchString + "%'";
+                            string searchQuery = "[" + GlobalDefinitions.EscapeSpecialCharacters(column.ColumnName) + "] LIKE '%" + EscapeLikeValue(searchString) + "%'";
 
                             searchQueryList.Add(searchQuery);
                         }
@@ -164,7 +164,7 @@ namespace EvroRix
                         }
                         else
                         {
-                            singleQuery = "[" + columnName + "]" + " = " + "'" + childName + "'";
+                            singleQuery = "[" + columnName + "]" + " = " + "'" + childName.Replace("'", "''") + "'";
                         }
 
                         OrQuery1List.Add(singleQuery);
@@ -269,6 +269,10 @@ namespace EvroRix
                 string andChildQuerys = string.Join(" AND ", andChildQueryList.ToArray());
 
                 DataGridQuery += andChildQuerys;
+            }
+            else if (DataGridQuery.EndsWith(" AND "))
+            {
+                DataGridQuery = DataGridQuery.Substring(0, DataGridQuery.Length - " AND ".Length);
             }
 
             return DataGridQuery;
@@ -558,6 +562,21 @@ namespace EvroRix
             dt.Columns.Add("DataUnit", typeof(string));
 
             dt.Columns.Add("ItemCount", typeof(int));
+        }
+
+        private static string EscapeLikeValue(string value)
+        {
+            var sb = new System.Text.StringBuilder(value.Length);
+            foreach (char c in value)
+            {
+                if (c == '*' || c == '%' || c == '[' || c == ']')
+                    sb.Append('[').Append(c).Append(']');
+                else if (c == '\'')
+                    sb.Append("''");
+                else
+                    sb.Append(c);
+            }
+            return sb.ToString();
         }
 
         private static void AddRows(DataTable src, DataTable des)
