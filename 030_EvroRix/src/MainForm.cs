@@ -1798,6 +1798,7 @@ namespace EvroRix
                 ApplicationSpace.EvroRixMessageBox.Show("The EvroRix default config file doesn't exist! EvroRix application won't start without it.", "Default Config File Missing", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 ApplicationSpace.ApplicationOptions.PRICEConfigFileVersionOnUserMachine = ApplicationSpace.ApplicationOptions.PRICEConfigFileVersion - 1;
                 this.Close();
+                return;
             }
             
             // The user layout is preferred. The PRICE config is used when the user file name is
