@@ -487,6 +487,7 @@ namespace EvroRix
                     // The dictionary entry is reverted so the column no longer counts as checked
                     // in later fits.
                     ApplicationSpace.Workspace.ColumnCheckedStateInFindersDict[name].CheckedInMultiCurveFinder = false;
+                    e.NewValue = CheckState.Unchecked;
                     ShowHideControls();
                     return;
                 }
@@ -498,6 +499,7 @@ namespace EvroRix
                 ApplicationSpace.Workspace.MultiCurveFitEngine.MLRA = null;
                 multiCurveChartInMultiCurveFinder.ClearControls();
                 ApplicationSpace.Workspace.ColumnCheckedStateInFindersDict[name].CheckedInMultiCurveFinder = false;
+                e.NewValue = CheckState.Unchecked;
                 ShowHideControls();
             }
         }
