@@ -131,6 +131,7 @@ namespace EvroRix
             {
                 treeGridViewFindings.Nodes.Clear();
                 treeGridViewFindings.Controls.Remove(_headerCheckBox);
+                _headerCheckBox = null;
                 ShowHideAllColumns(false);
                 PageTitle = "Findings";
             }
@@ -475,6 +476,10 @@ namespace EvroRix
                                     mnuOption.ToolTipText = "This finding can not be deleted because it is linked in: \n " + "Cost Object: " + linkedFC.LinkedCostObject + "\n "+ linkedFC.LinkedItemType +": " + linkedFC.LinkedItemName;
                                 }
                             }
+                            else
+                            {
+                                mnuOption.Click += mnuDeleteFinding_Click;
+                            }
                             ApplicationSpace.EvroRixMenuStrip.Items.AddRange(new ToolStripItem[] { mnuOption });
                         }
                     }
@@ -522,6 +527,10 @@ namespace EvroRix
                                         mnuDeleteItem.Enabled = false;
                                         mnuDeleteItem.ToolTipText = "This finding can not be deleted because it is linked in: \n " + "Cost Object: " + linkedFC.LinkedCostObject + "\n " + linkedFC.LinkedItemType + ": " + linkedFC.LinkedItemName;
                                     }
+                                }
+                                else
+                                {
+                                    mnuDeleteItem.Click += mnuDeleteFinding_Click;
                                 }
 
                                 ApplicationSpace.EvroRixMenuStrip.Items.AddRange(new ToolStripItem[] { mnuDeleteItem });
@@ -699,7 +708,8 @@ namespace EvroRix
 
         #region Create And Handle Checkbox In The Header To Select/Deselect Rows
         /// <summary>
-        /// Created once and added to the grid lazily from CellPainting.
+        /// Created when missing, again after a project closes, and added to the grid lazily from
+        /// CellPainting.
         /// </summary>
         private void AddHeaderCheckBox()
         {
