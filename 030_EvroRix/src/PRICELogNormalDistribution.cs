@@ -60,7 +60,7 @@ namespace EvroRix
 
         public override double LogProbabilityDensityFunction(double x)
         {
-            return ProbabilityFunction(x);
+            return m_lognormalDistribution.LogProbabilityDensityFunction(x);
         }
 
     }
