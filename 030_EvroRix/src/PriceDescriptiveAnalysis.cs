@@ -180,7 +180,7 @@ namespace EvroRix
             if (expression.Length > 0)
             {
                 // Keeps only the rows with no null in any selected column.
-                DataRow[] drs = m_srcDataTable.Select(expression);
+                DataRow[] drs = m_srcDataTable.DefaultView.ToTable(false, m_sourceColumnNames).Select(expression);
 
                 if (drs != null)
                 {
