@@ -136,7 +136,15 @@ namespace EvroRix
             if ((ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
                 && (ApplicationSpace.Workspace.Project.ProjectActionEnum == GlobalDefinitions.ProjectActionEnum.Search))
             {
-                DialogResult = base.ShowDialog();
+                m_dr = DialogResult.None;
+
+                System.Windows.Forms.DialogResult result = base.ShowDialog();
+
+                // Keep a result already chosen by the OK or Cancel button
+                if (m_dr == DialogResult.None)
+                {
+                    DialogResult = result;
+                }
             }
         }
 
