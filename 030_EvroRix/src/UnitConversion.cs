@@ -302,7 +302,7 @@ namespace EvroRix
 
             set
             {
-                m_errorMessage = "";
+                m_errorMessage = value;
             }
         }
 
