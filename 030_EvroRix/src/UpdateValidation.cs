@@ -157,6 +157,7 @@ namespace EvroRix
         public ValidationError Copy()
         {
             ValidationError v = new ValidationError(_error, _message);
+            v._message = _message;
             return v;
         }
 
