@@ -24,10 +24,10 @@ namespace EvroRix
         /// </summary>
         private Guid m_projectId = Guid.Empty;
         /// <summary>
-        /// Assigning a value triggers a load. Once rates are loaded, later assignments change
-        /// ProjectId but keep the loaded rates.
+        /// Assigning a value triggers a load. Assigning another project drops the loaded rates,
+        /// so that the new project's rates are read.
         /// </summary>
-        public Guid ProjectId { get { return m_projectId; } set { m_projectId = value; Initialize(); } }
+        public Guid ProjectId { get { return m_projectId; } set { if (value != m_projectId) m_escaltionDict.Clear(); m_projectId = value; Initialize(); } }
 
         #endregion
 
