@@ -151,12 +151,13 @@ namespace EvroRix
       m_lock = GlobalDefinitions.GetBooleanNodeValue(attributeNode, "Lock");
       m_notes = GlobalDefinitions.GetTextNodeValue(attributeNode, "Notes");
       m_country = GlobalDefinitions.GetTextNodeValue(attributeNode, "Country");
-      // Country is held as a numeric code in a string. Any text that is not an integer makes
-      // Convert.ToInt32 throw FormatException.
+      // Country is held as a numeric code in a string. Text that is not an integer is treated
+      // like a code that is not in the country list.
       if (!string.IsNullOrEmpty(m_country))
       {
         // Ensure that a valid country code is stored in the Cost Object object.
-        Country country = ApplicationSpace.Workspace.Countries.GetCountry(Convert.ToInt32(m_country));
+        int countryId;
+        Country country = int.TryParse(m_country, out countryId) ? ApplicationSpace.Workspace.Countries.GetCountry(countryId) : null;
         // A code that is not in the country list is replaced with the project default. The lookup
         // of that default must succeed, or country is null on the next line.
         if (country == null)
