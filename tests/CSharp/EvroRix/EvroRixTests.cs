@@ -198,6 +198,42 @@ namespace Program.Tests.EvroRix
         }
 
         [Fact]
+        public void TimePhasedTotalKeepsItsDecimalsUnderACommaDecimalCulture()
+        {
+            InputUserValue value = new InputUserValue { Algorithm = "Linear", Total = "1234.5" };
+            value.TemporalDataValues.AddRange(new[] { 600.0, 634.5 });
+            System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            try
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+
+                Assert.Equal("Linear;1234.5;600;634.5", value.GenerateTotalWithTemporalDataString("Number"));
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+            }
+        }
+
+        [Fact]
+        public void CalibrationIterationsTakeNoDecimalPoint()
+        {
+            using (CalibrateFindingsForm form = new CalibrateFindingsForm())
+            {
+                System.Reflection.BindingFlags hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+                System.Windows.Forms.TextBox iterations = (System.Windows.Forms.TextBox)typeof(CalibrateFindingsForm).GetField("textBoxIterations", hidden).GetValue(form);
+                System.Windows.Forms.KeyPressEventArgs digit = new System.Windows.Forms.KeyPressEventArgs('3');
+                System.Windows.Forms.KeyPressEventArgs point = new System.Windows.Forms.KeyPressEventArgs('.');
+                typeof(System.Windows.Forms.Control).GetMethod("OnKeyPress", hidden).Invoke(iterations, new object[] { digit });
+                typeof(System.Windows.Forms.Control).GetMethod("OnKeyPress", hidden).Invoke(iterations, new object[] { point });
+
+                // Run parses the box as an integer.
+                Assert.False(digit.Handled);
+                Assert.True(point.Handled);
+            }
+        }
+
+        [Fact]
         public void MultiCurveFitGivesTheDependentValueOfNewIndependentValues()
         {
             DataTable table = new DataTable();
