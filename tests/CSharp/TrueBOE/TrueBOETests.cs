@@ -335,6 +335,48 @@ namespace Program.Tests.TrueBOE
         }
 
         [Fact]
+        public void ProPricerExportPerWBSActivityRatesTheBaseYearAtTheMonthsAverage()
+        {
+            var saved = new UserConfiguration { SelectMappingName = "M1" };
+            saved.Options.WBSActRes = true;
+            Configure(saved);
+            Open();
+
+            _engine.ExportProPricerFiles(Path.Combine(_folder, "Est.tsk"));
+
+            // The engineer costs 100 an hour in both months, the material a rate of 1 a month.
+            string[] directRates = File.ReadAllLines(Path.Combine(_folder, "Est.ddr"));
+            Assert.StartsWith("\"Engineer\",\"Labor\",\"Engineer\",,,\"Engineer_Burden Pool\",\"Hours\",\"100\",", directRates[0]);
+            Assert.StartsWith("\"Material\",\"Material\",\"Material\",,,\"Material_Burden Pool\",\"Cost\",\"1\",", directRates[1]);
+        }
+
+        [Fact]
+        public void ResourceByYearWritesTheYearsAfterAYearOfZeroCosts()
+        {
+            Open();
+            _configuration.UserConfiguration.Options.IncludeResourceByYear = true;
+            _configuration.CreateReportTableResourcesColumnDict();
+            // The widget's development, its January moved to a December 2023 that costs nothing.
+            DataTable resources = _dataSource.MainDataTable.AsEnumerable().Where(r => r[NameDefinition.CostObject].ToString() == "Widget"
+                && r[NameDefinition.Activity].ToString() == "Development").CopyToDataTable();
+            foreach (DataRow row in resources.AsEnumerable().Where(r => r.Field<DateTime>(NameDefinition.Period).Month == 1))
+            {
+                row[NameDefinition.Period] = new DateTime(2023, 12, 1);
+                row[NameDefinition.TotalCost] = 0d;
+            }
+            var word = new Microsoft.Office.Interop.Word.ApplicationClass();
+            var document = word.Documents.Add();
+
+            Call(new ReportEngine(_dataSource, _configuration), "WriteResourceByYear", document, resources, _configuration.ReportTableResourceByYearColumnDict);
+
+            object name = Path.Combine(_folder, "Years.docx");
+            document.SaveAs(ref name);
+            string text = DocxText((string)name);
+            Assert.DoesNotContain(NameDefinition.Resource + ": 2023", text);
+            Assert.Contains(NameDefinition.Resource + ": 2024", text);
+        }
+
+        [Fact]
         public void OptionsChangeTheReportsResourceColumns()
         {
             Open();
