@@ -153,6 +153,23 @@ namespace Program.Tests.EMViewer
         }
 
         [Fact]
+        public void AMapLabelledLittleEndianUtf16IsRead()
+        {
+            TPProject p = OpenProject(dir);
+            p.RecordResourceDrop(LaborA, Wbs(p, "1.1 Design, phase 1"), 40, 40, false, 0);
+            string file = Path.Combine(dir, "le.tpmap");
+            p.StoreMappingXml(file);
+            string[] lines = File.ReadAllLines(file);
+            lines[0] = lines[0].Replace("utf-8", "utf-16le");
+            File.WriteAllLines(file, lines);
+
+            p.CloseProject();
+            p.FillPbsAndWbsFromFile(file);
+            Assert.Equal("Hardware B", p.GetPBSCO(CoB).Name);
+            Assert.Equal(40, p.GetPBSRes(LaborA).AssignmentElements.Values.Single().PercentLabor);
+        }
+
+        [Fact]
         public void MappingRecordsCostsAndRefusesDropsAcrossWbsLevels()
         {
             TPProject p = OpenProject(dir);
@@ -327,6 +344,35 @@ namespace Program.Tests.EMViewer
             }
             finally
             {
+                CloseBridge(p);
+            }
+        }
+
+        /// <summary>
+        /// A project of another version than the running session's, from its file and then from the
+        /// database (the stand-in's folder) of a version that has no connections set up here.
+        /// </summary>
+        [Fact]
+        public void AProjectOpenedUnderAnotherVersionStaysOpen()
+        {
+            string file = Program.Tests.TruePlanning.TPDataTests.MakeProject(TPDomain.TPUtility.TP2016SR1Name, dir);
+            TPProject p = TPProject.Instance;
+            Environment.SetEnvironmentVariable("TRUEPLANNING_DATABASE", dir);
+            try
+            {
+                OpenThroughBridge(TPProject.TP2016SR1Name, file);
+                p.OpenProject(new TPProjectDetails { Name = "Radar", TPVersion = TPProject.TP2016SR2Name, FileName = file });
+                Assert.True(p.IsProjectOpen());
+
+                p.CloseProject();
+                p.OpenProject(new TPProjectDetails { Name = "Radar", Owner = Environment.UserName, TPVersion = TPProject.TP2014SR3Name });
+                Assert.True(p.IsProjectOpen());
+                p.FillTrees();
+                Assert.Equal("Array", p.GetPbsTreeBase().GetChildren().Single().Name);
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("TRUEPLANNING_DATABASE", null);
                 CloseBridge(p);
             }
         }
