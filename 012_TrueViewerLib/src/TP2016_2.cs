@@ -2220,7 +2220,7 @@ namespace TrueViewerLib
 
             int sibling = curNum;
             bool found = false;
-            for (int row = rv = startRow + 1; row < eData.RowCnt; row++)
+            for (int row = startRow + 1; row < eData.RowCnt; row++)
             {
                 if (eData.Data[row, levelCol] == null)
                 {
