@@ -19,12 +19,12 @@ namespace Program.Tests.TrueViewerDomain
             "<CostObject><DefinitionName>Software</DefinitionName><Name>Nav</Name></CostObject>" +
             "</Project></Root>";
 
-        static string MakeTpprj(string version)
+        static string MakeTpprj(string version, string projectXml = ProjectXml)
         {
             string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".tpprj");
             using (var zip = new ZipFile())
             {
-                zip.AddEntry("XmlProject.xml", string.Format(ProjectXml, version));
+                zip.AddEntry("XmlProject.xml", string.Format(projectXml, version));
                 zip.Save(path);
             }
             return path;
@@ -48,6 +48,27 @@ namespace Program.Tests.TrueViewerDomain
                 var top = root.GetChildren();
                 Assert.Equal(new[] { "Chassis", "Nav" }, top.Select(c => c.Name));
                 Assert.Equal(new[] { "Wheel", "Axle" }, top[0].GetChildren().Select(c => c.Name));
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+
+        [Fact]
+        public void NotesInCdataAndEmptyAttributesAreRead()
+        {
+            string path = MakeTpprj("16,2,3044,973",
+                "<Root><Project ProductVersionNum=\"{0}\">" +
+                "<CostObject><DefinitionName>Hardware</DefinitionName><Name>Wheel</Name><Notes><![CDATA[spare & tyre]]></Notes><Attribute/></CostObject>" +
+                "<CostObject><DefinitionName>Hardware</DefinitionName><Name>Axle</Name>" +
+                "<Attribute><InternalName>Mass</InternalName><Total>12</Total></Attribute></CostObject>" +
+                "</Project></Root>");
+            try
+            {
+                PbsElementList list = new TPProject().GetPbsFromTpprj(path);
+                Assert.Equal(new[] { "Wheel", "Axle" }, list.eleList.Skip(1).Select(e => e.Name));
+                Assert.Equal(new[] { " spare & tyre", " Mass 12" }, list.eleList.Skip(1).Select(e => e.Note));
             }
             finally
             {
