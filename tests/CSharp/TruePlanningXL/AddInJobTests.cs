@@ -165,6 +165,30 @@ namespace Program.Tests.TruePlanningXL
                 new TP.Application().OpenProject(file, Type.Missing, Type.Missing).CostObjects.Cast<TP.CostObject>().Select(c => c.Level + " " + c.Name + " " + c.Definition.Name));
         }
 
+        /// <summary>
+        /// A Create that fails before it makes a file (the sheet has lost a header it needs) leaves
+        /// the project that was open, and its file, as they were.
+        /// </summary>
+        [Fact]
+        public void FailedCreateKeepsTheOpenProjectsFile()
+        {
+            string file = MakeProject("Radar", 100);
+            using (var host = new ExcelAddInHost(typeof(ThisAddIn)))
+            {
+                host.NewWorkbook();
+                var api = (ITPXLApi)host.AutomationObject;
+                SelectWeightAndCost(api);
+                api.OpenProject(file, false, null, null);
+                host.ChangeCells("C1", "Type");
+
+                api.CreateProject("United States", "United States Escalation Table (2015)", "2015", Path.Combine(Dir, "Probe.tpprj"));
+
+                Assert.True(File.Exists(file));
+                Assert.StartsWith("Cannot create project because a valid Excel sheet", api.GetAPIMessage());
+                Assert.Equal(file, api.GetCurrentProject());
+            }
+        }
+
         [Fact]
         public void CreateDialogListsTheCountriesAndGlobalEscalationSets()
         {

@@ -138,6 +138,27 @@ namespace Program.Tests.TruePlanningXL
             Assert.Equal(new object[] { "Lander Rates", "United Kingdom", 2014 }, new object[] { escalation.Name, escalation.Country.Name, escalation.YearOfEconomics });
         }
 
+        /// <summary>A blank cell of the Escalations sheet (a set whose year is not filled in yet) is read as empty.</summary>
+        [Fact]
+        public void CreateReadsAnEscalationsSheetWithABlankCell()
+        {
+            string file = Path.Combine(Dir, "Probe.tpprj");
+            Workbook wb = Host.Application.ActiveWorkbook;
+            ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
+            Host.ChangeCells("A1:C2", new object[,] { { "Level", "Name", "Cost Object Type" }, { 0, "Probe", "System Folder" } });
+            Worksheet escalations = (Worksheet)wb.Worksheets.Add();
+            escalations.Name = "Escalations";
+            escalations.Activate();
+            Host.ChangeCells("A1:C4", new object[,] { { "Escalations", null, null }, { "Name", "Country", "Year of Economics" }, { "Rover Rates", "United States", null }, { "Probe Rates", "United Kingdom", 2015.0 } });
+            Select("Metric~!~Estimated Cost");
+            DialogTests.Answer(f => f.Controls[0].Controls.OfType<ComboBox>().ElementAt(1).SelectedItem = "Probe Rates", "Create Project");
+
+            Api.CreateProject(null, null, null, file);
+
+            Assert.Equal("", Api.GetAPIMessage());
+            Assert.Equal("Probe Rates", Read(file).Escalations[0].Name);
+        }
+
         [Fact]
         public void ChosenColumnsJoinTheCostObjectsSheetKeepingItsData()
         {
