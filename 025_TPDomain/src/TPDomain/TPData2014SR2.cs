@@ -2428,7 +2428,7 @@ namespace TPDomain
                     else
                     {
                         // fix for ES 16596 - 2011-11-10
-                        if ((sysFolderNames == null) || sysFolderNames.Contains(inputList[kvp.Key]))
+                        if ((sysFolderNames == null) || sysFolderNames.Contains(inputList[kvp.Key].Split('.')[0]))
                         {
                             // this input had units, so pull out the 
                             string[] splits = inputList[kvp.Key].Split('.');

@@ -2360,7 +2360,7 @@ namespace TPDomain
                             }
                     }
                 }
-                else if (sysinputs == null || sysinputs.Contains(inputList[kvp.Key]))
+                else if (sysinputs == null || sysinputs.Contains(inputList[kvp.Key].Split('.')[0]))
                 {
                     string[] parsedName = inputList[kvp.Key].Split('.');
                     if (inputsInCatVersions[curCO.Definition.Name].Contains(parsedName[0]))

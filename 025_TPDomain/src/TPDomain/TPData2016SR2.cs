@@ -975,10 +975,10 @@ namespace TPDomain
                 throw new Exception("GetWorksheetDataDump called when Project not open");
             }
 
-            // No ProjectToken is set here, unlike the other grid reads.
             string dOpt = "CWorksheetDataViewLogic";
 
             TruePlanningApi_16_2.GridOptions dGo = myApp.NewGridOptions(dOpt);
+            dGo.SetFeatureValue("ProjectToken", myProj.Id);
             myApp.GetGridOptions(dGo);
             TruePlanningApi_16_2.DataSet dDSet = myApp.GetDataSet(dGo);
 
@@ -2293,7 +2293,7 @@ namespace TPDomain
                             }
                         }
                     }
-                    else if((sysInputs == null) || sysInputs.Contains(inputList[kvp.Key]))
+                    else if((sysInputs == null) || sysInputs.Contains(inputList[kvp.Key].Split('.')[0]))
                     {
                         //Grab up the useful part of the overloaded Unit or Econ Base Year
                         string[] iTypName = inputList[kvp.Key].Split('.');
