@@ -185,15 +185,15 @@ namespace CalmeBexApiBL
                             string msels = val.Replace('(', ';');
                             // Replace keeps the length, so val.Length - 1 drops the last character
                             // of msels, the closing parenthesis.
-                            msels = msels.Remove(val.Length - 1);
+                            if (val.Contains('(')) msels = msels.Remove(val.Length - 1);
                             var vals = msels.Split(';');
                             msels = vals[0].Trim();
                             var multselVal = vals[1].Trim();
                             if (msels.Contains('%')) msels = msels.Remove(msels.Length - 1);
                             if (multselVal.Contains('%')) multselVal = multselVal.Remove(multselVal.Length - 1);
-                            // Needs three fields after splitting; fewer throw
-                            // IndexOutOfRangeException.
-                            var multSels = vals[2].Trim();
+                            // Without a language list the general value applies to every
+                            // language.
+                            var multSels = vals.Length > 2 ? vals[2].Trim() : string.Empty;
                             List<string> msls = multSels.Split(',').ToList();
                             // Language names are compared trimmed and lower-cased, so the match
                             // ignores case and spacing.

@@ -182,9 +182,9 @@ namespace CalmeBexApiBL
                         {
                             // Expects "general; specific (lang, lang)". '(' becomes a separator
                             // and the last character is dropped. For example, "10%; 20% (Java,
-                            // C#)" gives "10%", "20%" and "Java, C#". There must be three parts,
-                            // or baseVal[2] throws.
-                            string[] baseVal = val.Replace('(', ';').Remove(val.Length-1).Split(';');
+                            // C#)" gives "10%", "20%" and "Java, C#". Without a language list the
+                            // general value applies to every language.
+                            string[] baseVal = (val.Contains("(") ? val.Replace('(', ';').Remove(val.Length-1) : val).Split(';');
                             string nonSpec = baseVal[0].Trim();
                             string spec = baseVal[1].Trim();
 
@@ -194,7 +194,7 @@ namespace CalmeBexApiBL
                             if(spec.Contains("%"))
                                 spec = spec.Remove(spec.Length - 1);
 
-                            string[] languageGroup = baseVal[2].Trim().Split(',');
+                            string[] languageGroup = (baseVal.Length > 2 ? baseVal[2] : string.Empty).Trim().Split(',');
                             List<string> langs = languageGroup.ToList();
                             for (int i = 0; i < langs.Count(); i++)
                                 langs[i] = langs[i].Trim().ToLower();

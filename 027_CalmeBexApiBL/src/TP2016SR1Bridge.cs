@@ -447,6 +447,7 @@ namespace CalmeBexApiBL
 			string tableName = @"CWorksheetDataViewLogic";
 
 			GridOptions gridOption = app.NewGridOptions(tableName);
+			gridOption.SetFeatureValue("ProjectToken", project.Id);
 
 			app.GetGridOptions(gridOption);
 

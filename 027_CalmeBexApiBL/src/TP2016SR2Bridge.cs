@@ -13,7 +13,14 @@ namespace CalmeBexApiBL
             // Creates the TruePlanning application through COM by class id.
             Type TPAppType = Type.GetTypeFromCLSID(new Guid("975FB53E-09B1-46AF-9102-2665275F1BAC"));
             Application TPApp = (Application)Activator.CreateInstance(TPAppType) as Application;
-            return CreateTPProjectForCap(TPApp, fileSavePath, projName, ref caps, inputData, calibrationEngine, devActs);
+            try
+            {
+                return CreateTPProjectForCap(TPApp, fileSavePath, projName, ref caps, inputData, calibrationEngine, devActs);
+            }
+            finally
+            {
+                TPApp.CloseApplication();
+            }
         }
 
         /// <summary>
@@ -189,7 +196,8 @@ namespace CalmeBexApiBL
                             //found urban field which is text comonsed of number or number per language
                             //A123 % (A123 % (C++, Ada))
                             var u = curIdataByUser.Replace('(', ';');
-                            u = u.Remove(curIdataByUser.Length - 1);
+                            if (curIdataByUser.Contains('('))
+                                u = u.Remove(curIdataByUser.Length - 1);
                             var uarr = u.Split(';');
 
 
@@ -200,7 +208,7 @@ namespace CalmeBexApiBL
                                 u = u.Remove(u.Length - 1);
                             if (p3.Contains("%"))
                                 p3 = p3.Remove(p3.Length - 1);
-                            string langText = uarr[2].Trim();
+                            string langText = uarr.Length > 2 ? uarr[2].Trim() : string.Empty;
                             List<string> listOfIncludedLangs = langText.Split(',').ToList<string>();
                             for (int i = 0; i < listOfIncludedLangs.Count(); i++)
                                 listOfIncludedLangs[i] = listOfIncludedLangs[i].Trim().ToLower();
@@ -405,6 +413,7 @@ namespace CalmeBexApiBL
 
             string dataViewName = "CWorksheetDataViewLogic";
             GridOptions gOpt = TPApp.NewGridOptions(dataViewName);
+            gOpt.SetFeatureValue("ProjectToken", p.Id);
             TPApp.GetGridOptions(gOpt);
             DataSet data = TPApp.GetDataSet(gOpt);
 
