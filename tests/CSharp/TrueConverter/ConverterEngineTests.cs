@@ -72,6 +72,19 @@ namespace Program.Tests.TrueConverter
         }
 
         /// <summary>
+        /// The BOE report's sensitivity chart for a cost object named "R&amp;D Chassis", whose name
+        /// is in the chart's title and axis titles.
+        /// </summary>
+        [Fact]
+        public void SensitivityChartIsDrawnForANameWithAnAmpersand()
+        {
+            string file = Path.Combine(TempDir(), "2_R&D Chassis_Development.jpg");
+            object[,] data = { { 4.0, 44000.0 }, { 6.0, 45500.0 }, { 8.0, 47000.0 } };
+            new global::TrueConverter.Engines.SensitvityData().CreateChart(data, file, "2-R&D Chassis-Development", "Manufacturing Complexity\n(R&D Chassis)", "Estimated Cost\n(R&D Chassis)");
+            Assert.True(File.Exists(file));
+        }
+
+        /// <summary>
         /// The unique-id loop of the ACEIT export (TpToAceit.Run) on the rate rows it reads from the
         /// project: new rows get generated ids, the dialog's edits are taken back, a duplicate id is
         /// reported, and the list is kept in AceitUniqueIdList.xml under the AppDataPath setting.

@@ -198,9 +198,9 @@ namespace Program.Tests.TrueConverter
         /// 20 %), Display in C# (26, 40 %); 2000 development hours (design 1200, code 800), 100 of
         /// maintenance, 100 cross-project; the Configuration gives assemblies integration
         /// complexity 5 and both assemblies and components the worksheet set "SRR Rates", whose
-        /// software development multiplier is 1.5.
+        /// software development multiplier is 1.5. A deleted code size given goes to the components.
         /// </summary>
-        private string MakeSrr()
+        private string MakeSrr(string deletedCodeSize = null)
         {
             string file = Path.Combine(dir, "SRR.xlsx");
             using (var book = new XLWorkbook())
@@ -234,6 +234,7 @@ namespace Program.Tests.TrueConverter
                 Put(config, "A2", "Assembly", "WorksheetSet Name", "SRR Rates");
                 Put(config, "A3", "Software Component", "WorksheetSet Name", "SRR Rates");
                 Put(config, "A4", "Software Component", "Development", 1.5);
+                if (deletedCodeSize != null) Put(config, "A5", "Software Component", "Deleted Code Size", deletedCodeSize);
                 book.SaveAs(file);
             }
             return file;
@@ -269,6 +270,24 @@ namespace Program.Tests.TrueConverter
                 Assert.Equal("OK", cpp.Cell(15).GetString());
             }
             Assert.Equal(2, Directory.GetFiles(dir, "SRR_*.tpprj").Length);
+        }
+
+        /// <summary>
+        /// A component input of two values and no language list ("3; 5") gives every component its
+        /// first value: the C++ component's hours come from 56 + 3 + complexity 5.
+        /// </summary>
+        [Theory]
+        [InlineData(false)]
+        [InlineData(true)]
+        public void SrrExportGivesAValueWithoutLanguagesToEveryComponent(bool release161)
+        {
+            ConverterJobs.SrrExport(MakeSrr("3; 5"), Path.Combine(dir, "Summary.xlsx"), release161 ? new TP2016SR1Bridge() : null);
+
+            using (var book = new XLWorkbook(Path.Combine(dir, "Summary_Calibration.xlsx")))
+            {
+                IXLRangeRow cpp = book.Worksheet("Calibration Results").RangeUsed().Rows().Single(r => r.Cell(2).GetString() == "Track Fusion C++");
+                Assert.Equal(640, double.Parse(cpp.Cell(9).GetString()));
+            }
         }
 
         [Fact]

@@ -130,9 +130,10 @@ namespace Program.Tests.TrueConverter
         /// <summary>
         /// The SRR export to TruePlanning 16.2: GetSrrData's steps behind MessageFilter.Register in
         /// Excel's stand-in, the bridge's project in the application handed in, then the two
-        /// workbooks.
+        /// workbooks. A bridge given (one that makes its application with "new Application()")
+        /// makes the project instead.
         /// </summary>
-        internal static void SrrExport(string srr, string output)
+        internal static void SrrExport(string srr, string output, ITruePlanningBridge tpBridge = null)
         {
             var bridge = new SrrDataBridge();
             Set(bridge, "myMsg", new CalmeBexGenMsg());
@@ -147,8 +148,11 @@ namespace Program.Tests.TrueConverter
             Call(bridge, "CalculateResourceTimeValues", caps, acts[1], acts[2], acts[3]);
             Call(bridge, "CalculateTotalCodeCounts", caps);
             object config = Call(bridge, "GetConfigurationData", source);
-            object calData = Call(new TP2016SR2Bridge(), "CreateTPProjectForCap", (Api.Application)new TruePlanning162(), System.IO.Path.GetDirectoryName(output),
-                System.IO.Path.GetFileNameWithoutExtension(srr), caps, config, new SrrCalibrationEngine(), acts[1]);
+            object calData = tpBridge != null
+                ? tpBridge.CreateTPProjectForCap(System.IO.Path.GetDirectoryName(output), System.IO.Path.GetFileNameWithoutExtension(srr), ref caps,
+                    (SortedDictionary<string, SortedDictionary<string, object>>)config, new SrrCalibrationEngine(), (List<SrrTPActivity>)acts[1])
+                : Call(new TP2016SR2Bridge(), "CreateTPProjectForCap", (Api.Application)new TruePlanning162(), System.IO.Path.GetDirectoryName(output),
+                    System.IO.Path.GetFileNameWithoutExtension(srr), caps, config, new SrrCalibrationEngine(), acts[1]);
             Call(bridge, "WriteSrrWorkbooks", caps, acts[1], acts[2], acts[3], calData, output, xlApp, source);
         }
 

@@ -173,6 +173,38 @@ namespace Program.Tests.TruePlanning
     
 
         /// <summary>
+        /// The 16.0 worksheet dump put back under another set name, its columns headed in the order
+        /// the dump writes them: the new set is made from the activity row that comes first, with
+        /// that row's country and escalation.
+        /// </summary>
+        [Fact]
+        public void WorksheetDumpLoadsBackAsANewSet()
+        {
+            string[] headers = { "Worksheet Name", "Cost Object Name", "Activity Name", "Resource Name", "Multiplier", "Unit Cost", "Unit Cost Unit",
+                "Overhead", "Overtime", "Cost Of Money", "Fee Or Profit", "General And Administrative", "Escalation", "Economic Base Year", "Material Burden",
+                "Availability", "Availability Unit", "Time Worked", "Time Worked Unit", "Distribution", "Country" };
+            var columns = new SortedDictionary<string, int>();
+            for (int c = 0; c < headers.Length; c++)
+                columns[headers[c]] = c + 1;
+            List<TPWorksheetSetResource> resources = null;
+            MakeProject(TPUtility.TP2016Name, TempDir(), d =>
+            {
+                List<List<string>> dump = d.GetWorkSheetDataDump();
+                var values = new object[dump.Count + 2, headers.Length + 1];
+                for (int r = 0; r < dump.Count; r++)
+                {
+                    dump[r][0] = "SRR";
+                    for (int c = 0; c < dump[r].Count; c++)
+                        values[r + 2, c + 1] = dump[r][c];
+                }
+                d.AddWorksheetsToProject(values, dump.Count + 1, headers.Length, columns);
+                resources = d.GetWorksheetSetResources();
+            });
+
+            Assert.Contains(resources, r => r.WorksheetSetName == "SRR" && r.ResourceName == "Engineer");
+        }
+
+        /// <summary>
         /// A project saved to the database (the stand-in's folder, set by TRUEPLANNING_DATABASE)
         /// is listed by the 14.2 session, with its cost and owner, and opened by name.
         /// </summary>
