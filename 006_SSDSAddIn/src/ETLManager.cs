@@ -213,7 +213,7 @@ namespace SSDSAddIn
                 {
                     throw new System.ArgumentNullException("No file is opened!");
                 }
-                Excel.Worksheet thisWS = Globals.ThisAddIn.Application.ActiveWorkbook.ActiveSheet;
+                object thisWS = Globals.ThisAddIn.Application.ActiveWorkbook.ActiveSheet;
 
                 if (thisWS == null)
                 {
