@@ -2,6 +2,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using System.Linq;
 using AldaVio.Cloud;
 using Xunit;
 
@@ -68,6 +69,25 @@ namespace Program.Tests.GalvaNo
             Assert.Equal("Electronics", radar.GetMetaData(drive.MetaDataDefinition.Category));
             Assert.Equal("", radar.GetMetaData(drive.MetaDataDefinition.Author));
             Assert.Equal(new Size(4, 3), radar.Image.Size);
+        }
+
+        [Fact]
+        public void ListingWithoutAFilterGivesEveryObjectUnderItsKey()
+        {
+            AmazonCloudDrive drive = Drive();
+            string preview = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".png");
+            using (Bitmap bitmap = new Bitmap(5, 2))
+                bitmap.Save(preview, ImageFormat.Png);
+            Assert.True(drive.UploadFiles(new List<UploadFile>()
+            {
+                Upload("all/Sonar.tpprt", TempFile("Sonar.tpprt", new byte[10])),
+                Upload("all/Sonar.png", preview),
+            }));
+
+            List<CloudObject> listed = drive.ListBucketObjects(null, ".png").FindAll(o => o.Path.StartsWith("all/"));
+
+            Assert.Equal(new[] { "all/Sonar.png", "all/Sonar.tpprt" }, listed.Select(o => o.Name).OrderBy(n => n));
+            Assert.Equal(new Size(5, 2), listed.Single(o => o.Name == "all/Sonar.tpprt").Image.Size);
         }
 
         [Fact]

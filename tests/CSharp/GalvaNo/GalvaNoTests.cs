@@ -324,6 +324,21 @@ namespace Program.Tests.GalvaNo
         }
 
         [Fact]
+        public void PagesLeftForAnotherAreReleased()
+        {
+            using (Form form = Host("FileMasterControl"))
+            {
+                SearchControl search = Search(form, new Selection("Aircraft", ""));
+                Find<Button>(search).Single(b => b.Name == "buttonHome").PerformClick();
+                StartControl start = Find<StartControl>(form).Single();
+                Assert.True(search.IsDisposed);
+
+                Search(form, new Selection("Aircraft", ""));
+                Assert.True(start.IsDisposed);
+            }
+        }
+
+        [Fact]
         public void OpenPageListsTheRecentProjectsAndConnectionsAndHandsTheChosenOneBack()
         {
             string truePlanningKey = ClientKey.Substring(0, ClientKey.IndexOf(@"\Client"));
