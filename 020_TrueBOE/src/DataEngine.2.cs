@@ -272,6 +272,7 @@ namespace TrueBOE
             }
             var pluginID = "CWorksheetDataViewLogic"; // this is the datalogic plugin for the worksheet data view
             GridOptions gridOptions = _application.NewGridOptions(pluginID);
+            gridOptions.SetFeatureValue("ProjectToken", project.Id);
             _application.GetGridOptions(gridOptions);
             TruePlanningApi_16_2.DataSet ds = _application.GetDataSet(gridOptions);
 
@@ -301,8 +302,7 @@ namespace TrueBOE
             }
             var pluginID = "CProjectEscalationDataEngine";
             GridOptions gridOptions = _application.NewGridOptions(pluginID);
-            // Escalation data is requested for this project through its id; the worksheet variant
-            // passes no project token.
+            // Escalation data is requested for this project through its id.
             gridOptions.SetFeatureValue("ProjectToken", project.Id);
             _application.GetGridOptions(gridOptions);
             TruePlanningApi_16_2.DataSet ds = _application.GetDataSet(gridOptions);
