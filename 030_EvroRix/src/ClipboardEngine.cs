@@ -97,8 +97,8 @@ namespace EvroRix
                 list.Add(254);
                 list.Add(byte.MaxValue);
                 list.Add(byte.MaxValue);
-                byte[] collection = BitConverter.GetBytes((ushort)XmlString.Length);
-                list.AddRange(collection);
+                byte[] lengthBytes = BitConverter.GetBytes((ushort)XmlString.Length);
+                list.AddRange(lengthBytes);
             }
             else if ((uint)XmlString.Length < uint.MaxValue)
             {
@@ -108,8 +108,8 @@ namespace EvroRix
                 list.Add(byte.MaxValue);
                 list.Add(byte.MaxValue);
                 list.Add(byte.MaxValue);
-                byte[] collection2 = BitConverter.GetBytes((uint)XmlString.Length);
-                list.AddRange(collection2);
+                byte[] lengthBytes = BitConverter.GetBytes((uint)XmlString.Length);
+                list.AddRange(lengthBytes);
             }
             else
             {
@@ -124,7 +124,7 @@ namespace EvroRix
             dataObject.SetData(m_clipboardFormat, embeddedStream);
             // The grid selection as text, so pasting into another program yields the visible
             // cells.
-            dataObject.SetData(DataFormats.UnicodeText, ((DataGridView)ApplicationSpace.MainDataGridUserControl.GetDataGridView()).GetClipboardContent().GetText(TextDataFormat.UnicodeText));
+            dataObject.SetData(DataFormats.UnicodeText, ApplicationSpace.MainDataGridUserControl.GetDataGridView().GetClipboardContent().GetText(TextDataFormat.UnicodeText));
             Clipboard.SetDataObject(dataObject);
         }
 
@@ -161,10 +161,10 @@ namespace EvroRix
                     XmlString = Encoding.Unicode.GetString(memoryStream.ToArray());
                     // Drops the length prefix, which decodes to stray characters ahead of the
                     // first '<'.
-                    int num = XmlString.IndexOf("<");
-                    if (num > 0)
+                    int xmlStart = XmlString.IndexOf("<");
+                    if (xmlStart > 0)
                     {
-                        XmlString = XmlString.Substring(num);
+                        XmlString = XmlString.Substring(xmlStart);
                     }
                 }
                 else
@@ -180,24 +180,24 @@ namespace EvroRix
                 // Two layouts are accepted: a bare CostObjects root, as CopyMainDataGridRow
                 // writes, or a project document with Projects/Project/CostObjects. For the project
                 // layout, definitions at Project level are loaded as well.
-                XmlNode xmlNode = xmlDocument.SelectSingleNode("Projects/Project");
-                if (xmlNode != null)
+                XmlNode projectNode = xmlDocument.SelectSingleNode("Projects/Project");
+                if (projectNode != null)
                 {
-                    XmlNode attributeDefinitionsNode = xmlNode.SelectSingleNode("AttributeDefinitions");
+                    XmlNode attributeDefinitionsNode = projectNode.SelectSingleNode("AttributeDefinitions");
                     ApplicationSpace.Workspace.Project.TempAttributeDefinitions.FromXML(attributeDefinitionsNode);
                 }
-                XmlNode xmlNode2 = xmlDocument.SelectSingleNode("CostObjects");
-                if (xmlNode2 == null)
+                XmlNode costObjectsNode = xmlDocument.SelectSingleNode("CostObjects");
+                if (costObjectsNode == null)
                 {
-                    xmlNode2 = xmlDocument.SelectSingleNode("Projects/Project/CostObjects");
+                    costObjectsNode = xmlDocument.SelectSingleNode("Projects/Project/CostObjects");
                     // If neither layout is found, the paste ends with no import and no message.
-                    if (xmlNode2 == null)
+                    if (costObjectsNode == null)
                     {
                         return;
                     }
                 }
-                XmlNode attributeDefinitionsNode2 = xmlNode2.SelectSingleNode("AttributeDefinitions");
-                ApplicationSpace.Workspace.Project.TempAttributeDefinitions.FromXML(attributeDefinitionsNode2);
+                XmlNode costObjectsAttributeDefinitionsNode = costObjectsNode.SelectSingleNode("AttributeDefinitions");
+                ApplicationSpace.Workspace.Project.TempAttributeDefinitions.FromXML(costObjectsAttributeDefinitionsNode);
                 // Pasted items hang under one root node. Its text is a fresh GUID because it
                 // stands for no cost object.
                 if (ApplicationSpace.Workspace.Project.TempCostObjectIdTree.Nodes.Count == 0)
@@ -210,7 +210,7 @@ namespace EvroRix
                 }
                 // Order matters here. Definitions and items must be in the temp containers before
                 // the name update runs, and the table reads both.
-                HandleCostObjects(xmlNode2, ApplicationSpace.Workspace.Project.TempCostObjectIdTree.Nodes[0]);
+                HandleCostObjects(costObjectsNode, ApplicationSpace.Workspace.Project.TempCostObjectIdTree.Nodes[0]);
                 ApplicationSpace.Workspace.Project.UpdateLowerCaseLongNameToUNCInTempContainers();
                 ApplicationSpace.Workspace.ImportOptions.DataTable = GenerateDataTableForValidation();
                 ApplicationSpace.ImportEngine.Import();
@@ -272,8 +272,8 @@ namespace EvroRix
             string key = ApplicationSpace.Workspace.AdjustColumnNameForConfliction(name, coProperty).ToLower();
             if (!longNameLowerCaseToColumnIndexDict.ContainsKey(key))
             {
-                string name2 = GetAdjustedColumnNameWithUnits(name, dataType, units, countryIdString, eby, coProperty);
-                DataColumn dataColumn = dt.Columns.Add(name2, typeof(string));
+                string columnName = GetAdjustedColumnNameWithUnits(name, dataType, units, countryIdString, eby, coProperty);
+                DataColumn dataColumn = dt.Columns.Add(columnName, typeof(string));
                 longNameLowerCaseToColumnIndexDict.Add(key, dataColumn.Ordinal);
             }
         }
@@ -382,7 +382,7 @@ namespace EvroRix
         /// </summary>
         private DataTable GenerateDataTableForValidation()
         {
-            Dictionary<string, int> dictionary = new Dictionary<string, int>();
+            Dictionary<string, int> longNameLowerCaseToColumnIndexDict = new Dictionary<string, int>();
             DataTable dataTable = new DataTable();
             dataTable.TableName = "Cost Objects";
             dataTable.Columns.Add("Id", typeof(string));
@@ -391,67 +391,67 @@ namespace EvroRix
             dataTable.Columns.Add("Worksheet Set", typeof(string));
             // The first pass only creates columns, so every column exists before any row is
             // filled.
-            IDictionaryEnumerator enumerator = ApplicationSpace.Workspace.Project.TempCostObjects.GetEnumerator();
-            while (enumerator.MoveNext())
+            IDictionaryEnumerator costObjectEnumerator = ApplicationSpace.Workspace.Project.TempCostObjects.GetEnumerator();
+            while (costObjectEnumerator.MoveNext())
             {
-                CostObject costObject = (CostObject)enumerator.Value;
-                IDictionaryEnumerator enumerator2 = costObject.Inputs.GetEnumerator();
-                while (enumerator2.MoveNext())
+                CostObject costObject = (CostObject)costObjectEnumerator.Value;
+                IDictionaryEnumerator inputEnumerator = costObject.Inputs.GetEnumerator();
+                while (inputEnumerator.MoveNext())
                 {
-                    CostObjectInput input = (CostObjectInput)enumerator2.Value;
-                    UpdateLongNameLowerCaseToColumnIndexDict(dataTable, dictionary, input.Name, input.DataType, input.Units, input.Country, input.EconomicBaseYear, GlobalDefinitions.Kind.Input);
+                    CostObjectInput input = (CostObjectInput)inputEnumerator.Value;
+                    UpdateLongNameLowerCaseToColumnIndexDict(dataTable, longNameLowerCaseToColumnIndexDict, input.Name, input.DataType, input.Units, input.Country, input.EconomicBaseYear, GlobalDefinitions.Kind.Input);
                 }
-                IDictionaryEnumerator enumerator3 = costObject.Outputs.GetEnumerator();
-                while (enumerator3.MoveNext())
+                IDictionaryEnumerator outputEnumerator = costObject.Outputs.GetEnumerator();
+                while (outputEnumerator.MoveNext())
                 {
-                    CostObjectOutput output = (CostObjectOutput)enumerator3.Value;
-                    UpdateLongNameLowerCaseToColumnIndexDict(dataTable, dictionary, output.Name, output.DataType, output.Units, output.Country, output.OutputYear, GlobalDefinitions.Kind.Metric);
+                    CostObjectOutput output = (CostObjectOutput)outputEnumerator.Value;
+                    UpdateLongNameLowerCaseToColumnIndexDict(dataTable, longNameLowerCaseToColumnIndexDict, output.Name, output.DataType, output.Units, output.Country, output.OutputYear, GlobalDefinitions.Kind.Metric);
                 }
-                IDictionaryEnumerator enumerator4 = costObject.Attributes.GetEnumerator();
-                while (enumerator4.MoveNext())
+                IDictionaryEnumerator attributeEnumerator = costObject.Attributes.GetEnumerator();
+                while (attributeEnumerator.MoveNext())
                 {
-                    CostObjectAttribute costObjectAttribute = (CostObjectAttribute)enumerator4.Value;
+                    CostObjectAttribute costObjectAttribute = (CostObjectAttribute)attributeEnumerator.Value;
                     // Every attribute's InternalName must be present in TempAttributeDefinitions.
                     AttributeDefinition attributeDefinition = (AttributeDefinition)ApplicationSpace.Workspace.Project.TempAttributeDefinitions[costObjectAttribute.InternalName];
-                    UpdateLongNameLowerCaseToColumnIndexDict(dataTable, dictionary, attributeDefinition.Name, attributeDefinition.DataType, costObjectAttribute.Units, costObjectAttribute.Country, costObjectAttribute.EconomicBaseYear, GlobalDefinitions.Kind.Attribute);
+                    UpdateLongNameLowerCaseToColumnIndexDict(dataTable, longNameLowerCaseToColumnIndexDict, attributeDefinition.Name, attributeDefinition.DataType, costObjectAttribute.Units, costObjectAttribute.Country, costObjectAttribute.EconomicBaseYear, GlobalDefinitions.Kind.Attribute);
                 }
             }
             // The second pass must derive keys exactly as the first did,
             // AdjustColumnNameForConfliction then ToLower, or the dictionary lookups throw.
-            enumerator.Reset();
-            while (enumerator.MoveNext())
+            costObjectEnumerator.Reset();
+            while (costObjectEnumerator.MoveNext())
             {
-                CostObject costObject2 = (CostObject)enumerator.Value;
+                CostObject costObject = (CostObject)costObjectEnumerator.Value;
                 DataRow dataRow = dataTable.NewRow();
-                dataRow["Id"] = costObject2.Id.ToString();
-                dataRow["Name"] = costObject2.Name;
-                dataRow["Definition Name"] = costObject2.DefinitionName;
-                dataRow["Worksheet Set"] = costObject2.WorksheetSet;
-                IDictionaryEnumerator enumerator5 = costObject2.Inputs.GetEnumerator();
-                while (enumerator5.MoveNext())
+                dataRow["Id"] = costObject.Id.ToString();
+                dataRow["Name"] = costObject.Name;
+                dataRow["Definition Name"] = costObject.DefinitionName;
+                dataRow["Worksheet Set"] = costObject.WorksheetSet;
+                IDictionaryEnumerator inputEnumerator = costObject.Inputs.GetEnumerator();
+                while (inputEnumerator.MoveNext())
                 {
-                    CostObjectInput input2 = (CostObjectInput)enumerator5.Value;
-                    string key = ApplicationSpace.Workspace.AdjustColumnNameForConfliction(input2.Name, GlobalDefinitions.Kind.Input).ToLower();
-                    int num = dictionary[key];
-                    string columnName = dataTable.Columns[num].ColumnName;
+                    CostObjectInput input = (CostObjectInput)inputEnumerator.Value;
+                    string key = ApplicationSpace.Workspace.AdjustColumnNameForConfliction(input.Name, GlobalDefinitions.Kind.Input).ToLower();
+                    int columnIndex = longNameLowerCaseToColumnIndexDict[key];
+                    string columnName = dataTable.Columns[columnIndex].ColumnName;
                     // Inputs are formatted by their own value object whatever their data type.
-                    dataRow[num] = input2.UserValue.GenerateTotalWithTemporalDataString(input2.DataType);
-                    UpdateInputInProjectNormalizeContainer(columnName, costObject2, input2);
+                    dataRow[columnIndex] = input.UserValue.GenerateTotalWithTemporalDataString(input.DataType);
+                    UpdateInputInProjectNormalizeContainer(columnName, costObject, input);
                 }
-                IDictionaryEnumerator enumerator6 = costObject2.Outputs.GetEnumerator();
-                while (enumerator6.MoveNext())
+                IDictionaryEnumerator outputEnumerator = costObject.Outputs.GetEnumerator();
+                while (outputEnumerator.MoveNext())
                 {
-                    CostObjectOutput output2 = (CostObjectOutput)enumerator6.Value;
-                    string key2 = ApplicationSpace.Workspace.AdjustColumnNameForConfliction(output2.Name, GlobalDefinitions.Kind.Metric).ToLower();
-                    int num2 = dictionary[key2];
-                    string columnName2 = dataTable.Columns[num2].ColumnName;
-                    if (string.Compare(output2.DataType, "Date", true) == 0)
+                    CostObjectOutput output = (CostObjectOutput)outputEnumerator.Value;
+                    string key = ApplicationSpace.Workspace.AdjustColumnNameForConfliction(output.Name, GlobalDefinitions.Kind.Metric).ToLower();
+                    int columnIndex = longNameLowerCaseToColumnIndexDict[key];
+                    string columnName = dataTable.Columns[columnIndex].ColumnName;
+                    if (string.Compare(output.DataType, "Date", true) == 0)
                     {
-                        dataRow[num2] = GlobalDefinitions.ConvertDateString(output2.CalculatedValue.Total, CultureInfo.CurrentCulture);
+                        dataRow[columnIndex] = GlobalDefinitions.ConvertDateString(output.CalculatedValue.Total, CultureInfo.CurrentCulture);
                     }
-                    else if (string.Compare(output2.DataType, "Text", true) == 0)
+                    else if (string.Compare(output.DataType, "Text", true) == 0)
                     {
-                        dataRow[num2] = output2.CalculatedValue.Total;
+                        dataRow[columnIndex] = output.CalculatedValue.Total;
                     }
                     else
                     {
@@ -459,46 +459,46 @@ namespace EvroRix
                         // "1,234.5" becomes 1234.5, which a German culture writes as "1234,5".
                         // Unparseable text is kept as is.
                         double result = default(double);
-                        if (double.TryParse(output2.CalculatedValue.Total, NumberStyles.Any, CultureInfo.InvariantCulture, out result))
+                        if (double.TryParse(output.CalculatedValue.Total, NumberStyles.Any, CultureInfo.InvariantCulture, out result))
                         {
-                            dataRow[num2] = result.ToString();
+                            dataRow[columnIndex] = result.ToString();
                         }
                         else
                         {
-                            dataRow[num2] = output2.CalculatedValue.Total;
+                            dataRow[columnIndex] = output.CalculatedValue.Total;
                         }
                     }
-                    UpdateOutputInProjectNormalizeContainer(columnName2, costObject2, output2);
+                    UpdateOutputInProjectNormalizeContainer(columnName, costObject, output);
                 }
-                IDictionaryEnumerator enumerator7 = costObject2.Attributes.GetEnumerator();
-                while (enumerator7.MoveNext())
+                IDictionaryEnumerator attributeEnumerator = costObject.Attributes.GetEnumerator();
+                while (attributeEnumerator.MoveNext())
                 {
-                    CostObjectAttribute costObjectAttribute2 = (CostObjectAttribute)enumerator7.Value;
-                    AttributeDefinition attributeDefinition2 = (AttributeDefinition)ApplicationSpace.Workspace.Project.TempAttributeDefinitions[costObjectAttribute2.InternalName];
-                    string key3 = ApplicationSpace.Workspace.AdjustColumnNameForConfliction(attributeDefinition2.Name, GlobalDefinitions.Kind.Attribute).ToLower();
-                    int num3 = dictionary[key3];
-                    string columnName3 = dataTable.Columns[num3].ColumnName;
-                    if (string.Compare(attributeDefinition2.DataType, "Date", true) == 0)
+                    CostObjectAttribute costObjectAttribute = (CostObjectAttribute)attributeEnumerator.Value;
+                    AttributeDefinition attributeDefinition = (AttributeDefinition)ApplicationSpace.Workspace.Project.TempAttributeDefinitions[costObjectAttribute.InternalName];
+                    string key = ApplicationSpace.Workspace.AdjustColumnNameForConfliction(attributeDefinition.Name, GlobalDefinitions.Kind.Attribute).ToLower();
+                    int columnIndex = longNameLowerCaseToColumnIndexDict[key];
+                    string columnName = dataTable.Columns[columnIndex].ColumnName;
+                    if (string.Compare(attributeDefinition.DataType, "Date", true) == 0)
                     {
-                        dataRow[num3] = GlobalDefinitions.ConvertDateString(costObjectAttribute2.UserValue.Total, CultureInfo.CurrentCulture);
+                        dataRow[columnIndex] = GlobalDefinitions.ConvertDateString(costObjectAttribute.UserValue.Total, CultureInfo.CurrentCulture);
                     }
-                    else if (string.Compare(attributeDefinition2.DataType, "Text", true) == 0)
+                    else if (string.Compare(attributeDefinition.DataType, "Text", true) == 0)
                     {
-                        dataRow[num3] = costObjectAttribute2.UserValue.Total;
+                        dataRow[columnIndex] = costObjectAttribute.UserValue.Total;
                     }
                     else
                     {
-                        double result2 = default(double);
-                        if (double.TryParse(costObjectAttribute2.UserValue.Total, NumberStyles.Any, CultureInfo.InvariantCulture, out result2))
+                        double result = default(double);
+                        if (double.TryParse(costObjectAttribute.UserValue.Total, NumberStyles.Any, CultureInfo.InvariantCulture, out result))
                         {
-                            dataRow[num3] = result2.ToString();
+                            dataRow[columnIndex] = result.ToString();
                         }
                         else
                         {
-                            dataRow[num3] = costObjectAttribute2.UserValue.Total;
+                            dataRow[columnIndex] = costObjectAttribute.UserValue.Total;
                         }
                     }
-                    UpdateAttributeInProjectNormalizeContainer(columnName3, costObject2, costObjectAttribute2, attributeDefinition2);
+                    UpdateAttributeInProjectNormalizeContainer(columnName, costObject, costObjectAttribute, attributeDefinition);
                 }
                 dataTable.Rows.Add(dataRow);
             }
