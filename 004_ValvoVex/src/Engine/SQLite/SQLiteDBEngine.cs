@@ -94,8 +94,8 @@ namespace ValvoVex.Engine.SQLite
             }
 
             SQLiteConnection connection = _dataSetConnectionPool[databaseName];
-            string[] colQueryStrings = new string[dt.Columns.Count];
-            string[] colQueryStrings2 = new string[dt.Columns.Count];
+            string[] colDefinitionStrings = new string[dt.Columns.Count];
+            string[] colNameStrings = new string[dt.Columns.Count];
             string[] paramNameStrings = new string[dt.Columns.Count];
 
             for (int i = 0; i < dt.Columns.Count; i++)
@@ -103,19 +103,19 @@ namespace ValvoVex.Engine.SQLite
                 DataColumn col = dt.Columns[i];
 
 				DatabaseColumnDefinition colDef = colDefs.FirstOrDefault(x => x.Name == col.ColumnName);
-				colQueryStrings[i] = Globals.GenerateQueryForTableColDefinition(col, colDef);
+				colDefinitionStrings[i] = Globals.GenerateQueryForTableColDefinition(col, colDef);
 
-                colQueryStrings2[i] = $"[{col.ColumnName}]";
+                colNameStrings[i] = $"[{col.ColumnName}]";
 
                 paramNameStrings[i] = $"${i}";
             }
 
-            string colNamesString = string.Join(", ", colQueryStrings);
+            string colDefinitionsString = string.Join(", ", colDefinitionStrings);
 
-            string queryCreateTable = $"CREATE TABLE {dt.TableName} ( {colNamesString} )";
+            string queryCreateTable = $"CREATE TABLE {dt.TableName} ( {colDefinitionsString} )";
             _recordSet.ExecuteNonQuery(connection, queryCreateTable);
 
-            string colNamesString2 = string.Join(", ", colQueryStrings2);
+            string colNamesString = string.Join(", ", colNameStrings);
             string paramNameListString = string.Join(", ", paramNameStrings);
 
             if (fullTextSearch)
@@ -133,27 +133,27 @@ namespace ValvoVex.Engine.SQLite
                 }
 
                 string virtualTableName = $"v{dt.TableName}";
-                string queryCreateVirtualTable = $"CREATE VIRTUAL TABLE { virtualTableName } USING fts4( { colNamesString2 } )";
+                string queryCreateVirtualTable = $"CREATE VIRTUAL TABLE { virtualTableName } USING fts4( { colNamesString } )";
                 _recordSet.ExecuteNonQuery(connection, queryCreateVirtualTable);
 
-                string[] colQueryStrings3 = new string[colQueryStrings2.Count()];
-                for (int i = 0; i < colQueryStrings2.Count(); i++)
+                string[] newColNameStrings = new string[colNameStrings.Count()];
+                for (int i = 0; i < colNameStrings.Count(); i++)
                 {
-                    colQueryStrings3[i] = "new." + colQueryStrings2[i];
+                    newColNameStrings[i] = "new." + colNameStrings[i];
                 }
-                string colNamesString3 = string.Join(", ", colQueryStrings3);
+                string newColNamesString = string.Join(", ", newColNameStrings);
 
-                string queryCreateInsertTrigger = $"CREATE TRIGGER { dt.TableName }_insertTrigger AFTER INSERT ON { dt.TableName } BEGIN INSERT INTO { virtualTableName }( { colNamesString2 } ) VALUES( { colNamesString3 } ); END;";
+                string queryCreateInsertTrigger = $"CREATE TRIGGER { dt.TableName }_insertTrigger AFTER INSERT ON { dt.TableName } BEGIN INSERT INTO { virtualTableName }( { colNamesString } ) VALUES( { newColNamesString } ); END;";
                 _recordSet.ExecuteNonQuery(connection, queryCreateInsertTrigger);
 
                 string queryCreateDeleteTrigger = $"CREATE TRIGGER { dt.TableName }_deleteTrigger AFTER DELETE ON { dt.TableName } BEGIN DELETE FROM { virtualTableName } WHERE [{ pkColName }] = old.[{ pkColName }]; END;";
                 _recordSet.ExecuteNonQuery(connection, queryCreateDeleteTrigger);
 
-                string queryCreateUpdateTrigger = $"CREATE TRIGGER { dt.TableName }_updateTrigger AFTER UPDATE ON { dt.TableName } BEGIN DELETE FROM { virtualTableName } WHERE [{ pkColName }] = old.[{ pkColName }]; INSERT INTO { virtualTableName }( { colNamesString2 } ) VALUES( { colNamesString3 } ); END;";
+                string queryCreateUpdateTrigger = $"CREATE TRIGGER { dt.TableName }_updateTrigger AFTER UPDATE ON { dt.TableName } BEGIN DELETE FROM { virtualTableName } WHERE [{ pkColName }] = old.[{ pkColName }]; INSERT INTO { virtualTableName }( { colNamesString } ) VALUES( { newColNamesString } ); END;";
                 _recordSet.ExecuteNonQuery(connection, queryCreateUpdateTrigger);
             }
 
-            string queryInsertRecord = $"INSERT INTO {dt.TableName}( {colNamesString2} ) VALUES( {paramNameListString} );";
+            string queryInsertRecord = $"INSERT INTO {dt.TableName}( {colNamesString} ) VALUES( {paramNameListString} );";
 
             using (SQLiteTransaction trans = connection.BeginTransaction())
             {
@@ -349,9 +349,9 @@ namespace ValvoVex.Engine.SQLite
 
         ~SQLiteDBEngine()
         {
-            foreach (KeyValuePair<string, SQLiteConnection> tuple in _dataSetConnectionPool)
+            foreach (KeyValuePair<string, SQLiteConnection> entry in _dataSetConnectionPool)
             {
-                tuple.Value.Dispose();
+                entry.Value.Dispose();
             }
         }
     }
