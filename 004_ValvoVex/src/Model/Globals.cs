@@ -63,20 +63,20 @@ namespace ValvoVex.Model
         public static string DATATABLE_FIELD_ALIASES_COUNT = "Count";
 
         /***********************************************************
-         * SearchTable Filed Names
+         * SearchTable Field Names
          * *********************************************************/
-        public static string SEARCHTABLE_FILED_NAME = "Name";
-        public static string SEARCHTABLE_FILED_OPERATOR = "Operator";
-        public static string SEARCHTABLE_FILED_VALUE = "Value";
+        public static string SEARCHTABLE_FIELD_NAME = "Name";
+        public static string SEARCHTABLE_FIELD_OPERATOR = "Operator";
+        public static string SEARCHTABLE_FIELD_VALUE = "Value";
 
         /***********************************************************
-         * QueryCondition Filed Names
+         * QueryCondition Field Names
          * *********************************************************/
-        public static string QUERYCONDITION_FILED_FIELD = "Field";
-        public static string QUERYCONDITION_FILED_OPERATOR = "Operator";
-        public static string QUERYCONDITION_FILED_VALUE = "Value";
-        public static string QUERYCONDITION_FILED_LOGIC = "Logic";
-        public static string QUERYCONDITION_FILED_TYPE = "Type";
+        public static string QUERYCONDITION_FIELD_FIELD = "Field";
+        public static string QUERYCONDITION_FIELD_OPERATOR = "Operator";
+        public static string QUERYCONDITION_FIELD_VALUE = "Value";
+        public static string QUERYCONDITION_FIELD_LOGIC = "Logic";
+        public static string QUERYCONDITION_FIELD_TYPE = "Type";
         /// <summary>
         /// QueryCondition.Reset uses AND as the default Logic.
         /// </summary>
