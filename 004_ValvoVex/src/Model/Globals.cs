@@ -108,7 +108,7 @@ namespace ValvoVex.Model
         /// </summary>
         public static DataTable CreateFindingTableStructure()
         {
-            DataTable fidningDT = new DataTable()
+            DataTable findingDT = new DataTable()
             {
                 TableName =Globals.DATATABLE_NAME_FINDINGS,
                 Columns =
@@ -121,7 +121,7 @@ namespace ValvoVex.Model
                     { Globals.DATATABLE_FIELD_FILTERCONDITIONS, typeof(string) }
                 }
             };
-            return fidningDT;
+            return findingDT;
         }
 
         /// <summary>
@@ -373,15 +373,15 @@ namespace ValvoVex.Model
             if (colDef.IsUnique) constraints.Add("Unique");
             if (colDef.FK != null)
                 constraints.Add(string.Format("REFERENCES {0} ({1})", colDef.FK.TableName, colDef.FK.ColumnName));
-            string constStr = string.Empty;
+            string constraintsStr = string.Empty;
             if (constraints.Any())
             {
-                constStr = string.Join(" ", constraints.ToArray());
+                constraintsStr = string.Join(" ", constraints.ToArray());
             }
             // With a definition, the clause uses colDef.Type. The type mapped from col.DataType
             // only decides whether anything is returned. With no constraints the clause ends in a
             // space, e.g. "[Description] TEXT ".
-            query = $"[{col.ColumnName}] {colDef.Type} {constStr}";
+            query = $"[{col.ColumnName}] {colDef.Type} {constraintsStr}";
             return query;
         }
 
@@ -456,61 +456,59 @@ namespace ValvoVex.Model
                 return;
             }
             propertyName = columnHeader.Substring(0, openParen).Trim();
-            string openStr = columnHeader.Substring(openParen + 1, closeParen - openParen - 1).Trim();
+            string bracketContent = columnHeader.Substring(openParen + 1, closeParen - openParen - 1).Trim();
             string[] sep = new string[] { ";" };
             // Empty sections are kept, so "(double;;Metric)" gives an empty unit and Kind.Metric.
-            string[] subs = openStr.Split(sep, StringSplitOptions.None);
-            if (subs.Length == 1)
+            string[] sections = bracketContent.Split(sep, StringSplitOptions.None);
+            if (sections.Length == 1)
             {
-                valueTypeShortName = subs[0].Trim();
+                valueTypeShortName = sections[0].Trim();
                 return;
             }
-            if (subs.Length == 2)
+            if (sections.Length == 2)
             {
-                valueTypeShortName = subs[0].Trim();
-                unit = subs[1].Trim();
+                valueTypeShortName = sections[0].Trim();
+                unit = sections[1].Trim();
                 return;
             }
-            if (subs.Length == 3)
+            if (sections.Length == 3)
             {
-                valueTypeShortName = subs[0].Trim();
-                unit = subs[1].Trim();
-                string kindStr = subs[2].Trim();
+                valueTypeShortName = sections[0].Trim();
+                unit = sections[1].Trim();
+                string kindStr = sections[2].Trim();
                 // A blank kind section falls back to Attribute.
                 if (kindStr == "")
                 {
                     kind = Kind.Attribute;
                     return;
                 }
-                Kind tmpKind;
                 // Enum.TryParse is case-sensitive here, so "metric" yields Undefined.
-                if (!Enum.TryParse<Kind>(kindStr, out tmpKind))
+                if (!Enum.TryParse<Kind>(kindStr, out kind))
                 {
                     kind = Kind.Undefined;
                     return;
                 }
-                kind = tmpKind;
                 return;
             }
-            if (subs.Length == 4)
+            if (sections.Length == 4)
             {
-                valueTypeShortName = subs[0].Trim();
-                unit = subs[1].Trim();
-                string knd = subs[2].Trim();
-                if (knd == "")
+                valueTypeShortName = sections[0].Trim();
+                unit = sections[1].Trim();
+                string kindStr = sections[2].Trim();
+                if (kindStr == "")
                 {
                     kind = Kind.Attribute;
                 }
                 else {
                     // Same kind rules as the three-section case. The attribute is kept even when
                     // the kind is Undefined.
-                    if (!Enum.TryParse<Kind>(knd, out kind))
+                    if (!Enum.TryParse<Kind>(kindStr, out kind))
                     {
                         kind = Kind.Undefined;
                     }
                 }
 
-                attribute = subs[3].Trim();
+                attribute = sections[3].Trim();
                 return;
             }
             // Five or more sections throw instead of being truncated.
