@@ -23,14 +23,13 @@ namespace ValvoVex.Engine.SQLite
         {
             int ordinal = _reader.GetOrdinal(columnName);
 
-            bool isNull = _reader.IsDBNull(ordinal);
-            if (isNull)
+            if (_reader.IsDBNull(ordinal))
             {
                 return null;
             }
 
             byte[] bytes = new byte[_reader.GetBytes(ordinal, 0, null, 0, int.MaxValue)];
-            var read = _reader.GetBytes(ordinal, 0, bytes, 0, bytes.Length);
+            _reader.GetBytes(ordinal, 0, bytes, 0, bytes.Length);
 
             return bytes;
         }
