@@ -252,14 +252,14 @@ namespace TrueBOE
 
                 if (mainDataRows.Any())
                 {
-                    List<int> uandgs = new List<int>();
+                    List<int> sheetRowNumbers = new List<int>();
                     foreach (var r in mainDataRows)
                     {
                         // Maps the zero-based table index to its main-sheet row number: table row
                         // 0 becomes sheet row 2.
-                        uandgs.Add(_reportDataSource.MainDataTable.Rows.IndexOf(r) + 2);
+                        sheetRowNumbers.Add(_reportDataSource.MainDataTable.Rows.IndexOf(r) + 2);
                     }
-                    actRowsByYearDict.Add(year, uandgs);
+                    actRowsByYearDict.Add(year, sheetRowNumbers);
                 }
             }
 

@@ -130,10 +130,10 @@ namespace TrueBOE
 				// Hours is the column that FTE and the labor direct cost read from. It is switched
 				// to CalculatedHours whenever CER columns exist and the equation is non-empty,
 				// whatever the resource type.
-				string calillatedHoursCol = NameDefinition.Hours;
+				string calculatedHoursCol = NameDefinition.Hours;
 				if (this._reportConfiguration.HasCERColumns() && equation != string.Empty)
 				{
-					calillatedHoursCol = NameDefinition.CalculatedHours;
+					calculatedHoursCol = NameDefinition.CalculatedHours;
 				}
 
 				// Each column is chosen by its header text, so column order does not matter.
@@ -147,7 +147,7 @@ namespace TrueBOE
 					}
 					else if (headerCellText == NameDefinition.CalculatedHours)
 					{
-						if (calillatedHoursCol == NameDefinition.CalculatedHours)
+						if (calculatedHoursCol == NameDefinition.CalculatedHours)
 						{
 							range[row, col].Formula = newCalcHoursFormula ?? "";
 						}
@@ -158,7 +158,7 @@ namespace TrueBOE
 					}
 					else if (headerCellText == NameDefinition.FTE)
 					{
-						range[row, col].Formula = $"={this._reportDataSource.MainDataColumnAddressDict[calillatedHoursCol].Name}{rowForFormula}/{Global.FTEConstant}";
+						range[row, col].Formula = $"={this._reportDataSource.MainDataColumnAddressDict[calculatedHoursCol].Name}{rowForFormula}/{Global.FTEConstant}";
 					}
 					else if (headerCellText == NameDefinition.DirectCost)
 					{
@@ -168,7 +168,7 @@ namespace TrueBOE
 							// Throws if the Direct Rates table has no rate for this resource and
 							// month.
 							string directRateAddress = this._reportDataSource.DirectRatesDict[directRatesKey];
-							range[row, col].Formula = $"={this._reportDataSource.MainDataColumnAddressDict[calillatedHoursCol].Name}{rowForFormula}*'{NameDefinition.WorksheetDirectRates}'!{directRateAddress}";
+							range[row, col].Formula = $"={this._reportDataSource.MainDataColumnAddressDict[calculatedHoursCol].Name}{rowForFormula}*'{NameDefinition.WorksheetDirectRates}'!{directRateAddress}";
 						}
 						else
 						{

@@ -531,7 +531,7 @@ namespace TrueBOE
             //Now we need to override any Activity-level selections
             foreach (WbsCERSelectionJalvelinForCostObject WbsCERSelectionJalvelinForCostObject in wbsCERSelectionJalvelinForCostObjects)
             {
-                //Find the matching wbsCERSelection for this WaitBasis.  This is the one that hte user has (possibly) edited
+                //Find the matching wbsCERSelection for this mapping.  This is the one that hte user has (possibly) edited
                 string mappingName = WbsCERSelectionJalvelinForCostObject.MappingName;
                 // Saved edits are looked up by MappingName. If several saved entries share a name,
                 // only the first is applied.

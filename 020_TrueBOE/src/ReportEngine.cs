@@ -1047,16 +1047,16 @@ namespace TrueBOE
                     distinctItemIds.Columns.Add(NameDefinition.CostObjectID, typeof(string));
                     distinctItemIds.Columns.Add(NameDefinition.CostObject, typeof(string));
 
-                    HashSet<string> distinctCosetObjectIdSet = new HashSet<string>();
+                    HashSet<string> distinctCostObjectIdSet = new HashSet<string>();
                     foreach (DataRow preCORow in filteredTable.Rows)
                     {
                         string actId = preCORow[NameDefinition.ActivityID].ToString();
                         Tuple<string, string> coIdToNameTuple = _reportDataSource.ActIdToCoIdNameDict[actId];
                         string coId = coIdToNameTuple.Item1;
                         string coName = coIdToNameTuple.Item2;
-                        if (!distinctCosetObjectIdSet.Contains(coId))
+                        if (!distinctCostObjectIdSet.Contains(coId))
                         {
-                            distinctCosetObjectIdSet.Add(coId);
+                            distinctCostObjectIdSet.Add(coId);
                             var newRow = distinctItemIds.NewRow();
                             newRow[NameDefinition.CostObjectID] = coId;
                             newRow[NameDefinition.CostObject] = coName;
