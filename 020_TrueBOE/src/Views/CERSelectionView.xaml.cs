@@ -414,19 +414,19 @@ namespace TrueBOE.Views
                 // which means a count of 5 covers 4 selections.
                 for (int rowIndex = 1; rowIndex < worksheet.UsedRange.RowCount; rowIndex++)
                 {
-                    string xAxisItemFullName = ((object)worksheet.Cells[rowIndex, _xAxisNameColIndex].Value).ToString();
-                    string yAxisItemFullName = ((object)worksheet.Cells[rowIndex, _yAxisNameColIndex].Value).ToString();
+                    string xAxisItemFullName = worksheet.Cells[rowIndex, _xAxisNameColIndex].Value.ToString();
+                    string yAxisItemFullName = worksheet.Cells[rowIndex, _yAxisNameColIndex].Value.ToString();
                     Tuple<string, string> xAxisItemFullNameSplit = CommonUtilities.SplitItemFullName(xAxisItemFullName);
                     Tuple<string, string> yAxisItemFullNameSplit = CommonUtilities.SplitItemFullName(yAxisItemFullName);
 
                     CERSelectionForCostObjectType cerSelection = new CERSelectionForCostObjectType();
-                    cerSelection.CostObjectDefinitionName = ((object)worksheet.Cells[rowIndex, 0].Value).ToString();
-                    cerSelection.InputName = ((object)worksheet.Cells[rowIndex, _inputNameColIndex].Value).ToString();
+                    cerSelection.CostObjectDefinitionName = worksheet.Cells[rowIndex, 0].Value.ToString();
+                    cerSelection.InputName = worksheet.Cells[rowIndex, _inputNameColIndex].Value.ToString();
                     cerSelection.XAxisItemGroupName = xAxisItemFullNameSplit.Item1;
                     cerSelection.XAxisItemName = xAxisItemFullNameSplit.Item2;
                     cerSelection.YAxisItemGroupName = yAxisItemFullNameSplit.Item1;
                     cerSelection.YAxisItemName = yAxisItemFullNameSplit.Item2;
-                    string coDefName = ((object)worksheet.Cells[rowIndex, _coDefinitionNameColIndex].Value).ToString();
+                    string coDefName = worksheet.Cells[rowIndex, _coDefinitionNameColIndex].Value.ToString();
 
                     DataTable cerDataTable = _reportEngine.ReportDataSource.CERDataSet.Tables[NameDefinition.CERInfoForCostObjectTypesTableName];
                     // SingleOrDefault throws if a type has two rows with the same full name. A
