@@ -1263,7 +1263,7 @@ WHERE p.Name = @ProjectName
         {
             TruePlanningApi_14_2.Connection myC = _tpApp.Connections.ItemByName(ConnectionName);
             string dataS = myC.DataServer;
-            string specD = myC.DataBase;
+            string dbName = myC.DataBase;
 
             string fullStr = myC._GetConnectionString();
 
@@ -1275,19 +1275,19 @@ WHERE p.Name = @ProjectName
                 // Only whether the application's connection string contains "Integrated
                 // Security=SSPI" chooses the authentication. Pooling is off, so each query opens a
                 // new physical connection. The 120 second timeout applies to connecting.
-                connStr = "Data Source=" + dataS + ";Initial Catalog=" + specD + ";Integrated Security=SSPI" + ";Connection Timeout=120;Pooling=false";
+                connStr = "Data Source=" + dataS + ";Initial Catalog=" + dbName + ";Integrated Security=SSPI" + ";Connection Timeout=120;Pooling=false";
 
             }
             else
             {
-                connStr = "Data Source=" + dataS + ";Initial Catalog=" + specD + ";User Id=" + "TruePlanningAdmin" + ";Password=" + "<password>" + ";Connection Timeout=120;Pooling=false";
+                connStr = "Data Source=" + dataS + ";Initial Catalog=" + dbName + ";User Id=" + "TruePlanningAdmin" + ";Password=" + "<password>" + ";Connection Timeout=120;Pooling=false";
 
             }
 
 
             // The password is masked before the string reaches the log. log must already be set,
             // or this throws.
-            string connDebugStr = string.Format("Connection Name: {0}, Server: {1}, dbName: {2}, Full string: {3}", ConnectionName, dataS, specD, MaskConnectionString(connStr));
+            string connDebugStr = string.Format("Connection Name: {0}, Server: {1}, dbName: {2}, Full string: {3}", ConnectionName, dataS, dbName, MaskConnectionString(connStr));
             log.AddMessage(connDebugStr);
 
             return connStr;

@@ -304,22 +304,22 @@ namespace EMViewerLib.DAL
 		{
 			int fm = _tpProj.FiscalYear;
 			//Read Data here
-			DataSet dancingDS = new DataSet();
+			DataSet myDS = new DataSet();
 
 			// Each call appends a table named through its adapter mapping, and the names must
 			// match those read just below. Each query runs on its own connection against the
 			// database, not against the COM object.
-			GetCOTreeData(ref dancingDS);
-			GetCOData(ref dancingDS);
-			GetResourcePeriodData(ref dancingDS);
-			GetInputData(ref dancingDS);
-			GetMetricData(ref dancingDS);
+			GetCOTreeData(ref myDS);
+			GetCOData(ref myDS);
+			GetResourcePeriodData(ref myDS);
+			GetInputData(ref myDS);
+			GetMetricData(ref myDS);
 
-			var coTreeTable = dancingDS.Tables["coTreeData"];
-			var coTable = dancingDS.Tables["coData"];
-			var resTable = dancingDS.Tables["resourcePeriodData"];
-			var inputTable = dancingDS.Tables["inputData"];
-			var metricTable = dancingDS.Tables["metricData"];
+			var coTreeTable = myDS.Tables["coTreeData"];
+			var coTable = myDS.Tables["coData"];
+			var resTable = myDS.Tables["resourcePeriodData"];
+			var inputTable = myDS.Tables["inputData"];
+			var metricTable = myDS.Tables["metricData"];
 
 			// An empty period table is taken to mean the project has not been calculated. Nothing
 			// is added to pbsTreeList in that case.
@@ -344,9 +344,9 @@ namespace EMViewerLib.DAL
 			if ((cots == null) || (cots.Count() < 1))
 				return;
 
-			// This counts cost objects, not activities. It is raised only when a previous cost
+			// This counts cost objects. It is raised only when a previous cost
 			// object is flushed, so the first cost object gets Order 1, the second 2, and so on.
-			int actOrder = 1;
+			int coOrder = 1;
 			Guid prevCO = Guid.Empty;
 			Guid prevAct = Guid.Empty;
 
@@ -371,7 +371,7 @@ namespace EMViewerLib.DAL
 					{
 						treeCO.SetActList(actList);
 						pbsTreeList.coList.Add(treeCO);
-						actOrder++;
+						coOrder++;
 					}
 					prevCO = co.Id;
 
@@ -381,7 +381,7 @@ namespace EMViewerLib.DAL
 					treeCO.DefinitionName = co.CODefName;
 					treeCO.InternalName = co.COIntName;
 					treeCO.Indent = co.COIndent;
-					treeCO.Order = actOrder;
+					treeCO.Order = coOrder;
 
 					actList = new List<PBSTreeAct>();
 					// These are the inputs of this cost object in display order. The localized

@@ -526,7 +526,7 @@ namespace EMViewerLib.DAL
             //
             // Build PBS object from lower ADO dataset
             //
-            int olisteep = 1;
+            int coOrder = 1;
             Guid cid = Guid.Empty;
             Guid actid = Guid.Empty;
             PBSTreeCO pbsCO = null;
@@ -559,7 +559,7 @@ namespace EMViewerLib.DAL
                         // The counter rises only when a cost object is stored, so Order is a
                         // 1-based position among stored nodes, not the database COOrder. For
                         // example, the first node gets 1 and the second gets 2.
-                        olisteep++;
+                        coOrder++;
                     }
 
 
@@ -571,7 +571,7 @@ namespace EMViewerLib.DAL
                     pbsCO.DefinitionName = node.CODefName;
                     pbsCO.InternalName = node.COIntName;
                     pbsCO.Indent = node.COIndent;
-                    pbsCO.Order = olisteep;
+                    pbsCO.Order = coOrder;
 
                     // make activity list for CO
                     acts = new List<PBSTreeAct>();
@@ -746,7 +746,7 @@ namespace EMViewerLib.DAL
                     //
                     // Get resource level Estimated Costs and Labor Rates
                     //
-                    var lari = from cod in resPeriod.AsEnumerable().Where(cod => cod.Field<Guid>("ResourceId") == pbsRes.Id)
+                    var resPeriodRows = from cod in resPeriod.AsEnumerable().Where(cod => cod.Field<Guid>("ResourceId") == pbsRes.Id)
                                select new
                                {
                                    ResECStr = cod.Field<string>("ResEC"), 
@@ -776,7 +776,7 @@ namespace EMViewerLib.DAL
                     // the user's locale is. With it, "1,234.5" reads as 1234.5 and "$" is accepted
                     // as the currency symbol.
                     System.Globalization.CultureInfo provider = System.Globalization.CultureInfo.CreateSpecificCulture("en-US");
-                    foreach (var eca in lari)
+                    foreach (var eca in resPeriodRows)
                     {
                         try
                         {
@@ -1309,7 +1309,7 @@ WHERE p.Name = @ProjectName
 
 
             // go through TP Cost Obejcts and build TP PBS Tree structure
-            int olisteep = 1;
+            int coOrder = 1;
             foreach (TruePlanningApi_16_1.CostObject co in this._tpProj.CostObjects)
             {
 
@@ -1320,7 +1320,7 @@ WHERE p.Name = @ProjectName
 
                 // Order is 1-based in API enumeration order, like the counter in
                 // FillPbsTreeListFromDB.
-                pbsCO.Order = olisteep;
+                pbsCO.Order = coOrder;
                 pbsCO.DefinitionName = co.Definition.Name;
                 pbsCO.InternalName = co.Definition.InternalName;
                 pbsCO.Id = new Guid(co.Id);
@@ -1488,7 +1488,7 @@ WHERE p.Name = @ProjectName
 
                 // store built Cost Object
                 pbsTreeList.coList.Add(pbsCO);
-                olisteep++;
+                coOrder++;
             }//end foreach (TP Cost Objects)
         }//end FillPbsTreeListOrig
 
@@ -1641,12 +1641,12 @@ WHERE p.Name = @ProjectName
             string dataserver = conn.DataServer;
             string initialCatalog = conn.DataBase;
            
-            string seccPwd = conn._GetConnectionString();
+            string storedConnStr = conn._GetConnectionString();
             
             string result = string.Empty;
             // The database connection uses integrated security exactly when the API's own
             // connection string does. Otherwise it uses a SQL login.
-            if (seccPwd.Contains("Integrated Security=SSPI"))
+            if (storedConnStr.Contains("Integrated Security=SSPI"))
             {
                 // Using a trusted connection
                 result = "Data Source=" + dataserver + ";Initial Catalog=" + initialCatalog + ";Integrated Security=SSPI;Connection Timeout=30";
