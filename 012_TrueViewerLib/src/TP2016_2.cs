@@ -863,9 +863,9 @@ namespace TrueViewerLib
             {
                 LogMsg("TP2016.GetInputSubset - Getting project");
 
-                int j1k = data.IndexOf(";");
-                string targetHeaders = data.Substring(j1k + 1);
-                string pName = data.Substring(0, j1k);
+                int indexCmdData = data.IndexOf(";");
+                string targetHeaders = data.Substring(indexCmdData + 1);
+                string pName = data.Substring(0, indexCmdData);
 
                 // Sanity check
                 if (string.IsNullOrEmpty(pName))
@@ -1057,9 +1057,9 @@ namespace TrueViewerLib
             {
                 LogMsg("TP2016.GetMetricSubset - Getting project");
 
-                int j1k = data.IndexOf(";");
-                string targetHeaders = data.Substring(j1k + 1);
-                string pName = data.Substring(0, j1k);
+                int indexCmdData = data.IndexOf(";");
+                string targetHeaders = data.Substring(indexCmdData + 1);
+                string pName = data.Substring(0, indexCmdData);
 
                 // Sanity check
                 if (string.IsNullOrEmpty(pName))
@@ -1143,9 +1143,9 @@ namespace TrueViewerLib
 
                 // Without a ';', IndexOf returns -1 and Substring throws; the catch then returns
                 // an Error message.
-                int j1k = cmdData.IndexOf(";");
-                string targetHeaders = cmdData.Substring(j1k + 1);
-                string pName = cmdData.Substring(0, j1k);
+                int indexCmdData = cmdData.IndexOf(";");
+                string targetHeaders = cmdData.Substring(indexCmdData + 1);
+                string pName = cmdData.Substring(0, indexCmdData);
 
                 LogMsg("TP2016.GetInputSubset - setup header subset");
                 string dsName = "CProjectElementInputDataEngine";
