@@ -114,10 +114,10 @@ namespace TrueViewerLib
                     if (data == null)
                         throw new Exception("TP2016_1.GenerateFindingsFile: InputData not found");
 
-                    ((object[,])data.Data)[0, 0] = "Level";
-                    ((object[,])data.Data)[0, 2] = "Name";
-                    ((object[,])data.Data)[0, 3] = "Definition Name";
-                    ((object[,])data.Data)[0, 4] = "Start Date (Date;;Input)";
+                    data.Data[0, 0] = "Level";
+                    data.Data[0, 2] = "Name";
+                    data.Data[0, 3] = "Definition Name";
+                    data.Data[0, 4] = "Start Date (Date;;Input)";
 
                     // The header writes above overwrite labels set by GetInputDataToExcel. With no
                     // target headers, column 3 was dropped there and its cell labelled "Cost
@@ -2536,7 +2536,7 @@ namespace TrueViewerLib
             int row = startRow;
 
             // The level we are going to look for is in the data passed in
-            if (((object[,])eData.Data)[startRow, col] == null)
+            if (eData.Data[startRow, col] == null)
             {
                 // this case should never happen - level should exist
                 return row;
@@ -2544,7 +2544,7 @@ namespace TrueViewerLib
 
             int testRow = -1;
             // pull the Level out of the cell
-            if (!int.TryParse(((object[,])eData.Data)[startRow, col].ToString(), out testRow))
+            if (!int.TryParse(eData.Data[startRow, col].ToString(), out testRow))
             {
                 // this case should never happen - Level is supposed to be an INT
                 return row;
@@ -2560,14 +2560,14 @@ namespace TrueViewerLib
 
                 // A null level marks the end of this project's rows in the merged grid, so the
                 // search stops there.
-                if (((object[,])eData.Data)[ii, col] == null)
+                if (eData.Data[ii, col] == null)
                 {
                     // end of row data - This can looks like when a new Project
                     // file is processed
                     break;
                 }
                 // pull the Level out of the cell
-                if (!int.TryParse(((object[,])eData.Data)[ii, col].ToString(), out testRow))
+                if (!int.TryParse(eData.Data[ii, col].ToString(), out testRow))
                 {
                     // unlikely to happen -- colItion cell should have Int value - break out
                     break;
