@@ -224,7 +224,7 @@ namespace TruePlanningXLDomain
             string activ = this.Activities == true ? Tag_Value_Yes : Tag_Value_No;
             string res = this.Resources == true ? Tag_Value_Yes : Tag_Value_No;
             string notes = this.Notes == true ? Tag_Value_Yes : Tag_Value_No;
-            string gernames = this.GenNameRangesOnOpen == true ? Tag_Value_Yes : Tag_Value_No;
+            string genNames = this.GenNameRangesOnOpen == true ? Tag_Value_Yes : Tag_Value_No;
             string sortalph = this.SortInputsAlpha == true ? Tag_Value_Yes : Tag_Value_No;
             string autocalc = this.AutoCalc == true ? Tag_Value_Yes : Tag_Value_No;
             string dblcalib = this.DoubleCalib == true ? Tag_Value_Yes : Tag_Value_No;
@@ -341,7 +341,7 @@ namespace TruePlanningXLDomain
                                                 new XElement(Tag_IF_Name,
                                                             GenNameRangesOnOpenStr),
                                                 new XElement(Tag_IF_Include,
-                                                            gernames)),
+                                                            genNames)),
 
                                             new XElement(Tag_IncludeFeature,
                                                 new XElement(Tag_IF_Name,
