@@ -3086,8 +3086,6 @@ namespace TPDomain
             ref TPBOEAct inAct, GenStatus inGS, string inStatusMsg)
         {
             //Must get the numeric value of the input from its value
-            double azTest = ip.Definition.MinValue;
-            double mxTest = ip.Definition.MaxValue;
             double curVal = 0.0;
             if (double.TryParse((string)Convert.ToString(ip.Value), out curVal))
             {
@@ -3158,8 +3156,6 @@ namespace TPDomain
         {
             //Must get the numeric value of the input from its value
             string ipName = ip.Name;
-            double azTest = ip.Definition.MinValue;
-            double mxTest = ip.Definition.MaxValue;
             double curVal = 0.0;
             if (double.TryParse((string)Convert.ToString(ip.Value), out curVal))
             {
