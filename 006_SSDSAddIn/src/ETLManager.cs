@@ -213,9 +213,9 @@ namespace SSDSAddIn
                 {
                     throw new System.ArgumentNullException("No file is opened!");
                 }
-                object thisWS = Globals.ThisAddIn.Application.ActiveWorkbook.ActiveSheet;
+                object activeSheet = Globals.ThisAddIn.Application.ActiveWorkbook.ActiveSheet;
 
-                if (thisWS == null)
+                if (activeSheet == null)
                 {
                     thisMessage = "Internal Error - HandleMakeProject!";
                     throw new System.ArgumentNullException("Active Sheet was null!");
