@@ -102,9 +102,9 @@ namespace SSDSAddIn
         // column names above must stay in sheet order.
         for (int r = startRow; r < (startRow + numRows); r++)
         {
-          object[] dr = new object[27];
+          object[] dr = new object[Constants.NUMBER_XL_COLS];
 
-          for (int c = 0; c < 27; c++)
+          for (int c = 0; c < Constants.NUMBER_XL_COLS; c++)
           {
             dr[c] = ws.Cells[r, (c + 1)].Text;
           }
@@ -152,19 +152,19 @@ namespace SSDSAddIn
 
         // The table always starts with a row holding only the sheet name, under CSCI DESCRIPTION.
         // Consumers must expect numRows + 1 rows.
-        object[] dr = new object[22];
-        for (int i = 0; i < 22; i++)
+        object[] dr = new object[Constants.NUMBER_XL_COLS_SOFTWARE];
+        for (int i = 0; i < Constants.NUMBER_XL_COLS_SOFTWARE; i++)
           dr[i] = (i == 2) ? ws.Name : "";
         dt.Rows.Add(dr);
 
         for (int r = startRow; r < (startRow + numRows); r++)
         {
-          object[] drv = new object[22];
+          object[] drv = new object[Constants.NUMBER_XL_COLS_SOFTWARE];
           int extraCol = 0;
 
           // Data columns 0 to 20 come from sheet columns B to V (c + 2). Column 21 (COMMENTS)
           // comes from column Z (21 + 2 + 3), so W, X and Y are skipped.
-          for (int c = 0; c < 22; c++)
+          for (int c = 0; c < Constants.NUMBER_XL_COLS_SOFTWARE; c++)
           {
             if (c == 21) extraCol = 3;
             drv[c] = ws.Cells[r, c + 2 + extraCol].Text;
@@ -251,7 +251,7 @@ namespace SSDSAddIn
         numRows = GetLastRow(thisWS) - startRow + 1;
         // GetStartRow returns 0 when rows 11 to 110 are all empty in column A, which this test
         // catches.
-        if (startRow < 11 || numRows < 1)
+        if (startRow < Constants.XL_FIRST_POSSIBLE_CO_ROW || numRows < 1)
         {
           DisplayErrorMessage("The active sheet [" + thisWS.Name + "] is has no valid cost objects!");
           valid = false;
@@ -306,7 +306,7 @@ namespace SSDSAddIn
         numRows = GetLastRowSoftware(thisWS) - startRow + 1;
         // Software rows start at 21, below the two-row header at 19 and 20. A start of 0 means
         // rows 21 to 120 of column B are empty.
-        if (startRow < 21 || numRows < 1)
+        if (startRow < Constants.XL_FIRST_POSSIBLE_CO_ROW_SOFTWARE || numRows < 1)
         {
           DisplayErrorMessage("The sheet [" + thisWS.Name + "] has no valid cost objects!");
           valid = false;
