@@ -453,7 +453,6 @@ namespace SSDSAddIn
         newName = newName.Replace(" ", string.Empty);
 
         string activeWbPath = Globals.ThisAddIn.Application.ActiveWorkbook.Path;
-        string xlsSsdsName = Globals.ThisAddIn.Application.ActiveWorkbook.FullName;
 
         SaveFileDialog saveFileDialog1 = new SaveFileDialog
         {
