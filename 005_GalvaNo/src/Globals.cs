@@ -439,7 +439,7 @@ namespace GalvaNo
             // LoadString returns the number of characters copied, and 0 when the id is not found,
             // in which case defaultString is used. Strings longer than the 8192-character buffer
             // come back cut short.
-            int outputCode = (int)NativeMethods.LoadString(_resourceDllPtr, resourceId, sb, sb.Capacity);
+            int outputCode = NativeMethods.LoadString(_resourceDllPtr, resourceId, sb, sb.Capacity);
             string outputString = defaultString;
             if (outputCode > 0)
             {
