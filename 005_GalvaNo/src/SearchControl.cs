@@ -486,13 +486,13 @@ namespace GalvaNo
                     // A category must equal one whole ';'-separated entry, ignoring case. For
                     // example, "Hardware;Software" matches "software" but not "soft".
                     _filteredTemplates = _allTemplates.Where(template =>
-                        template.Category.Split(';').ToList().Contains(selection.Category, StringComparer.OrdinalIgnoreCase)
+                        template.Category.Split(Globals.SPLIT_SEPARATOR).ToList().Contains(selection.Category, StringComparer.OrdinalIgnoreCase)
                         ).ToList();
                 }
                 else
                 {
                     _filteredTemplates = _allTemplates.Where(template =>
-                        template.Category.Split(';').ToList().Contains(selection.Category, StringComparer.OrdinalIgnoreCase) &&
+                        template.Category.Split(Globals.SPLIT_SEPARATOR).ToList().Contains(selection.Category, StringComparer.OrdinalIgnoreCase) &&
                         (template.Keywords.IndexOf(selection.Keywords, StringComparison.OrdinalIgnoreCase) >= 0
                         || template.Title.IndexOf(selection.Keywords, StringComparison.OrdinalIgnoreCase) >= 0)).ToList();
                 }
