@@ -217,7 +217,7 @@ namespace GalvaNo
         }
         #endregion
 
-        public void MaserControlChanged(Type controlType, Globals.FILECONTROL_TYPE fileControlType)
+        public void MasterControlChanged(Type controlType, Globals.FILECONTROL_TYPE fileControlType)
         {
             SwitchControls(controlType, fileControlType);
         }

@@ -68,7 +68,7 @@ namespace GalvaNo
             }
             else
             {
-                _masterControl.MaserControlChanged(typeof(StartMasterControl), Globals.FILECONTROL_TYPE.UNKNOWN);
+                _masterControl.MasterControlChanged(typeof(StartMasterControl), Globals.FILECONTROL_TYPE.UNKNOWN);
             }
         }
 

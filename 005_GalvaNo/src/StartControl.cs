@@ -565,7 +565,7 @@ namespace GalvaNo
             }
             else if (_startMasterControl != null)
             {
-                _startMasterControl.MasterControl.MaserControlChanged(typeof(FileMasterControl), Globals.FILECONTROL_TYPE.NEW);
+                _startMasterControl.MasterControl.MasterControlChanged(typeof(FileMasterControl), Globals.FILECONTROL_TYPE.NEW);
                 var fileMasterControl = _startMasterControl.MasterControl.GetFileMasterControl();
                 if (fileMasterControl != null)
                 {
