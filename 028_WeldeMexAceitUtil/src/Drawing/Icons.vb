@@ -284,28 +284,27 @@ Public Class Icons
 	''' transparent.
 	''' </summary>
 	Friend Shared Function GetAlphaBitmap(ByVal icon As Icon) As Bitmap
-		Dim orib, Mask As Bitmap
+		Dim colorBitmap As Bitmap
 
 		Dim ii As ICONINFO = New ICONINFO
 		' GetIconInfo creates copies of the color and mask bitmaps that the caller must delete.
-		' Both are deleted once the color bitmap has been copied into orib.
+		' Both are deleted once the color bitmap has been copied into colorBitmap.
 		GetIconInfo(icon.Handle, ii)
 
 		'hbmColor = the icon color bitmap
 		'hbmMask = the icon mask bitmap
 
-		orib = System.Drawing.Image.FromHbitmap(ii.hbmColor)
+		colorBitmap = System.Drawing.Image.FromHbitmap(ii.hbmColor)
 		DeleteObject(ii.hbmColor)
 		Dim info As System.Drawing.Imaging.BitmapData
 		DeleteObject(ii.hbmMask)
 
 
-		If System.Drawing.Image.GetPixelFormatSize(orib.PixelFormat) < 32 Then
+		If System.Drawing.Image.GetPixelFormatSize(colorBitmap.PixelFormat) < 32 Then
 			Return icon.ToBitmap()
 		End If
 
-		Mask = orib
-		info = Mask.LockBits(New System.Drawing.Rectangle(0, 0, orib.Width, orib.Height), ImageLockMode.ReadOnly, orib.PixelFormat)
+		info = colorBitmap.LockBits(New System.Drawing.Rectangle(0, 0, colorBitmap.Width, colorBitmap.Height), ImageLockMode.ReadOnly, colorBitmap.PixelFormat)
 		' Wraps the locked pixels as 32bpp ARGB so that alpha is read as stored.
 		Dim bm As New Bitmap(info.Width, info.Height, info.Stride, PixelFormat.Format32bppArgb, info.Scan0)
 		Dim i As Integer, j As Integer
@@ -326,7 +325,7 @@ Public Class Icons
 				Exit For
 			End If
 		Next
-		orib.UnlockBits(info)
+		colorBitmap.UnlockBits(info)
 
 		If bTransparency Then
             Return New Bitmap(bm)
