@@ -148,7 +148,7 @@ Public Class Matrix(Of T)
                     Next i
                 ElseIf GetType(V).IsAssignableFrom(GetType(T)) Then
                     For i = 0 To Me.mRowCount - 1
-                        returnObject(i) = CType(CType(CType(Me.mValues(itemLocation, i), Object), V), V)
+                        returnObject(i) = CType(CType(Me.mValues(itemLocation, i), Object), V)
                     Next i
                 End If
             End If
@@ -165,7 +165,7 @@ Public Class Matrix(Of T)
                     Next j
                 ElseIf GetType(V).IsAssignableFrom(GetType(T)) Then
                     For j = 0 To Me.mColumnCount - 1
-                        returnObject(j) = CType(CType(CType(Me.mValues(j, itemLocation), Object), V), V)
+                        returnObject(j) = CType(CType(Me.mValues(j, itemLocation), Object), V)
                     Next j
                 End If
             End If

@@ -96,7 +96,7 @@ Namespace Inflation
 
         ' The merge starts from the cached items, so a code held by the cache always keeps its
         ' cached definition over any active-table copy.
-        Dim mergedAppropriations As New AppropriationCollection(CType(Me, AppropriationSetBase), MyBase.Data)
+        Dim mergedAppropriations As New AppropriationCollection(Me, MyBase.Data)
 
         For Each table As InflationTable In mActiveTables
           For Each sourceAppropriation As Appropriation In table.Appropriations
