@@ -100,18 +100,15 @@ Public Class LibraryCollection
 	End Property
 
 	Public Overrides Function Add(ByVal library As Library) As Integer
-		Dim index As Integer = MyBase.Add(library)
-		Return index
+		Return MyBase.Add(library)
 	End Function
 
 	Public Overrides Function Remove(ByVal library As Library) As Integer
-		Dim index As Integer = MyBase.Remove(library)
-		Return index
+		Return MyBase.Remove(library)
 	End Function
 
 	Public Overrides Function RemoveAt(ByVal index As Integer) As Library
-		Dim library As Library = MyBase.RemoveAt(index)
-		Return library
+		Return MyBase.RemoveAt(index)
 	End Function
 
 	Public Overrides Sub Clear()

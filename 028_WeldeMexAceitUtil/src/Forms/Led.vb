@@ -37,8 +37,7 @@ Namespace Forms
       If Not System.Enum.IsDefined(GetType(LedColorEnum), color) Then Throw New ArgumentOutOfRangeException("color")
 
       Dim resourceName As String = String.Format("{0}Led{1}", color.ToString, IIf(isOn, "On", "Off"))
-      Dim icon As Icon = Drawing.Icons.LoadIcon(16, resourceName)
-      Return icon
+      Return Drawing.Icons.LoadIcon(16, resourceName)
     End Function
 
     Public Sub New(ByVal control As Form, ByVal color As LedColorEnum, ByVal isOn As Boolean)
