@@ -177,7 +177,7 @@ Public Class Catalog
 		Try
 			Dim bytesAvailable As Boolean = False
 
-            If (stream.Position + 136) <= stream.Length Then
+            If (stream.Position + PacketTag.TAG_SIZE) <= stream.Length Then
                 mCatalogTag = New PacketTag(stream)
                 If Not mCatalogTag Is Nothing Then
                     If (stream.Position + mCatalogTag.PacketSize) <= stream.Length Then
