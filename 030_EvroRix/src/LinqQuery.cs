@@ -116,11 +116,6 @@ namespace EvroRix
                 }//if querylist
             }
 
-            if (DataGridQuery.Length > 0 && m_filterConditions.Conditions.Count > 0)
-            {
-                DataGridQuery += " AND ";
-            }
-
             string andChildQuery;
             List<string> andChildQueryList = new List<string>();
 
@@ -268,11 +263,11 @@ namespace EvroRix
                 // Condition clauses are combined with AND, so a row must satisfy every condition.
                 string andChildQuerys = string.Join(" AND ", andChildQueryList.ToArray());
 
+                if (DataGridQuery.Length > 0)
+                {
+                    DataGridQuery += " AND ";
+                }
                 DataGridQuery += andChildQuerys;
-            }
-            else if (DataGridQuery.EndsWith(" AND "))
-            {
-                DataGridQuery = DataGridQuery.Substring(0, DataGridQuery.Length - " AND ".Length);
             }
 
             return DataGridQuery;
