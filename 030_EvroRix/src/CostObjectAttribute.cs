@@ -156,8 +156,7 @@ namespace EvroRix
       if (!string.IsNullOrEmpty(m_country))
       {
         // Ensure that a valid country code is stored in the Cost Object object.
-        int countryId;
-        Country country = int.TryParse(m_country, out countryId) ? ApplicationSpace.Workspace.Countries.GetCountry(countryId) : null;
+        Country country = ApplicationSpace.Workspace.Countries.GetCountryById(m_country);
         // A code that is not in the country list is replaced with the project default. The lookup
         // of that default must succeed, or country is null on the next line.
         if (country == null)

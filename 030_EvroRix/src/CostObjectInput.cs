@@ -175,12 +175,7 @@ namespace EvroRix
 			// code. This must run after DataType, Units and Country have been read.
 			if (ApplicationSpace.Workspace.DataTypes.IsCurrency(m_dataType))
 			{
-				Country country = null;
-				int countryId;
-				if (int.TryParse(m_country, out countryId))
-				{
-					country = ApplicationSpace.Workspace.Countries.GetCountry(countryId);
-				}
+				Country country = ApplicationSpace.Workspace.Countries.GetCountryById(m_country);
 				if (country == null)
 				{
 					country = ApplicationSpace.Workspace.Countries.GetCountry(ApplicationSpace.Workspace.Project.DefaultCountryCode);

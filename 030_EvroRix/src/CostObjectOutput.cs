@@ -96,8 +96,7 @@ namespace EvroRix
             // code. The stored id is replaced so the next save writes the resolved country.
             if (ApplicationSpace.Workspace.DataTypes.IsCurrency(m_dataType))
             {
-                int countryId;
-                Country country = int.TryParse(m_country, out countryId) ? ApplicationSpace.Workspace.Countries.GetCountry(countryId) : null;
+                Country country = ApplicationSpace.Workspace.Countries.GetCountryById(m_country);
                 if (country == null)
                 {
                     country = ApplicationSpace.Workspace.Countries.GetCountry(ApplicationSpace.Workspace.Project.DefaultCountryCode);

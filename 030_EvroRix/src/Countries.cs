@@ -132,6 +132,15 @@ namespace EvroRix {
                 return null;
         }
 
+        /// <summary>
+        /// Gets the country by its id held as text. Text that is not an integer gives null, as an
+        /// unknown id does.
+        /// </summary>
+        public Country GetCountryById(string countryId) {
+            int id;
+            return int.TryParse(countryId, out id) ? GetCountry(id) : null;
+        }
+
 
         /// <summary>
         /// Gets the country by country name.
