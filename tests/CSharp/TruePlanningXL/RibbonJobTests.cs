@@ -55,6 +55,23 @@ namespace Program.Tests.TruePlanningXL
             f.Controls.OfType<Button>().First(b => b.Text == "Save").PerformClick();
         }, "Save As");
 
+        /// <summary>
+        /// Names the first sheet Cost Objects with one system folder, adds an Escalations sheet
+        /// holding two sets (name, country, year of economics), and selects Estimated Cost.
+        /// </summary>
+        void CostObjectsAndEscalations(string system, object[] firstSet, object[] secondSet)
+        {
+            Workbook wb = Host.Application.ActiveWorkbook;
+            ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
+            Host.ChangeCells("A1:C2", new object[,] { { "Level", "Name", "Cost Object Type" }, { 0, system, "System Folder" } });
+            Worksheet escalations = (Worksheet)wb.Worksheets.Add();
+            escalations.Name = "Escalations";
+            escalations.Activate();
+            Host.ChangeCells("A1:C4", new object[,] { { "Escalations", null, null }, { "Name", "Country", "Year of Economics" },
+                { firstSet[0], firstSet[1], firstSet[2] }, { secondSet[0], secondSet[1], secondSet[2] } });
+            Select("Metric~!~Estimated Cost");
+        }
+
         [Fact]
         public void SaveAsWritesTheChangesToTheNewFileOnly()
         {
@@ -120,14 +137,7 @@ namespace Program.Tests.TruePlanningXL
         public void CreateTakesTheEscalationSetOfTheEscalationsSheet()
         {
             string file = Path.Combine(Dir, "Lander.tpprj");
-            Workbook wb = Host.Application.ActiveWorkbook;
-            ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
-            Host.ChangeCells("A1:C2", new object[,] { { "Level", "Name", "Cost Object Type" }, { 0, "Lander", "System Folder" } });
-            Worksheet escalations = (Worksheet)wb.Worksheets.Add();
-            escalations.Name = "Escalations";
-            escalations.Activate();
-            Host.ChangeCells("A1:C4", new object[,] { { "Escalations", null, null }, { "Name", "Country", "Year of Economics" }, { "Lander Rates", "United Kingdom", 2014.0 }, { "Probe Rates", "United States", 2016.0 } });
-            Select("Metric~!~Estimated Cost");
+            CostObjectsAndEscalations("Lander", new object[] { "Lander Rates", "United Kingdom", 2014.0 }, new object[] { "Probe Rates", "United States", 2016.0 });
             SaveFileAs(file);
             DialogTests.Answer(f => f.Controls[0].Controls.OfType<ComboBox>().ElementAt(1).SelectedItem = "Lander Rates", "Create Project");
 
@@ -143,14 +153,7 @@ namespace Program.Tests.TruePlanningXL
         public void CreateReadsAnEscalationsSheetWithABlankCell()
         {
             string file = Path.Combine(Dir, "Probe.tpprj");
-            Workbook wb = Host.Application.ActiveWorkbook;
-            ((Worksheet)wb.Worksheets[1]).Name = "Cost Objects";
-            Host.ChangeCells("A1:C2", new object[,] { { "Level", "Name", "Cost Object Type" }, { 0, "Probe", "System Folder" } });
-            Worksheet escalations = (Worksheet)wb.Worksheets.Add();
-            escalations.Name = "Escalations";
-            escalations.Activate();
-            Host.ChangeCells("A1:C4", new object[,] { { "Escalations", null, null }, { "Name", "Country", "Year of Economics" }, { "Rover Rates", "United States", null }, { "Probe Rates", "United Kingdom", 2015.0 } });
-            Select("Metric~!~Estimated Cost");
+            CostObjectsAndEscalations("Probe", new object[] { "Rover Rates", "United States", null }, new object[] { "Probe Rates", "United Kingdom", 2015.0 });
             DialogTests.Answer(f => f.Controls[0].Controls.OfType<ComboBox>().ElementAt(1).SelectedItem = "Probe Rates", "Create Project");
 
             Api.CreateProject(null, null, null, file);
