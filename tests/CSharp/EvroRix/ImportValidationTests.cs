@@ -1,10 +1,8 @@
-using System;
 using System.Collections.Generic;
-using System.Linq;
-using System.Reflection;
 using System.Runtime.Serialization;
 using EvroRix;
 using Xunit;
+using static Program.Tests.TrueConverter.ConverterJobs;
 
 namespace Program.Tests.EvroRix
 {
@@ -19,21 +17,21 @@ namespace Program.Tests.EvroRix
         {
             ImportValidationForm form = (ImportValidationForm)FormatterServices.GetUninitializedObject(typeof(ImportValidationForm));
             Dictionary<string, int> idToRow = new Dictionary<string, int>();
-            SetField(form, "m_IdToRowIndexDict", idToRow);
+            Set(form, "m_IdToRowIndexDict", idToRow);
 
             // A file without an Id column gets one.
             SpreadsheetGear.IWorksheet withoutIds = Sheet("Name", "Width(Length;m;Input)");
-            Invoke(form, "CreateIdColumnIfNeeded", withoutIds.Cells.CurrentRegion);
+            Call(form, "CreateIdColumnIfNeeded", withoutIds.Cells.CurrentRegion);
             Assert.Equal("Id", withoutIds.Cells["A1"].Text);
 
             // A file with its Ids after the width, imported twice by the same form.
             SpreadsheetGear.IWorksheet withIds = Sheet("Name", "Width(Length;m;Input)", "Id");
             withIds.Cells["C2"].Value = "a1";
             withIds.Cells["C3"].Value = "a2";
-            SetField(form, "m_costObjectsWS", withIds);
-            Invoke(form, "CreateIdColumnIfNeeded", withIds.Cells.CurrentRegion);
-            Invoke(form, "BuildIdToRowIndexDict");
-            Invoke(form, "BuildIdToRowIndexDict");
+            Set(form, "m_costObjectsWS", withIds);
+            Call(form, "CreateIdColumnIfNeeded", withIds.Cells.CurrentRegion);
+            Call(form, "BuildIdToRowIndexDict");
+            Call(form, "BuildIdToRowIndexDict");
 
             Assert.Equal("Id", withIds.Cells["C1"].Text);
             Assert.Equal(new Dictionary<string, int> { { "a1", 1 }, { "a2", 2 } }, idToRow);
@@ -51,23 +49,6 @@ namespace Program.Tests.EvroRix
             sheet.Cells["A3"].Value = "Wheel";
             sheet.Cells["B3"].Value = 2.5;
             return sheet;
-        }
-
-        private static void SetField(object target, string name, object value)
-        {
-            target.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).SetValue(target, value);
-        }
-
-        private static void Invoke(object target, string name, params object[] arguments)
-        {
-            try
-            {
-                target.GetType().GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(target, arguments);
-            }
-            catch (TargetInvocationException e)
-            {
-                throw e.InnerException;
-            }
         }
     }
 }
