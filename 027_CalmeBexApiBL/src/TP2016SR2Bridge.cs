@@ -408,6 +408,14 @@ namespace CalmeBexApiBL
 
             Type TPAppType = Type.GetTypeFromCLSID(new Guid("975FB53E-09B1-46AF-9102-2665275F1BAC"));
             Application TPApp = (Application)Activator.CreateInstance(TPAppType) as Application;
+            return GetWorksheetData(TPApp, fileName);
+        }
+
+        /// <summary>
+        /// GetWorksheetData's steps in the TruePlanning application it started.
+        /// </summary>
+        private Tuple<object[,], object[,], object[,]> GetWorksheetData(Application TPApp, string fileName)
+        {
             Project p = TPApp.OpenProject(fileName);
             p.Calculate();
 

@@ -56,18 +56,10 @@ namespace Program.Tests.TrueConverter
             target.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance).SetValue(target, value);
         }
 
-        /// <summary>ACEIT import: the bridge's read of the worksheet view in the application it made, then Run.</summary>
+        /// <summary>ACEIT import: the bridge's read of the worksheet view in the application handed in, then Run.</summary>
         internal static void AceitImport(TpToAceit converter, string file, string workbook)
         {
-            Api.IApplication app = new TruePlanning162();
-            Api.Project project = app.OpenProject(file, Type.Missing, Type.Missing);
-            project.Calculate();
-            Api.GridOptions options = app.NewGridOptions("CWorksheetDataViewLogic");
-            app.GetGridOptions(options);
-            Api.DataSet data = app.GetDataSet(options);
-            var worksheet = Tuple.Create((object[,])data.GetRowDescriptor(0), (object[,])data.GetColumnDescriptor(0), (object[,])data.GetGrid(0));
-            project.Close();
-            app.CloseApplication();
+            object worksheet = Call(new TP2016SR2Bridge(), "GetWorksheetData", (Api.Application)new TruePlanning162(), file);
             Call(converter, "Run", file, workbook, worksheet);
         }
 
