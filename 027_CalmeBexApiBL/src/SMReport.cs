@@ -23,6 +23,16 @@ namespace CalmeBexApiBL
 
         public void ProduceSpaceMissionReport(string outFileName, string projectName, string ownerName)
         {
+            string newFileName = ProcessExcelData(GetReportData(projectName, ownerName), outFileName);
+            myMsg.DisplayMessage(string.Format("Project: {0} processed. Report saved in: {1}", projectName, newFileName));
+        }
+
+        /// <summary>
+        /// The report's rows from the project: the resource table, two empty rows, then the
+        /// product breakdown table.
+        /// </summary>
+        private List<List<string>> GetReportData(string projectName, string ownerName)
+        {
             // The activity list is filled before the project and session are closed, because every
             // step after this reads only the in-memory node tree.
             ITPData tpData = GetCurrentTPVersion();
@@ -39,8 +49,7 @@ namespace CalmeBexApiBL
             eData.Add(new List<string>());
             eData.Add(new List<string>());
             BuildSMPbs(topNode, ref eData);
-            string newFileName = ProcessExcelData(eData, outFileName);
-            myMsg.DisplayMessage(string.Format("Project: {0} processed. Report saved in: {1}", projectName, newFileName));
+            return eData;
         }
 
         public DataTable GetProjectList()

@@ -149,25 +149,13 @@ namespace Program.Tests.TrueConverter
         }
 
         /// <summary>
-        /// The Space Mission report of a project in the database: ProduceSpaceMissionReport's steps,
+        /// The Space Mission report of a project in the database: ProduceSpaceMissionReport's rows,
         /// then its Excel step in Excel's stand-in. Returns the file it saved.
         /// </summary>
         internal static string SpaceMissionReport(CalmeBexGenMsg msg, string project, string owner, string workbook)
         {
             var sm = new SMReport(msg);
-            var tpData = (ITPData)Call(sm, "GetCurrentTPVersion");
-            tpData.LoadAndCalcProject(project, owner);
-            TPProject prj = tpData.GetProjectData();
-            TPCostObjectNode topNode = prj.GetNodesFromProject(tpData);
-            tpData.FillActivityList(topNode, Convert.ToInt32(prj.FiscalYear));
-            tpData.CloseProject();
-            tpData.CloseSessionAndApp();
-            var rows = new List<List<string>>();
-            object[] args = { topNode, rows };
-            Call(sm, "BuildSpaceSystemResourceData", args);
-            rows.Add(new List<string>());
-            rows.Add(new List<string>());
-            Call(sm, "BuildSMPbs", args);
+            object rows = Call(sm, "GetReportData", project, owner);
             object[] excel = { new Microsoft.Office.Interop.Excel.Application(), rows, workbook, null };
             return (string)Call(sm, "ProcessExcelData", excel);
         }
