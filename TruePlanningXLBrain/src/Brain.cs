@@ -211,7 +211,7 @@ namespace TruePlanningXLBrain
             SendStatus("Updating project");
             List<string> inputs = SelectedNames(TPXLConstants.InputTypeInput);
             ExcelData sheet = GetSheetDataByName(Constants.SheetIdCostObject);
-            List<string> headers = Enumerable.Range(0, sheet.ColCnt).Select(c => Convert.ToString(sheet.Data[0, c])).ToList();
+            List<string> headers = Headers(sheet);
             JArray grid = new JArray();
             for (int i = 0; i < inputs.Count; i++)
             {
@@ -285,7 +285,7 @@ namespace TruePlanningXLBrain
             if (string.IsNullOrEmpty(myPrefs.CalibrationMetric)) return "Err_Calibration_CalibrationMetricNotSelected";
             if (!SheetExistsByID(Constants.SheetIdCostObject)) return "Err_NoCalibrationHeaders";
             ExcelData sheet = GetSheetDataByName(Constants.SheetIdCostObject);
-            List<string> headers = Enumerable.Range(0, sheet.ColCnt).Select(c => Convert.ToString(sheet.Data[0, c])).ToList();
+            List<string> headers = Headers(sheet);
             if (!headers.Contains(myPrefs.CalibrationInput_A) || !headers.Contains(myPrefs.CalibrationMetric)
                 || (myPrefs.DoubleCalib && !headers.Contains(myPrefs.CalibrationInput_B)))
             {
