@@ -100,19 +100,24 @@ namespace TPMidApp_16_2
         {
             TP.Project project = OpenProject(engine, file, out TP.Application app);
             for (int k = 0; k < calculators.Count; k++)
+            {
+                string[] path = calculators[k].Split('.');
                 foreach (TP.CostObject co in project.CostObjects)
+                {
+                    List<JToken> given = values.Where(v => (int)v[0] == k && (string)v[1] == co.Name).ToList();
+                    if (given.Count == 0) continue;
                     foreach (TP.Input input in co.Inputs)
                         foreach (TP.Calculator calc in input.calculators)
                         {
-                            string[] path = calculators[k].Split('.');
-                            List<JToken> given = values.Where(v => (int)v[0] == k && (string)v[1] == co.Name).ToList();
-                            if (given.Count == 0 || calc.Name != path.Last() || (path.Length > 2 && (co.Definition.Name != path[0] || input.Name != path[1]))) continue;
+                            if (calc.Name != path.Last() || (path.Length > 2 && (co.Definition.Name != path[0] || input.Name != path[1]))) continue;
                             foreach (JToken v in given)
                                 foreach (TP.CalculatorInput ci in calc.CalculatorInputs)
                                     if (ci.Name == (string)v[2]) ci.Value = v[3].ToObject<object>();
                             calc.Calculate();
                             calc.MapOutputs();
                         }
+                }
+            }
             return JsonTools.GenerateSimpleJsonCmdString(Constants.CmdSuccess, file);
         }
 
