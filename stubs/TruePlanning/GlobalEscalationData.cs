@@ -12,11 +12,18 @@ namespace TruePlanningStandIn
     {
         public const string View = "CGlobalEscalationDataEngine";
 
-        public static DataSet Make(StandInApplication app, GridOptions options)
+        /// <summary>The application's escalation sets, a row a set; the view CGlobalEscalationView shows them so, read-only.</summary>
+        public static DataSet Sets(StandInApplication app)
         {
             DataSet d = new DataSet { Columns = new[] { "Name", "Country", "Year Of Economics", "Start Of Fiscal Year" } };
             foreach (Escalation e in app.GlobalEscalations.List)
                 d.Rows.Add(new object[] { e.Name, e.Country.Name, e.YearOfEconomics, e.StartOfFiscalYear });
+            return d;
+        }
+
+        public static DataSet Make(StandInApplication app, GridOptions options)
+        {
+            DataSet d = Sets(app);
             d.Setter = (row, column, value) =>
             {
                 if (row == app.GlobalEscalations.List.Count)

@@ -15,14 +15,8 @@ namespace TruePlanningStandIn
             if (options.GridType == Reports.View) return Reports.Make(app, options);
             if (options.GridType == CalculatorLookups.View) return CalculatorLookups.Make(app, options);
             if (options.GridType == GlobalEscalationData.View) return GlobalEscalationData.Make(app, options);
-            if (options.GridType == "CGlobalEscalationView")
-            {
-                // The application's escalation tables, no project needed.
-                DataSet tables = new DataSet { Columns = new[] { "Name", "Country", "Year Of Economics", "Start Of Fiscal Year" } };
-                foreach (Escalation e in app.GlobalEscalations.List)
-                    tables.Rows.Add(new object[] { e.Name, e.Country.Name, e.YearOfEconomics, e.StartOfFiscalYear });
-                return tables;
-            }
+            // The application's escalation tables, no project needed.
+            if (options.GridType == "CGlobalEscalationView") return GlobalEscalationData.Sets(app);
             Project p = app.Projects.ItemById(options.Feature("ProjectToken")) ?? app.Projects.List.LastOrDefault();
             if (p == null)
             {
