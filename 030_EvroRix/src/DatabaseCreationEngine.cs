@@ -189,17 +189,16 @@ namespace EvroRix
                     findingContentRow["Value"] = findingContent.Value;
                     // Statistics are looked up by label in the distribution table, so these labels
                     // must match the labels in that table exactly.
-                    findingContentRow["Min"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Min") ?? (object)DBNull.Value;
-                    findingContentRow["Max"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Max") ?? (object)DBNull.Value;
-                    findingContentRow["25Percent"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "25%") ?? (object)DBNull.Value;
-                    findingContentRow["75Percent"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "75%") ?? (object)DBNull.Value;
-                    findingContentRow["Mean"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Mean") ?? (object)DBNull.Value;
-                    findingContentRow["Median"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Median") ?? (object)DBNull.Value;
-                    findingContentRow["Mode"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Mode") ?? (object)DBNull.Value;
-                    findingContentRow["StandardDev"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Standard Deviation") ?? (object)DBNull.Value;
-                    findingContentRow["CV"] = FindingValidationEngine.GetStatisticValue(findingContent.DistributionDataTable, "Coefficient of Variation") ?? (object)DBNull.Value;
-                    // A statistic the distribution table lacks is stored as DBNull, an empty cell;
-                    // the null values below are not assigned, so those cells keep the column's
+                    findingContentRow["Min"] = GetStatisticCell(findingContent.DistributionDataTable, "Min");
+                    findingContentRow["Max"] = GetStatisticCell(findingContent.DistributionDataTable, "Max");
+                    findingContentRow["25Percent"] = GetStatisticCell(findingContent.DistributionDataTable, "25%");
+                    findingContentRow["75Percent"] = GetStatisticCell(findingContent.DistributionDataTable, "75%");
+                    findingContentRow["Mean"] = GetStatisticCell(findingContent.DistributionDataTable, "Mean");
+                    findingContentRow["Median"] = GetStatisticCell(findingContent.DistributionDataTable, "Median");
+                    findingContentRow["Mode"] = GetStatisticCell(findingContent.DistributionDataTable, "Mode");
+                    findingContentRow["StandardDev"] = GetStatisticCell(findingContent.DistributionDataTable, "Standard Deviation");
+                    findingContentRow["CV"] = GetStatisticCell(findingContent.DistributionDataTable, "Coefficient of Variation");
+                    // The null values below are not assigned, so those cells keep the column's
                     // default value.
                     if (findingContent.RSquare != null) findingContentRow["RSquare"] = (double)findingContent.RSquare;
                     if (findingContent.StdEOrStdD != null) findingContentRow["StandardError"] = (double)findingContent.StdEOrStdD;
@@ -209,6 +208,15 @@ namespace EvroRix
                     findingContentCounter += 1;
                 }
             }
+        }
+
+        /// <summary>
+        /// The statistic's value for a finding content row; a statistic the distribution table
+        /// lacks is stored as DBNull, an empty cell.
+        /// </summary>
+        private static object GetStatisticCell(DataTable distributionDataTable, string statisticsName)
+        {
+            return FindingValidationEngine.GetStatisticValue(distributionDataTable, statisticsName) ?? (object)DBNull.Value;
         }
 
         /// <summary>
