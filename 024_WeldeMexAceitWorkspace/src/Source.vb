@@ -434,6 +434,16 @@ Partial Public Class FileSource
         End Get
     End Property
 
+    ''' <summary>
+    ''' Whether the keys' passwords are handed to the wrapper now: only once it is bound, and only
+    ''' for an archive or an archived file.
+    ''' </summary>
+    Private ReadOnly Property PasswordsReachWrapper As Boolean
+        Get
+            Return mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived))
+        End Get
+    End Property
+
     Public Property DecryptionKey As Cryptography.KeyBase Implements IFileSource.DecryptionKey
         Get
             Return mDecryptionKey
@@ -443,11 +453,11 @@ Partial Public Class FileSource
                 ' Passwords reach the wrapper only for archives and archived files. Other key
                 ' types are only stored, and so is any key of a source not bound yet: binding
                 ' hands an archive its stored keys.
-                If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
+                If PasswordsReachWrapper Then
                     mFileWrapper.ZipDecryptionPassword = CType(value, PasswordKey).Password
                 End If
             ElseIf value Is Nothing Then
-                If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
+                If PasswordsReachWrapper Then
                     mFileWrapper.ZipDecryptionPassword = String.Empty
                 End If
             End If
@@ -476,7 +486,7 @@ Partial Public Class FileSource
                 mEncryptionDisabled = False
 
                 If TypeOf value Is PasswordKey Then
-                    If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
+                    If PasswordsReachWrapper Then
                         mFileWrapper.ZipEncryptionPassword = CType(value, PasswordKey).Password
                     End If
                 End If
@@ -493,7 +503,7 @@ Partial Public Class FileSource
                 mEncryptionDisabled = True
                 mEncryptionKey = Nothing
 
-                If mFileWrapper IsNot Nothing AndAlso (mType = SourceTypeEnum.Archive OrElse (mType = SourceTypeEnum.File AndAlso mFileWrapper.IsArchived)) Then
+                If PasswordsReachWrapper Then
                     mFileWrapper.ZipEncryptionPassword = String.Empty
                 End If
             End If
