@@ -177,8 +177,8 @@ Public Class Packager
 	End Function
 
 	Public Overloads Sub [Stop]() Implements IPackager.[Stop]
-		' Blocks until the current beat's one-second sleep ends, because the loop holds the
-		' mutex while sleeping.
+		' Waits at most for the current beat's blink and broadcast; the loop sees the flag on its
+		' next beat.
 		mHeartMutex.WaitOne()
 		Try
 			mIsStopping = True
@@ -207,10 +207,6 @@ Public Class Packager
 
 					'broadcast heartbeat
 					MyBase.BeginBroadcast(Me, New BroadcastArgs(BroadcastTypeFlags.Heartbeat))
-
-					' The sleep happens while the mutex is held. RegisterHeartbeat and Stop
-					' therefore wait up to a second.
-					Thread.Sleep(1000)
 				Else
 					Exit While
 				End If
@@ -218,6 +214,10 @@ Public Class Packager
 			Finally
 				mHeartMutex.ReleaseMutex()
 			End Try
+
+			' The sleep happens after the mutex is released: a mutex released and taken again at
+			' once need not pass to RegisterHeartbeat or Stop waiting for it.
+			Thread.Sleep(1000)
 		End While
 
 		If Not IsSilent Then
