@@ -12,7 +12,7 @@ Imports WeldeMex.Aceit.Workspace
 
 ''' <summary>
 ''' Runs the jobs of the ACEIT libraries in a scratch folder and prints what they give:
-'''   AceitExample            session file, XML signing, RTF, file locations, packager, librarian
+'''   AceitExample            session file, XML signing, RTF, file locations, packager, heartbeat, librarian
 '''   AceitExample dialogs    also opens Util's dialogs one after another (each closes after 3 s)
 ''' </summary>
 Module Program
@@ -28,6 +28,7 @@ Module Program
         Console.WriteLine("File locations: user libraries in {0}", Environment.FileLocations.Path(Environment.FileLocationEnum.UserLibraries))
         Console.WriteLine("Licence check (no licence here): '{0}'", New Legacy.Environment().CheckMinimumRequirements(0))
         Packages(folder)
+        Heartbeats()
         Libraries(folder)
 
         If args.Length > 0 AndAlso args(0) = "dialogs" Then Dialogs()
@@ -80,6 +81,22 @@ Module Program
         Console.WriteLine("Archive {0}: rates.xml without password -> {1}", Path.GetFileName(zipPath), rates.GetDataStatus())
         reopened.DecryptionKey = New PasswordKey("example", Date.Now, "open sesame")
         Console.WriteLine("  with password -> {0}", rates.GetData(TextEncodingEnum.UTF8))
+    End Sub
+
+    ''' <summary>Two clients' heartbeats registered with a packager whose LED sits on a form.</summary>
+    Private Sub Heartbeats()
+        Using window As New Form()
+            Dim beating As New Packager(New Led(window, LedColorEnum.Green, False), False, True)
+            Dim clients() As Heartbeat = {New Heartbeat("estimator"), New Heartbeat("reviewer")}
+            For Each client As Heartbeat In clients
+                beating.RegisterHeartbeat(client)
+            Next
+            Threading.Thread.Sleep(1200)
+            For Each client As Heartbeat In clients
+                Console.WriteLine("Heartbeat {0} (id {1}) last heard {2:HH:mm:ss}", client.Name, client.Id, client.LastBeat)
+            Next
+            beating.Stop()
+        End Using
     End Sub
 
     ''' <summary>

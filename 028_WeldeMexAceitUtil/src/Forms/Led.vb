@@ -93,7 +93,7 @@ Namespace Forms
       Set(ByVal value As Boolean)
         If Not Me.mIsDisposed Then
           Me.mIsOn = value
-          Dim obj As Object = IIf(Me.mIsOn, Me.mOnPicture, Me.mOffPicture)
+          Dim obj As Object = Microsoft.VisualBasic.IIf(Me.mIsOn, Me.mOnPicture, Me.mOffPicture)
           If TypeOf Me.mControl Is PictureBox Then
             Dim pb As PictureBox = DirectCast(Me.mControl, PictureBox)
             pb.Image = DirectCast(obj, Image)

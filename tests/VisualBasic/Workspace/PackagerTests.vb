@@ -144,6 +144,18 @@ Namespace WorkspaceSuite
             Assert.Equal(DataStatusEnum.NotApplicable, mPackager.Open(mFolder, SourceTypeEnum.Folder).GetDataStatus())
         End Sub
 
+        <Fact>
+        Public Sub AClientHearsThePackagersHeartbeatWhileTheLedBlinks()
+            Using form As New System.Windows.Forms.Form()
+                Dim beating As New Packager(New WeldeMex.Aceit.Util.Forms.Led(form, WeldeMex.Aceit.Util.Forms.LedColorEnum.Green, False), False, True)
+                Dim client As New Heartbeat("estimator")
+                Assert.Equal(0, beating.RegisterHeartbeat(client))
+                Thread.Sleep(1200)
+                Assert.NotEqual(Date.MinValue, client.LastBeat)
+                beating.Stop()
+            End Using
+        End Sub
+
     End Class
 
 End Namespace
