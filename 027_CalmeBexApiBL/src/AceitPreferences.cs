@@ -210,8 +210,8 @@ namespace CalmeBexApiBL
             }
 
             string prefPath = this.GetPrefFilePath();
-            // With an empty path from GetPrefFilePath, CreateDirectory throws ArgumentException.
-            if (!Directory.Exists(prefPath))
+            // With an empty path from GetPrefFilePath, the file is written to the current directory.
+            if (!string.IsNullOrEmpty(prefPath) && !Directory.Exists(prefPath))
                 Directory.CreateDirectory(prefPath);
 
             prefPath = Path.Combine(prefPath, AceitPreferences.prefFileName);
@@ -465,7 +465,7 @@ namespace CalmeBexApiBL
             // if the key itself is missing it returns null.
             var val = Registry.GetValue(fullName, keyId, AceitPreferences.regNoVal);
 
-            return val.ToString();
+            return val == null ? AceitPreferences.regNoVal : val.ToString();
         }
 
         private void SaveExcelFile(string fileName, Excel.Workbook wb)
@@ -547,18 +547,27 @@ namespace CalmeBexApiBL
             }
             // connection and creation of Excel file
             Application excelApp = new Application();
+            Workbook theWB = null;
+            try
+            {
+                theWB = excelApp.Workbooks.Add(XlWBATemplate.xlWBATWorksheet);
+                Excel.Worksheet ws = (Worksheet) theWB.Worksheets[1];
+                ws.Name = WSName;
 
-            var theWB = excelApp.Workbooks.Add(XlWBATemplate.xlWBATWorksheet);
-            Excel.Worksheet ws = (Worksheet) theWB.Worksheets[1];
-            ws.Name = WSName;
-
-            // The range is entryCnt rows by five columns, matching vals so that Value2 takes the
-            // whole array.
-            Excel.Range start = ws.Cells[1, 1];
-            Excel.Range end = ws.Cells[entryCnt, 5];
-            var exWSRange = ws.Range[start, end];
-            exWSRange.Value2 = vals;
-            this.SaveExcelFile(returnFileName, theWB);
+                // The range is entryCnt rows by five columns, matching vals so that Value2 takes the
+                // whole array.
+                Excel.Range start = ws.Cells[1, 1];
+                Excel.Range end = ws.Cells[entryCnt, 5];
+                var exWSRange = ws.Range[start, end];
+                exWSRange.Value2 = vals;
+                this.SaveExcelFile(returnFileName, theWB);
+            }
+            finally
+            {
+                if (theWB != null)
+                    theWB.Close(false, missing, missing);
+                excelApp.Quit();
+            }
 
             return returnFileName;
         }
@@ -569,7 +578,10 @@ namespace CalmeBexApiBL
                 throw new Exception(fileName + " was not found, cannot load saved Unique Ids");
 
             Application excelApp = new Application();
-            Workbook theWB = excelApp.Workbooks.Open(fileName, false, true,
+            Workbook theWB = null;
+            try
+            {
+            theWB = excelApp.Workbooks.Open(fileName, false, true,
                 missing, missing, missing, missing, missing, missing, true, missing, missing, missing, missing, missing);
 
             Worksheet ws = null;
@@ -641,10 +653,6 @@ namespace CalmeBexApiBL
                 else if (excelData[indx, actIndx] != null && !string.IsNullOrEmpty(excelData[indx, actIndx].ToString()))
                 {
                     string actName = excelData[indx, actIndx].ToString();
-                    if (currAct != null)
-                    {
-                        ActList.Add(currAct);
-                    }
                     currAct = new TPActivity();
                     currAct.Name = actName;
                     ActList.Add(currAct);
@@ -675,6 +683,13 @@ namespace CalmeBexApiBL
             }
 
             return coOut;
+            }
+            finally
+            {
+                if (theWB != null)
+                    theWB.Close(false, missing, missing);
+                excelApp.Quit();
+            }
         }
 
         private void LaunchExcelForInboundData(string fileName)
@@ -813,10 +828,6 @@ namespace CalmeBexApiBL
                 else if(values[indx, actIndx] != null && !String.IsNullOrEmpty(values[indx, actIndx].ToString()))
                 {
                     string actName = values[indx, actIndx].ToString();
-                    if (currAct != null)
-                    {
-                        ActList.Add(currAct);
-                    }
                     currAct = new TPActivity();
                     currAct.Name = actName;
                     ActList.Add(currAct);
