@@ -264,7 +264,7 @@ Public Class DatabaseConverter : Implements IDisposable
 		Dim libraryDefinitions As New DefinitionLibrary
 
 		'Process CERs
-		methodologyLibrary.Libraries.AddRange(Me.GetCerLibraries(libraryDefinitions.Definitions))
+		methodologyLibrary.Libraries.AddRange(Me.GetCerLibraries(libraryDefinitions.Definitions, cerLibraryNames))
 
 		'Process Definitions
 		If libraryDefinitions.Definitions.Count > 0 Then
@@ -288,7 +288,7 @@ Public Class DatabaseConverter : Implements IDisposable
 		Dim libraryDefinitions As New DefinitionLibrary
 
 		'Process WBS'
-		wbsLibrary.Libraries.AddRange(Me.GetExpansionLibraries(libraryDefinitions.Definitions))
+		wbsLibrary.Libraries.AddRange(Me.GetExpansionLibraries(libraryDefinitions.Definitions, wbsNames))
 
 		'Process WBS sets
 		wbsLibrary.ExpansionSets.AddRange(Me.GetExpansionSets(libraryDefinitions.Definitions))
@@ -547,7 +547,7 @@ Public Class DatabaseConverter : Implements IDisposable
 
 		' Each line of this file becomes one row of iRs. Items for the expansion sets are read
 		' from here, not from the database.
-		Dim sReader As New StreamReader(New FileStream("c:\temp\wbsitems.csv", FileMode.Open))
+		Using sReader As New StreamReader(New FileStream("c:\temp\wbsitems.csv", FileMode.Open))
 
 		While sReader.EndOfStream = False
 			Dim line As String = sReader.ReadLine
@@ -561,6 +561,7 @@ Public Class DatabaseConverter : Implements IDisposable
 				Next
 			End If
 		End While
+		End Using
 
 		Dim setRs As ADODB.Recordset = OpenDistinctWbsItemsRecordset()
 		Try
