@@ -93,10 +93,10 @@ Public Class Definition
       Return mContent
     End Get
     Set(ByVal value As String)
-      ' Option Compare Text makes this comparison case-insensitive, and Nothing equals an empty
-      ' string. A change only in letter case is therefore not stored and does not mark the
-      ' definition modified.
-      If mContent <> value Then
+      ' The new content is compared with the content read from the source, ordinally, so a
+      ' change only in letter case is stored and marks the definition modified. Nothing equals
+      ' an empty string.
+      If Not String.Equals(If(Content, String.Empty), If(value, String.Empty), StringComparison.Ordinal) Then
         mContent = value
         mIsModified = True
       End If
@@ -134,8 +134,9 @@ Public Class Definition
 #Region " SOURCE "
 
   Protected Overrides Function OnLoadingSource(ByVal reloading As Boolean, ByVal deep As Boolean) As Boolean
-    If Source IsNot Nothing Then
-      ' Overwrites the cached content with the source data. mIsModified is not reset here.
+    If Source IsNot Nothing AndAlso (reloading OrElse Not mIsModified) Then
+      ' Overwrites the cached content with the source data unless it holds unsaved edits and
+      ' this is not a reload. mIsModified is not reset here.
       mContent = Source.GetData(TextEncodingEnum.Ascii)
     End If
   End Function
