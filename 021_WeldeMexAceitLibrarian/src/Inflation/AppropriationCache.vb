@@ -346,8 +346,9 @@ Namespace Inflation
         Throw New AppropriationNotFoundException(String.Format("Appropriation code '{0}' not found", code.ToString()))
       End If
 
-      ' 09-01-09 The appropriation is being added to the cache even if there is an error in the call
-      ' to "Inflate" below.  It shouldn't be added until the inflated value is successfully calculated.
+      ' 09-01-09 The appropriation is added to the cache only after the call to "Inflate"
+      ' below has successfully calculated the inflated value.
+      Dim inflatedValue As Double = foundAppropriation.Inflate(value, fromYear, toYear, method)
       If (fromCache = False) Then
         ' Copying a table hit into the cache means the next lookup of this code is answered from
         ' the cache. Refresh can later replace it once its table's revision moves on.
@@ -355,7 +356,7 @@ Namespace Inflation
       End If
       ' End of 09-01-09
 
-      Return foundAppropriation.Inflate(value, fromYear, toYear, method)
+      Return inflatedValue
     End Function
 
     Public Function InflateByTerm(ByVal term As String, ByVal value As Double, ByVal fromYear As Short, ByVal toYear As Short, ByVal method As InflationMethodEnum) As Double Implements IAppropriationCache.InflateByTerm
@@ -375,14 +376,15 @@ Namespace Inflation
         Throw New AppropriationNotFoundException(String.Format("Appropriation term '{0}' not found", term))
       End If
 
-      ' 09-01-09 The appropriation is being added to the cache even if there is an error in the call
-      ' to "Inflate" below.  It shouldn't be added until the inflated value is successfully calculated.
+      ' 09-01-09 The appropriation is added to the cache only after the call to "Inflate"
+      ' below has successfully calculated the inflated value.
+      Dim inflatedValue As Double = foundAppropriation.Inflate(value, fromYear, toYear, method)
       If (fromCache = False) Then
         MyBase.AddItem(foundAppropriation)
       End If
       ' End of 09-01-09
 
-      Return foundAppropriation.Inflate(value, fromYear, toYear, method)
+      Return inflatedValue
     End Function
 
     ''' --------------------------------------------------------------------
@@ -426,14 +428,15 @@ Namespace Inflation
         End If
       End If
 
-      ' 09-01-09 The appropriation is being added to the cache even if there is an error in the call
-      ' to "Inflate" below.  It shouldn't be added until the inflated value is successfully calculated.
+      ' 09-01-09 The appropriation is added to the cache only after the call to "Inflate"
+      ' below has successfully calculated the inflated value.
+      Dim inflatedValue As Double = foundAppropriation.Inflate(value, fromYear, toYear, method)
       If (fromCache = False) Then
         MyBase.AddItem(foundAppropriation)
       End If
       ' End of 09-01-09
 
-      Return foundAppropriation.Inflate(value, fromYear, toYear, method)
+      Return inflatedValue
     End Function
 
     ''' --------------------------------------------------------------------
