@@ -61,13 +61,13 @@ Namespace Inflation
                 Return MyBase.SigningKey
             End Get
             Set(ByVal value As Cryptography.ISigningKey)
-                ' The base key is set first. The loop then copies it to tables that lack a key or
-                ' carry one with a different Id. Reading DiscountTables loads the source, so
+                ' The base key is set first. The loop then copies it, or its absence, to tables that
+                ' lack a key or carry one with a different Id. Reading DiscountTables loads the source, so
                 ' setting a key forces a load.
                 MyBase.SigningKey = value
 
                 For Each item As DiscountTable In Me.DiscountTables
-                    If item.SigningKey Is Nothing OrElse item.SigningKey.Id <> Me.SigningKey.Id Then
+                    If item.SigningKey Is Nothing OrElse Me.SigningKey Is Nothing OrElse item.SigningKey.Id <> Me.SigningKey.Id Then
                         item.SigningKey = Me.SigningKey
                     End If
                 Next
