@@ -38,6 +38,7 @@ Namespace Inflation
     ''' properties expose this as TriState.Null.
     ''' </summary>
     Private mIsSystem As Object
+    Private mConstructedIsSystem As Object
     Private mIsFiscal As Object
     Private mStartMonth As Object
     Private mRevisions As ICollection
@@ -51,6 +52,7 @@ Namespace Inflation
     Friend Sub New(ByVal name As String, ByVal isSystem As Boolean)
       mName = name
       mIsSystem = isSystem
+      mConstructedIsSystem = isSystem
     End Sub
 
 
@@ -160,7 +162,7 @@ Namespace Inflation
 
         mAppropriations = New AppropriationCollection(Me)
         mDiscountTables = New DiscountTableCollection(Me)
-        mIsSystem = Nothing
+        mIsSystem = mConstructedIsSystem
         mIsFiscal = Nothing
         mStartMonth = Nothing
 
