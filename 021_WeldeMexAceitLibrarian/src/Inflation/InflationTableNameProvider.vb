@@ -11,7 +11,7 @@ Namespace Inflation
     ''' other type gives Nothing.
     ''' </summary>
     Public Function GetValue(ByVal item As Object) As Object Implements Util.Filtering.IItemValueProvider.GetValue
-      If TypeOf item Is IDescription Then
+      If TypeOf item Is IInflationTableName Then
         Return CType(item, IInflationTableName).Value
       ElseIf TypeOf item Is String Then
         Return item
