@@ -693,6 +693,7 @@ Partial Public Class Library
 				ElseIf mDefinition.Source IsNot Nothing Then
 					If mDefinition.Content Is Nothing OrElse mDefinition.Content.Length = 0 Then
 						folderSource.Children.Remove(mDefinition.Source)
+						mDefinition.Source = Nothing
 					End If
 				End If
 			End If
