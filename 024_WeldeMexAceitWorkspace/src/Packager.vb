@@ -31,7 +31,7 @@ Public Class Packager
 	End Function
 
 	Public Shared Shadows Function GetRemoteInstance(launch As Boolean, remotePath As String, copyLocal As Boolean, isSilent As Boolean) As Packager
-		Return CType(RemotableObjectBase.GetRemoteInstance(PROTOCOL, CHANNEL_PORT, CLASS_NAME, launch, EXECUTABLE_NAME, remotePath, True, isSilent), Packager)
+		Return CType(RemotableObjectBase.GetRemoteInstance(PROTOCOL, CHANNEL_PORT, CLASS_NAME, launch, EXECUTABLE_NAME, remotePath, copyLocal, isSilent), Packager)
 	End Function
 
 	Shared Sub New()
@@ -128,11 +128,11 @@ Public Class Packager
 			End Try
 
 			' Ids start at 0, because the counter begins at -1.
-			mLastHeartbeatId += 1
-			heartbeat.Register(mLastHeartbeatId)
+			Dim id As Integer = Interlocked.Increment(mLastHeartbeatId)
+			heartbeat.Register(id)
 
 			MyBase.AddListener(heartbeat)
-			Return mLastHeartbeatId
+			Return id
 		End If
 
 		Return -1
