@@ -206,7 +206,7 @@ Public MustInherit Class SourceBase
 	End Function
 
 	Protected Overridable Sub Dispose(disposing As Boolean)
-		If disposing Then
+		If disposing AndAlso mChildren IsNot Nothing Then
 			For Each child As SourceBase In mChildren
 				' Errors from one child are swallowed so that the remaining children are still
 				' disposed.
