@@ -40,7 +40,7 @@ Public Class SourceListener
 	End Sub
 
 	Protected Overridable Sub Dispose(disposing As Boolean)
-		If disposing Then
+		If disposing AndAlso mSource IsNot Nothing Then
 			' Throws if the listener is no longer registered with the source under mType.
 			mSource.RemoveListener(Me, mType)
 			mSource = Nothing
