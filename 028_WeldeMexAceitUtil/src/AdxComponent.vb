@@ -95,7 +95,7 @@ Public Class AdxComponent
 			Component.Log.Append("Registrator reports success")
 			Return Component.StatusEnum.Success
 		ElseIf Strings.StartsWith(status, "Error: ") Then
-			message = Strings.TrimPrefix(message, "Error: ")
+			message = Strings.TrimPrefix(status, "Error: ")
 			Component.Log.Append(message)
 			Return Component.StatusEnum.Failure
 		Else
