@@ -48,10 +48,14 @@ Public Class Array
 					' Each element of array0 is compared against the matching element of
 					' array1. A Nothing in array0 is not IComparable and takes the reference
 					' test below.
-					If (DirectCast(array0(index), IComparable).CompareTo( _
-							array1(index)) <> 0) Then
+					Try
+						If (DirectCast(array0(index), IComparable).CompareTo( _
+								array1(index)) <> 0) Then
+							Return False
+						End If
+					Catch ex As System.ArgumentException
 						Return False
-					End If
+					End Try
 				Else
 					' Objects here are compared by reference, so two distinct objects with
 					' equal contents count as different. Two Nothing elements match.
