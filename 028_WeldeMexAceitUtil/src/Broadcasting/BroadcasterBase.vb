@@ -177,8 +177,12 @@ Namespace Broadcasting
 				groupId < mBroadcastGroupCount) Then
 				' The keys are copied because RemoveDelegate may change the Hashtable during the
 				' loop, and enumerating a changed Hashtable throws.
+				Dim delegates As ArrayList
+				SyncLock mListeners(groupId).SyncRoot
+					delegates = New ArrayList(mListeners(groupId).Keys)
+				End SyncLock
 				For Each delegateObj As BroadcastDelegate In _
-					New ArrayList(mListeners(groupId).Keys)
+					delegates
 					' result becomes True once any one listener's call has started; later failures
 					' do not reset it. groupId travels as AsyncState so EndBroadcast can prune the
 					' right group. A SocketException drops the listener; other errors leave it
@@ -234,7 +238,9 @@ Namespace Broadcasting
 				AddressOf listener.OnBroadcastReceived)
 			' Delegates to the same method of the same object are equal keys, so adding a listener
 			' twice to one group makes Hashtable.Add throw.
-			mListeners(groupId).Add(broadcastHandler, listener)
+			SyncLock mListeners(groupId).SyncRoot
+				mListeners(groupId).Add(broadcastHandler, listener)
+			End SyncLock
 
 		End Sub ' AddListener
 
@@ -352,15 +358,17 @@ Namespace Broadcasting
 			If (0 <= groupId AndAlso _
 				groupId < mBroadcastGroupCount) Then
 				' Get the Async group.
-				For Each del As BroadcastDelegate In _
-						mListeners(groupId).Keys
-					' Check for same object.
-					If (DirectCast(mListeners(groupId)(del), _
-						IBroadcastListener) Is listener) Then
-						' Found it.
-						Return del
-					End If
-				Next
+				SyncLock mListeners(groupId).SyncRoot
+					For Each del As BroadcastDelegate In _
+							mListeners(groupId).Keys
+						' Check for same object.
+						If (DirectCast(mListeners(groupId)(del), _
+							IBroadcastListener) Is listener) Then
+							' Found it.
+							Return del
+						End If
+					Next
+				End SyncLock
 			Else
 				' A valid group with no matching listener also yields Nothing, by falling out of
 				' the loop.
@@ -383,8 +391,10 @@ Namespace Broadcasting
 				groupId < mBroadcastGroupCount) Then
 				' Hashtable.Remove ignores a missing key, so a listener removed by both
 				' BeginBroadcast and EndBroadcast does not throw.
-				mListeners(groupId).Remove( _
-					[delegate])
+				SyncLock mListeners(groupId).SyncRoot
+					mListeners(groupId).Remove( _
+						[delegate])
+				End SyncLock
 			End If
 		End Sub ' RemoveDelegate
 
