@@ -40,6 +40,10 @@ Public Class GenericDictionary(Of K, T)
         Set(ByVal value As T)
             ' Writing through the indexer adds or replaces an entry without raising Adding or
             ' Added, and does not subscribe to the new value's Modified event.
+            Dim previous As Object = mInnerList(key)
+            If TypeOf previous Is IModificationEvents AndAlso Not Object.ReferenceEquals(previous, value) Then
+                RemoveHandler DirectCast(previous, IModificationEvents).Modified, AddressOf OnItemModified
+            End If
             mInnerList(key) = value
             If Me.mEvents Then
                 RaiseEvent Modified(Me, New Events.ModifiedEventArgs(Runtime.GetCallingMethod()))
