@@ -212,7 +212,7 @@ Namespace Collections
       Protected Overridable Function _Add(ByVal item As T) As Integer
          If QueryAdding(item) Then
             Dim index As Integer = SortedAdd(item)
-            Me.NotifyAdded(index, New T() {item})
+            If index >= 0 Then Me.NotifyAdded(index, New T() {item})
             Return index
          Else
             Return Not mInnerList.Count
@@ -283,7 +283,7 @@ Namespace Collections
             If old <> index Then
                mIsSorted = False
                mInnerList.RemoveAt(old)
-               mInnerList.Insert(index, item)
+               mInnerList.Insert(Math.Min(index, mInnerList.Count), item)
                Return True
             End If
          ElseIf mRaisesErrors Then
