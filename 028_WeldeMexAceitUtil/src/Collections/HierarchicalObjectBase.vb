@@ -200,7 +200,7 @@ testParent:
       ''' </summary>
       Private Function GetSibling(ByVal index As Integer) As HierarchicalObjectBase
          Dim col As IHierarchicalCollection = Me.Siblings
-         If (0 <= index) AndAlso (index < col.Count) Then
+         If (col IsNot Nothing) AndAlso (0 <= index) AndAlso (index < col.Count) Then
             Dim result As IHierarchicalObject = col.Item(index)
             If TypeOf result Is HierarchicalObjectBase Then Return DirectCast(result, HierarchicalObjectBase)
          End If
