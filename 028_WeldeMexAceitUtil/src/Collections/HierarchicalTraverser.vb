@@ -54,6 +54,7 @@ Namespace Collections
          ElseIf mIsBeforeFirst AndAlso (mRoot IsNot Nothing) AndAlso (mRoot.Count > 0) Then
             mCurrentObject = mRoot.Item(0)
          End If
+         mIsBeforeFirst = False
          Return mCurrentObject IsNot Nothing
       End Function
       Public Sub Reset() Implements System.Collections.IEnumerator.Reset
