@@ -18,7 +18,10 @@ Namespace Collections
         ''' </summary>
         Public Sub New(ByVal [function] As String)
             MyBase.New()
-            Dim EndOfFunctionReturn As Integer = [function].IndexOf("="c)
+            ' Only an "=" before the first "(" marks an assignment.
+            Dim FirstParenthesis As Integer = [function].IndexOf("("c)
+            If FirstParenthesis < 0 Then FirstParenthesis = [function].Length
+            Dim EndOfFunctionReturn As Integer = [function].IndexOf("="c, 0, FirstParenthesis)
             If EndOfFunctionReturn >= 0 Then
                 mHasFunctionAssignment = True
                 mFunctionAssignment = [function].Substring(0, EndOfFunctionReturn)
@@ -30,7 +33,7 @@ Namespace Collections
             ' The final character, taken as the closing parenthesis, is never part of a parameter.
             length = [function].Length - 1
             Do While StartOfParameters < length
-                Dim ParameterLength As Integer = 0
+                Dim ParameterLength As Integer = -1
                 Dim ParenthesisLevel As Integer = 0
                 Dim InsideFunctionString As Boolean = False
                 Dim InsideCommentString As Boolean = False
@@ -39,7 +42,7 @@ Namespace Collections
                 ' A comma ends a parameter only at parenthesis level 0 and outside text in single
                 ' or double quotes. Nested calls and quoted commas therefore stay in one
                 ' parameter.
-                Do While i < length AndAlso ParameterLength = 0
+                Do While i < length AndAlso ParameterLength < 0
                     Dim c As Char = [function](i)
                     If InsideCommentString Then
                         If c = "'"c Then InsideCommentString = False
@@ -60,7 +63,7 @@ Namespace Collections
                     End If
                     i += 1
                 Loop
-                If ParameterLength > 0 Then
+                If ParameterLength >= 0 Then
                     MyBase.Add([function].Substring(StartOfParameters, ParameterLength))
                 Else
                     MyBase.Add([function].Substring(StartOfParameters, length - StartOfParameters))
