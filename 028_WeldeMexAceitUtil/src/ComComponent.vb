@@ -30,7 +30,7 @@ Public Class ComComponent
         '   example 1:  type.Namespace = WeldeMex.Aceit.Util.ComComponent, mRootNamespace = WeldeMex.Aceit, namespace = Util.ComComponent
         '   example 2:  type.Namespace = WeldeMex.Aceit.Util.ComComponent, mRootNamespace = WeldeMex, namespace = Aceit.Util.ComComponent
         '   example 3:  type.Namespace = WeldeMex.Aceit.Util.ComComponent, mRootNamespace = <none>, namespace = WeldeMex.Aceit.Util.ComComponent
-        If rootNamespace <> String.Empty AndAlso type.Namespace.StartsWith(rootNamespace) Then
+        If rootNamespace <> String.Empty AndAlso type.Namespace.StartsWith(rootNamespace) AndAlso type.Namespace.Length > rootNamespace.Length Then
             ' Skips the separating dot unless rootNamespace already ends with one, e.g. "A.B.C"
             ' with root "A" or "A." gives "B.C".
             Return type.Namespace.Substring(rootNamespace.Length + Generics.IIf(rootNamespace.EndsWith("."), 0, 1))
