@@ -437,6 +437,7 @@ Public Class Convert
         If Not IntPtr.Zero.Equals(handle) Then
             Dim ico As Icon = Icon.FromHandle(handle)
 
+            If free Then ico = CType(ico.Clone(), Icon)
             If free Then Drawing.Icons.Free(handle)
             Return ico
         End If
@@ -511,7 +512,7 @@ Public Class Convert
 #End Region
 
     Public Shared Function GetLoWord(ByVal word As Integer) As Short
-        Return (word And &H7FFF)
+        Return ((word << 16) >> 16)
     End Function
 
     Public Shared Function GetHiWord(ByVal word As Integer) As Short
