@@ -59,7 +59,7 @@ Namespace Cryptography
       ' Replaces the freshly generated key with the imported one.
       Me.mDsaAlgorithm.FromXmlString(xmlKeyValue)
 
-      Me.mHasPrivateParameters = Me.mDsaAlgorithm.ExportParameters(True).Q IsNot Nothing
+      Me.mHasPrivateParameters = Not Me.mDsaAlgorithm.PublicOnly
     End Sub
 #End Region
 
