@@ -126,7 +126,7 @@ Public Class RsaKeyPair
     Public Overloads Overrides ReadOnly Property AlgorithmName( _
             ByVal acronym As Boolean) As String
         Get
-            Return IIf(acronym, "RSA", "Rivest-Shamir-Adleman")
+            Return CStr(IIf(acronym, "RSA", "Rivest-Shamir-Adleman"))
         End Get
     End Property
 
@@ -199,8 +199,8 @@ Public Class RsaKeyPair
     Public Function Sign( _
             ByVal hashAlgorithm As HashAlgorithmEnum, _
             ByVal hash As Byte()) As Byte() Implements ISigningKey.Sign
-        If hashAlgorithm <> HashAlgorithmEnum.SHA1 OrElse _
-                hashAlgorithm = HashAlgorithmEnum.MD5 Then
+        If hashAlgorithm <> HashAlgorithmEnum.SHA1 AndAlso _
+                hashAlgorithm <> HashAlgorithmEnum.MD5 Then
             Throw New ArgumentException("algorithm must be MD5 or SHA1")
         End If
         If mRsaAlgorithm Is Nothing Then
@@ -220,8 +220,8 @@ Public Class RsaKeyPair
             ByVal hashAlgorithm As HashAlgorithmEnum, _
             ByVal hash As Byte(), _
             ByVal signature As Byte()) As Boolean Implements ISigningKey.Verify
-        If hashAlgorithm <> HashAlgorithmEnum.SHA1 OrElse _
-                hashAlgorithm = HashAlgorithmEnum.MD5 Then
+        If hashAlgorithm <> HashAlgorithmEnum.SHA1 AndAlso _
+                hashAlgorithm <> HashAlgorithmEnum.MD5 Then
             Throw New ArgumentException("algorithm must be MD5 or SHA1")
         End If
         If mRsaAlgorithm Is Nothing Then
