@@ -175,7 +175,7 @@ Namespace Cryptography
 
         Public Overrides Function Encrypt(ByVal plaintextData() As Byte) As Byte()
             If Not mRijndaelAlgorithm Is Nothing Then
-                Dim cryptoTransformer As ICryptoTransform = mRijndaelAlgorithm.CreateEncryptor(mRijndaelAlgorithm.Key, mRijndaelAlgorithm.IV)
+                Dim cryptoTransformer As ICryptoTransform = mRijndaelAlgorithm.CreateEncryptor(mRijndaelAlgorithm.Key, New Byte(mRijndaelAlgorithm.BlockSize \ 8 - 1) {})
                 Dim stream As New System.IO.MemoryStream
                 Dim cryptoStream As New System.Security.Cryptography.CryptoStream(stream, cryptoTransformer, CryptoStreamMode.Write)
 
@@ -188,7 +188,7 @@ Namespace Cryptography
 
         Public Overrides Function Decrypt(ByVal encryptedData() As Byte) As Byte()
             If Not mRijndaelAlgorithm Is Nothing Then
-                Dim cryptoTransformer As ICryptoTransform = mRijndaelAlgorithm.CreateDecryptor(mRijndaelAlgorithm.Key, mRijndaelAlgorithm.IV)
+                Dim cryptoTransformer As ICryptoTransform = mRijndaelAlgorithm.CreateDecryptor(mRijndaelAlgorithm.Key, New Byte(mRijndaelAlgorithm.BlockSize \ 8 - 1) {})
                 Dim stream As New System.IO.MemoryStream(encryptedData)
                 Dim cryptoStream As New System.Security.Cryptography.CryptoStream(stream, cryptoTransformer, CryptoStreamMode.Read)
 
