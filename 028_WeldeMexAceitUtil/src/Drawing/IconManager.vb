@@ -90,7 +90,7 @@ Public Class IconManager
 			If Not icon Is Nothing Then
 				index = GetMappedIndex(icon)
 				If index < 0 Then
-					index = Add(Drawing.Convert.ToImage(icon, True))
+					index = Add(Drawing.Convert.ToImage(icon, False))
 					' Entry marked not to be freed: an icon passed in here stays owned by the
 					' caller.
 					mIconMap.Item(icon) = New MapEntry(index, False)
