@@ -122,7 +122,11 @@ Public Class ImageManager
 
     Public Overloads Function Add(ByVal flags As Integer, ByVal ParamArray imageArray() As Image) As Integer
         Dim composite As Image = Images.GetCompositeBitmap(mWidth, mHeight, imageArray)
-        Return Add(flags, composite)
+        Dim index As Integer = Add(flags, composite)
+        ' Once its handle exists the image list keeps a copy; before that it may keep the image
+        ' itself, which then stays in use until Dispose.
+        If mImageList.HandleCreated Then composite.Dispose()
+        Return index
     End Function
 
 
