@@ -4,6 +4,7 @@ Imports System.Collections
 Imports System.Drawing
 Imports System.Drawing.Imaging
 Imports System.IO
+Imports System.Threading
 
 Imports WeldeMex.Aceit.Util.Environment
 Imports WeldeMex.Aceit.Util.Drawing
@@ -14,6 +15,7 @@ Public Class Images
 	Private Structure SplashInfo
 		Public image As Image
 		Public duration As Integer
+		Public ownsImage As Boolean
 	End Structure
 
 #Region "Public Methods"
@@ -51,17 +53,28 @@ Public Class Images
 		' shown.
 		fileName = FileLocations.GetQualifiedFileName(imageFile, FileLocationEnum.Images)
 		If File.Exists(fileName) Then
-			ShowSplash(Image.FromFile(fileName), duration, wait)
+			ShowSplash(Image.FromFile(fileName), duration, wait, True)
 		End If
 	End Sub
 
 	'''	Makes splash image visible on the desktop.
 	Public Overloads Shared Sub ShowSplash(ByVal image As Image, ByVal duration As Integer, ByVal wait As Boolean)
+		ShowSplash(image, duration, wait, False)
+	End Sub
+
+	Private Overloads Shared Sub ShowSplash(ByVal image As Image, ByVal duration As Integer, ByVal wait As Boolean, ByVal ownsImage As Boolean)
 		If Not image Is Nothing Then
 			Dim info As SplashInfo
 			info.image = image
 			info.duration = Math.LimitRange(duration, 1, 10)
-			DrawSplash(info)
+			info.ownsImage = ownsImage
+			If wait Then
+				DrawSplash(info)
+			Else
+				Dim t As New Thread(AddressOf DrawSplash)
+				t.SetApartmentState(ApartmentState.STA)
+				t.Start(info)
+			End If
 		End If
 	End Sub
 
@@ -74,6 +87,10 @@ Public Class Images
 			Dim spi As SplashInfo = CType(info, SplashInfo)
 			Dim splash As SplashScreen = New SplashScreen(spi.image, spi.duration)
 			splash.ShowDialog()
+			splash.Dispose()
+			If spi.ownsImage Then
+				spi.image.Dispose()
+			End If
 		End If
 	End Sub
 
