@@ -187,6 +187,8 @@ Namespace Environment
 
             End If
 
+            Return String.Empty
+
         End Function
 
         ''' <summary>
