@@ -194,8 +194,12 @@ Namespace Environment
 
             If match Then
                 ' Joining a folder that ends in "\" with a suffix such as "\DB" leaves a doubled
-                ' separator, which is collapsed here.
-                path = Replace(path, "\\", "\")
+                ' separator, which is collapsed here. A leading pair that starts a share path is kept.
+                If Left(path, 2) = "\\" Then
+                    path = "\" & Replace(Mid(path, 2), "\\", "\")
+                Else
+                    path = Replace(path, "\\", "\")
+                End If
 
                 ' Each pass can introduce new tokens, so expansion repeats until a pass finds none
                 ' or the depth runs out. Tokens still present at the limit stay in the result. For
