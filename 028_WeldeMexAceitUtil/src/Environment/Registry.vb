@@ -172,6 +172,7 @@ Namespace Environment
 
         Public Shared Sub SetFileLocation(ByVal rootKeys() As Microsoft.Win32.RegistryKey, ByVal entry As String, ByVal aceitVersion As String, ByVal value As String)
             Dim fileLocationsKey As Microsoft.Win32.RegistryKey
+            Dim lastError As Exception = Nothing
 
             For Each rootKey As Microsoft.Win32.RegistryKey In rootKeys
                 fileLocationsKey = Nothing
@@ -179,12 +180,14 @@ Namespace Environment
                 Try
                     fileLocationsKey = OpenSubKey(rootKey, GetFileLocationsPath(aceitVersion), True)
                     fileLocationsKey.SetValue(entry, value)
+                    lastError = Nothing
 
                     ' The loop stops at the first root key written. If every write fails, nothing
-                    ' is stored and no error is raised.
+                    ' is stored and the last error is raised.
                     Exit For
 
                 Catch ex As Exception
+                    lastError = ex
 
                 Finally
                     If fileLocationsKey IsNot Nothing Then fileLocationsKey.Close()
@@ -192,6 +195,8 @@ Namespace Environment
                 End Try
 
             Next
+
+            If lastError IsNot Nothing Then Throw lastError
 
         End Sub
 
