@@ -113,6 +113,7 @@ Public Class ErrorLogForm
                     ' The nested list is modal, so this dialog waits until it closes.
                     Dim logForm As New ErrorLogForm(ex)
                     logForm.ShowDialog()
+                    logForm.Dispose()
                     logForm = Nothing
                 End If
 
