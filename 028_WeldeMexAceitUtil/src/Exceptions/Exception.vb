@@ -30,10 +30,17 @@ Namespace Exceptions
             ' Get Inner-Most Exception with a usable message and compile StackTrace
             Dim trace As String = ex.StackTrace
 
-            ' A reflection call wraps the real error, so one level is unwrapped. The trace kept so
-            ' far is the wrapper's.
+            ' A reflection call wraps the real error, so one level is unwrapped. The inner trace is
+            ' put in front of the wrapper's.
             If TypeOf ex Is TargetInvocationException Then
                 ex = ex.InnerException
+                If ex.StackTrace IsNot Nothing AndAlso ex.StackTrace.Length > 0 Then
+                    If trace IsNot Nothing AndAlso trace.Length > 0 Then
+                        trace = ex.StackTrace + vbNewLine + trace
+                    Else
+                        trace = ex.StackTrace
+                    End If
+                End If
             End If
 
             ' Walks inward past blank messages and puts each inner trace in front. With outer
