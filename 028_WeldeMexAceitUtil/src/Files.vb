@@ -14,7 +14,7 @@ Public Class Files
    ''' </summary>
    Private Shared sIllegalCharacterMap As New NameValueCollection()
    Private Shared sIllegalCharacterArray As Char() = New Char() {}
-   Private Shared sDosDriverNames As String() = {"CON", "AUX", "CLOCK$", "COM1", "COM2", "COM3", "COM4", "PRN", "LPT1", "LPT2", "LPT3"}
+   Private Shared sDosDriverNames As String() = {"CON", "AUX", "NUL", "CLOCK$", "COM1", "COM2", "COM3", "COM4", "PRN", "LPT1", "LPT2", "LPT3"}
 
 
    '######################################################################################################################################
@@ -100,7 +100,7 @@ Public Class Files
 
          ' Token text already in the name is protected by escaping every "&". For example, "&pipe"
          ' becomes "&amppipe" and decodes back to "&pipe".
-         If HasEncodedCharacters(name, True) Then
+         If HasEncodedCharacters(name, True) OrElse (name.StartsWith("&") AndAlso IsDosDeviceDriverName(name.Substring(1))) Then
             Return name.Replace("&", "&amp")
          End If
 
@@ -277,7 +277,7 @@ Public Class Files
       If fileName.Length <= maxPathLength Then Return fileName
 
       Dim lastSeparator As Int32 = fileName.LastIndexOf(Path.DirectorySeparatorChar)
-      If lastSeparator = 0 Then Return fileName
+      If lastSeparator <= 0 Then Return fileName
 
       Dim head As String
       Dim partCount As Int32
@@ -294,11 +294,11 @@ Public Class Files
          rootLength = 3
       ElseIf fileName.Substring(0, 2) = CStr(Path.DirectorySeparatorChar) & CStr(Path.DirectorySeparatorChar) Then
          'network share root
-         rootLength = fileName.IndexOf(Path.DirectorySeparatorChar, 3)
+         rootLength = fileName.IndexOf(Path.DirectorySeparatorChar, 3) + 1
       End If
 
       head = fileName.Substring(0, rootLength)
-      If rootLength = lastSeparator Then Return head & tail
+      If lastSeparator < rootLength Then Return head & tail
 
       result = head & "..." & CStr(Path.DirectorySeparatorChar) & tail
 
