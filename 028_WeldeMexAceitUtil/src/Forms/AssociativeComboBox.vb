@@ -53,7 +53,7 @@ Namespace Forms
                 End If
             End Get
             Set(ByVal value As String)
-                Dim index As Integer = Util.Strings.FindCaseInsensitive(mItemList, value)
+                Dim index As Integer = Util.Strings.FindCaseInsensitive(GetItemTexts(), value)
                 ' A match inside Items selects it. A match beyond Items clears the selection. With
                 ' no match, the text is remembered only while the list is empty; otherwise the
                 ' selection is left unchanged.
@@ -154,6 +154,14 @@ Namespace Forms
 
         Public Function GetItems(Of T)() As T()
             Return Util.Array.GetArray(Of T)(mItemList)
+        End Function
+
+        Private Function GetItemTexts() As List(Of Object)
+            Dim texts As List(Of Object) = New List(Of Object)
+            For Each entry As Object In mItemList
+                texts.Add(mTextDelegate(entry))
+            Next
+            Return texts
         End Function
 
         Private Function GetObjectText(ByVal item As Object) As String
