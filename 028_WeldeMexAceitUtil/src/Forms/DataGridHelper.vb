@@ -52,8 +52,9 @@ Public Class DataGridHelper
     ''' </summary>
     Private Sub OnRowPostPaint(ByVal sender As Object, ByVal e As DataGridViewRowPostPaintEventArgs)
         Try
-            Dim font As New System.Drawing.Font(e.InheritedRowStyle.Font, FontStyle.Bold)
-            e.Graphics.DrawString(mGetRowHeader(mDataGrid.Rows(e.RowIndex)), font, New System.Drawing.SolidBrush(mDataGrid.RowHeadersDefaultCellStyle.ForeColor), e.RowBounds.Location.X + 10, e.RowBounds.Location.Y + 4)
+            Using font As New System.Drawing.Font(e.InheritedRowStyle.Font, FontStyle.Bold), brush As New System.Drawing.SolidBrush(mDataGrid.RowHeadersDefaultCellStyle.ForeColor)
+                e.Graphics.DrawString(mGetRowHeader(mDataGrid.Rows(e.RowIndex)), font, brush, e.RowBounds.Location.X + 10, e.RowBounds.Location.Y + 4)
+            End Using
         Catch ex As System.Exception
         End Try
     End Sub
