@@ -88,20 +88,20 @@ Namespace Forms
                         Dim colWidth As Integer
                         Try
                             Dim fnt As Font = New Font(GridView.Columns(j).DefaultCellStyle.Font, Generics.IIf(Of FontStyle)(vhh OrElse vh > 0, FontStyle.Bold, FontStyle.Regular))
-                            Dim gr As Graphics = GridView.CreateGraphics
+                            Using gr As Graphics = GridView.CreateGraphics
                             colWidth = 0
                             For i As Integer = 0 To nval - 1
                                 Dim txt As String = Me.GetValueText(i, j)
                                 If txt <> String.Empty Then
                                     ' Past the header rows of a plain column, later rows are
-                                    ' measured in regular weight, but only while the form's own
-                                    ' Font is bold.
-                                    If Not vhh AndAlso Me.Font.Bold AndAlso i >= vh Then
+                                    ' measured in regular weight.
+                                    If Not vhh AndAlso i >= vh Then
                                         fnt = New Font(GridView.Columns(j).DefaultCellStyle.Font, FontStyle.Regular)
                                     End If
                                     colWidth = Math.Max(colWidth, CType(gr.MeasureString(txt, fnt).Width, Integer))
                                 End If
                             Next
+                            End Using
                             ' Columns only widen here, and an all-empty column keeps its width.
                             If GridView.Columns(j).Width < colWidth Then
                                 GridView.Columns(j).Width = colWidth
