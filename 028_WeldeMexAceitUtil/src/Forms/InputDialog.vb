@@ -44,7 +44,7 @@ Public Class InputDialog
     ''' </summary>
     Public Shared Function InputBox(ByVal prompt As String, ByVal title As String, ByVal defaultResponse As String, ByVal xPosition As Integer, ByVal yPosition As Integer, ByVal characterLimit As Integer, ByVal passwordCharacter As String) As String
 
-        Dim dialog As New InputDialog
+        Using dialog As New InputDialog
         Dim defaultLocation As Point = dialog.Location
         If xPosition <> -1 Then
             defaultLocation.X = xPosition
@@ -60,6 +60,7 @@ Public Class InputDialog
         Else
             Return Nothing
         End If
+        End Using
 
     End Function
     ''' <summary>
