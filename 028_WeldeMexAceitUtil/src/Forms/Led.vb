@@ -16,6 +16,7 @@ Namespace Forms
     Private mIsOn As Boolean
     Private mOnPicture, mOffPicture As Object
     Private mIsDisposed As Boolean
+    Private ReadOnly mSync As New Object
 
     ''' <summary>
     ''' Both timers are created stopped (infinite due time and period). Blink starts the on-timer,
@@ -96,7 +97,11 @@ Namespace Forms
           Dim obj As Object = Microsoft.VisualBasic.IIf(Me.mIsOn, Me.mOnPicture, Me.mOffPicture)
           If TypeOf Me.mControl Is PictureBox Then
             Dim pb As PictureBox = DirectCast(Me.mControl, PictureBox)
-            pb.Image = DirectCast(obj, Image)
+            If pb.InvokeRequired Then
+              pb.BeginInvoke(New Action(Of Image)(AddressOf SetPictureBoxImage), DirectCast(obj, Image))
+            Else
+              pb.Image = DirectCast(obj, Image)
+            End If
           ElseIf TypeOf mControl Is Form Then
           End If
         Else
@@ -104,6 +109,10 @@ Namespace Forms
         End If
       End Set
     End Property
+
+    Private Sub SetPictureBoxImage(ByVal img As Image)
+      DirectCast(Me.mControl, PictureBox).Image = img
+    End Sub
 
     Public Sub Blink(ByVal duration As Int32)
       ' A period of -1 is Timeout.Infinite, so the on-timer fires exactly once.
@@ -127,6 +136,7 @@ Namespace Forms
     End Sub
 
     Private Sub BlinkOn(ByVal o As Object)
+      SyncLock Me.mSync
       If Not Me.mIsDisposed Then
         If Me.mBlinkCount <> 0 Then
           ' The count only decreases when positive, so a negative count never reaches zero.
@@ -141,12 +151,15 @@ Namespace Forms
           Me.mBlinkOnTimer.Change(Timeout.Infinite, Timeout.Infinite)
         End If
       End If
+      End SyncLock
     End Sub
 
     Private Sub BlinkOff(ByVal o As Object)
+      SyncLock Me.mSync
       If Not Me.mIsDisposed Then
         Me.IsOn = False
       End If
+      End SyncLock
     End Sub
   #End Region
 
@@ -171,6 +184,7 @@ Namespace Forms
           Me.mOffPicture = Nothing
         End If
 
+        SyncLock Me.mSync
         If Me.mBlinkOnTimer IsNot Nothing Then
           Me.mBlinkOnTimer.Dispose()
           Me.mBlinkOnTimer = Nothing
@@ -183,6 +197,7 @@ Namespace Forms
 
         ' From here on, the property accessors throw and the timer callbacks do nothing.
         Me.mIsDisposed = True
+        End SyncLock
       End If
     End Sub
   #End Region
