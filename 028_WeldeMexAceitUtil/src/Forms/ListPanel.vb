@@ -128,7 +128,7 @@ Namespace Forms
             ' Starts at 0, so on an empty panel the first item lands at PanelGap.
             Dim bottom As Integer = 0
             For Each item As PanelListItemBase In Me.ListItems
-                bottom = Math.Max(bottom, item.Bottom)
+                If item.CurrentVisibility <> PanelListItemBase.VisibilityEnum.Hide Then bottom = Math.Max(bottom, item.Bottom)
             Next
             Return bottom
         End Function
