@@ -122,11 +122,16 @@ Public Class ListViewComparer
         Dim s As String
         Dim t As String
 
-        ' An item with no subitem at Column sorts before the other item (x is checked first). This
-        ' result skips the Order step.
+        ' An item with no subitem at Column sorts before an item that has one, and two such items
+        ' are equal. This result skips the Order step.
         Try
             s = CType(listView1.SubItems(Me.Column).Text, String)
         Catch
+            Try
+                t = CType(listView2.SubItems(Me.Column).Text, String)
+            Catch
+                Return 0
+            End Try
             Return -1
         End Try
         Try
