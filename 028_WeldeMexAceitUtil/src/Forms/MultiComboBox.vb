@@ -138,7 +138,9 @@ Namespace Forms
                 mHelperWindow.LastFocused = e.Index
             End If
 
-            e.Graphics.FillRectangle(New SolidBrush(e.BackColor), e.Bounds)
+            Using backBrush As New SolidBrush(e.BackColor)
+                e.Graphics.FillRectangle(backBrush, e.Bounds)
+            End Using
             Dim text As String = String.Empty
             Dim box As Rectangle = e.Bounds
             If e.Index >= 0 Then
@@ -177,7 +179,9 @@ Namespace Forms
                 End If
             End If
             ' Disabled boxes draw their text in InactiveCaptionText.
-            e.Graphics.DrawString(text, e.Font, New SolidBrush(Util.Generics.IIf(Of System.Drawing.Color)(MyBase.Enabled, e.ForeColor, System.Drawing.SystemColors.InactiveCaptionText)), box.Location)
+            Using textBrush As New SolidBrush(Util.Generics.IIf(Of System.Drawing.Color)(MyBase.Enabled, e.ForeColor, System.Drawing.SystemColors.InactiveCaptionText))
+                e.Graphics.DrawString(text, e.Font, textBrush, box.Location)
+            End Using
         End Sub
 
         Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
