@@ -74,7 +74,8 @@ Namespace Forms
             If Char.IsDigit(e.KeyChar) Then
                 ' Digits are OK
             ElseIf keyInput.Equals(decimalSep) OrElse keyInput.Equals(groupSep) _
-               OrElse keyInput.Equals(negativeSign) OrElse e.KeyChar = vbBack Then
+               OrElse keyInput.Equals(negativeSign) OrElse e.KeyChar = vbBack _
+               OrElse e.KeyChar = ChrW(1) OrElse e.KeyChar = ChrW(3) OrElse e.KeyChar = ChrW(22) OrElse e.KeyChar = ChrW(24) Then
                 ' Decimal separator is OK
             Else
                 ' Consume this invalid key
