@@ -80,6 +80,8 @@ Public Class TogglePanelButton
     Private mCanDisable As ButtonStateDelegate
     ''' <summary> CHECKED state; only applies if the button is ACTIVE </summary>
     Private mShouldEnable As ButtonStateDelegate
+    ''' <summary> Font last created by Update for this button </summary>
+    Private mFont As Font
 
 #End Region
 
@@ -237,7 +239,16 @@ Public Class TogglePanelButton
             BackColor = Parent.BackColor
         End If
         ' Checked buttons are drawn bold whether or not they are clicky.
-        Font = New Font(Font, Generics.IIf(Checked, FontStyle.Bold, FontStyle.Regular))
+        Dim oldFont As Font = mFont
+        mFont = New Font(Font, Generics.IIf(Checked, FontStyle.Bold, FontStyle.Regular))
+        Font = mFont
+        ' Font keeps its current value when given an equal one, so the font left unused is freed.
+        If (Font IsNot mFont) Then
+            mFont.Dispose()
+            mFont = oldFont
+        ElseIf (oldFont IsNot Nothing) Then
+            oldFont.Dispose()
+        End If
 
         If (Behavior(FlagsEnum.CanEnable)) Then
             ' Setting Clicky calls Update again, and that second pass sets the same value, so the
@@ -259,7 +270,9 @@ Public Class TogglePanelButton
     Protected Overrides Sub OnPaint(e As System.Windows.Forms.PaintEventArgs)
         ' The clip area is filled with BackColor before the label paints its text, so the colour
         ' chosen in Update shows behind the caption.
-        e.Graphics.FillRectangle(New SolidBrush(BackColor), e.ClipRectangle)
+        Using brush As New SolidBrush(BackColor)
+            e.Graphics.FillRectangle(brush, e.ClipRectangle)
+        End Using
         MyBase.OnPaint(e)
     End Sub
 
