@@ -112,11 +112,15 @@ Public Class TogglePanelList(Of T)
     ''' <param name="item">Item in list to search for.</param>
     Public ReadOnly Property Panel(ByVal item As T) As TogglePanelListItem(Of T)
         Get
-            ' An item is found only if its type implements IComparable; otherwise this always
-            ' returns Nothing. The first panel whose item compares equal wins.
+            ' Items whose type implements IComparable are matched with CompareTo; other items
+            ' are matched with Equals. The first panel whose item compares equal wins.
             For Each InfrastructurePanel As TogglePanelListItem(Of T) In Panels
                 ' If any entry matches then return its panel
-                If (TypeOf (item) Is IComparable) AndAlso (CType(item, IComparable).CompareTo(InfrastructurePanel.Item) = 0) Then
+                If (TypeOf (item) Is IComparable) Then
+                    If (CType(item, IComparable).CompareTo(InfrastructurePanel.Item) = 0) Then
+                        Return InfrastructurePanel
+                    End If
+                ElseIf Object.Equals(item, InfrastructurePanel.Item) Then
                     Return InfrastructurePanel
                 End If
             Next
