@@ -204,7 +204,9 @@ Partial Public Class TreeListControl
                     For i = top_index To Math.Min(index_max, visNodes.Count - 1)
                         ' Reading through the indexer creates an empty entry for a node that has
                         ' no value yet.
-                        g.DrawString(Me(visNodes(i), 1), Me.TreeView.Font, New SolidBrush(Me.TreeView.ForeColor), 0, y)
+                        Using textBrush As New SolidBrush(Me.TreeView.ForeColor)
+                            g.DrawString(Me(visNodes(i), 1), Me.TreeView.Font, textBrush, 0, y)
+                        End Using
                         y += Me.TreeView.ItemHeight
                     Next
                 End If
@@ -243,6 +245,8 @@ Partial Public Class TreeListControl
         ' With HideSelection off, a selected node stays marked when the tree loses focus, but it
         ' is drawn in control colors instead of highlight colors.
         If e.Node.IsSelected Then
+            foreground.Dispose()
+            background.Dispose()
             If TreeView.Focused Then
                 'Change colors for highlighted line
                 foreground = New SolidBrush(Color.FromKnownColor(KnownColor.HighlightText))
@@ -268,10 +272,13 @@ Partial Public Class TreeListControl
             ' at X = 40 with column 0 width 150 puts column 1 at x = 150.
             If c = 0 Then
                 left = Me.Columns(c).Width
-            Else
+            ElseIf c > 0 Then
                 left += Me.Columns(c).Width
             End If
         Next
+
+        foreground.Dispose()
+        background.Dispose()
 
 
     End Sub
