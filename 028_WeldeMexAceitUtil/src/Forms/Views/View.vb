@@ -215,6 +215,9 @@ Namespace Forms.Views
           Return graphics.MeasureString(text, control.Font).Width
         Finally
           graphics.Dispose()
+          If (Not control Is container) Then
+            control.Dispose()
+          End If
         End Try
       End If
     End Function
@@ -738,7 +741,7 @@ Namespace Forms.Views
       Return CreateComboBox(mContainer.Controls, textDelegate, top, mWorkingArea.Left, mWorkingArea.Width)
     End Function
     Protected Function CreateComboBox(ByVal textDelegate As Strings.StringConversionDelegate, ByVal top As Integer, ByVal left As Integer) As AssociativeComboBox
-      Return CreateComboBox(mContainer.Controls, textDelegate, top, left, mWorkingArea.Width - left)
+      Return CreateComboBox(mContainer.Controls, textDelegate, top, left, mWorkingArea.Right - left)
     End Function
     Protected Function CreateComboBox(ByVal textDelegate As Strings.StringConversionDelegate, ByVal top As Integer, ByVal left As Integer, ByVal width As Integer) As AssociativeComboBox
       Return CreateComboBox(mContainer.Controls, textDelegate, top, left, width)
@@ -791,6 +794,8 @@ Namespace Forms.Views
         .Location = New Point(left, top)
         .Minimum = limits.Min
         .Maximum = limits.Max
+        .Increment = limits.Increment
+        .DecimalPlaces = limits.Decimals
         .ResetText()
       End With
       mContainer.Controls.Add(content)
@@ -892,7 +897,7 @@ Namespace Forms.Views
       Return CreateStandardPanel(controls, top, WorkingArea.Left, WorkingArea.Width, WorkingArea.Height - (top - WorkingArea.Top))
     End Function
     Protected Function CreateStandardPanel(ByVal controls As Control.ControlCollection, ByVal top As Integer, ByVal left As Integer, ByVal width As Integer) As Panel
-      Return CreateStandardPanel(controls, top, left, width, WorkingArea.Height - top)
+      Return CreateStandardPanel(controls, top, left, width, WorkingArea.Bottom - top)
     End Function
     Protected Function CreateStandardPanel(ByVal controls As Control.ControlCollection, ByVal top As Integer, ByVal left As Integer, ByVal width As Integer, ByVal height As Integer) As Panel
       Dim panel As New Panel
