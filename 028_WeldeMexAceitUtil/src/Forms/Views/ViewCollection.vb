@@ -366,14 +366,18 @@ Public Class ViewCollection
 
 
 	''' <summary>
-	''' Spans from the working area's origin to the farthest child edge. Example: origin (5,5) with
+	''' Spans from the working area's origin to the farthest edge of a child that reaches into the
+	''' working area (children wholly to its left are skipped). Example: origin (5,5) with
 	''' child bottoms at 40 and 70 gives height 65. With no children the size is zero.
 	''' </summary>
 	Private Shared Function GetUsedArea(ByVal container As IViewContainer) As Rectangle
-		Dim result As New Rectangle(container.GetWorkingArea.Location, New Size(0, 0))
+		Dim area As Rectangle = container.GetWorkingArea
+		Dim result As New Rectangle(area.Location, New Size(0, 0))
 
 		'* Compare rectangles
 		For Each ctrl As Control In container.Controls
+			'* Skip controls lying beside the working area, such as a heading label
+			If ctrl.Right <= area.Left Then Continue For
 			result.Height = System.Math.Max(result.Bottom, ctrl.Bottom) - result.Top
 			result.Width = System.Math.Max(result.Right, ctrl.Right) - result.Left
 		Next
