@@ -124,14 +124,17 @@ Public Class ViewFormBase
 
     Protected Overrides Sub OnFormClosed(ByVal e As System.Windows.Forms.FormClosedEventArgs)
         Try
-            For Each viewContainer As IViewContainer In mViewContainers
-                For Each view As View In viewContainer.Views
-                    view.IsActive = False
+            Try
+                For Each viewContainer As IViewContainer In mViewContainers
+                    For Each view As View In viewContainer.Views
+                        view.IsActive = False
+                    Next
                 Next
-            Next
-            ' The base call, which raises FormClosed, runs only after every view deactivates
-            ' without throwing.
-            MyBase.OnFormClosed(e)
+            Finally
+                ' The base call, which raises FormClosed, runs even if a view throws while
+                ' deactivating.
+                MyBase.OnFormClosed(e)
+            End Try
         Catch exp As System.Exception
             Exception.Display(exp)
         End Try
