@@ -164,10 +164,11 @@ Public Class WizardCardBase
 	Public Overloads Sub Dispose() Implements IDisposable.Dispose
 		'* Dispose
 		Me.Dispose(True)
+		MyBase.Dispose()
 	End Sub
 
 	''' <summary>
-	''' Derived cards put their cleanup here; the public Dispose calls only this overload.
+	''' Derived cards put their cleanup here; the public Dispose calls this overload, then the base disposal.
 	''' </summary>
 	Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
 		'* No default behavior
