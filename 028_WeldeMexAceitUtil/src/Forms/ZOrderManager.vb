@@ -49,6 +49,7 @@ Public Class ZOrderManager
 		If mhWnd <> 0 Then
 			' System.Timers.Timer fires on a thread-pool thread, so SetWindowPos is called off the
 			' UI thread.
+			If mForceTopmost IsNot Nothing Then mForceTopmost.Dispose()
 			mForceTopmost = New System.Timers.Timer(10)
 			mForceTopmost.Enabled = True
 		End If
@@ -64,6 +65,7 @@ Public Class ZOrderManager
 		SetWindowPos(mhWnd, HWND_TOPMOST, 0, 0, 0, 0, SWP_NOMOVE Or SWP_NOSIZE)
 
 		'* Start the timer to remove the topmost designation
+		If mClearTopmost IsNot Nothing Then mClearTopmost.Dispose()
 		mClearTopmost = New System.Timers.Timer(10)
 		' The window stays topmost for about 10 ms, then drops back while staying ahead of other
 		' normal windows.
