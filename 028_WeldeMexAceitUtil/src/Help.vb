@@ -232,7 +232,7 @@ Public Class Help
 
             ' Only forms with a help button are tracked. Call this at most once per open form,
             ' because Hashtable.Add throws ArgumentException on a repeated key.
-            If TypeOf control Is Form AndAlso consumer.GetHelpButton IsNot Nothing Then
+            If TypeOf control Is Form AndAlso consumer.GetHelpButton IsNot Nothing AndAlso provider IsNot Nothing Then
                 sHelpInformationMap.Add(control, New HelpInformation(control, consumer.GetHelpButton, provider))
 
                 AddHandler CType(control, Form).Closed, AddressOf OnFormClose
@@ -292,7 +292,7 @@ Public Class Help
         If Files.GetExtension(demoQualifiedName) = "exe" Then
             Shell(demoQualifiedName, AppWinStyle.MinimizedFocus)
         ElseIf File.Exists(Help.DemoExecutable) Then
-            Shell(String.Format("{0} {1}", Help.DemoExecutable, demoQualifiedName), AppWinStyle.MinimizedFocus)
+            Shell(String.Format("""{0}"" ""{1}""", Help.DemoExecutable, demoQualifiedName), AppWinStyle.MinimizedFocus)
         End If
     End Sub
 
