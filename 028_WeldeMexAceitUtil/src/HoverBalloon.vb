@@ -121,6 +121,7 @@ Public Class HoverBalloon
                 SendMessage(mNativeWindow.Handle, TTM_ADDTOOL, 0, ptrTI)
                 ' Freed right after TTM_ADDTOOL, because the tooltip control keeps its own copy of
                 ' the text.
+                Marshal.DestroyStructure(ptrTI, GetType(TOOLINFO))
                 Marshal.FreeHGlobal(ptrTI)
 
                 SendMessage(mNativeWindow.Handle, TTM_SETMAXTIPWIDTH, 0, CType(mMaximumWidth, IntPtr))
