@@ -250,6 +250,7 @@ Public MustInherit Class Component
         Try
             lProcess.Start()
             If WaitForRegistration Then lProcess.WaitForExit()
+            If Not lProcess.HasExited Then Return StatusEnum.Unknown
 
             Component.Log.Append("Process completed with exit code 0x{0:X}", lProcess.ExitCode)
 
@@ -270,6 +271,8 @@ Public MustInherit Class Component
             End If
             message = ex.Message
             Return StatusEnum.Failure
+        Finally
+            lProcess.Dispose()
         End Try
     End Function
 
@@ -398,6 +401,7 @@ Public Class DotNetComponent
 
     Private Function FindFile(searchPath As String, fileName As String) As String
         ' Subdirectories are searched too, and the first exact match in enumeration order wins.
+        If Not Directory.Exists(searchPath) Then Return String.Empty
         For Each lFile As String In Directory.GetFiles(searchPath, fileName, SearchOption.AllDirectories)
             ' The search pattern alone can also match longer extensions, so each hit is checked by
             ' its exact file name, compared case-insensitively under Option Compare Text.
