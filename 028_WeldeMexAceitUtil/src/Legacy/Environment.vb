@@ -221,6 +221,7 @@ Namespace Legacy
                             Dim msg As String = "You do not have sufficient rights to the following locations. Please contact your network administrator for assistance."
                             Dim form As Exceptions.ErrorLogForm = New Exceptions.ErrorLogForm(exception, msg, False)
                             form.ShowDialog()
+                            form.Dispose()
                             form = Nothing
                         End If
 
@@ -315,15 +316,20 @@ Namespace Legacy
             If Not IO.Directory.Exists(targetPath) Then
                 IO.Directory.CreateDirectory(targetPath)
 
-                For Each sourceFile As String In IO.Directory.GetFiles(sourcePath)
-                    ' The target folder was just created, so copying without overwrite meets no
-                    ' existing names.
-                    IO.File.Copy(sourceFile, IO.Path.Combine(targetPath, IO.Path.GetFileName(sourceFile)))
-                Next
+                Try
+                    For Each sourceFile As String In IO.Directory.GetFiles(sourcePath)
+                        ' The target folder was just created, so copying without overwrite meets no
+                        ' existing names.
+                        IO.File.Copy(sourceFile, IO.Path.Combine(targetPath, IO.Path.GetFileName(sourceFile)))
+                    Next
 
-                For Each sourceDir As String In IO.Directory.GetDirectories(sourcePath)
-                    CopyFolder(sourceDir, IO.Path.Combine(targetPath, IO.Path.GetFileName(sourceDir)))
-                Next
+                    For Each sourceDir As String In IO.Directory.GetDirectories(sourcePath)
+                        CopyFolder(sourceDir, IO.Path.Combine(targetPath, IO.Path.GetFileName(sourceDir)))
+                    Next
+                Catch
+                    IO.Directory.Delete(targetPath, True)
+                    Throw
+                End Try
             End If
         End Sub
 
