@@ -37,12 +37,12 @@ Public Class Log
     Me.LogName = name
   End Sub
   ''' <summary>
-  ''' Gives Nothing unless Mode is File. Under Option Compare Text, Nothing compares equal to
+  ''' Gives Nothing unless Mode is File and LogName is set. Under Option Compare Text, Nothing compares equal to
   ''' String.Empty, so the file append is skipped.
   ''' </summary>
   Public ReadOnly Property LogFile As String
     Get
-      If Me.Mode = ModeEnum.File Then Return Path.Combine(Me.LogPath, Me.LogName)
+      If Me.Mode = ModeEnum.File AndAlso Me.LogName IsNot Nothing Then Return Path.Combine(Me.LogPath, Me.LogName)
     End Get
   End Property
 
