@@ -30,6 +30,7 @@ Public Class Matrix(Of T)
 
     Public Sub New(ByVal initializer As T, ByVal cellFactory As CellFactoryDelegate, ByVal toString As ToValueDelegate(Of String))
         MyBase.New()
+        Me.mInitializer = initializer
         Me.mCellFactory = Util.Generics.AutoSelect(cellFactory, New CellFactoryDelegate(AddressOf Me.CellFactory))
         Me.mToString = Util.Generics.AutoSelect(toString, New ToValueDelegate(Of String)(AddressOf Me.GetCellString))
     End Sub 'New
@@ -273,7 +274,7 @@ Public Class Matrix(Of T)
                     Next i
                 Next j
             End If
-            If Me.mColumnCount > 1 Then
+            If Me.mColumnCount > 0 Then
                 Me.mColumnCount -= 1
             End If
         End If
@@ -322,8 +323,6 @@ Public Class Matrix(Of T)
             Next row
         Catch ex As System.Xml.XmlException
             Throw New RethrownException(ex)
-        Catch ex As Exception
-
         End Try
     End Sub 'LoadData
 
@@ -415,9 +414,11 @@ Public Class Matrix(Of T)
     Protected Overridable Sub InitializeCells(ByVal oldRowCount As Integer, ByVal newRowCount As Integer, ByVal oldColumnCount As Integer, ByVal newColumnCount As Integer)
         Dim i As Integer
         Dim j As Integer
-        For i = oldRowCount To newRowCount - 1
-            For j = oldColumnCount To newColumnCount - 1
-                Me.mValues(j, i) = Me.mInitializer
+        For i = 0 To newRowCount - 1
+            For j = 0 To newColumnCount - 1
+                If i >= oldRowCount OrElse j >= oldColumnCount Then
+                    Me.mValues(j, i) = Me.mInitializer
+                End If
             Next j
         Next i
     End Sub 'InitializeCells
