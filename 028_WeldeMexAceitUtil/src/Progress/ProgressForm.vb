@@ -151,6 +151,7 @@ Namespace Progress
 
                     Dim nHeight As Integer = task.Panel.Height + Me.mBorderSize
                     Me.Controls.Remove(task.Panel)
+                    task.Panel.Dispose()
 
                     Dim rPanel As Panel
                     ' After RemoveAt, the tasks that followed the removed one start at nIndex, so
@@ -212,7 +213,7 @@ Namespace Progress
                 ' Without Status, the bar moves up into the label's place. The panel, the button
                 ' and the form all shrink by 24 px with the designer layout.
                 If ((Me.mFeatures And ProgressFeaturesFlags.Status) = 0) Then
-                    Dim nDiff As Integer = Me.StatusLabel.Top - Me.ProgressBar.Top
+                    Dim nDiff As Integer = Me.ProgressBar.Top - Me.StatusLabel.Top
                     Me.StatusLabel.Visible = False
                     Me.ProgressBar.Top = Me.StatusLabel.Top
                     Me.TaskPanel.Height -= nDiff
