@@ -131,7 +131,9 @@ Namespace Progress
 
         Public Sub [Step]()
             If Not Double.IsNaN(Me.mIncrement) Then
-                Me.Value = Math.Min(CInt(Me.mValue + Me.mIncrement), Me.mProgressBar.Maximum)
+                Me.mValue = Math.Min(Me.mValue + Me.mIncrement, Me.mProgressBar.Maximum)
+                Me.mProgressBar.Value = CInt(Me.mValue)
+                Application.DoEvents()
             End If
         End Sub
 
