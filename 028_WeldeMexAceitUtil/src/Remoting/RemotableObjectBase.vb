@@ -12,6 +12,7 @@ Namespace Remoting
 #Region " -- Class Members ---------------------------------------------------------------------"
 
         Private mIsSilent As Boolean
+        Private Shared mClientProtocols As New Hashtable
 
         Public Shared Function GetRemoteInstance(ByVal protocol As ProtocolEnum, ByVal port As Integer, ByVal name As String) As RemotableObjectBase
             Return RemotableObjectBase.GetRemoteInstance(protocol, port, name, False, Nothing, False)
@@ -38,7 +39,12 @@ Namespace Remoting
         End Function 'GetRemoteInstance
 
         Public Shared Function GetRemoteInstance(ByVal protocol As ProtocolEnum, ByVal port As Integer, ByVal name As String, ByVal launch As Boolean, ByVal executable As String, ByVal remotePath As String, ByVal copyLocal As Boolean, ByVal isSilent As Boolean) As RemotableObjectBase
-            RemotableObjectBase.InitializeChannel(String.Empty, protocol, 0, isSilent)
+            SyncLock mClientProtocols
+                If Not mClientProtocols.ContainsKey(protocol) Then
+                    RemotableObjectBase.InitializeChannel(String.Empty, protocol, 0, isSilent)
+                    mClientProtocols(protocol) = True
+                End If
+            End SyncLock
             If launch Then
                 Dim remoteFile As String = Files.JoinNameAndPath(remotePath, executable)
                 Dim shellFile As String = Nothing
