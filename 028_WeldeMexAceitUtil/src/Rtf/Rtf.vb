@@ -175,11 +175,11 @@ Namespace Rtf
                 ' Growing keeps existing heights and gives new rows a height of 0. Shrinking only
                 ' lowers the count and keeps the arrays and cells.
                 If value > mRowCount Then
-                    ReDim Preserve mRowHeights(value - 1)
+                    If mRowHeights Is Nothing OrElse value > mRowHeights.Length Then ReDim Preserve mRowHeights(value - 1)
                     ' ReDim Preserve can only change the last dimension and rows are the first, so
                     ' the cells are copied back by hand.
                     Dim cells As RtfCell(,) = DirectCast(mCells.Clone, RtfCell(,))
-                    ReDim mCells(value - 1, mCells.GetUpperBound(1))
+                    ReDim mCells(System.Math.Max(value - 1, cells.GetUpperBound(0)), mCells.GetUpperBound(1))
                     For r As Integer = 0 To cells.GetUpperBound(0)
                         For c As Integer = 0 To cells.GetUpperBound(1)
                             mCells(r, c) = cells(r, c)
@@ -277,8 +277,8 @@ Namespace Rtf
             ' so the length checks in the next two setters compare against the real size. The
             ' clone shares its RtfCell objects with this table.
             result.Cells = mCells
-            result.RowHeights = mRowHeights
-            result.ColumnWidths = mColumnWidths
+            If mRowHeights IsNot Nothing Then result.RowHeights = mRowHeights
+            If mColumnWidths IsNot Nothing Then result.ColumnWidths = mColumnWidths
 
             Return result
         End Function
