@@ -296,7 +296,7 @@ Public Class RtfDocument
 
                 For loop1 As Integer = 0 To NewSecs.Count - 1
                     NewSection = NewSecs(loop1)
-                    Me.mSections.Add(NewSection, Index + loop1 - 1)
+                    Me.mSections.Add(NewSection, Index + loop1)
                     If NewSecStart < 0 Then
                         NewSecStart = NewSection.Index
                         Me.mIsModified = True
@@ -331,7 +331,11 @@ Public Class RtfDocument
             With Me.mSections.Add(Document.Sections(SecNew).Clone, Index + SecNew)
                 ' The indent is added to each section's own left indent, so indents nest when
                 ' documents are combined.
-                .LeftIndent = .LeftIndent + LeftIndent
+                If .LeftIndent = VALUE_NOT_SET Then
+                    If LeftIndent <> 0 Then .LeftIndent = LeftIndent
+                Else
+                    .LeftIndent = .LeftIndent + LeftIndent
+                End If
 
                 If Document.Fonts.Count > 0 Then
 
@@ -392,6 +396,7 @@ Public Class RtfDocument
     Public Sub Clear()
         Me.mSections.Clear()
         Me.mFonts.Clear()
+        Me.mIsModified = True
     End Sub
 #End Region
 
@@ -507,7 +512,7 @@ Public Class RtfDocument
                         RtfAlign = HorizontalAlignmentEnum.rtfAlignCenter
                     Case PARAGRAPH_RESET
                         RtfAlign = HorizontalAlignmentEnum.rtfAlignLeft
-                    Case PICTURE_START
+                    Case Mid(PICTURE_START, 2)
                         ' DocCursor holds the depth here, so one less is the level around the
                         ' picture group. The next read skips the whole hex-encoded picture instead
                         ' of turning it into text.
@@ -546,11 +551,13 @@ Public Class RtfDocument
         Loop Until RtfType = PieceTypeEnum.rtfTypeEndOfDocument
 
         ' Sometimes an extra carriage return at the end- we don't want this.
-        With Sections(Sections.Count)
-            If .Text = vbLf And .SectionType = SectionTypeEnum.rtfSecTypeText Then
-                Sections.RemoveAt(Sections.Count)
-            End If
-        End With
+        If Sections.Count > 0 Then
+            With Sections(Sections.Count - 1)
+                If .Text = vbLf And .SectionType = SectionTypeEnum.rtfSecTypeText Then
+                    Sections.RemoveAt(Sections.Count - 1)
+                End If
+            End With
+        End If
 
         Return Sections
     End Function
@@ -585,7 +592,8 @@ Public Class RtfDocument
             ElseIf Left(Piece, Len(FONT_DEFAULT)) = FONT_DEFAULT And IsNumeric(Mid(Piece, Len(FONT_DEFAULT) + 1)) Then
                 Fonts.DefaultFont = CInt(Mid(Piece, Len(FONT_DEFAULT) + 1))
             End If
-        Loop Until EndOfFontTable = True
+        Loop Until EndOfFontTable = True Or PType = PieceTypeEnum.rtfTypeEndOfDocument
+        If Not EndOfFontTable Then Exit Sub
 
         ' Next let's grab the font numbers and names:
         Do
