@@ -24,9 +24,9 @@ Public Class Runtime
 
     Public Shared ReadOnly Property Is64BitOperatingSystem() As Boolean
         Get
-            ' A 64-bit process proves a 64-bit OS, so the environment variable is read only
+            ' A 64-bit process proves a 64-bit OS, so the environment variables are read only
             ' for 32-bit processes.
-            If Not Is64BitProcess AndAlso Not System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE").Contains("64") Then
+            If Not Is64BitProcess AndAlso Not String.Concat(System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE"), System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432")).Contains("64") Then
                 Return False
             Else
                 Return True
@@ -147,7 +147,7 @@ Public Class Runtime
                     End If
 
                     If assembly IsNot Nothing Then
-                        If method.DeclaringType.Namespace.StartsWith("Talnevio") Then
+                        If method.DeclaringType.Namespace IsNot Nothing AndAlso method.DeclaringType.Namespace.StartsWith("Talnevio") Then
                             If includeAceit OrElse Not assembly.FullName.StartsWith("Aceit.") Then
                                 ' Resetting the lock means a single RunMessageLoop frame
                                 ' allows only one replacement.
