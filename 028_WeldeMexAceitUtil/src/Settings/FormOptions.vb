@@ -353,8 +353,8 @@ Namespace Settings
 
             If mHasWindowState Then destination.WriteAttribute("WindowState", mWindowState.ToString())
             If mHasLocation Then destination.WriteAttribute("Location", mLocation.X.ToString & "," & mLocation.Y.ToString)
-            ' Size is written only for resizable forms, matching Attach.
-            If mCanResize AndAlso mHasSize Then destination.WriteAttribute("Size", mSize.Height.ToString & "," & mSize.Width.ToString)
+            ' Attach clears the size of a fixed-border form, so only a known size is written.
+            If mHasSize Then destination.WriteAttribute("Size", mSize.Height.ToString & "," & mSize.Width.ToString)
 
             If mData IsNot Nothing AndAlso mData.Count > 0 Then
                 Dim key As String
@@ -366,16 +366,16 @@ Namespace Settings
 
         ''' <summary>
         ''' The state is recorded on every move, but the location only while Normal, so the stored
-        ''' bounds are the restored ones. A form closed while minimized has that state saved and
-        ''' reapplied by the next Attach.
+        ''' bounds are the restored ones. A minimized state is not recorded, so a form closed while
+        ''' minimized keeps its last other state for the next Attach.
         ''' </summary>
         Private Sub OnFormLocationChanged(ByVal sender As Object, ByVal e As EventArgs)
             If TypeOf sender Is Form Then
                 Dim form As Form = DirectCast(sender, Form)
-                mWindowState = form.WindowState
+                If form.WindowState <> FormWindowState.Minimized Then mWindowState = form.WindowState
                 mHasWindowState = True
 
-                If mWindowState = FormWindowState.Normal Then
+                If form.WindowState = FormWindowState.Normal Then
                     mLocation = form.Location
                     mHasLocation = True
                 End If
@@ -385,10 +385,10 @@ Namespace Settings
         Private Sub OnFormSizeChanged(ByVal sender As Object, ByVal e As EventArgs)
             If TypeOf sender Is Form Then
                 Dim form As Form = DirectCast(sender, Form)
-                mWindowState = form.WindowState
+                If form.WindowState <> FormWindowState.Minimized Then mWindowState = form.WindowState
                 mHasWindowState = True
 
-                If mWindowState = FormWindowState.Normal Then
+                If form.WindowState = FormWindowState.Normal Then
                     mSize = form.Size
                     mHasSize = True
                 End If
