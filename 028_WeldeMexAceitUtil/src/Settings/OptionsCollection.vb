@@ -204,8 +204,6 @@ Public Class OptionsCollection
             Catch ex As System.Xml.XmlException
                 Exception.Display(ex)
 
-            Catch
-
             Finally
                 ' The database is closed before the outer Finally closes the stream it writes to.
                 If (db IsNot Nothing) Then
@@ -313,8 +311,8 @@ Public Class OptionsCollection
                 ' appearance. With Option Compare Text the match ignores case, and Nothing equals
                 ' an empty string. For example, categories A, B, a, B give a section A with two
                 ' options and a section B with two.
-                If (pickedList.Count = 0) OrElse (pickedCategory = options.Category) Then
-                    pickedCategory = options.Category
+                If (pickedList.Count = 0) OrElse (pickedCategory = category) Then
+                    pickedCategory = category
                     pickedList.Add(options)
                 End If
             Next
