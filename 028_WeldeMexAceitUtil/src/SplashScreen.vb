@@ -63,6 +63,8 @@ Friend Class SplashScreen
         mTimer.Enabled = True
         mTimer.Start()
 
+        MyBase.OnLoad(e)
+
     End Sub
 
     Private Sub OnTimer(ByVal sender As Object, ByVal e As EventArgs)
