@@ -98,7 +98,7 @@ Public Module SxSLoader
     fullPath = Path.Combine(BasePath, assemblyPath)
 
     If Not File.Exists(fullPath) Then
-      Dim localPath As String = BasePath
+      Dim localPath As String = Path.Combine(BasePath, Path.GetFileName(assemblyPath))
       If File.Exists(localPath) Then
         fullPath = localPath
       Else
