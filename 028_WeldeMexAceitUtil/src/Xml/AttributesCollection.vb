@@ -185,7 +185,7 @@ Namespace Xml
         End Sub
 
         Public Overrides Sub [Set](ByVal name As String, ByVal value As Date, Optional ByVal [optional] As Boolean = False)
-            If Not [optional] OrElse value >= Date.MinValue Then
+            If Not [optional] OrElse value > Date.MinValue Then
                 ' Local rather than Unspecified to ensure time zone translation
                 MyBase.Set(name, XmlConvert.ToString(value, XmlDateTimeSerializationMode.Local))
             End If
