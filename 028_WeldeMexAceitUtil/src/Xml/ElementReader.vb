@@ -109,7 +109,8 @@ Namespace Xml
 
         Public Function ReadInnerXml() As String
             If Me.NodeType = XmlNodeType.Element Then
-                Return Me.mXmlReader.ReadInnerXml()
+                ReadInnerXml = Me.mXmlReader.ReadInnerXml()
+                Me.mHasReadOuterXml = True
             End If
         End Function
 
