@@ -124,7 +124,7 @@ Namespace Xml
         End Property
 
         Public Overrides Function Verify(ByVal key As TUC.ISigningKey) As Boolean
-            If Me.IsValid Then
+            If Me.IsConsistent Then
                 Try
                     Return key.Verify(TUC.HashAlgorithmEnum.SHA1, Me.mCurrentDigest, Me.mSignature)
                 Catch ex As Exception
