@@ -28,7 +28,7 @@ Namespace Xml
             ElseIf mode = ModeEnum.Write Then
                 Me.mMode = mode
 
-                Me.mWriter = New XmlTextWriter(stream, Encoding.Default)
+                Me.mWriter = New XmlTextWriter(stream, Encoding.UTF8)
                 Me.mWriter.Formatting = Formatting.Indented
 
                 Me.mRootElement = New XmlDatabaseElement(Me, Nothing, isBuffered)
