@@ -433,7 +433,6 @@ Public Class XmlDatabaseElement
                 mDatabase.Writer.WriteAttributeString(name, value)
             Catch e As XmlException
                 Throw New RethrownException(e)
-            Catch
             End Try
             ' try
         End If
@@ -458,7 +457,6 @@ Public Class XmlDatabaseElement
                 mDatabase.Writer.WriteString(text)
             Catch e As XmlException
                 Throw New RethrownException(e)
-            Catch
             End Try
         End If
     End Sub
@@ -530,7 +528,6 @@ Public Class XmlDatabaseElement
                     mDatabase.Writer.WriteEndElement()
                 Catch e As XmlException
                     Throw New RethrownException(e)
-                Catch
                 Finally
                     ' Runs in Finally so the active element is restored even when writing the end
                     ' tag fails.
@@ -579,6 +576,8 @@ Public Class XmlDatabaseElement
             Catch e As XmlException
                 Throw New RethrownException(e)
             Catch
+                mDatabase.LeaveElement()
+                Throw
             Finally
                 mIsAtStart = False
             End Try
@@ -616,6 +615,8 @@ Public Class XmlDatabaseElement
             Catch e As XmlException
                 Throw New RethrownException(e)
             Catch
+                mDatabase.LeaveElement()
+                Throw
             End Try
         End If
     End Sub
@@ -675,7 +676,6 @@ Public Class XmlDatabaseElement
                 mDatabase.Writer.WriteAttributeString(name, value)
             Catch e As XmlException
                 Throw New RethrownException(e)
-            Catch
             End Try
         Next 'name
 
@@ -684,7 +684,6 @@ Public Class XmlDatabaseElement
                 mDatabase.Writer.WriteString(mText)
             Catch e As XmlException
                 Throw New RethrownException(e)
-            Catch
             End Try
         Else
             Dim child As XmlDatabaseElement
