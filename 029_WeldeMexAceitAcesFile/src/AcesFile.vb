@@ -203,8 +203,9 @@ Public Class AcesFile
         If File.Exists(mOriginalFilePath) Then
             ' get file and place it in the temp location specified by working path //
             File.Copy(mOriginalFilePath, mWorkingFilePath)
+            Dim fileStream As FileStream = Nothing
             Try
-                Dim fileStream As New FileStream(mWorkingFilePath, FileMode.Open, FileAccess.Read)
+                fileStream = New FileStream(mWorkingFilePath, FileMode.Open, FileAccess.Read)
                 Dim checkSumCheck As Boolean = False
                 ' read summary //
                 mSummary = Me.ReadSummary(fileStream)
@@ -229,6 +230,10 @@ Public Class AcesFile
                     Return False
                 End If
             Catch ex As Exception
+                If Not fileStream Is Nothing Then
+                    fileStream.Close()
+                End If
+                Me.Close()
                 Return False
             End Try
         End If
@@ -281,8 +286,10 @@ Public Class AcesFile
             ' catalog. Without one, the container's catalog is used as it is.
             mCatalog = Me.ReadCatalog(GetModifiedFilePath(CATALOG_FILE_NAME), True)
         Else
-            ' no further action needed //
+            ' no further catalog updates needed //
             mCatalog = orginalCatalog
+            mWorkingFilePath = mOriginalFilePath
+            Me.OpenLockFile()
             Return True
         End If
         mWorkingFilePath = mOriginalFilePath
@@ -425,7 +432,13 @@ Public Class AcesFile
                     End If
                     SourceStream.Position = mPacketOffset + oldEntry.StartIndex
                     ' CreateNew throws if a modified file with the new name is already present.
-                    Dim DestinationStream As New FileStream(GetModifiedFilePath(newFileName), FileMode.CreateNew)
+                    Dim DestinationStream As FileStream = Nothing
+                    Try
+                        DestinationStream = New FileStream(GetModifiedFilePath(newFileName), FileMode.CreateNew)
+                    Catch
+                        SourceStream.Close()
+                        Throw
+                    End Try
                     ' [copy data from original stream to new stream] //
                     For ByteCopy As Long = 1 To oldEntry.Size
                         DestinationStream.WriteByte(SourceStream.ReadByte())
@@ -520,8 +533,10 @@ Public Class AcesFile
             If entry.Status = FileStatusEnum.Original Then
                 entry.Status = FileStatusEnum.Modified
             End If
+        Else
+            Return False
         End If
-        ' The catalog is written to Modified on every call, and its timestamp is what
+        ' The catalog is written to Modified on every call that stores data, and its timestamp is what
         ' HasContentToRecover compares.
         mCatalog.SaveToDisk(Me.GetModifiedFilePath(CATALOG_FILE_NAME))
         Return True
@@ -581,6 +596,7 @@ Public Class AcesFile
         End If
 
         Dim pass As Boolean = True
+        Dim savedCatalog As New Catalog(mCatalog)
         For Each entry As CatalogEntry In mCatalog.PacketList
             ' first, get the bytes //
             Dim bytes() As Byte = GetDataBytes(entry)
@@ -625,13 +641,27 @@ Public Class AcesFile
             mCatalog.SaveToDisk(GetModifiedFilePath(CATALOG_FILE_NAME))
         Else
             ' problem copying one file.. restore back original state
+            mCatalog = savedCatalog
             pass = Me.CopyDirectory(tempCopyDirectoryPath, ModifiedDirectoryPath)
+            If pass Then
+                Try
+                    For Each modifiedFile As String In Directory.GetFiles(ModifiedDirectoryPath)
+                        If Not File.Exists(Path.Combine(tempCopyDirectoryPath, Path.GetFileName(modifiedFile))) Then
+                            File.Delete(modifiedFile)
+                        End If
+                    Next
+                Catch ex As Exception
+                    pass = False
+                End Try
+            End If
             ' If still not success, the Modified state is unknwon, just let everything like it is, on the other folder, the last safe state is present
             If Not pass Then
                 ' If the rollback copy also fails, Modified is left as it is and the last
                 ' consistent copy stays in "Modified.saved".
                 Return ModifyProtectionStatusEnum.FailedWithPartialUpdate
             End If
+            DeleteDirectory(tempCopyDirectoryPath)
+            Return ModifyProtectionStatusEnum.Failed
         End If
         If pass Then
             ' delete safe save folder of modified files
