@@ -159,7 +159,7 @@ Public Class Catalog
     Public Function SaveToDisk(ByVal filePath As String) As Boolean
         Dim myPacket As Packet
         Dim catalogData As String = GetCatalogString()
-        Dim filedata() As Byte = System.Text.Encoding.ASCII.GetBytes(catalogData)
+        Dim filedata() As Byte = System.Text.Encoding.UTF8.GetBytes(catalogData)
 
         myPacket = New Packet(Me.mCatalogTag)
         Return (myPacket.SetData(filedata, mPassword, filePath) > 0)
@@ -201,9 +201,9 @@ Public Class Catalog
 
     Public Function WriteXML(ByVal stream As System.IO.Stream) As Boolean
         Dim catalogData As String = GetCatalogString()
-        Dim catalogBytes As Byte() = System.Text.Encoding.ASCII.GetBytes(catalogData)
+        Dim catalogBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(catalogData)
 
-        mCatalogTag.PacketSize = catalogData.Length
+        mCatalogTag.PacketSize = catalogBytes.Length
         mCatalogTag.Write(stream)
         stream.Write(catalogBytes, 0, catalogBytes.Length)
 
@@ -216,7 +216,7 @@ Public Class Catalog
 
     Private Function ParseCatalogData(ByVal bytes() As Byte) As Boolean
         Try
-            Dim catalogData As String = System.Text.Encoding.ASCII.GetString(bytes)
+            Dim catalogData As String = System.Text.Encoding.UTF8.GetString(bytes)
             Dim document As New System.Xml.XmlDocument
             document.XmlResolver = Nothing
 
