@@ -27,7 +27,12 @@ Public Sub New(Optional ByVal method As CheckSumSchemeEnum = CheckSumSchemeEnum.
             ReDim data(length - 1)
 
             stream.Position = startIndex
-            stream.Read(data, 0, data.Length)
+            Dim total As Integer = 0
+            Do While total < data.Length
+                Dim n As Integer = stream.Read(data, total, data.Length - total)
+                If n <= 0 Then Throw New System.IO.EndOfStreamException()
+                total += n
+            Loop
             Return UpdateCrc32(data, 0, length)
         End If
 
