@@ -40,7 +40,7 @@ Public Class CompressionFilter
                 Return decompressedData
             End If
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError("Decompress failed: " & ex.ToString())
         End Try
 
         Return Nothing
