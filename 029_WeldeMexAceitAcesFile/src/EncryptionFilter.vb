@@ -60,8 +60,8 @@ Public Class EncryptionFilter
         If Me.mMethod = EncryptionSchemeEnum.DES Then
             Dim desTransform As DES
             desTransform = (System.Security.Cryptography.DES.Create())
-            desTransform.Key = (System.Text.Encoding.ASCII.GetBytes(HashedKey))
-            desTransform.IV = (System.Text.Encoding.ASCII.GetBytes(HashedKey))
+            desTransform.Key = (System.Text.Encoding.ASCII.GetBytes(HashedKey.Substring(0, 8)))
+            desTransform.IV = (System.Text.Encoding.ASCII.GetBytes(HashedKey.Substring(0, 8)))
             cryptoStream = New CryptoStream(outFile, desTransform.CreateEncryptor(), CryptoStreamMode.Write)
         Else
             Dim aesTransform As Rijndael
@@ -104,8 +104,8 @@ Public Class EncryptionFilter
 		If Me.mMethod = EncryptionSchemeEnum.DES Then
 			Dim desTransform As DES
 			desTransform = (System.Security.Cryptography.DES.Create())
-			desTransform.Key = (System.Text.Encoding.ASCII.GetBytes(HashedKey))
-			desTransform.IV = (System.Text.Encoding.ASCII.GetBytes(HashedKey))
+			desTransform.Key = (System.Text.Encoding.ASCII.GetBytes(HashedKey.Substring(0, 8)))
+			desTransform.IV = (System.Text.Encoding.ASCII.GetBytes(HashedKey.Substring(0, 8)))
 			cryptoStream = New CryptoStream(outFile, desTransform.CreateDecryptor(), CryptoStreamMode.Read)
 		Else
 			Dim aesTransform As Rijndael
