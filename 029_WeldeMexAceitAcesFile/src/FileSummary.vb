@@ -126,6 +126,7 @@ Public Class FileSummary
 
         ' Open the xml file
         xXMLr = Xml.XmlWriter.Create(targetFileName)
+        Try
 
         xXMLr.WriteStartElement("ace_session_file")
 
@@ -147,7 +148,9 @@ Public Class FileSummary
 
         xXMLr.WriteEndElement()
 
-        xXMLr.Close()
+        Finally
+            xXMLr.Close()
+        End Try
     End Sub
 
     Public Function ReadXML(ByVal stream As IO.Stream) As Boolean
