@@ -118,7 +118,7 @@ Public Class Packet
         End If
 
         ' finally, check the content checksum
-        If Tag.ContentChecksum = checksumFilter.GetChecksum(contentData) Then
+        If Tag.ContentChecksum = New ChecksumFilter(mTag.ChecksumScheme).GetChecksum(contentData) Then
             Return contentData
         Else
             Return Nothing
@@ -156,16 +156,19 @@ Public Class Packet
 
         ' Set up the checksum data for the packet content and the packet size now that we're done
         ' modifying the data (encryption, compression)
-        mTag.PacketChecksum = checksumFilter.GetChecksum(packetData)
+        mTag.PacketChecksum = New ChecksumFilter(CheckSumSchemeEnum.ThirtyTwoBitCRC).GetChecksum(packetData)
         mTag.PacketSize = packetData.Length
 
         ' Now write the tag and packet to the file
         Dim targetStream As New FileStream(filePath, FileMode.Create)
 
-        mTag.Write(targetStream)
-        targetStream.Write(packetData, 0, packetData.Length)
-        SetData = targetStream.Length
-        targetStream.Close()
+        Try
+            mTag.Write(targetStream)
+            targetStream.Write(packetData, 0, packetData.Length)
+            SetData = targetStream.Length
+        Finally
+            targetStream.Close()
+        End Try
 
     End Function
 
@@ -207,6 +210,12 @@ Public Class Packet
         ' decrypt with the old algorithm/password if necessary
         Try
             If mTag.EncryptionScheme <> EncryptionSchemeEnum.NoEncryption AndAlso _
+                oldPassword = String.Empty AndAlso _
+                (newEncryptionScheme <> mTag.EncryptionScheme OrElse newPassword <> String.Empty) Then
+                Return -1
+            End If
+
+            If mTag.EncryptionScheme <> EncryptionSchemeEnum.NoEncryption AndAlso _
                 oldPassword <> String.Empty Then
 
                 Dim encFilter As New EncryptionFilter(mTag.EncryptionScheme, oldPassword)
@@ -234,10 +243,13 @@ Public Class Packet
         ' Now write the tag and packet to the file
         Dim targetStream As New FileStream(filePath, FileMode.Create)
 
-        mTag.Write(targetStream)
-        targetStream.Write(contentData, 0, contentData.Length)
-        ResetData = targetStream.Length
-        targetStream.Close()
+        Try
+            mTag.Write(targetStream)
+            targetStream.Write(contentData, 0, contentData.Length)
+            ResetData = targetStream.Length
+        Finally
+            targetStream.Close()
+        End Try
 
     End Function
 
