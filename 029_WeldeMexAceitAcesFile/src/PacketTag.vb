@@ -162,6 +162,7 @@ Public Class PacketTag
 
         Dim tagData() As Byte = Me.BuildTag()
         target.Write(tagData, 0, tagData.Length)
+        Return True
 
     End Function
 
@@ -219,7 +220,7 @@ Public Class PacketTag
             End If
 
             ' CatalogID
-            CatalogID = New String(tagChars, 16, 36)
+            CatalogID = New String(tagChars, 16, 36).TrimStart(" "c)
 
             ' Packet size
             Dim packetSizeString As String = New String(tagChars, 52, 16)
