@@ -79,7 +79,7 @@ Namespace Inflation
                 ' Reading Appropriations loads the source, so setting a key forces a load. Items
                 ' that already carry a key with the same Id are left untouched.
                 For Each item As Appropriation In Appropriations
-                    If item.SigningKey Is Nothing OrElse item.SigningKey.Id <> SigningKey.Id Then
+                    If item.SigningKey Is Nothing OrElse SigningKey Is Nothing OrElse item.SigningKey.Id <> SigningKey.Id Then
                         item.SigningKey = SigningKey
                     End If
                 Next
