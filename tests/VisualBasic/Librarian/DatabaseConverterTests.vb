@@ -28,7 +28,10 @@ Namespace LibrarianSuite
                     "INSERT INTO INFTABLE VALUES ('2', 'Old Indices 2009', 'C', NULL, '2009-02-01')",
                     "INSERT INTO APPROP VALUES ('1506', 'APN', 'Aircraft Procurement', 'NAVY', 2010, 'USD', 'P', '2010-01-15', 'S1', 'Budget', '1')",
                     "INSERT INTO INDICES VALUES (2010, 1.0, 1.02, '1506', '1')",
-                    "INSERT INTO INDICES VALUES (2011, 1.025, 1.05, '1506', '1')"}
+                    "INSERT INTO INDICES VALUES (2011, 1.025, 1.05, '1506', '1')",
+                    "CREATE TABLE CERLIB (cerlibid TEXT, descriptio TEXT, definition BLOB)",
+                    "INSERT INTO CERLIB VALUES ('1', 'USCM8 CERs', NULL)",
+                    "INSERT INTO CERLIB VALUES ('2', 'USAF CERs', NULL)"}
                     Using command As New SQLiteCommand(statement, connection)
                         command.ExecuteNonQuery()
                     End Using
@@ -49,6 +52,14 @@ Namespace LibrarianSuite
             Assert.Equal(1506, apn.Code)
             Assert.Equal("APN", apn.Term)
             Assert.Equal(102.5, apn.Inflate(100, 2010, 2011, InflationMethodEnum.ByToBy), 6)
+        End Sub
+
+        <Fact>
+        Public Sub ReadsOnlyTheCerLibrariesAskedFor()
+            MakeCustomDatabase()
+            Dim converter As New DatabaseConverter(mFolder, TriState.False)
+            Assert.Equal("USCM8 CERs", converter.GetMethodologyLibrary("USCM8 CERs").Libraries(0).Name)
+            Assert.Null(converter.GetMethodologyLibrary("USAF CERs"))
         End Sub
 
     End Class

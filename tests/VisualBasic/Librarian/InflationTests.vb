@@ -41,6 +41,25 @@ Namespace LibrarianSuite
         End Sub
 
         <Fact>
+        Public Sub AFailedInflationThroughAnActiveTableLeavesTheCacheAsItWas()
+            Dim navy As New AppropriationSet() With {.Name = "Navy", .Table = "Navy Indices", .Description = "Navy Indices", .Revision = New Date(2020, 2, 1)}
+            navy.Appropriations.Add(MakeCache().FindAppropriation(3010))
+            Dim table As New InflationTable("Navy Indices")
+            table.InflationSets.Add(navy)
+            Dim cache As New AppropriationCache("session")
+            cache.ActiveTables.Add(table)
+
+            Dim failures As New List(Of Func(Of Object)) From {
+                Function() cache.InflateByCode(3010, 100, 1990, 2022, InflationMethodEnum.ByToBy),
+                Function() cache.InflateByTerm("APN", 100, 1990, 2022, InflationMethodEnum.ByToBy),
+                Function() cache.Inflate("APN", AppropriationTypeEnum.Term, 100, 1990, 2022, InflationMethodEnum.ByToBy)}
+            For Each failure As Func(Of Object) In failures
+                Assert.Throws(Of InflationFailureException)(failure)
+                Assert.False(cache.HasAppropriationCode(3010))
+            Next
+        End Sub
+
+        <Fact>
         Public Sub AnAppropriationSignedWithTheLibrariansKeyVerifiesUntilChanged()
             Dim signingKey = DirectCast(KeyBase.KeyFactory(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "signing.key"))), ISigningKey)
             Dim original As Appropriation = MakeCache().FindAppropriation(3010)
@@ -52,6 +71,22 @@ Namespace LibrarianSuite
             original.SigningKey = New RsaKeyPair("someone else")
             original.Name = "Procurement (copy)"
             Assert.False(New Appropriation(Nothing, original.GetXml()).IsSigned)
+        End Sub
+
+        <Fact>
+        Public Sub ClearingASetsSigningKeyClearsTheKeysOfItsTablesAndAppropriations()
+            Dim signingKey = DirectCast(KeyBase.KeyFactory(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "signing.key"))), ISigningKey)
+            Dim discounts As New DiscountSet("Rates", Nothing, Nothing)
+            discounts.DiscountTables.Add(New DiscountTable(Nothing))
+            discounts.SigningKey = signingKey
+            discounts.SigningKey = Nothing
+            Assert.Null(discounts.DiscountTables(0).SigningKey)
+
+            Dim navy As New AppropriationSet()
+            navy.Appropriations.Add(MakeCache().FindAppropriation(3010))
+            navy.SigningKey = signingKey
+            navy.SigningKey = Nothing
+            Assert.Null(navy.Appropriations(0).SigningKey)
         End Sub
 
         <Fact>

@@ -75,6 +75,30 @@ Namespace LibrarianSuite
         End Sub
 
         <Fact>
+        Public Sub ALibrarysDefinitionIsSavedAsEditedAndItsFileGoesWhenItIsCleared()
+            Dim folder As String = Path.Combine(mFolder, "Shared")
+            Directory.CreateDirectory(Path.Combine(folder, "Inflation"))
+            File.WriteAllText(Path.Combine(folder, "Inflation", "library.rtf"), "Navy rates")
+            Dim rtf As String = Path.Combine(folder, "Inflation", "library.rtf")
+
+            ' Set before the old text was ever read.
+            Dim inflation As Library = New AceitLibrarian(New Packager(), folder).Libraries(0).Libraries(0)
+            inflation.Definition.Content = "Navy rates 2021"
+            inflation.Commit()
+            Assert.Equal("Navy rates 2021", File.ReadAllText(rtf))
+
+            inflation = New AceitLibrarian(New Packager(), folder).Libraries(0).Libraries(0)
+            inflation.Definition.Content = "NAVY RATES 2021"
+            inflation.Commit()
+            Assert.Equal("NAVY RATES 2021", File.ReadAllText(rtf))
+
+            inflation = New AceitLibrarian(New Packager(), folder).Libraries(0).Libraries(0)
+            inflation.Definition.Content = String.Empty
+            inflation.Commit()
+            Assert.False(File.Exists(rtf))
+        End Sub
+
+        <Fact>
         Public Sub InflatesThroughTheActiveInflationTablesOfTheLibraries()
             Dim system As String = Path.Combine(mFolder, "System")
             Directory.CreateDirectory(Path.Combine(system, "Inflation"))

@@ -145,6 +145,16 @@ Namespace WorkspaceSuite
         End Sub
 
         <Fact>
+        Public Sub ASourceAndAListenerToItMayBeDisposedTwice()
+            Dim folder As FileSource = mPackager.Open(mFolder, SourceTypeEnum.Folder)
+            Dim listener As New SourceListener(folder, BroadcastTypeFlags.SourceModified, Sub(sender, e) Return)
+            listener.Dispose()
+            listener.Dispose()
+            folder.Dispose()
+            folder.Dispose()
+        End Sub
+
+        <Fact>
         Public Sub AClientHearsThePackagersHeartbeatWhileTheLedBlinks()
             Using form As New System.Windows.Forms.Form()
                 Dim beating As New Packager(New WeldeMex.Aceit.Util.Forms.Led(form, WeldeMex.Aceit.Util.Forms.LedColorEnum.Green, False), False, True)
