@@ -663,6 +663,8 @@ Public Class XmlDatabaseElement
             Catch e As XmlException
                 Throw New RethrownException(e)
             Catch
+                mDatabase.LeaveElement()
+                Throw
             End Try
         Else
             ValidateMode(XmlDatabase.ModeEnum.Write)
