@@ -68,6 +68,28 @@ Namespace AcesFile
         End Sub
 
         <Fact>
+        Public Sub KeepsANonAsciiFileNameThroughSaveAndReopen()
+            Dim name As String = "Kostensch" & ChrW(&HE4) & "tzung.xml"
+            Dim sessionPath As String = Path.Combine(mFolder, "names.aces")
+            Dim session = mLibrary.Open(sessionPath, "")
+            Assert.True(session.SetData(name, Encoding.UTF8.GetBytes("<model/>"), FileCategoryEnum.SessionFiles))
+            Assert.True(session.Save())
+            mLibrary.Close(sessionPath)
+
+            Dim reopened = mLibrary.Open(sessionPath, "")
+            Assert.Equal(New String() {name}, reopened.FileList)
+            Assert.Equal("<model/>", Encoding.UTF8.GetString(reopened.GetData(name)))
+            mLibrary.Close(sessionPath)
+        End Sub
+
+        <Fact>
+        Public Sub EncryptsAndDecryptsWithTheDesScheme()
+            Dim filter As New EncryptionFilter(EncryptionSchemeEnum.DES, "secret")
+            Dim data As Byte() = Encoding.UTF8.GetBytes("cost data")
+            Assert.Equal(data, filter.Decrypt(filter.Encrypt(data)))
+        End Sub
+
+        <Fact>
         Public Sub RefusesAWrongPassword()
             Dim sessionPath As String = MakeSession("locked.aces", "secret")
             Dim reopened = mLibrary.Open(sessionPath, "guess")
