@@ -103,6 +103,15 @@ Namespace AcesFile
         End Sub
 
         <Fact>
+        Public Sub ReportsThatProtectionWasNotRemovedWithAWrongPassword()
+            Dim sessionPath As String = MakeSession("guarded.aces", "secret")
+            Dim session = mLibrary.Open(sessionPath, "guess")
+            Assert.Equal(ModifyProtectionStatusEnum.Failed, session.ModifyProtection(ProtectionLevelEnum.None, ""))
+            Assert.True(session.IsEncrypted)
+            mLibrary.Close(sessionPath)
+        End Sub
+
+        <Fact>
         Public Sub RecoversTheUnsavedChangesOfASessionLeftOpen()
             Dim sessionPath As String = MakeSession("crashed.aces", "")
             Dim session = mLibrary.Open(sessionPath, "")
