@@ -167,6 +167,9 @@ Namespace Forms.Views
           Return graphics.MeasureString(text, control.Font, width).Height
         Finally
           graphics.Dispose()
+          If (Not control Is container) Then
+            control.Dispose()
+          End If
         End Try
       End If
     End Function
@@ -244,6 +247,9 @@ Namespace Forms.Views
         Return padding
       Finally
         graphics.Dispose()
+        If (Not control Is container) Then
+          control.Dispose()
+        End If
       End Try
     End Function
     ''' <summary>
