@@ -96,11 +96,13 @@ Namespace Forms
                                     ' Past the header rows of a plain column, later rows are
                                     ' measured in regular weight.
                                     If Not vhh AndAlso i >= vh Then
+                                        fnt.Dispose()
                                         fnt = New Font(GridView.Columns(j).DefaultCellStyle.Font, FontStyle.Regular)
                                     End If
                                     colWidth = Math.Max(colWidth, CType(gr.MeasureString(txt, fnt).Width, Integer))
                                 End If
                             Next
+                            fnt.Dispose()
                             End Using
                             ' Columns only widen here, and an all-empty column keeps its width.
                             If GridView.Columns(j).Width < colWidth Then
