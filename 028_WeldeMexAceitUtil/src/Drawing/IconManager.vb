@@ -239,7 +239,10 @@ Public Class IconManager
 	Public Overloads Function Add(ByVal flags As Integer, ByVal ParamArray iconArray() As Icon) As Integer
 		If Not mIconMap Is Nothing Then
 			Dim bmp As Image = Drawing.Images.GetCompositeBitmap(mPixels, mPixels, iconArray)
-			Return MyBase.Add(flags, bmp)
+			Dim index As Integer = MyBase.Add(flags, bmp)
+			' As in ImageManager, the composite is released once the image list keeps its own copy.
+			If ImageList.HandleCreated Then bmp.Dispose()
+			Return index
 		Else
 			Throw New ObjectDisposedException(TypeName(Me))
 		End If
