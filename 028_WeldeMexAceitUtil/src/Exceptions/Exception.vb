@@ -86,6 +86,7 @@ Namespace Exceptions
                     If guidelibEx.LogEntryCount > 0 Then
                         Dim errorLog As New ErrorLogForm(guidelibEx)
                         errorLog.ShowDialog()
+                        errorLog.Dispose()
                         Exit Sub
                     End If
                 ElseIf TypeOf guideEx Is DetailedException Then
@@ -96,6 +97,7 @@ Namespace Exceptions
                     If detailEx.Details.Count > 0 Then
                         Dim errorTrace As New ErrorTraceForm(message, String.Join(vbNewLine, detailEx.Details), title, severity)
                         errorTrace.ShowDialog()
+                        errorTrace.Dispose()
                         Exit Sub
                     End If
                 ElseIf TypeOf guideEx Is UserCanceledException Then
@@ -130,6 +132,7 @@ Namespace Exceptions
                     Dim custMessage As String = source + " has encountered an unexpected problem. Please send an email to support@helpdesk.example describing what you were doing when the issue occurred. Use the ""Copy"" button below to copy details into the email."
                     Dim errorTrace As New ErrorTraceForm(custMessage, message, title, ErrorSeverityEnum.Unexpected)
                     errorTrace.ShowDialog()
+                    errorTrace.Dispose()
                 Case ErrorSeverityEnum.Critical
                     MsgBox(message, MsgBoxStyle.Critical, title)
                 Case ErrorSeverityEnum.Warning
