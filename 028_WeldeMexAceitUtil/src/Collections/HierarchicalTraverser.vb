@@ -82,8 +82,8 @@ Namespace Collections
                Return o.Children.Item(0)
             End If
 testSibling:
-            Dim i As Integer = o.Siblings.IndexOf(o)
-            Dim s As IHierarchicalObject = Me.GetSibling(o, i + 1)
+            Dim s As IHierarchicalObject = Nothing
+            If o.Siblings IsNot Nothing Then s = Me.GetSibling(o, o.Siblings.IndexOf(o) + 1)
             If s IsNot Nothing Then Return s
 testParent:
             If (root Is Nothing) OrElse (o.Siblings IsNot root) Then
