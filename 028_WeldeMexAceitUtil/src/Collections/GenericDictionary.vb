@@ -151,7 +151,11 @@ Public Class GenericDictionary(Of K, T)
                     If TypeOf entry Is T Then
                         Dim value As T = DirectCast(entry, T)
                         If Me.QueryAdding(value) Then
-                            ' Here an existing key is overwritten instead of throwing as Add does.
+                            ' Here an existing key is overwritten instead of throwing as Add does, and the
+                            ' replaced value is no longer relayed.
+                            If TypeOf mInnerList.Item(key) Is IModificationEvents Then
+                                RemoveHandler DirectCast(mInnerList.Item(key), IModificationEvents).Modified, AddressOf OnItemModified
+                            End If
                             mInnerList.Item(key) = value
                             items.Add(value)
                         End If
