@@ -1,5 +1,6 @@
 Imports System.Text
 Imports WeldeMex.Aceit.Util
+Imports WeldeMex.Aceit.Util.Collections
 Imports WeldeMex.Aceit.Util.Cryptography
 Imports WeldeMex.Aceit.Util.Environment
 Imports WeldeMex.Aceit.Util.Filtering
@@ -176,8 +177,77 @@ Namespace UtilSuite
         End Sub
 
         <Fact>
+        Public Sub AShareKeystoneKeepsItsLeadingSeparators()
+            Dim version As String = "0." & Guid.NewGuid().ToString("N")
+            Try
+                KeystonePath.KeystonePath(KeystoneEnum.UserDataRoot, version) = "\\server\costs"
+                Assert.Equal("\\server\costs\Shared Libs", KeystonePath.ExpandKeystones("<User Data Root>\Shared Libs", version))
+            Finally
+                KeystonePath.KeystonePath(KeystoneEnum.UserDataRoot, version) = String.Empty
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub TheMinimumRequirementsCheckFindsNoLicence()
             Assert.Equal(String.Empty, New Legacy.Environment().CheckMinimumRequirements(0))
+        End Sub
+    End Class
+
+    ' The collections of Util.Collections and the tree walks over them.
+    Public Class CollectionTests
+
+        <Fact>
+        Public Sub ItemsMoveParseAndRelayAsTheySay()
+            Dim items As New GenericCollection(Of String)("a", "b", "c")
+            items.Move(items.Count, "a")
+            Assert.Equal(New String() {"b", "c", "a"}, items.ToArray())
+
+            Dim call1 As New ParametersCollection("total=Sum(,rate,""a=b"")")
+            Assert.Equal("total", call1.FunctionAssignment)
+            Assert.Equal(New String() {"", "rate", """a=b"""}, call1.ToArray())
+            Assert.False(New ParametersCollection("Max(a=b,c)").HasFunctionAssignment)
+
+            Dim tables As New GenericDictionary(Of String, GenericDictionary(Of String, String))()
+            Dim replaced As New GenericDictionary(Of String, String)()
+            tables.Add("rates", replaced)
+            tables("rates") = New GenericDictionary(Of String, String)()
+            Dim relayed As Integer = 0
+            AddHandler tables.Modified, Sub(sender, e) relayed += 1
+            replaced("2024") = "1.02"
+            Assert.Equal(0, relayed)
+        End Sub
+
+        Private Class Node
+            Inherits HierarchicalObjectBase
+            Public Overrides ReadOnly Property Key() As String
+                Get
+                    Return "node"
+                End Get
+            End Property
+        End Class
+
+        <Fact>
+        Public Sub TreeWalksEndAfterTheLastNode()
+            Assert.Null(HierarchicalObjectBase.GetNextObject(New Node()))
+
+            Dim nodes As New HierarchicalCollection(Of Node)()
+            nodes.Add(New Node())
+            Dim walk As New HierarchicalTraverser(nodes)
+            Assert.True(walk.MoveNext())
+            Assert.False(walk.MoveNext())
+            Assert.False(walk.MoveNext())
+        End Sub
+    End Class
+
+    ' Comparisons and conversions of Util's shared helpers.
+    Public Class ConversionTests
+
+        <Fact>
+        Public Sub ValuesOfMixedKindsCompareAndConvert()
+            Assert.False(WeldeMex.Aceit.Util.Array.CompareArrays(New Object() {"Radar", 1}, New Object() {"Radar", 1L}))
+            Assert.False(WeldeMex.Aceit.Util.Array.CompareArrays(New Object() {12}, New Object() {"12"}))
+            Assert.Equal(CShort(-1), WeldeMex.Aceit.Util.Convert.GetLoWord(&H2FFFF))
+            Assert.Equal("WeldeMex.Aceit.Util", ComComponent.GetNamespace(GetType(ComComponent), "WeldeMex.Aceit.Util"))
         End Sub
     End Class
 
