@@ -50,7 +50,7 @@ Namespace Progress
             Me.State = state
             Me.Total = total
             Me.Processed = processed
-            Me.Percent = processed / total
+            If total <> 0 Then Me.Percent = processed / total
         End Sub 'New
 
         Public Sub New(ByVal state As ProgressStateEnum, ByVal total As Long, ByVal processed As Long, ByVal percent As Decimal)
