@@ -5,7 +5,8 @@ Imports WeldeMex.Aceit.Util.Xml
 
 Namespace UtilSuite
 
-    ' Signatures checked by keys rebuilt from their public part, by other hashes and after a failed try.
+    ' Signatures checked by keys rebuilt from their public part, by other hashes and after a failed try;
+    ' data decrypted by a key rebuilt from its XML.
     Public Class CryptographyTests
 
         Private ReadOnly mData As Byte() = Encoding.UTF8.GetBytes("<Estimate Name=""Radar"" />")
@@ -30,6 +31,14 @@ Namespace UtilSuite
             Assert.False(signature.Verify(New RsaKeyPair("stranger"), True))
             Assert.True(signature.Verify(key, True))
             Assert.True(signature.IsValid)
+        End Sub
+
+        <Fact>
+        Public Sub AKeyRebuiltFromItsXmlDecryptsWhatItEncrypted()
+            Dim key As New RijndaelKey("vault", Date.Now, Encoding.ASCII.GetBytes("k3y-for-the-vault-of-32-bytes-!!"))
+            Dim secret As Byte() = key.Encrypt(Encoding.UTF8.GetBytes("Radar: labour 1200 h at 95.50"))
+            Dim again = KeyBase.KeyFactory("vault", key.Timestamp, key.ToXmlString())
+            Assert.Equal("Radar: labour 1200 h at 95.50", Encoding.UTF8.GetString(again.Decrypt(secret)))
         End Sub
 
     End Class
