@@ -204,8 +204,6 @@ namespace CalmeBexApiBL
                     }
                     coXML.Add(actXML);
                 }
-                string testval = coXML.ToString();
-                string rootVal = root.ToString();
                 root.Add(coXML);
             }
 
@@ -324,8 +322,6 @@ namespace CalmeBexApiBL
                     {
                         currCO = query.First();
                     }
-
-                    currAct = null;
 
                     // See if we have the activity
                     currAct = currCO.GetTPActivityByName(actName);
@@ -486,11 +482,9 @@ namespace CalmeBexApiBL
             int entryCnt = 0;
             foreach (TPCostObjectLeaf currCO in coData)
             {
-                var coName = currCO.CODefName;
                 List<Tuple<string, List<Tuple<string,string,string>>>> coVals = currCO.GetActsWithResources();
                 foreach (Tuple<string, List<Tuple<string,string,string>>> currAct in coVals)
                 {
-                    var actName = currAct.Item1;
                     foreach (Tuple<string, string,string> currRes in currAct.Item2)
                     {
                         entryCnt++;

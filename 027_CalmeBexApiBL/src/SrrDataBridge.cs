@@ -1259,7 +1259,6 @@ namespace CalmeBexApiBL
                 targetSheet.Select(Type.Missing);
 
                 // Columns A to C are read, holding the object name, attribute name and value.
-                int sRow = 1;
                 int eRow = LastRowUsed(targetSheet);
                 int sCol = 3;
 

@@ -364,7 +364,6 @@ namespace CalmeBexApiBL
                 int colRes = 7;
                 int colStart = 14;
                 int colEnd = 15;
-                int colDuration = 11;
 
                 string header = "\"ID\",\"Outline Level\",\"Name\",\"Start\",\"Finish\",\"Resource_Names\",\"Task_Mode\"";
                 file.WriteLine(header);
@@ -465,7 +464,6 @@ namespace CalmeBexApiBL
                 int colRes = 7;
                 int colStart = 14;
                 int colEnd = 15;
-                int colDuration = 11;
                 string actStart = System.DateTime.Now.ToShortDateString();
                 string actEnd = System.DateTime.Now.ToShortDateString();
                 // Maps an outline level to the ID of the most recent cost object line at that
