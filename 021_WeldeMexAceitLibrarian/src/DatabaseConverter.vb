@@ -541,7 +541,7 @@ Public Class DatabaseConverter : Implements IDisposable
 		' Builds a disconnected recordset with one BSTR field per WBSITEMS member, in enum
 		' order. ReadExpansion can then read it by the same positions as a database recordset.
 		For Each field As DBA.WBSITEMS In System.Enum.GetValues(GetType(DBA.WBSITEMS))
-			iRs.Fields.Append(CType(field, DBA.WBSITEMS).ToString, ADODB.DataTypeEnum.adBSTR)
+			iRs.Fields.Append(field.ToString, ADODB.DataTypeEnum.adBSTR)
 		Next
 		iRs.Open()
 
