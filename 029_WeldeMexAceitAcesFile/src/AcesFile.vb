@@ -18,12 +18,12 @@ Public Class AcesFile
                 Dim str As New FileStream(fileName, FileMode.Open, FileAccess.Read)
                 ' A file must be strictly longer than the 8-byte trailer, whose ASCII bytes are
                 ' compared at the very end of the file. Any exception reports False.
-                If str.Length > "{@TRIO}@".Length Then
-                    str.Position = str.Length - "{@TRIO}@".Length
-                    Dim bytes("{@TRIO}@".Length - 1) As Byte
-                    str.Read(bytes, 0, "{@TRIO}@".Length)
+                If str.Length > PacketTag.CLOSE_TAG_INDICATOR.Length Then
+                    str.Position = str.Length - PacketTag.CLOSE_TAG_INDICATOR.Length
+                    Dim bytes(PacketTag.CLOSE_TAG_INDICATOR.Length - 1) As Byte
+                    str.Read(bytes, 0, PacketTag.CLOSE_TAG_INDICATOR.Length)
                     Dim packettagid As String = System.Text.Encoding.ASCII.GetString(bytes)
-                    If packettagid = "{@TRIO}@" Then
+                    If packettagid = PacketTag.CLOSE_TAG_INDICATOR Then
                         result = True
                     End If
                 End If

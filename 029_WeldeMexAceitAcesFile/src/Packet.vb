@@ -66,7 +66,7 @@ Public Class Packet
             If bytes.Length < PacketTag.TAG_SIZE Then
                 Return Nothing
             Else
-                Dim tagBytes(135) As Byte
+                Dim tagBytes(PacketTag.TAG_SIZE - 1) As Byte
                 System.Array.Copy(bytes, tagBytes, tagBytes.Length)
                 mTag = New PacketTag(tagBytes)
 
@@ -183,7 +183,7 @@ Public Class Packet
         End If
 
         If mTag Is Nothing Then
-            Dim tagBytes(135) As Byte
+            Dim tagBytes(PacketTag.TAG_SIZE - 1) As Byte
             System.Array.Copy(bytes, tagBytes, tagBytes.Length)
             mTag = New PacketTag(tagBytes)
         End If
