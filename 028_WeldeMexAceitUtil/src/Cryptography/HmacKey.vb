@@ -85,7 +85,7 @@ Public Class HmacKey
     Public Overrides ReadOnly Property Size() As Integer
         Get
             If Not mHmacAlgorithm Is Nothing Then
-                Return (DirectCast(mHmacAlgorithm, HMAC).Key.Length * 8)
+                Return mHmacAlgorithm.Key.Length * 8
             End If
         End Get
     End Property
@@ -109,7 +109,7 @@ Public Class HmacKey
     Public Overrides Function ToXmlString() As String
         If Not mHmacAlgorithm Is Nothing Then
             Return WeldeMex.Aceit.Util.Cryptography.SymmetricKey.ToXmlString( _
-                DirectCast(mHmacAlgorithm, HMAC).Key, Me.XmlElement, Me.Xmlns)
+                mHmacAlgorithm.Key, Me.XmlElement, Me.Xmlns)
         End If
     End Function
 
