@@ -78,7 +78,7 @@ Public Class DataGridHelper
                     For i As Integer = 0 To dataArrayRow.Length - 1
                         ' Cells that would fall past the last column are dropped silently.
                         If (columnIndex + i < mDataGrid.ColumnCount) Then
-                            mDataGrid.Rows(rowIndex).Cells(CInt(columnIndex + i)).Value = dataArrayRow(i)
+                            mDataGrid.Rows(rowIndex).Cells(columnIndex + i).Value = dataArrayRow(i)
                         End If
                     Next
 

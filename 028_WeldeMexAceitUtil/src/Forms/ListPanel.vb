@@ -112,8 +112,8 @@ Namespace Forms
                     ' The enum value is the direction. Hide (-1) pulls later items up and Show
                     ' (+1) pushes them down. Hiding a 24-pixel item moves everything after it up
                     ' 28 pixels.
-                    movement += CInt(item.PendingVisibility * (item.Height + PanelListBase.PanelGap))
-                    item.CurrentVisibility = CType(item.PendingVisibility, PanelListItemBase.VisibilityEnum)
+                    movement += item.PendingVisibility * (item.Height + PanelListBase.PanelGap)
+                    item.CurrentVisibility = item.PendingVisibility
                     item.PendingVisibility = Nothing 'to avoid superfluously triggering the above condition again
                 End If
                 item.Update()

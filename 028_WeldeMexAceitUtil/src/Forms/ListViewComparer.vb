@@ -125,17 +125,17 @@ Public Class ListViewComparer
         ' An item with no subitem at Column sorts before an item that has one, and two such items
         ' are equal. This result skips the Order step.
         Try
-            s = CType(listView1.SubItems(Me.Column).Text, String)
+            s = listView1.SubItems(Me.Column).Text
         Catch
             Try
-                t = CType(listView2.SubItems(Me.Column).Text, String)
+                t = listView2.SubItems(Me.Column).Text
             Catch
                 Return 0
             End Try
             Return -1
         End Try
         Try
-            t = CType(listView2.SubItems(Me.Column).Text, String)
+            t = listView2.SubItems(Me.Column).Text
         Catch
             Return 1
         End Try
