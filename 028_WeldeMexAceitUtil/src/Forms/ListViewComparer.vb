@@ -91,12 +91,12 @@ Public Class ListViewComparer
             Return 0
         End If
 
-        Dim listView1 As ListViewItem = CType(x, ListViewItem)
-        Dim listView2 As ListViewItem = CType(y, ListViewItem)
+        Dim xItem As ListViewItem = CType(x, ListViewItem)
+        Dim yItem As ListViewItem = CType(y, ListViewItem)
 
         'First we want to check the z order.
-        Dim x_IsDisplayedFirst = Me.mTopImageIndicies.ContainsKey(listView1.ImageIndex)
-        Dim y_IsDisplayedFirst = Me.mTopImageIndicies.ContainsKey(listView2.ImageIndex)
+        Dim x_IsDisplayedFirst = Me.mTopImageIndicies.ContainsKey(xItem.ImageIndex)
+        Dim y_IsDisplayedFirst = Me.mTopImageIndicies.ContainsKey(yItem.ImageIndex)
 
         ' These returns come before the Ascending/Descending step, so pinned items stay on top in
         ' both directions.
@@ -106,8 +106,8 @@ Public Class ListViewComparer
         'Next we order among the superceding image indicies.
         If x_IsDisplayedFirst AndAlso y_IsDisplayedFirst Then
 
-            Dim x_serial_index = Me.mTopImageIndicies(listView1.ImageIndex)
-            Dim y_serial_index = Me.mTopImageIndicies(listView2.ImageIndex)
+            Dim x_serial_index = Me.mTopImageIndicies(xItem.ImageIndex)
+            Dim y_serial_index = Me.mTopImageIndicies(yItem.ImageIndex)
 
             ' A higher dictionary value sorts first. For example, x mapped to 2 and y mapped to 5
             ' gives 5 - 2 = 3, so the result is +1 and y comes before x.
@@ -125,17 +125,17 @@ Public Class ListViewComparer
         ' An item with no subitem at Column sorts before an item that has one, and two such items
         ' are equal. This result skips the Order step.
         Try
-            s = listView1.SubItems(Me.Column).Text
+            s = xItem.SubItems(Me.Column).Text
         Catch
             Try
-                t = listView2.SubItems(Me.Column).Text
+                t = yItem.SubItems(Me.Column).Text
             Catch
                 Return 0
             End Try
             Return -1
         End Try
         Try
-            t = listView2.SubItems(Me.Column).Text
+            t = yItem.SubItems(Me.Column).Text
         Catch
             Return 1
         End Try
