@@ -299,11 +299,11 @@ Partial Public Class TreeListControl
     Private Sub OnColumnWidthChanging(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnWidthChangingEventArgs) Handles Headers.ColumnWidthChanging
         ' This is the proposed total: the current total minus the old width plus the new width. It
         ' is limited in the same way as after the change, but before the drag is applied.
-        Dim temp As Integer = Me.GetColumnHeadersWidth()
-        temp -= Me.Columns(e.ColumnIndex).Width
-        temp += e.NewWidth
-        If temp > Me.Width Then
-            e.NewWidth = Math.Max(0, e.NewWidth - (temp - Me.Width))
+        Dim proposedTotal As Integer = Me.GetColumnHeadersWidth()
+        proposedTotal -= Me.Columns(e.ColumnIndex).Width
+        proposedTotal += e.NewWidth
+        If proposedTotal > Me.Width Then
+            e.NewWidth = Math.Max(0, e.NewWidth - (proposedTotal - Me.Width))
         End If
 
         Me.Redraw()
