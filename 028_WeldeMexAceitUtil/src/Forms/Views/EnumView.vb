@@ -176,26 +176,26 @@ Namespace Forms.Views
       ElseIf Me.mHorizontal Then
         Dim w As Int32 = 0
         For Each value As E In Me.mValues
-          w += View.GetTextWidth(Nothing, Me.GetDisplayText(value), 20)
+          w += View.GetTextWidth(Nothing, Me.GetDisplayText(value), View.OPTIONTEXT_PADDING)
         Next
-        Dim h As Int32 = View.DefaultBottomPadding + Math.IIf(Me.mMode = ModeEnum.Composite, 24, 0)
+        Dim h As Int32 = View.DefaultBottomPadding + Math.IIf(Me.mMode = ModeEnum.Composite, View.LABEL_HEIGHT, 0)
         If Me.mDisplayAs = DisplayAsEnum.RadioButtons Then
-          Return New System.Drawing.Size(w, 24 + h)
+          Return New System.Drawing.Size(w, View.RADIOBUTTON_HEIGHT + h)
         Else 'mCheckBoxes
-          Return New System.Drawing.Size(w, 24 + h)
+          Return New System.Drawing.Size(w, View.CHECKBOX_HEIGHT + h)
         End If
       Else
         Dim w As Int32 = 0
         Dim count As Int32 = 0
         For Each value As E In Me.mValues
-          w = System.Math.Max(w, View.GetTextWidth(Nothing, Me.GetDisplayText(value), 20))
+          w = System.Math.Max(w, View.GetTextWidth(Nothing, Me.GetDisplayText(value), View.OPTIONTEXT_PADDING))
           count += 1
         Next
-        Dim h As Int32 = View.DefaultBottomPadding + Math.IIf(Me.mMode = ModeEnum.Composite, 24, 0)
+        Dim h As Int32 = View.DefaultBottomPadding + Math.IIf(Me.mMode = ModeEnum.Composite, View.LABEL_HEIGHT, 0)
         If Me.mDisplayAs = DisplayAsEnum.RadioButtons Then
-          Return New System.Drawing.Size(w, count * 24 + h)
+          Return New System.Drawing.Size(w, count * View.RADIOBUTTON_HEIGHT + h)
         Else 'mCheckBoxes
-          Return New System.Drawing.Size(w, count * 24 + h)
+          Return New System.Drawing.Size(w, count * View.CHECKBOX_HEIGHT + h)
         End If
       End If
     End Function
@@ -213,7 +213,7 @@ Namespace Forms.Views
           Dim lbl As Label = Me.CreateLabel(Me.mCaption, t)
           t = lbl.Bottom
           ' Items are indented 16 pixels under the caption label.
-          l = l + 16
+          l = l + View.INDENT_PADDING
         End If
 
         ' Holds one control per value, at the same index as in mValues.

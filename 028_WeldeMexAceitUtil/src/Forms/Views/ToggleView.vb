@@ -13,7 +13,7 @@ Namespace Forms.Views
             If mode = View.ModeEnum.Container Then
                 ' The group caption is padding sized from the text rather than the text itself;
                 ' the check box carries the text.
-                Return View.GetTextPadding(Nothing, View.GetTextWidth(Nothing, text, 20))
+                Return View.GetTextPadding(Nothing, View.GetTextWidth(Nothing, text, View.OPTIONTEXT_PADDING))
             ElseIf mode = View.ModeEnum.Composite Then
                 Return String.Empty
             End If
