@@ -90,19 +90,19 @@ Public Class ErrorLogForm
     End Sub
 
     Private Sub OnViewDetails(ByVal sender As Object, ByVal e As EventArgs) Handles DetailsButton.Click, LogView.DoubleClick
-        Dim object1 As Object
+        Dim selectedTag As Object
 
         ' Does nothing when no row, or more than one row, is selected.
         If Me.LogView.SelectedItems.Count = 1 Then
             ' Get the tag for the selected item
-            object1 = Me.LogView.SelectedItems(0).Tag
+            selectedTag = Me.LogView.SelectedItems(0).Tag
 
-            If TypeOf object1 Is LoggedException Then
+            If TypeOf selectedTag Is LoggedException Then
                 ' Got a LoggedException object, which can be any of the following:
                 '   - a ErrorLogForm if it has LogEntryCount > 0
                 '   - a ErrorTraceForm if it has LogEntryCount = 0
                 '   - another ErrorLogForm if LogEntryCount = 1 but it has inner exceptions
-                Dim ex As LoggedException = DirectCast(object1, LoggedException)
+                Dim ex As LoggedException = DirectCast(selectedTag, LoggedException)
                 ' An entry with one log line and inner exceptions opens that inner exception
                 ' directly instead of another list.
                 If ex.LogEntryCount = 0 Then
@@ -117,8 +117,8 @@ Public Class ErrorLogForm
                     logForm = Nothing
                 End If
 
-            ElseIf TypeOf object1 Is System.Exception Then
-                Exception.Display(DirectCast(object1, System.Exception))
+            ElseIf TypeOf selectedTag Is System.Exception Then
+                Exception.Display(DirectCast(selectedTag, System.Exception))
 
             End If
         End If
