@@ -334,14 +334,14 @@ Public Class Array
 
 		Dim remappedValues(0 To indices1.Length - 1, _
 			0 To indices2.Length - 1) As T
-		Dim index1 As Integer, index2 As Integer, index2New As Integer
+		Dim index1 As Integer, sourceRow As Integer, index2New As Integer
 		For index1 = 0 To indices1.Length - 1
 			' Result cell (i, j) is values(indices1(i), indices2(j)): indices1 picks source
 			' rows and indices2 picks source columns.
-			index2 = indices1(index1)
+			sourceRow = indices1(index1)
 			For index2New = 0 To indices2.Length - 1
 				remappedValues(index1, index2New) = _
-					values(index2, indices2(index2New))
+					values(sourceRow, indices2(index2New))
 			Next
 		Next
 		Return remappedValues
