@@ -59,8 +59,8 @@ Public Class Icons
 			Me.iIcon = 0
 			Me.dwAttributes = dwAttributes
 			' Pre-filled with nulls to the fixed lengths the marshaller copies.
-			Me.szDisplayName = New [String](CType(Chr(0), Char), 260)
-			Me.szTypeName = New [String](CType(Chr(0), Char), 80)
+			Me.szDisplayName = New [String](Chr(0), 260)
+			Me.szTypeName = New [String](Chr(0), 80)
 		End Sub
 
 		Public hIcon As IntPtr
