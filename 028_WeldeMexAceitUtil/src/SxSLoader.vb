@@ -93,7 +93,6 @@ Public Module SxSLoader
 
     Log(LOG_UNEVALUATED_ASSEMBLY_PATH, assemblyPath)
 
-    fullPath = BasePath
     ' Path.Combine returns assemblyPath unchanged if it is already rooted.
     fullPath = Path.Combine(BasePath, assemblyPath)
 
