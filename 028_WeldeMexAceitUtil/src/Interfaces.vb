@@ -244,7 +244,7 @@ Public MustInherit Class Component
             .Verb = Strings.IIf(RUNASADMIN, "runas", String.Empty)
             ' The runas verb only takes effect through the shell, so the shell is used only when
             ' elevating. CreateNoWindow applies to the direct launch.
-            .UseShellExecute = Generics.IIf(Of Boolean)(RUNASADMIN, True, False)
+            .UseShellExecute = RUNASADMIN
 
         End With
         Try
