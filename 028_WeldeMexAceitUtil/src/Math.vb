@@ -398,9 +398,7 @@ Public Class Math
                     Dim numX As Integer
 
                     For numX = col To matrixOrder * 2
-                        Dim temp2 As Double
-                        temp2 = working(col - 1, numX - 1) * scale
-                        working(rowX - 1, numX - 1) = working(rowX - 1, numX - 1) - temp2
+                        working(rowX - 1, numX - 1) = working(rowX - 1, numX - 1) - working(col - 1, numX - 1) * scale
 
                     Next numX
 
