@@ -263,7 +263,7 @@ Public Class Matrix(Of T)
             If itemLocation < 0 OrElse itemLocation >= Me.mColumnCount Then
                 Throw New ArgumentOutOfRangeException("ColumnIndex", String.Format("Invalid Column Index ({0})", itemLocation))
             End If
-            If Me.mColumnCount > 1 AndAlso Me.mRowCount > 0 AndAlso Me.mRowCount > 0 AndAlso Me.mColumnCount > 1 Then
+            If Me.mColumnCount > 1 AndAlso Me.mRowCount > 0 Then
                 ReDim result(Me.mColumnCount - 2, Me.mRowCount - 1)
                 Dim j As Integer
                 For j = 0 To Me.mColumnCount - 2
