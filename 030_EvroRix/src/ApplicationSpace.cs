@@ -1083,7 +1083,7 @@ namespace EvroRix
                 }
                 else if (argsNum == 1) // TP.
                 {
-                    string strArg0 = (string)m_applicationCmdArgs[0];
+                    string strArg0 = m_applicationCmdArgs[0];
                     // A TruePlanning launch passes a single argument made of "-p " and a
                     // JSON-encoded AppParameter. The prefix, including its trailing space, must
                     // match exactly and with the same case, or the argument is treated as a plain

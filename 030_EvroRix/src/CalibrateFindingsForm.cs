@@ -1283,7 +1283,7 @@ namespace EvroRix
                 // per row wins, and with an empty map nothing is loaded.
                 foreach (KeyValuePair<string, string> pair in m_rowIdMap)
                 {
-                    if (((string)pair.Value == origRowId) &&
+                    if ((pair.Value == origRowId) &&
                         !m_colToCalibrationContent[colName].DataCalibrationStatus.ContainsKey(pair.Key))
                     {
                         m_colToCalibrationContent[colName].DataCalibrationStatus.Add(pair.Key, calibStatus);

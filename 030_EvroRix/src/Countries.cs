@@ -111,7 +111,7 @@ namespace EvroRix {
         public Country GetCountry(string countryCode) {
             // A null code throws ArgumentNullException; an unknown code returns null.
             if (m_countryCodeDict.ContainsKey(countryCode)) {
-                return (Country)m_countryCodeDict[countryCode];
+                return m_countryCodeDict[countryCode];
             }
             else
                 return null;
@@ -126,7 +126,7 @@ namespace EvroRix {
         public Country GetCountry(int countryId) {
             // An unknown id returns null rather than throwing.
             if (m_countryIdDict.ContainsKey(countryId)) {
-                return (Country)m_countryIdDict[countryId];
+                return m_countryIdDict[countryId];
             }
             else
                 return null;
@@ -151,7 +151,7 @@ namespace EvroRix {
         public Country GetCountryByName(string countryName) {
             // A null name throws ArgumentNullException; an unknown name returns null.
             if (m_countryNameDict.ContainsKey(countryName)) {
-                return (Country)m_countryNameDict[countryName];
+                return m_countryNameDict[countryName];
             } else {
                 return null;
             }

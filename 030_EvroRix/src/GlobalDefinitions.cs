@@ -3263,7 +3263,7 @@ namespace EvroRix
             using (MemoryStream ms = new MemoryStream())
             {
                 chart.SaveImage(ms, ChartImageFormat.Bmp);
-                Clipboard.SetImage((System.Drawing.Image)(new Bitmap(ms)));
+                Clipboard.SetImage(new Bitmap(ms));
             }
         }
 

@@ -703,7 +703,7 @@ namespace EvroRix
                                     // The object Id is read from column 0, so Id must be the first
                                     // column here. A value in that column that is not a GUID
                                     // string makes the Guid constructor throw.
-                                    Guid objectId = new Guid(((object)m_costObjectsWS.Cells[rowIndex, 0].Value).ToString());
+                                    Guid objectId = new Guid(m_costObjectsWS.Cells[rowIndex, 0].Value.ToString());
                                     // Only the first value per object is queued. Entries already
                                     // queued by MergeColumns in the same pass are kept, so merged
                                     // values keep the unit of the column they came from rather
@@ -1400,7 +1400,7 @@ namespace EvroRix
                 {
                     for (int i = 0; i < m_costObjectsWS.Cells.CurrentRegion.ColumnCount; i++)
                     {
-                        if (((object)m_costObjectsWS.Cells[0, i].Value).ToString() == columnName)
+                        if (m_costObjectsWS.Cells[0, i].Value.ToString() == columnName)
                         {
                             m_costObjectsWS.Cells[0, i].EntireColumn.Delete(DeleteShiftDirection.Left);
                             break;
@@ -1516,7 +1516,7 @@ namespace EvroRix
                         // from "Len(T;u2;Input)" into the unit of "Len(T;u1;Input)".
                         UnitConversion newUNC = pair.Value.UNC.Copy();
                         newUNC.Value = rows[i, 0];
-                        Guid objectId = new Guid(((object)m_costObjectsWS.Cells[i + 1, 0].Value).ToString());
+                        Guid objectId = new Guid(m_costObjectsWS.Cells[i + 1, 0].Value.ToString());
                         ApplicationSpace.Workspace.Project.TempNormalizeDict[columnName].Add(objectId, newUNC);
                     }
                 }
@@ -1600,7 +1600,7 @@ namespace EvroRix
                 {
                     if (m_costObjectsWS.Cells[0, i].Value != null)
                     {
-                        m_costObjectsWS.Cells[0, i].Value = ((object)m_costObjectsWS.Cells[0, i].Value).ToString().Trim();
+                        m_costObjectsWS.Cells[0, i].Value = m_costObjectsWS.Cells[0, i].Value.ToString().Trim();
                     }
                 }
             }
@@ -1717,7 +1717,7 @@ namespace EvroRix
                 UnitConversion userValue = pair.Value;
                 //get rowIndex based on objectId
                 int rowIndex = m_IdToRowIndexDict[objectId];
-                string strValue = ((object)m_costObjectsWS.Cells[rowIndex, columnIndex].Value).ToString();
+                string strValue = m_costObjectsWS.Cells[rowIndex, columnIndex].Value.ToString();
                 // Strips a unit suffix written by UpdateDataGrid, so "12.5 (u)" becomes "12.5". A
                 // value that starts with "(" is left unchanged.
                 int bracketIndex = strValue.IndexOf("(");
@@ -2030,7 +2030,7 @@ namespace EvroRix
 
                             // Any earlier suffix is stripped first, so repeated refreshes do not
                             // stack suffixes.
-                            string value = ((object)m_costObjectsWS.Cells[rowIndex, columnIndex].Value).ToString();
+                            string value = m_costObjectsWS.Cells[rowIndex, columnIndex].Value.ToString();
                             int bracketIndex = value.IndexOf("(");
                             if (bracketIndex > 0)
                             {
@@ -2322,7 +2322,7 @@ namespace EvroRix
             GlobalDefinitions.SpreadSheetGearCellInfo cellInfo = new GlobalDefinitions.SpreadSheetGearCellInfo();
             if (m_requiredColumnsDict.ContainsKey(columnHeader.Text.Trim()))
             {
-                if (cell == null || cell.Value == null || ((object)cell.Value).ToString().Trim().Length == 0)
+                if (cell == null || cell.Value == null || cell.Value.ToString().Trim().Length == 0)
                 {
                     cellInfo.ErrorCode = GlobalDefinitions.ValidationErrorCode.MissingRequiredValue;
                     cellInfo.GenerateSuggestedFix();
@@ -2338,7 +2338,7 @@ namespace EvroRix
             }
 
             // Blank cells in optional columns are accepted.
-            if (cell == null || cell.Value == null || ((object)cell.Value).ToString().Trim().Length == 0)
+            if (cell == null || cell.Value == null || cell.Value.ToString().Trim().Length == 0)
             {
                 // don't stop, blank cell validation only needs to be done one time for a column and it is already done.
                 return cellInfo;
@@ -2376,7 +2376,7 @@ namespace EvroRix
                     {
                         cellInfo.UNC.Value = cell.Value;
                         double actualValue = 0.0;
-                        if (!double.TryParse(((object)cell.Value).ToString(), out actualValue) && !GlobalDefinitions.IsTemporalDataString(((object)cell.Value).ToString()))
+                        if (!double.TryParse(cell.Value.ToString(), out actualValue) && !GlobalDefinitions.IsTemporalDataString(cell.Value.ToString()))
                         {
                             cellInfo.UNC.ErrorCode = GlobalDefinitions.DataTypeValidationErrorCode.ValueNotMatchTypeDefinition;
                         }
@@ -2842,7 +2842,7 @@ namespace EvroRix
                         int rowIndex = m_IdToRowIndexDict[objectId];
                         IRange cellRange = m_costObjectsWS.Cells[rowIndex, columnIndex];
 
-                        string originalValueString = ((object)cellRange.Value).ToString();
+                        string originalValueString = cellRange.Value.ToString();
                         // Any suffix from "(" onwards is dropped, including one at position 0,
                         // before the number is read. Example: "12 (u,C in 2020)" becomes "12".
                         int bracketIndex = originalValueString.IndexOf("(");

@@ -1937,7 +1937,7 @@ namespace EvroRix
         {
             // A null active page returns before uniqueName is read.
             if (this.kryptonDockableWorkspace.ActivePage == null) { return; }
-            string uniqueName = (string)this.kryptonDockableWorkspace.ActivePage.UniqueName;            
+            string uniqueName = this.kryptonDockableWorkspace.ActivePage.UniqueName;            
             if (ApplicationSpace.Workspace != null && ApplicationSpace.Workspace.LastHighlightedDGVInControlsDict.ContainsKey(uniqueName))
             {
                 if (uniqueName == "Distribution Finder")

@@ -811,12 +811,12 @@ namespace EvroRix
 
         private void mnuRegressionTableCopy_Click(object sender, EventArgs e)
         {
-            GlobalDefinitions.CopyDataGridViewToClipboard((KryptonDataGridView)kryptonDataGridViewRegressionTable, DataGridViewClipboardCopyMode.EnableWithoutHeaderText);
+            GlobalDefinitions.CopyDataGridViewToClipboard(kryptonDataGridViewRegressionTable, DataGridViewClipboardCopyMode.EnableWithoutHeaderText);
         }
 
         private void mnuRegressionTableCopyWithHeader_Click(object sender, EventArgs e)
         {
-            GlobalDefinitions.CopyDataGridViewToClipboard((KryptonDataGridView)kryptonDataGridViewRegressionTable, DataGridViewClipboardCopyMode.EnableAlwaysIncludeHeaderText);
+            GlobalDefinitions.CopyDataGridViewToClipboard(kryptonDataGridViewRegressionTable, DataGridViewClipboardCopyMode.EnableAlwaysIncludeHeaderText);
         }
 
         /// <summary>
@@ -853,12 +853,12 @@ namespace EvroRix
 
         private void mnuAnovaTableCopy_Click(object sender, EventArgs e)
         {
-            GlobalDefinitions.CopyDataGridViewToClipboard((KryptonDataGridView)kryptonaGridViewAnovaTable, DataGridViewClipboardCopyMode.EnableWithoutHeaderText);
+            GlobalDefinitions.CopyDataGridViewToClipboard(kryptonaGridViewAnovaTable, DataGridViewClipboardCopyMode.EnableWithoutHeaderText);
         }
 
         private void mnuAnovaTableCopyWithHeader_Click(object sender, EventArgs e)
         {
-            GlobalDefinitions.CopyDataGridViewToClipboard((KryptonDataGridView)kryptonaGridViewAnovaTable, DataGridViewClipboardCopyMode.EnableAlwaysIncludeHeaderText);
+            GlobalDefinitions.CopyDataGridViewToClipboard(kryptonaGridViewAnovaTable, DataGridViewClipboardCopyMode.EnableAlwaysIncludeHeaderText);
         }
 
         /// <summary>
@@ -895,12 +895,12 @@ namespace EvroRix
 
         private void mnuCoefficientsTableCopy_Click(object sender, EventArgs e)
         {
-            GlobalDefinitions.CopyDataGridViewToClipboard((KryptonDataGridView)kryptonDataGridViewCoefficientsTable, DataGridViewClipboardCopyMode.EnableWithoutHeaderText);
+            GlobalDefinitions.CopyDataGridViewToClipboard(kryptonDataGridViewCoefficientsTable, DataGridViewClipboardCopyMode.EnableWithoutHeaderText);
         }
 
         private void mnuCoefficientsTableCopyWithHeader_Click(object sender, EventArgs e)
         {
-            GlobalDefinitions.CopyDataGridViewToClipboard((KryptonDataGridView)kryptonDataGridViewCoefficientsTable, DataGridViewClipboardCopyMode.EnableAlwaysIncludeHeaderText);
+            GlobalDefinitions.CopyDataGridViewToClipboard(kryptonDataGridViewCoefficientsTable, DataGridViewClipboardCopyMode.EnableAlwaysIncludeHeaderText);
         }
 
         #endregion Regression Statistics Methods

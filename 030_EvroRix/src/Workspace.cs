@@ -948,9 +948,9 @@ namespace EvroRix
                 OnProjectChanged(this, EventArgs.Empty);
             if (ApplicationSpace.Owner == GlobalDefinitions.ApplicationOwner.EvroRix)
             {
-                FormBorderStyle borderStyle = ((System.Windows.Forms.Form)ApplicationSpace.MainForm).FormBorderStyle;
-                ((System.Windows.Forms.Form)ApplicationSpace.MainForm).FormBorderStyle = FormBorderStyle.None;
-                ((System.Windows.Forms.Form)ApplicationSpace.MainForm).FormBorderStyle = borderStyle;
+                FormBorderStyle borderStyle = ApplicationSpace.MainForm.FormBorderStyle;
+                ApplicationSpace.MainForm.FormBorderStyle = FormBorderStyle.None;
+                ApplicationSpace.MainForm.FormBorderStyle = borderStyle;
             }
         }
 
@@ -2471,7 +2471,7 @@ namespace EvroRix
         {
             if (string.IsNullOrEmpty(columnName) || string.IsNullOrEmpty(nonMangledName) || m_evroRixDBDataTable == null)
                 return;
-            IDictionaryEnumerator idic = (IDictionaryEnumerator)ApplicationSpace.Workspace.Project.CostObjects.GetEnumerator();
+            IDictionaryEnumerator idic = ApplicationSpace.Workspace.Project.CostObjects.GetEnumerator();
             while (idic.MoveNext())
             {
                 CostObject costObject = (CostObject)idic.Value;
