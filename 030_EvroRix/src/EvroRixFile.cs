@@ -532,7 +532,7 @@ namespace EvroRix
                     s = s.Substring(1, s.Length - 2);
                     if (s.Contains(ESCAPED_QUOTE))
                     {
-                        s = s.Replace(ESCAPED_QUOTE, "\"");
+                        s = s.Replace(ESCAPED_QUOTE, QUOTE);
                     }
                 }
                 return s;

@@ -654,14 +654,14 @@ namespace EvroRix
                     // If a text filter already lists "(Empty)", removing that entry is enough to
                     // hide empty rows. When "(Empty)" is the only entry, the filter is left as it
                     // is.
-                    if (childItem.NameList.Contains("(Empty)"))
+                    if (childItem.NameList.Contains(GlobalDefinitions.EmptyValue))
                     {
                         if (childItem.NameList.Count == 1)
                         {
                             return;
                         }
 
-                        childItem.NameList.Remove("(Empty)");
+                        childItem.NameList.Remove(GlobalDefinitions.EmptyValue);
                         GlobalDefinitions.UpdateFilterConditionAndSearch(parentItem, childItem);
                         return;
                     }
