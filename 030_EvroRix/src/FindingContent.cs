@@ -1121,7 +1121,7 @@ namespace EvroRix
             // Existing controls are cleared only once the range has produced a data set.
             m_dataGridViewControlDict.Clear();
 
-            DataTable tmpTmp = ds.Tables[0];
+            DataTable nameValueTable = ds.Tables[0];
             DataGridViewControl c = null;
             DataGridViewControl.SelectedCellClass s = null;
 
@@ -1130,7 +1130,7 @@ namespace EvroRix
             // "SelectedCell.ColumnIndex" completes it, so ToExcelWorksheet must keep writing each
             // RowIndex row before its ColumnIndex row. "Control.Type" rows have no branch and are
             // skipped.
-            foreach (DataRow r in tmpTmp.Rows)
+            foreach (DataRow r in nameValueTable.Rows)
             {
                 String name = r["Name"].ToString();
                 Object value = r["Value"];
@@ -1204,11 +1204,11 @@ namespace EvroRix
 
             m_dataGridViewControlDict.Clear();
 
-            DataTable tmpTmp = ds.Tables[0];
+            DataTable nameValueTable = ds.Tables[0];
             DataGridViewControl c = null;
             DataGridViewControl.SelectedCellClass s = null;
 
-            foreach (DataRow r in tmpTmp.Rows)
+            foreach (DataRow r in nameValueTable.Rows)
             {
                 String name = r["Name"].ToString();
                 Object value = r["Value"];

@@ -304,9 +304,9 @@ namespace EvroRix
 				// children of the temp tree's first root are carried over, never that root itself.
 				if (m_costObjectIdTree.Nodes.Count == 0)	// the tree is empty
 				{
-					TreeNode ziroNode = new TreeNode();
-					ziroNode.Text = Guid.NewGuid().ToString();
-					m_costObjectIdTree.Nodes.Add(ziroNode);
+					TreeNode rootNode = new TreeNode();
+					rootNode.Text = Guid.NewGuid().ToString();
+					m_costObjectIdTree.Nodes.Add(rootNode);
 				}
 
 				foreach (TreeNode node in m_tempCostObjectIdTree.Nodes[0].Nodes)
