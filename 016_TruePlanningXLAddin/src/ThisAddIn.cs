@@ -32,7 +32,7 @@ namespace TruePlanningXLAddin
     [EditorBrowsable(EditorBrowsableState.Never)]
     [DebuggerNonUserCode]
     public ThisAddIn(Microsoft.Office.Tools.Excel.ApplicationFactory factory, IServiceProvider serviceProvider)
-      : base((Factory) factory, serviceProvider, "AddIn", "ThisAddIn")
+      : base(factory, serviceProvider, "AddIn", "ThisAddIn")
     {
       Globals.Factory = factory;
     }
@@ -220,7 +220,7 @@ namespace TruePlanningXLAddin
           this.myMainVM = this.myEngine.GetMainVM();
         this.myTpXlApi = new TPXLApi(this.myMainVM, this.myEngine);
       }
-      return (object) this.myTpXlApi;
+      return this.myTpXlApi;
     }
 
     private void InternalStartup()
@@ -257,7 +257,7 @@ namespace TruePlanningXLAddin
       if (this.DataHost == null)
         return;
       if (this.DataHost.IsCacheInitialized)
-        this.DataHost.FillCachedData((object) this);
+        this.DataHost.FillCachedData(this);
     }
 
     [EditorBrowsable(EditorBrowsableState.Never)]
@@ -265,8 +265,8 @@ namespace TruePlanningXLAddin
     [DebuggerNonUserCode]
     private void InitializeControls()
     {
-      this.CustomTaskPanes = Globals.Factory.CreateCustomTaskPaneCollection((IServiceProvider) null, (IHostItemProvider) null, "CustomTaskPanes", "CustomTaskPanes", (object) this);
-      this.VstoSmartTags = Globals.Factory.CreateSmartTagCollection((IServiceProvider) null, (IHostItemProvider) null, "VstoSmartTags", "VstoSmartTags", (object) this);
+      this.CustomTaskPanes = Globals.Factory.CreateCustomTaskPaneCollection(null, null, "CustomTaskPanes", "CustomTaskPanes", this);
+      this.VstoSmartTags = Globals.Factory.CreateSmartTagCollection(null, null, "VstoSmartTags", "VstoSmartTags", this);
     }
 
     [GeneratedCode("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "15.0.0.0")]
@@ -294,28 +294,28 @@ namespace TruePlanningXLAddin
     [DebuggerNonUserCode]
     private void StartCaching(string MemberName)
     {
-      this.DataHost.StartCaching((object) this, MemberName);
+      this.DataHost.StartCaching(this, MemberName);
     }
 
     [EditorBrowsable(EditorBrowsableState.Advanced)]
     [DebuggerNonUserCode]
     private void StopCaching(string MemberName)
     {
-      this.DataHost.StopCaching((object) this, MemberName);
+      this.DataHost.StopCaching(this, MemberName);
     }
 
     [DebuggerNonUserCode]
     [EditorBrowsable(EditorBrowsableState.Advanced)]
     private bool IsCached(string MemberName)
     {
-      return this.DataHost.IsCached((object) this, MemberName);
+      return this.DataHost.IsCached(this, MemberName);
     }
 
     [DebuggerNonUserCode]
     [EditorBrowsable(EditorBrowsableState.Advanced)]
     private bool NeedsFill(string MemberName)
     {
-      return this.DataHost.NeedsFill((object) this, MemberName);
+      return this.DataHost.NeedsFill(this, MemberName);
     }
 
     [DebuggerNonUserCode]

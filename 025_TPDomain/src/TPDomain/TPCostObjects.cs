@@ -226,7 +226,7 @@ namespace TPDomain
 					int dist = this.myCO.Order - kvp.Value;
 					if (dist < closestDistance)
 					{
-						closestCO = (int)kvp.Value;
+						closestCO = kvp.Value;
 						closestDistance = dist;
 					}
 				}

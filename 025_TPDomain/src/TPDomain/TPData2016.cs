@@ -317,7 +317,7 @@ namespace TPDomain
                         {
                             TPInputDef tpinput = new TPInputDef();
                             tpinput.Name = input.Definition.Name;
-                            tpinput.isSpread = (bool)input.Definition.IsTemporal;
+                            tpinput.isSpread = input.Definition.IsTemporal;
                             if (InputsAdded.Keys.Contains(tpinput.Name))
                             {
                                 tpinput.ColId = InputsAdded[tpinput.Name];
@@ -343,7 +343,7 @@ namespace TPDomain
                                     unitInputName += input.Definition.DataType.ToString() + " Unit";
 
                                 tpUnitinput.Name = unitInputName;
-                                tpUnitinput.isSpread = (bool)input.Definition.IsTemporal;
+                                tpUnitinput.isSpread = input.Definition.IsTemporal;
                                 if (InputsAdded.Keys.Contains(tpUnitinput.Name))
                                 {
                                     tpUnitinput.ColId = InputsAdded[unitInputName];
@@ -396,7 +396,7 @@ namespace TPDomain
                     {
                         TPInputDef tpinput = new TPInputDef();
                         tpinput.Name = input.Definition.Name;
-                        tpinput.isSpread = (bool)input.Definition.IsTemporal;
+                        tpinput.isSpread = input.Definition.IsTemporal;
                         if (InputsAdded.Keys.Contains(tpinput.Name))
                         {
                             tpinput.ColId = InputsAdded[tpinput.Name];
@@ -420,7 +420,7 @@ namespace TPDomain
                                 unitInputName += input.Definition.DataType.ToString() + " Unit";
 
                             tpUnitinput.Name = unitInputName;
-                            tpUnitinput.isSpread = (bool)input.Definition.IsTemporal;
+                            tpUnitinput.isSpread = input.Definition.IsTemporal;
                             if (InputsAdded.Keys.Contains(tpUnitinput.Name))
                             {
                                 tpUnitinput.ColId = InputsAdded[tpUnitinput.Name];
@@ -473,8 +473,8 @@ namespace TPDomain
                     tpact.Name = act.Name;
                     tpact.DefinitionName = act.Definition.Name;
                     tpact.InternalName = act.Definition.InternalName;
-                    tpact.StartDate = (DateTime)act.StartDate;
-                    tpact.EndDate = (DateTime)act.EndDate;
+                    tpact.StartDate = act.StartDate;
+                    tpact.EndDate = act.EndDate;
                     tpco.AddActivity(tpact);
                 }
                 SortedDictionary<string, string> MetricsSD = new SortedDictionary<string, string>();
@@ -547,8 +547,8 @@ namespace TPDomain
                     tpact.Name = act.Name;
                     tpact.DefinitionName = act.Definition.Name;
                     tpact.InternalName = act.Definition.InternalName;
-                    tpact.StartDate = (DateTime)act.StartDate;
-                    tpact.EndDate = (DateTime)act.EndDate;
+                    tpact.StartDate = act.StartDate;
+                    tpact.EndDate = act.EndDate;
                     tpco.AddActivity(tpact);
                 }
 
@@ -586,7 +586,7 @@ namespace TPDomain
             foreach (string inputName in cList.GetInputsForCatalog(co.Definition.Name))
             {
                 Input input = co.Inputs.ItemByName(inputName);
-                if (!(bool)input.Definition.IsTemporal)
+                if (!input.Definition.IsTemporal)
                 {
                     int colid = cList.GetColIdForInput(node.CODefName, input.Definition.Name);
                     if (colid > 0)
@@ -1369,7 +1369,7 @@ namespace TPDomain
                 TPInputDef tpInputVal = new TPInputDef();
                 tpInputVal.Name = sysDefVal.Name;
                 tpInputVal.InternalName = sysDefVal.InternalName;
-                tpInputVal.isSpread = (bool)sysDefVal.IsTemporal;
+                tpInputVal.isSpread = sysDefVal.IsTemporal;
                 if (tpInputVal.isSpread)
                 {
                     if (sysDefVal.SpreadType == SpreadTypes.Cumulative)
@@ -2676,8 +2676,8 @@ namespace TPDomain
                 tpAct.InternalName = act.Definition.InternalName;
                 tpAct.COId = new Guid(local.Id);
                 tpAct.ActId = new Guid(act.Id);
-                tpAct.StartDate = (DateTime)act.CalculatedStartDate;
-                tpAct.EndDate = (DateTime)act.CalculatedEndDate;
+                tpAct.StartDate = act.CalculatedStartDate;
+                tpAct.EndDate = act.CalculatedEndDate;
                 tpAct.Type = SetActivityType(act.Definition);
                 tpAct.Order = actOrder;
                 actOrder++;

@@ -1021,7 +1021,7 @@ namespace TPDomain
                 {
                     try
                     {
-                        string nextIpVal = GetStr((string)curIp.Note);
+                        string nextIpVal = GetStr(curIp.Note);
                         inputVals.Add(ipCol, nextIpVal);
                     }
                     catch (Exception ipexp)

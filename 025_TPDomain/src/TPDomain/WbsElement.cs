@@ -636,7 +636,7 @@ namespace TPDomain {
                 col = 3;
                 List<double> copyOfValues = res.Value.ToList();
                 for(int i = 0; i < copyOfValues.Count(); i++) {
-                    values[curRow, col + i] = (object)copyOfValues[i];
+                    values[curRow, col + i] = copyOfValues[i];
                     totalCost += copyOfValues[i];
                 }
                 values[curRow, 1] = totalCost;
@@ -744,7 +744,7 @@ namespace TPDomain {
                 col = 3;
                 List<double> copyOfValues = res.Value.ToList();
                 for (int i = 0; i < copyOfValues.Count(); i++) {
-                    values[curRow, col + i] = (object)copyOfValues[i];
+                    values[curRow, col + i] = copyOfValues[i];
                     totalCost += copyOfValues[i];
                 }
                 values[curRow, 1] = totalCost;
@@ -984,7 +984,7 @@ namespace TPDomain {
                 col = 3;
                 List<double> copyOfValues = res.Value.ToList();
                 for (int i = 0; i < copyOfValues.Count(); i++) {
-                    values[curRow, col + i] = (object)copyOfValues[i];
+                    values[curRow, col + i] = copyOfValues[i];
                     totalCost += copyOfValues[i];
                 }
                 values[curRow, 1] = totalCost;
