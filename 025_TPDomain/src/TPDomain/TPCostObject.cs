@@ -705,8 +705,7 @@ namespace TPDomain
         /// </summary>
         public int FullChildCount()
         {
-            int cnt = myActs.Sum(z => z.GetResCount());
-            return cnt;
+            return myActs.Sum(z => z.GetResCount());
         }
 
         /// <summary>
@@ -732,8 +731,7 @@ namespace TPDomain
                     rcnt++;
                 }
             }
-            Tuple<object[,], int, int> data = new Tuple<object[,], int, int>(retVal, rows, cols);
-            return data;
+            return new Tuple<object[,], int, int>(retVal, rows, cols);
         }
 
         /// <summary>
@@ -789,8 +787,7 @@ namespace TPDomain
                 }
             }
 
-            Tuple<string, string> returnVals = new Tuple<string, string>(uniqueID, formula);
-            return returnVals;
+            return new Tuple<string, string>(uniqueID, formula);
         }
 
         /// <summary>

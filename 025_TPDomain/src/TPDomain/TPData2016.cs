@@ -1271,8 +1271,7 @@ namespace TPDomain
                 }
                 moneyFSDict.Add(year, manSum);
             }
-            List<SortedDictionary<int, double>> tmpRet = new List<SortedDictionary<int, double>>() { retDict, retFSDict, moneyDict, moneyFSDict };
-            return tmpRet;
+            return new List<SortedDictionary<int, double>>() { retDict, retFSDict, moneyDict, moneyFSDict };
         }
 
         /// <summary>

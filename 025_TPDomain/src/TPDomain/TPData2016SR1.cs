@@ -97,8 +97,7 @@ namespace TPDomain
         /// <returns>DataTable</returns>
         public DataTable GetProjectList()
         {
-            DataTable dt = null;
-            return dt;
+            return null;
         }
 
         private void GetTPSession()

@@ -2998,8 +2998,7 @@ namespace TPDomain
         {
             // double.ToString uses the current culture, the same culture Double.TryParse uses when
             // values are read back.
-            string returnStr = val.ToString();
-            return returnStr;
+            return val.ToString();
         }
         private string GetStr(string val)
         {
@@ -3011,13 +3010,11 @@ namespace TPDomain
         }
         private string GetStr(int val)
         {
-            string returnStr = val.ToString();
-            return returnStr;
+            return val.ToString();
         }
         private string GetStr(decimal val)
         {
-            string returnStr = val.ToString();
-            return returnStr;
+            return val.ToString();
         }
         /// <summary>
         /// Database nulls are written as empty cells.
