@@ -132,21 +132,21 @@ namespace TruePlanningXLAddin
 
     private void ThisAddIn_SheetChange(object sender, Microsoft.Office.Interop.Excel.Range target)
     {
-      bool flag = false;
-      string str = "";
-      int length = 0;
+      bool isCalcOrNotesSheet = false;
+      string sheetId = "";
+      int cellCount = 0;
       if (Globals.ThisAddIn.Application.ActiveSheet.Cells[1, 1].Value != null)
       {
-        str = Globals.ThisAddIn.Application.ActiveSheet.Cells[1, 1].Value.ToString();
-        if (str == "Calculator" || str == "TPXL - Notes")
-          flag = true;
+        sheetId = Globals.ThisAddIn.Application.ActiveSheet.Cells[1, 1].Value.ToString();
+        if (sheetId == "Calculator" || sheetId == "TPXL - Notes")
+          isCalcOrNotesSheet = true;
       }
-      if (flag && target != null && target.Count < 1000000)
-        length = target.Count;
-      object[,] values = new object[Math.Min(length, 1), Math.Min(length, 1)];
-      if (length > 1)
+      if (isCalcOrNotesSheet && target != null && target.Count < 1000000)
+        cellCount = target.Count;
+      object[,] values = new object[Math.Min(cellCount, 1), Math.Min(cellCount, 1)];
+      if (cellCount > 1)
         values = target.Value2;
-      this.myMainVM.ExcelSheetChanged(Globals.ThisAddIn.Application.ActiveSheet.Name, target.Row, target.Column, values, str);
+      this.myMainVM.ExcelSheetChanged(Globals.ThisAddIn.Application.ActiveSheet.Name, target.Row, target.Column, values, sheetId);
     }
 
     private void EnableButtons(bool enabled)
