@@ -118,8 +118,8 @@ namespace TPMidShared
        public const string TPGridOptionFeatureProjectTokenForFavorites = "projectToken"; //need to separate the feature for favorites, used by UI
        public const string TPGridOptionFeatureProjectElementToken = "ProjectElementToken";
        public const string TPGridOptionApplicationSpaceToken = "ApplicationSpaceToken";
-       public const string TPGirdOptionGridName = "GridName";
-       public const string TPGirdOptionName = "Name";
+       public const string TPGridOptionGridName = "GridName";
+       public const string TPGridOptionName = "Name";
        public const string TPGridOptionGridNameValue = "Value";
        public const string TPGridOptionGridNameUnit = "Units";
        public const string TPGridOptionGridNameOptimistic = "Optimistic";

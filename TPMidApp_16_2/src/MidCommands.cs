@@ -40,7 +40,7 @@ namespace TPMidApp_16_2
                     return ElementGrid(engine, data, Constants.TPGridTypeMCOptimizer, null, new Dictionary<string, string>());
                 case Constants.CmdGetReportData:
                     return ElementGrid(engine, new[] { data[0], data[2] }, Constants.TPGridTypeReports, Constants.TPGridOptionFeatureProjectTokenForFavorites,
-                        new Dictionary<string, string> { [Constants.TPGirdOptionName] = data[1] });
+                        new Dictionary<string, string> { [Constants.TPGridOptionName] = data[1] });
                 case Constants.CmdGetCalcInputDefinitionData:
                     return CalculatorInputs(data[0].Split('.'));
                 case Constants.CmdSaveAsProject:
