@@ -5,7 +5,7 @@ namespace WeldeMex.Aceit.AceEngine
     using System.Runtime.InteropServices;
     using WeldeMex.Aceit.Packager;
 
-    public partial class RiskSpecificationCollection : RiskSpecificationBase2, IDisposable, ICollection
+    public partial class RiskSpecificationCollection : RiskSpecificationCollectionBase, IDisposable, ICollection
     {
         private bool m_IsPersonal;
         private unsafe TRiskSpecList* m_Specs;

@@ -1,6 +1,6 @@
 namespace WeldeMex.Aceit.AceEngine
 {
-    public class RiskSpecificationBase2
+    public class RiskSpecificationCollectionBase
     {
         /// <summary>
         /// A raw native handle; the garbage collector neither tracks nor frees what it points to.
