@@ -25,7 +25,7 @@ internal partial class InflateDelegate
         // new string(sbyte*) reads up to the first null byte using the default ANSI code page, so
         // the term must be null-terminated.
         Appropriation appropriation = this.m_Cache.FindAppropriation(new string(term), true);
-        return ((appropriation == null) ? 0.0 : ((double) appropriation.Code));
+        return ((appropriation == null) ? 0.0 : appropriation.Code);
     }
 
     /// <summary>

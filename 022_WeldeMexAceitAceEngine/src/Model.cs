@@ -37,7 +37,7 @@ namespace WeldeMex.Aceit.AceEngine
             Model.CaseUpdateEventHandler handler = this.CaseUpdate;
             if (handler != null)
             {
-                handler((object) this, e);
+                handler(this, e);
             }
             return true;
         }

@@ -114,7 +114,7 @@ namespace EMViewerLib.DAL
 				return;
 
 			// Missing.Value fills the optional COM parameters that are not supplied.
-			_tpProj = _tpApp.OpenProject(td.FileName, (System.Reflection.Missing)System.Reflection.Missing.Value, (System.Reflection.Missing)System.Reflection.Missing.Value);
+			_tpProj = _tpApp.OpenProject(td.FileName, System.Reflection.Missing.Value, System.Reflection.Missing.Value);
 			_tpProj.Calculate();
 		}
 

@@ -402,7 +402,7 @@ namespace EMViewerLib.DAL
             // for the same cost object collapse into one. EstCost is the project total and is the
             // same on every row.
             var cosColumns = (from cod in dtCOTree.AsEnumerable()
-                              orderby (Int32)cod.Field<int>("COOrder")
+                              orderby cod.Field<int>("COOrder")
                               select new { Id = cod.Field<System.Guid>("CostObjectId"), Name = cod.Field<string>("COName"), DefName = cod.Field<string>("CODefName"), IntName = cod.Field<string>("COIntName"), Order = cod.Field<int>("COOrder"), Indent = cod.Field<int>("COIndent"), EstCost = cod.Field<double>("EstCost") }).Distinct();
 
             // With no cost objects, pbsTreeList is left as it was.
@@ -457,7 +457,7 @@ namespace EMViewerLib.DAL
 
                     var cosInputs = (from cod in dtInputData.AsEnumerable()
                                      where cod.Field<System.Guid>("COId") == myCostObject.Id
-                                     orderby (Int32)cod.Field<int>("DisplayOrder")
+                                     orderby cod.Field<int>("DisplayOrder")
                                      select new { Name = cod.Field<string>("Name"), Id = cod.Field<System.Guid>("Id"), Note = cod.Field<string>("Notes"), Value = cod.Field<string>("Value"), Units = cod.Field<string>("Units"), DataType = cod.Field<string>("DataType") });
 
                     List<PBSTreeInput> inputsInnerList = new List<PBSTreeInput>();
@@ -481,7 +481,7 @@ namespace EMViewerLib.DAL
 
                     var cosMetrics = (from cod in dtMetricData.AsEnumerable()
                                       where cod.Field<System.Guid>("COId") == myCostObject.Id
-                                      orderby (Int32)cod.Field<int>("DisplayOrder")
+                                      orderby cod.Field<int>("DisplayOrder")
                                       select new { Name = cod.Field<string>("Name"), Id = cod.Field<System.Guid>("Id"), Value = cod.Field<string>("Value"), Units = cod.Field<string>("Units"), DataType = cod.Field<string>("DataType") });
 
                     List<PBSTreeMetric> metricsInnerList = new List<PBSTreeMetric>();
@@ -509,7 +509,7 @@ namespace EMViewerLib.DAL
                 // each activity's resources together.
                 var cosActivity = (from cod in dtCOData.AsEnumerable()
                                    where cod.Field<System.Guid>("CostObjectId") == myCostObject.Id
-                                   orderby (Int32)cod.Field<int>("ActOrder"), (Int32)cod.Field<int>("ResOrder")
+                                   orderby cod.Field<int>("ActOrder"), cod.Field<int>("ResOrder")
                                    select new { ActId = cod.Field<System.Guid>("Actid"),
                                        ActName = cod.Field<string>("ActName"),
                                        ActDefName = cod.Field<string>("ActDefName"), 

@@ -128,11 +128,11 @@ namespace EMViewerLib.Domain
 
         public uint ScrollRow { get; private set; }
         public uint ScrollColumn { get; private set; }
-        public WbsTreeBase WbsTree { get { return _wbsTreeNode as WbsTreeBase; } }
-        public GCOTreeCostObject GCOTree { get { return _gcoTreeNode as GCOTreeCostObject; } }
+        public WbsTreeBase WbsTree { get { return _wbsTreeNode; } }
+        public GCOTreeCostObject GCOTree { get { return _gcoTreeNode; } }
         public PBSTreeBase GetPbsTreeBase()
         {
-            return _pbsTreeNode as PBSTreeBase;
+            return _pbsTreeNode;
         }
         public bool IsProjectOpen() { return projectOpenFlag; }
         public void SetProjectOpen(bool isOpen) { projectOpenFlag = isOpen; }
