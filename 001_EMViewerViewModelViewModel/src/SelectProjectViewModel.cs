@@ -36,8 +36,7 @@ namespace EMViewerViewModel.ViewModel
         public SelectProjectViewModel(MainWindowViewModel mainWinVM)
         {
             currentSelectedFile = String.Empty;
-            string s0 = "Start " + this.ToString() + ":ctor";
-            mainWinVM.LogMessage(s0);
+            mainWinVM.LogMessage("Start " + this.ToString() + ":ctor");
 
             _isBusy = false;
             myMainWindow = mainWinVM;

@@ -396,8 +396,7 @@ namespace GalvaNo
         //For temporary suggest searchs:
         private List<string> GetSuggestSearchCateoryList(List<Template> templates)
         {
-            List<string> suggestedSearchCateoryList = new List<string>() { "Aircraft", "Unmanned Air Vehicles", "Ships and Maritime", "Electronics", "Surface Vehicles" };
-            return suggestedSearchCateoryList;
+            return new List<string>() { "Aircraft", "Unmanned Air Vehicles", "Ships and Maritime", "Electronics", "Surface Vehicles" };
         }
      
          private void FillSuggestSeachButtons()

@@ -47,8 +47,7 @@ namespace TrueConverter
         public string GetSelectedWbsName(List<string> names)
         {
             GetWbsNamesDelegate d = new GetWbsNamesDelegate(myMW.GetWbsNames);
-            string result = (string)myMW.Dispatcher.Invoke(d, System.Windows.Threading.DispatcherPriority.Normal, new object[] { names});
-            return result;
+            return (string)myMW.Dispatcher.Invoke(d, System.Windows.Threading.DispatcherPriority.Normal, new object[] { names});
         }
 
         public delegate Tuple<object[,], int, int> GetUpdatedUniqueIdsDelegate(Tuple<object[,], int, int> inT);
@@ -56,8 +55,7 @@ namespace TrueConverter
         {
             GetUpdatedUniqueIdsDelegate d = new GetUpdatedUniqueIdsDelegate(myMW.GetUpdatedUniqueIds);
             // Null when the unique id dialog is closed without OK.
-            Tuple<object[,], int, int> result = (Tuple<object[,], int, int>)myMW.Dispatcher.Invoke(d, System.Windows.Threading.DispatcherPriority.Normal, new object[] { inT });
-            return result;
+            return (Tuple<object[,], int, int>)myMW.Dispatcher.Invoke(d, System.Windows.Threading.DispatcherPriority.Normal, new object[] { inT });
         }
         public void DisplayMsg(string msg)
         {

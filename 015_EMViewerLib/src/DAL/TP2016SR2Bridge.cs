@@ -1328,8 +1328,7 @@ namespace EMViewerLib.DAL
 
             }
             // The connection string reaches the log only through MaskPassword.
-            string tmp = string.Format("Connection Name: {0}, Server: {1}, dbName: {2}, Full string: {3}", ConnectionName, server, database, MaskPassword(conStr));
-            log.AddMessage(tmp);
+            log.AddMessage(string.Format("Connection Name: {0}, Server: {1}, dbName: {2}, Full string: {3}", ConnectionName, server, database, MaskPassword(conStr)));
             return conStr;
 
         }

@@ -2979,8 +2979,7 @@ namespace EMViewerLib.Domain
             RegistryKey software = Registry.CurrentUser.OpenSubKey(connectionsPath);
             if (software == null) return "NOTFOUND";
             // "NOTFOUND" is returned when the version has no default connection value.
-            string retString = software.GetValue("DefaultConnectionName", "NOTFOUND").ToString();
-            return retString;
+            return software.GetValue("DefaultConnectionName", "NOTFOUND").ToString();
 
         }
 
