@@ -66,14 +66,14 @@ namespace EMViewerViewModel.ViewModel
                 // Uses an icon named after the internal name when that file is listed, otherwise
                 // the folder icon. For example, "X" gives Images\X_Small.png if X_Small.png is
                 // listed, else Images\Folder.png.
-                string tmp = _node.InternalName + "_Small.png";
-                if (!_fileNames.Contains(tmp))
+                string imageName = _node.InternalName + "_Small.png";
+                if (!_fileNames.Contains(imageName))
                 {
-                    tmp = "Folder.png";
+                    imageName = "Folder.png";
                 }
                 // folder manipulation - move path
-                tmp = @"Images\" + tmp;
-                return tmp; 
+                imageName = @"Images\" + imageName;
+                return imageName; 
             }
         }
 

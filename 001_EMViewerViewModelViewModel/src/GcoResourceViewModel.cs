@@ -56,16 +56,16 @@ namespace EMViewerViewModel.ViewModel
             get
             {
                 // Any type other than Labor, Material or Expense gets an empty image name.
-                string tmp = string.Empty;
+                string imageName = string.Empty;
 
                 if (_res.Type == GCOTreeResource.ResourceType.Labor)
-                { tmp = "Images\\LaborResource.png"; }
+                { imageName = "Images\\LaborResource.png"; }
                 else if (_res.Type == GCOTreeResource.ResourceType.Material)
-                { tmp = "Images\\MaterialResource.png"; }
+                { imageName = "Images\\MaterialResource.png"; }
 
                 else if (_res.Type == GCOTreeResource.ResourceType.Expense)
-                { tmp = "Images\\Other Cost_Small.png"; }
-                return tmp;
+                { imageName = "Images\\Other Cost_Small.png"; }
+                return imageName;
             }
         }
 

@@ -805,12 +805,12 @@ namespace TrueViewerLib
                 {
                     if (inputColumnHeaders[i1, 0] != null)
                     {
-                        string tmp = inputColumnHeaders[i1, 0].ToString();
+                        string header = inputColumnHeaders[i1, 0].ToString();
                         // Every input header is tagged as text here, and the header pass in the
                         // findings builders retypes it later. The ";Input)" tag is how template
                         // headers are routed back to this engine.
-                        tmp = $"{tmp} (Text;;Input)";
-                        inputColumnHeaders[i1, 0] = tmp;
+                        header = $"{header} (Text;;Input)";
+                        inputColumnHeaders[i1, 0] = header;
                     }
                 }
 
@@ -1020,11 +1020,11 @@ namespace TrueViewerLib
                 {
                     if (metricColumnHeaders[i1, 0] != null)
                     {
-                        string tmp = metricColumnHeaders[i1, 0].ToString();
+                        string header = metricColumnHeaders[i1, 0].ToString();
                         // The ";Metric)" tag routes template headers back to the metric engine in
                         // GetMetriNamesFromTFHeaders.
-                        tmp = $"{tmp} (Text;;Metric)";
-                        metricColumnHeaders[i1, 0] = tmp;
+                        header = $"{header} (Text;;Metric)";
+                        metricColumnHeaders[i1, 0] = header;
                     }
                 }
 
@@ -1367,12 +1367,12 @@ namespace TrueViewerLib
             }
             if (tpProj == null)
             {
-                foreach (TruePlanningApi_16_2.Project tmp in tpSes.Projects)
+                foreach (TruePlanningApi_16_2.Project project in tpSes.Projects)
                 {
-                    if (tmp.Name == pName)
+                    if (project.Name == pName)
                     {
                         LogMsg(String.Format("Project {0} found, about to open", pName));
-                        tpProj = tmp;
+                        tpProj = project;
                         tpProj.Open();
                         ProjectOpen = true;
                         LogMsg(String.Format("Project {0} open", pName));
@@ -1715,11 +1715,11 @@ namespace TrueViewerLib
                 {
                     if (attrColumnHeaders[i1, 0] != null)
                     {
-                        string tmp = attrColumnHeaders[i1, 0].ToString();
+                        string header = attrColumnHeaders[i1, 0].ToString();
                         // Attribute headers carry no ";;" tag, so the numeric header pass never
                         // retypes them and the template parser classes them as attributes.
-                        tmp = $"{tmp} (Text)";
-                        attrColumnHeaders[i1, 0] = tmp;
+                        header = $"{header} (Text)";
+                        attrColumnHeaders[i1, 0] = header;
                     }
                 }
                 object[,] values = tpInpDS.GetGrid(0);

@@ -45,15 +45,15 @@ namespace TrueViewerDomain
                 }
                 else
                 {
-                    PbsElement tmp = q.First();
-                    if (tmp == null)
+                    PbsElement element = q.First();
+                    if (element == null)
                     {
                         throw new Exception(string.Format("BuildTree unable to cast PbsElement for order number: {0}", currentJ + 1));
                     }
 
-                    if (tmp.isParent)
+                    if (element.isParent)
                     {
-                        newbie = new PbsTreeNode(tmp);
+                        newbie = new PbsTreeNode(element);
                         // For example, with orders 1 (indent 2), 2 (indent 4) and 3 (indent 2),
                         // node 1 consumes 2 and returns 2, so this node continues with 3.
                         currentJ = ((PbsTreeNode)newbie).BuildTree(pbsList);
@@ -61,7 +61,7 @@ namespace TrueViewerDomain
                     }
                     else
                     {
-                        newbie = new PbsTreeLeaf(tmp);
+                        newbie = new PbsTreeLeaf(element);
                         children.Add(newbie);
                         currentJ = currentJ + 1;
                     }

@@ -267,10 +267,10 @@ namespace EMViewerLib.DAL
 
         public string GetOpenProjectName()
         {
-            string tmp = string.Empty;
+            string projectName = string.Empty;
             if (_tpProj != null)
-               tmp = _tpProj.Name;
-            return tmp;
+               projectName = _tpProj.Name;
+            return projectName;
         }
 
         /// <summary>
@@ -362,12 +362,12 @@ namespace EMViewerLib.DAL
 		/// </summary>
 		public string GetFirstConnectionName()
 		{
-			string tmp = string.Empty;
+			string connectionName = string.Empty;
 			if (_tpApp != null)
 			{
-				tmp = _tpApp.Connections[0].Name;
+				connectionName = _tpApp.Connections[0].Name;
 			}
-			return tmp;
+			return connectionName;
 		}
 
         public void FillPbsTreeListFromDB(ref PBSTreeList pbsTreeList, LifeCylcleList lcList)
