@@ -501,7 +501,7 @@ namespace SSDSAddIn
 
       // Only the first 100 rows below the header are searched for the first WBS entry. Anything
       // starting later is treated as no data.
-      for (int i = 11; i < 111; i++)
+      for (int i = Constants.XL_FIRST_POSSIBLE_CO_ROW; i < 111; i++)
       {
         if (thisWS.Cells[i, 1].value2 != null)
         {
@@ -517,7 +517,7 @@ namespace SSDSAddIn
     {
       int startRow = 0;
 
-      for (int i = 21; i < 121; i++)
+      for (int i = Constants.XL_FIRST_POSSIBLE_CO_ROW_SOFTWARE; i < 121; i++)
       {
         if (thisWS.Cells[i, 2].value2 != null)
         {
