@@ -340,7 +340,7 @@ Public Class Files
 
    '######################################################################################################################################
    Public Shared Function BrowseForFile(ByVal title As String, ByVal filter As String) As String
-      Dim dialog As New OpenFileDialog()
+      Using dialog As New OpenFileDialog()
       dialog.Title = title
       dialog.Filter = filter
 
@@ -348,11 +348,12 @@ Public Class Files
       If dialog.ShowDialog() = DialogResult.OK Then
          Return dialog.FileName
       End If
+      End Using
    End Function
 
 
    Public Shared Function BrowseForFiles(ByVal title As String, ByVal filter As String) As String()
-      Dim dialog As New OpenFileDialog()
+      Using dialog As New OpenFileDialog()
       dialog.Title = title
       dialog.Filter = filter
       dialog.Multiselect = True
@@ -360,6 +361,7 @@ Public Class Files
       If dialog.ShowDialog() = DialogResult.OK Then
          Return dialog.FileNames
       End If
+      End Using
    End Function
 
 
