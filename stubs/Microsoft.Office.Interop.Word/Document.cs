@@ -21,7 +21,7 @@ namespace Microsoft.Office.Interop.Word
 
         public string Name => "Microsoft Word";
         public Documents Documents => documents;
-        public Window ActiveWindow => ((DocumentClass)documents.List.LastOrDefault())?.Window;
+        public Window ActiveWindow => documents.List.LastOrDefault()?.Window;
         public bool Visible { get; set; }
 
         public void Quit([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument)
