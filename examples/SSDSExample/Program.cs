@@ -208,7 +208,7 @@ namespace SSDSExample
             string[] steps;
             if (software)
             {
-                int row, rows, i = 0;
+                int row, rows;
                 foreach (Worksheet sheet in book.Worksheets)
                 {
                     if (!Utils.ValidDataSheetSoftware(sheet, out row, out rows)) continue;
