@@ -160,15 +160,11 @@ Public Class Packet
         mTag.PacketSize = packetData.Length
 
         ' Now write the tag and packet to the file
-        Dim targetStream As New FileStream(filePath, FileMode.Create)
-
-        Try
+        Using targetStream As New FileStream(filePath, FileMode.Create)
             mTag.Write(targetStream)
             targetStream.Write(packetData, 0, packetData.Length)
             SetData = targetStream.Length
-        Finally
-            targetStream.Close()
-        End Try
+        End Using
 
     End Function
 
@@ -241,15 +237,11 @@ Public Class Packet
         mTag.PacketSize = contentData.Length
 
         ' Now write the tag and packet to the file
-        Dim targetStream As New FileStream(filePath, FileMode.Create)
-
-        Try
+        Using targetStream As New FileStream(filePath, FileMode.Create)
             mTag.Write(targetStream)
             targetStream.Write(contentData, 0, contentData.Length)
             ResetData = targetStream.Length
-        Finally
-            targetStream.Close()
-        End Try
+        End Using
 
     End Function
 
