@@ -1,7 +1,6 @@
 Imports WeldeMex.Aceit.Util
 Imports WeldeMex.Aceit.Util.Progress
 Imports WeldeMex.Aceit.Util.Rtf
-Imports WeldeMex.Aceit.Util.Settings
 
 Namespace UtilSuite
 
@@ -85,40 +84,6 @@ Namespace UtilSuite
         Public Sub NothingToProcessGivesZeroPercent()
             Assert.Equal(0D, New ProgressEventArgs(ProgressStateEnum.Progression, "Converting", 0, 0).Percent)
             Assert.Equal(0D, New ProgressEventArgs(ProgressStateEnum.Progression, 0, 0).Percent)
-        End Sub
-
-    End Class
-
-    ' Form layouts kept in the settings file.
-    Public Class FormLayoutTests
-        Implements IDisposable
-
-        Private ReadOnly mFolder As String = Path.Combine(Path.GetTempPath(), "form-layout-tests-" & Guid.NewGuid().ToString("N"))
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            If Directory.Exists(mFolder) Then Directory.Delete(mFolder, True)
-        End Sub
-
-        <Fact>
-        Public Sub ASessionThatNeverOpensTheFormKeepsItsStoredSize()
-            Dim first As New OptionsCollection(mFolder) With {.ElementName = "User", .CurrentVersion = "1"}
-            Dim layout As New FormOptions("Main Form")
-            first.Add(layout)
-            Using form As New System.Windows.Forms.Form() With {.Size = New System.Drawing.Size(300, 200)}
-                layout.Attach(form)
-            End Using
-            first.Save()
-
-            Dim second As New OptionsCollection(mFolder) With {.ElementName = "User"}
-            second.Load()
-            second.Save()
-
-            Dim third As New OptionsCollection(mFolder) With {.ElementName = "User"}
-            third.Load()
-            Using reopened As New System.Windows.Forms.Form()
-                DirectCast(third("Forms.MainForm"), FormOptions).Attach(reopened)
-                Assert.Equal(New System.Drawing.Size(300, 200), reopened.Size)
-            End Using
         End Sub
 
     End Class

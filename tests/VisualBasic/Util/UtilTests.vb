@@ -92,6 +92,28 @@ Namespace UtilSuite
         End Sub
 
         <Fact>
+        Public Sub ASessionThatNeverOpensTheFormKeepsItsStoredSize()
+            Dim first As New OptionsCollection(mFolder) With {.ElementName = "User", .CurrentVersion = "1"}
+            Dim layout As New FormOptions("Main Form")
+            first.Add(layout)
+            Using form As New System.Windows.Forms.Form() With {.Size = New System.Drawing.Size(300, 200)}
+                layout.Attach(form)
+            End Using
+            first.Save()
+
+            Dim second As New OptionsCollection(mFolder) With {.ElementName = "User"}
+            second.Load()
+            second.Save()
+
+            Dim third As New OptionsCollection(mFolder) With {.ElementName = "User"}
+            third.Load()
+            Using reopened As New System.Windows.Forms.Form()
+                DirectCast(third("Forms.MainForm"), FormOptions).Attach(reopened)
+                Assert.Equal(New System.Drawing.Size(300, 200), reopened.Size)
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub WritesAnRtfDocumentWithTextAndATable()
             Dim document As New RtfDocument()
             document.AddText("Cost Summary", Bold:=ValueSettingEnum.rtfValueOn, FontName:="Arial")
