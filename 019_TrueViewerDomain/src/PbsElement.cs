@@ -29,9 +29,9 @@ namespace TrueViewerDomain
         }
 
         /// <summary>
-        /// Appends the upper-cased, tick-escaped words of Note, then of Name, without clearing
-        /// earlier tags, so each call adds them again. Runs of spaces give empty tags: Note " pipe
-        /// rock's" yields "", "PIPE", "ROCK''S".
+        /// Appends the upper-cased words of Note, then of Name, without clearing earlier tags, so
+        /// each call adds them again; CleanUpForDB escapes their ticks. Runs of spaces give empty
+        /// tags: Note " pipe rock's" yields "", "PIPE", "ROCK'S".
         /// </summary>
         public void FillTagsFromNotes()
         {
@@ -40,7 +40,7 @@ namespace TrueViewerDomain
                 string[] split = Note.Split(' ');
                 for (int i = 0; i < split.Length; i++)
                 {
-                    string temp = FixNaughtDBChars(split[i].ToUpper());
+                    string temp = split[i].ToUpper();
                     tags.Add(temp);
                 }
             }
@@ -51,7 +51,7 @@ namespace TrueViewerDomain
                 string[] split = Name.Split(' ');
                 for (int i = 0; i < split.Length; i++)
                 {
-                    string temp = FixNaughtDBChars(split[i].ToUpper());
+                    string temp = split[i].ToUpper();
                     tags.Add(temp);
                 }
             }
@@ -60,8 +60,7 @@ namespace TrueViewerDomain
         // Clean up for the DB: remove ticks "'" that would blow up the db insert
         public void CleanUpForDB()
         {
-            // Each call doubles ticks again, so run it once per value. Tags made by
-            // FillTagsFromNotes are already escaped.
+            // Each call doubles ticks again, so run it once per value.
             Name = FixNaughtDBChars(Name);
             Note = FixNaughtDBChars(Note);
             DefinitionName = FixNaughtDBChars(DefinitionName);

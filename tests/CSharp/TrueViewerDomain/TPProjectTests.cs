@@ -77,6 +77,16 @@ namespace Program.Tests.TrueViewerDomain
         }
 
         [Fact]
+        public void TagsAreEscapedForTheDatabaseOnceLikeTheNameAndNote()
+        {
+            var pbs = new PbsElement { Name = "Rock's pump", Note = "O'Brien" };
+            pbs.FillTagsFromNotes();
+            pbs.CleanUpForDB();
+            Assert.Equal("Rock''s pump", pbs.Name);
+            Assert.Equal(new[] { "O''BRIEN", "ROCK''S", "PUMP" }, pbs.tags);
+        }
+
+        [Fact]
         public void UnsupportedVersionGivesNullAndIsLogged()
         {
             string path = MakeTpprj("11,0,1,1");
