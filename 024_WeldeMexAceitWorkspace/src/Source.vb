@@ -943,14 +943,13 @@ Partial Public Class FileSource
     ''' </summary>
     ''' <returns>Indicates that the update can proceed.</returns>
     Private Function BeginUpdate() As Boolean
-        ' Returns True for archives and folders even when binding fails, so the caller still
-        ' runs EndUpdate for them. Files return False.
+        ' Returns True only for archives and folders that could be bound, so the caller runs
+        ' EndUpdate only where there is a wrapper to end. Files return False.
         If Type = SourceTypeEnum.Archive OrElse Type = SourceTypeEnum.Folder Then
             If BindToFileWrapper(True) Then
                 mFileWrapper.BeginBatchUpdate()
+                Return True
             End If
-
-            Return True
         End If
     End Function
 
