@@ -358,6 +358,11 @@ namespace CalmeBexApiBL
                 string currentAct = string.Empty;
                 string currentRes = string.Empty;
                 int currentOutline = -1;
+                // The current activity's cost object, outline level and dates, kept for its line.
+                string actCO = string.Empty;
+                int actOutline = -1;
+                string actStart = string.Empty;
+                string actEnd = string.Empty;
                 int colOutline = 0;
                 int colCo = 2;
                 int colAct = 4;
@@ -395,16 +400,20 @@ namespace CalmeBexApiBL
                             // then.
                             if (!string.IsNullOrEmpty(currentAct))
                             {
-                                string fancyActName = string.Format("{0} {1} {2}", seqID, currentCO, currentAct);
+                                string fancyActName = string.Format("{0} {1} {2}", seqID, actCO, currentAct);
                                 // Double quotes would end the quoted CSV field early, so they are
                                 // replaced with '-'.
                                 fancyActName = fancyActName.Replace('"', '-');
-                                string res = string.Format("\"{0}\",\"{1}\",\"{2}\",\"{3}\",\"{4}\",\"{5}\",\"Manually Scheduled\"", seqID, currentOutline, fancyActName, tStart, tEnd, currentRes);
+                                string res = string.Format("\"{0}\",\"{1}\",\"{2}\",\"{3}\",\"{4}\",\"{5}\",\"Manually Scheduled\"", seqID, actOutline, fancyActName, actStart, actEnd, currentRes);
                                 file.WriteLine(res);
                                 file.Flush();
                             }
                             currentAct = val;
                             currentRes = string.Empty;
+                            actCO = currentCO;
+                            actOutline = currentOutline;
+                            actStart = tStart;
+                            actEnd = tEnd;
                          }
                         else
                         {
