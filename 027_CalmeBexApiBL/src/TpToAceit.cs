@@ -395,9 +395,9 @@ namespace CalmeBexApiBL
                             string tEnd = GetJustDate(CO2S(resTaskData, curRow, colEnd));
                             //stuff out the previous activity, and reset the current res
                             seqID++;
-                            // An activity's line is emitted only when the next activity row is
-                            // reached, so its resource rows have been joined into currentRes by
-                            // then.
+                            // An activity's line is emitted only when the next activity row or
+                            // the end of the grid is reached, so its resource rows have been
+                            // joined into currentRes by then.
                             if (!string.IsNullOrEmpty(currentAct))
                             {
                                 string fancyActName = string.Format("{0} {1} {2}", seqID, actCO, currentAct);
@@ -431,6 +431,13 @@ namespace CalmeBexApiBL
                         }
                     }
                     curRow++;
+                }
+                //stuff out the last activity
+                if (!string.IsNullOrEmpty(currentAct))
+                {
+                    seqID++;
+                    string fancyActName = string.Format("{0} {1} {2}", seqID, actCO, currentAct).Replace('"', '-');
+                    file.WriteLine(string.Format("\"{0}\",\"{1}\",\"{2}\",\"{3}\",\"{4}\",\"{5}\",\"Manually Scheduled\"", seqID, actOutline, fancyActName, actStart, actEnd, currentRes));
                 }
                 file.Flush();
                 file.Close();
