@@ -75,9 +75,11 @@ namespace EvroRix
             }
             catch
             {
-                // On any failure the cache is emptied and the id reset, so every lookup returns 1.
+                // On any failure the cache is emptied and the id reset, and the error goes on to
+                // the caller, so no lookup takes 1 for a factor that could not be read.
                 m_cvFactorDict.Clear();
                 m_projectId = Guid.Empty;
+                throw;
             }
         }
 

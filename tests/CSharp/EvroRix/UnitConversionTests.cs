@@ -85,6 +85,19 @@ namespace Program.Tests.EvroRix
         }
 
         [Fact]
+        public void UnreadableConversionFactorsAreReportedNotTakenAsOne()
+        {
+            using (SQLiteCommand command = new SQLiteCommand("INSERT INTO GlobalCVFactors VALUES (1, 2030, NULL)", m_connection))
+            {
+                command.ExecuteNonQuery();
+            }
+            Connections connections = (Connections)FormatterServices.GetUninitializedObject(typeof(Connections));
+            typeof(Connections).GetField("m_sqliteConnection", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(connections, m_connection);
+
+            Assert.ThrowsAny<InvalidCastException>(() => new CVFactors(connections) { ProjectId = Guid.Empty });
+        }
+
+        [Fact]
         public void CurrencyWithoutADestinationYearIsRefused()
         {
             Assert.Throws<Exception>(() => m_engine.ConvertUnits(Unc("Currency", "$", 100.0, "USA", 2000), Unc("Currency", "$", null, "GBR")));
