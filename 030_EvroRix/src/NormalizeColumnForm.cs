@@ -224,7 +224,9 @@ namespace EvroRix
                 }
                 // apply conversion?
                 ApplicationSpace.Workspace.Project.ApplyConversion = kryptonCheckBoxApply.Checked;
-                ApplicationSpace.Workspace.Project.ColumnDstnUNC.Kind = (GlobalDefinitions.Kind)kryptonComboBoxKind.SelectedItem;
+                // A source kind the combo doesn't offer (Undefined, CalibratedInput) leaves it with
+                // no selection, and the column keeps that kind.
+                ApplicationSpace.Workspace.Project.ColumnDstnUNC.Kind = kryptonComboBoxKind.SelectedItem == null ? ApplicationSpace.Workspace.Project.ColumnSrcUNC.Kind : (GlobalDefinitions.Kind)kryptonComboBoxKind.SelectedItem;
                 // since we have updated column name in project, need to refeed EvroRix child table
                 ApplicationSpace.SearchUserControl.GetMyTreeViewWithButtonControl().FromNormalize = true;
                 if (OnClosedForm != null)
