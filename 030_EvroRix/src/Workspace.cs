@@ -1841,17 +1841,16 @@ namespace EvroRix
         }
 
         /// <summary>
-        /// tempFindingFileName comes in as a bare file name and goes out as a path inside the temp
-        /// knowledge-base folder.
+        /// tempFindingFileName comes in as a bare file name and goes out as a path in the temp
+        /// folder, beside the knowledge-base folder that is zipped into it and then deleted.
         /// </summary>
         public void ExportTempFindings(Findings findings, ref string tempFindingFileName)
         {
             try
             {
                 m_tempEvroRixFile.CreateKBFolder();
-                string projectExcelFileName = m_tempEvroRixFile.KBFolderPath + @"findings.xlsx";
-                findings.ToExcelFiles(projectExcelFileName, false);
-                tempFindingFileName = m_tempEvroRixFile.KBFolderPath + tempFindingFileName;
+                findings.ToExcelFiles(m_tempEvroRixFile.KBFolderPath, false);
+                tempFindingFileName = GlobalDefinitions.GetTempPath() + tempFindingFileName;
                 m_tempEvroRixFile.ZipKBFile(tempFindingFileName);
 
             }
