@@ -4131,7 +4131,7 @@ namespace EvroRix
         /// </summary>
         public static void SetDataGridViewControlGridStylesInSingleControl(Control control, DataGridView excludedDGV)
         {
-            IEnumerable<Control> kdgvList = GetChildrenControls(control, typeof(DataGridView));
+            IEnumerable<Control> kdgvList = GetChildrenControls(control, typeof(ComponentFactory.Krypton.Toolkit.KryptonDataGridView));
             foreach (ComponentFactory.Krypton.Toolkit.KryptonDataGridView kdgv in kdgvList)
             {
                 if (kdgv.Name != excludedDGV.Name)

@@ -2,6 +2,7 @@ using System;
 using System.Data;
 using System.IO;
 using System.Linq;
+using System.Windows.Forms;
 using EvroRix;
 using Xunit;
 
@@ -116,6 +117,26 @@ namespace Program.Tests.EvroRix
             finally
             {
                 Directory.Delete(root, true);
+            }
+        }
+
+        [Fact]
+        public void GridStylesReachTheToolkitGridsAndPassOverPlainOnes()
+        {
+            using (Panel control = new Panel())
+            {
+                ComponentFactory.Krypton.Toolkit.KryptonDataGridView highlighted = new ComponentFactory.Krypton.Toolkit.KryptonDataGridView { Name = "Statistics" };
+                ComponentFactory.Krypton.Toolkit.KryptonDataGridView other = new ComponentFactory.Krypton.Toolkit.KryptonDataGridView { Name = "Coefficients" };
+                other.GridStyles.Style = ComponentFactory.Krypton.Toolkit.DataGridViewStyle.Sheet;
+                control.Controls.Add(highlighted);
+                control.Controls.Add(other);
+                control.Controls.Add(new DataGridView { Name = "Plain" });
+
+                GlobalDefinitions.SetDataGridViewControlGridStylesInSingleControl(control, highlighted);
+
+                Assert.Equal(ComponentFactory.Krypton.Toolkit.DataGridViewStyle.Sheet, highlighted.GridStyles.Style);
+                Assert.Equal(DataGridViewContentAlignment.MiddleLeft, highlighted.ColumnHeadersDefaultCellStyle.Alignment);
+                Assert.Equal(ComponentFactory.Krypton.Toolkit.DataGridViewStyle.List, other.GridStyles.Style);
             }
         }
 
