@@ -479,6 +479,8 @@ namespace EvroRix
                 // only when a parent row with a different name arrives or the rows run out.
                 ParentItem parentItem = null;
                 ChildItem childItem = null;
+                // The first saved priority replaces the defaults that SetDefault put in.
+                bool priorityRead = false;
 
                 foreach (System.Data.DataRow dr in dt.Rows)
                 {
@@ -508,6 +510,11 @@ namespace EvroRix
                     }
                     else if (name == "Priority")
                     {
+                        if (!priorityRead)
+                        {
+                            m_priority.Clear();
+                            priorityRead = true;
+                        }
                         m_priority.Add(obj.ToString());
                     }
                     else if (name == "TypeGrouping")

@@ -121,6 +121,32 @@ namespace Program.Tests.EvroRix
         }
 
         [Fact]
+        public void FilterConditionsOfAKnowledgeBaseOpenWithTheirPrioritiesOnce()
+        {
+            // Save writes FilterConditions.xlsx through ToExcelWorksheet; Open reads it back.
+            string file = Path.Combine(Path.GetTempPath(), "filter-" + Guid.NewGuid().ToString("N") + ".xls");
+            try
+            {
+                GlobalDefinitions.FilterConditions saved = new GlobalDefinitions.FilterConditions();
+                SpreadsheetGear.IWorkbook workbook = SpreadsheetGear.Factory.GetWorkbook();
+                SpreadsheetGear.IWorksheet sheet = workbook.Worksheets["Sheet1"];
+                sheet.Name = "FilterConditions";
+                saved.ToExcelWorksheet(sheet.Cells["A1"]);
+                workbook.SaveAs(file, SpreadsheetGear.FileFormat.Excel8);
+                workbook.Close();
+
+                GlobalDefinitions.FilterConditions opened = new GlobalDefinitions.FilterConditions();
+                opened.FromExcelFile(file);
+
+                Assert.Equal(GlobalDefinitions.PriorityNameList, opened.PriorityList);
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        [Fact]
         public void GridStylesReachTheToolkitGridsAndPassOverPlainOnes()
         {
             using (Panel control = new Panel())
