@@ -536,32 +536,9 @@ Public Class DatabaseConverter : Implements IDisposable
 
 		InitiateProgress(ProgressEventEnum.Outer, String.Empty)
 
-		Dim iRs As New ADODB.Recordset
-
-		' Builds a disconnected recordset with one BSTR field per WBSITEMS member, in enum
-		' order. ReadExpansion can then read it by the same positions as a database recordset.
-		For Each field As DBA.WBSITEMS In System.Enum.GetValues(GetType(DBA.WBSITEMS))
-			iRs.Fields.Append(field.ToString, ADODB.DataTypeEnum.adBSTR)
-		Next
-		iRs.Open()
-
-		' Each line of this file becomes one row of iRs. Items for the expansion sets are read
-		' from here, not from the database.
-		Using sReader As New StreamReader(New FileStream("c:\temp\wbsitems.csv", FileMode.Open))
-
-		While sReader.EndOfStream = False
-			Dim line As String = sReader.ReadLine
-			Dim fields() As String = Strings.ParseCsvString(line)
-			If fields IsNot Nothing AndAlso fields.Length > 0 Then
-				iRs.AddNew()
-				' Values map to columns by position. Extra CSV values are dropped, and missing
-				' ones leave the remaining columns empty.
-				For index As Integer = 0 To Math.Min(fields.Length, iRs.Fields.Count) - 1
-					iRs.Fields(index).Value = fields(index)
-				Next
-			End If
-		End While
-		End Using
+		' Every row of the database's WBSITEMS table. The items of each expansion set are read
+		' from here.
+		Dim iRs As ADODB.Recordset = OpenTableRecordset(DatabaseEnum.Ace, DBA.TABLES.WBSITEMS)
 
 		Dim setRs As ADODB.Recordset = OpenDistinctWbsItemsRecordset()
 		Try
@@ -574,10 +551,10 @@ Public Class DatabaseConverter : Implements IDisposable
 				set_.Id = setId
 
 				' Only the NEWFAA set and sets starting with NFAA are filled. The set is added
-				' before its items, so it is kept even if no CSV row matches.
+				' before its items, so it is kept even if no WBSITEMS row matches.
 				If setId = "NEWFAA" OrElse setId.StartsWith("NFAA") Then
 					sets.Add(setId, set_)
-					' The whole CSV recordset is rescanned for every set, so the work grows
+					' The whole WBSITEMS recordset is rescanned for every set, so the work grows
 					' with sets times rows.
 					iRs.MoveFirst()
 					Do While iRs IsNot Nothing AndAlso iRs.EOF = False
@@ -1354,9 +1331,8 @@ Public Class DatabaseConverter : Implements IDisposable
 		''' </summary>
 		Public Enum WBSITEMS As Integer
 			''' <summary>
-			''' Member order here is also the column order of the in-memory recordset that
-			''' GetExpansionSets builds. It is therefore the order the CSV columns are expected
-			''' in.
+			''' Member order here is the column order of the WBSITEMS table, which ReadExpansion
+			''' reads by position.
 			''' </summary>
 			uniqueid
 			itemname

@@ -1,6 +1,7 @@
 Imports System.Data.SQLite
 Imports WeldeMex.Aceit.Librarian
 Imports WeldeMex.Aceit.Librarian.Inflation
+Imports WeldeMex.Aceit.Librarian.Wbs
 Imports TriState = WeldeMex.Aceit.Util.TriState
 
 Namespace LibrarianSuite
@@ -31,7 +32,10 @@ Namespace LibrarianSuite
                     "INSERT INTO INDICES VALUES (2011, 1.025, 1.05, '1506', '1')",
                     "CREATE TABLE CERLIB (cerlibid TEXT, descriptio TEXT, definition BLOB)",
                     "INSERT INTO CERLIB VALUES ('1', 'USCM8 CERs', NULL)",
-                    "INSERT INTO CERLIB VALUES ('2', 'USAF CERs', NULL)"}
+                    "INSERT INTO CERLIB VALUES ('2', 'USAF CERs', NULL)",
+                    "CREATE TABLE WBSITEMS (uniqueid TEXT, itemname TEXT, parentid TEXT, expansioni TEXT, phase TEXT, wbsnumber TEXT, cesnumber TEXT, approp TEXT, cersubject TEXT, defid TEXT, wbsorder INTEGER, editwbs TEXT, execcodes TEXT)",
+                    "INSERT INTO WBSITEMS VALUES ('u1', 'Air Vehicle', 'NEWFAA', '0', 'D', '1.1', 'C1', '3010', NULL, NULL, 1, NULL, NULL)",
+                    "INSERT INTO WBSITEMS VALUES ('u2', 'Training', 'NEWFAA', '0', 'D', '1.2', 'C2', '3010', NULL, NULL, 2, NULL, NULL)"}
                     Using command As New SQLiteCommand(statement, connection)
                         command.ExecuteNonQuery()
                     End Using
@@ -60,6 +64,14 @@ Namespace LibrarianSuite
             Dim converter As New DatabaseConverter(mFolder, TriState.False)
             Assert.Equal("USCM8 CERs", converter.GetMethodologyLibrary("USCM8 CERs").Libraries(0).Name)
             Assert.Null(converter.GetMethodologyLibrary("USAF CERs"))
+        End Sub
+
+        <Fact>
+        Public Sub ReadsTheItemsOfTheExpansionSetsFromTheDatabase()
+            MakeCustomDatabase()
+            Dim converter As New DatabaseConverter(mFolder, TriState.False)
+            Dim faa As ExpansionSet = converter.GetWbsLibrary().ExpansionSets.Item("NEWFAA")
+            Assert.Equal({"Air Vehicle", "Training"}, faa.Expansions.Cast(Of Expansion)().Select(Function(item) item.Description))
         End Sub
 
     End Class
