@@ -446,7 +446,7 @@ Namespace Inflation
     ''' </summary>
     ''' --------------------------------------------------------------------
     Public Function Refresh() As Boolean Implements IAppropriationCache.Refresh
-      ' Without purge, superseded entries are replaced rather than dropped.
+      ' Without purge, entries that no active table holds are kept rather than dropped.
       Return Refresh(False)
     End Function
 
@@ -481,7 +481,8 @@ Namespace Inflation
       ' collection being enumerated would disturb the enumeration.
       For Each oldAppropriation In New ArrayList(cachedAppropriations)
         ' Only active tables are searched, by code, and the first table wins. A cached entry whose
-        ' code is in no active table is left as it is, even when purge is True.
+        ' code is in no active table cannot be refreshed: purge removes it, otherwise it is left
+        ' as it is.
         newAppropriation = GetActiveAppropriation(oldAppropriation.Code)
 
         If (newAppropriation IsNot Nothing) Then
@@ -492,12 +493,13 @@ Namespace Inflation
 
             cachedAppropriations.Remove(oldAppropriation)
 
-            If (purge = False) Then
-              ' The replacement is appended, so it moves to the end of the collection. With purge
-              ' it is dropped, and the code then has no cached entry.
-              cachedAppropriations.Add(newAppropriation)
-            End If
+            ' The replacement is appended, so it moves to the end of the collection.
+            cachedAppropriations.Add(newAppropriation)
           End If
+        ElseIf (purge) Then
+          modified = True
+
+          cachedAppropriations.Remove(oldAppropriation)
         End If
       Next oldAppropriation
 

@@ -90,6 +90,23 @@ Namespace LibrarianSuite
         End Sub
 
         <Fact>
+        Public Sub RefreshWithPurgeReplacesSupersededEntriesAndDropsThoseNoActiveTableHolds()
+            Dim newer As Appropriation = MakeCache().FindAppropriation(3010)
+            newer.Revision = New Date(2021, 1, 1)
+            Dim navy As New AppropriationSet() With {.Name = "Navy", .Table = "Navy Indices", .Description = "Navy Indices", .Revision = New Date(2021, 2, 1)}
+            navy.Appropriations.Add(newer)
+            Dim table As New InflationTable("Navy Indices")
+            table.InflationSets.Add(navy)
+            Dim cache As AppropriationCache = MakeCache()
+            cache.Appropriations.Add(New Appropriation(cache.Appropriations) With {.Name = "Operations", .Code = 1804, .Term = "OMN", .BaseYear = 2020})
+            cache.ActiveTables.Add(table)
+
+            Assert.True(cache.Refresh(True))
+            Assert.Equal(New Date(2021, 1, 1), cache.FindAppropriation(3010).Revision)
+            Assert.False(cache.HasAppropriationCode(1804))
+        End Sub
+
+        <Fact>
         Public Sub SpreadsByTheOutlayProfileAndDiscountsByTheDiscountTable()
             Dim procurement As Appropriation = MakeCache().FindAppropriation(3010)
             procurement.OutlayRates.Add(New OutlayRates(2020, 0.6, 0.4))
