@@ -638,14 +638,15 @@ Public Class Appropriation : Inherits InflationData : Implements IAppropriation 
   ''' until the EndUpdate method is called. The ModifiedEvent will be raised once when
   ''' the EndUpdate method is called.</remarks>
   ''' -------------------------------------------------------------------------------------
-  Public Overrides Sub EndUpdate()
-    MyBase.EndUpdate()
-
-    ' The flag is cleared before Reset, and the reset runs after the base EndUpdate.
+  Public Overrides Sub EndUpdate(ByVal discardPendingModifications As Boolean)
+    ' The cache is reset before the base EndUpdate raises the held Modified events, so their
+    ' listeners read the new rates. A batch whose events are discarded keeps its edits, so it
+    ' resets the cache as well.
     If mRequiresCacheReset Then
       mRequiresCacheReset = False
       mRateCache.Reset()
     End If
+    MyBase.EndUpdate(discardPendingModifications)
   End Sub
 #End Region
 

@@ -90,6 +90,16 @@ Namespace LibrarianSuite
         End Sub
 
         <Fact>
+        Public Sub ABatchEditWhoseEventsAreDiscardedStillInflatesByTheNewEscalation()
+            Dim procurement As Appropriation = MakeCache().FindAppropriation(3010)
+            Assert.Equal(100 * 1.061208 * 1.02, procurement.Inflate(100, 2020, 2024, InflationMethodEnum.ByToBy), 6)
+            procurement.BeginUpdate()
+            procurement.AnnualEscalation = 1.05
+            procurement.EndUpdate(True)
+            Assert.Equal(100 * 1.061208 * 1.05, procurement.Inflate(100, 2020, 2024, InflationMethodEnum.ByToBy), 6)
+        End Sub
+
+        <Fact>
         Public Sub RefreshWithPurgeReplacesSupersededEntriesAndDropsThoseNoActiveTableHolds()
             Dim newer As Appropriation = MakeCache().FindAppropriation(3010)
             newer.Revision = New Date(2021, 1, 1)
