@@ -430,7 +430,7 @@ namespace TPDomain {
                 if (result != null) {
                     if (result.Count() > 0) {
                         foreach (KeyValuePair<string, double> res in result) {
-                            r.MonthLabCost[res.Key] = (res.Value * (r.PctNLab / 100.0));
+                            r.MonthLabCost[res.Key] = (res.Value * (r.PctLab / 100.0));
                         }
                     }
                 }

@@ -51,5 +51,35 @@ namespace Program.Tests.TruePlanning
             Assert.Equal(100.0, values[4, 1]);   // Material: a quarter of 400 in 2017
             Assert.Equal(100.0, values[4, 4]);
         }
+
+        /// <summary>
+        /// The BOE report's monthly results: a resource mapped with 50 % labour and 25 % non-labour
+        /// takes half of its monthly labour cost.
+        /// </summary>
+        [Fact]
+        public void MonthlyLaborCostTakesTheLaborShare()
+        {
+            var wbs = new Wbs();
+            wbs.AddElement("1", "Program");
+            var root = new WbsElement("W", null);
+            root.BuildTree(wbs, "", -1, "W");
+            string engineer = "1" + D + "Array" + D + "Development" + D + "Engineer";
+            root.AddResources(new SortedList<string, List<string>> { { "W.1 Program", new List<string> { engineer } } }, "W", D);
+            root.AddResPercents(new SortedList<string, double>
+            {
+                { engineer + D + "W.1 Program" + D + "PctLabor", 50 },
+                { engineer + D + "W.1 Program" + D + "PctNonLabor", 25 },
+            }, D);
+            var labor = new TPRes { Name = "Engineer", Type = "Labor" };
+            labor.Data.Add("2016" + D + "1", 1000);
+            var cost = new TPCo { Order = "1", Name = "Array" };
+            cost.myAct.Add(new TPAct { Name = "Development" });
+            cost.myAct[0].myRes.Add(labor);
+            root.CalcFancyMonthCostResults(cost, new List<string> { "2016" + D + "1" }, D);
+
+            var acts = new List<TPBOEAct>();
+            root.GetBoeActivityData(new SortedList<string, TPCo>(), ref acts);
+            Assert.Equal(500.0, acts.Single().myRes.Single().LabCost);
+        }
     }
 }
