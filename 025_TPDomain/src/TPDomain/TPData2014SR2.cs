@@ -2871,6 +2871,10 @@ namespace TPDomain
                 }
                 currID++;
             }
+            foreach (KeyValuePair<string, List<int>> kvp in failedCalcsMap)
+            {
+                LogMsg("TPData2014SR2.UpdateCalcDataInProject - Failed to set value for calculator: " + kvp.Key + " on cost objects: " + string.Join(", ", kvp.Value.Distinct()));
+            }
         }
 
         /// <summary>

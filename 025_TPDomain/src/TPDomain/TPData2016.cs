@@ -2303,6 +2303,10 @@ namespace TPDomain
                 // enumeration position.
                 cnt++;
             }
+            foreach (KeyValuePair<string, List<int>> kvp in calcErrList)
+            {
+                LogMsg("TPData2016.UpdateCalcDataInProject - Failed to set value for calculator: " + kvp.Key + " on cost objects: " + string.Join(", ", kvp.Value.Distinct()));
+            }
         }
         /** Helper function to list calculators in project */
         public SortedDictionary<string, SortedDictionary<string, List<string>>> ListCalculators()

@@ -2649,7 +2649,8 @@ namespace TPDomain
         /// Writes edited calculator inputs back. Cost objects are numbered from 1 in project order,
         /// and that number must match column 0 of the sheet rows. A calculator is recalculated, and
         /// its outputs mapped to its input, only when at least one of its values changed. "Failed
-        /// to set value" errors are collected per calculator instead of ending the run.
+        /// to set value" errors are collected per calculator instead of ending the run, and
+        /// reported through LogMsgEvent at its end.
         /// </summary>
         public void UpdateCalcDataInProject(string projName, string projOwner, SortedDictionary<string, SortedDictionary<int, List<string>>> sheetData)
         {
@@ -2758,6 +2759,10 @@ namespace TPDomain
                     }
                 }
                 costOrder++;
+            }
+            foreach (KeyValuePair<string, List<int>> kvp in sheetsWithInputSetErrors)
+            {
+                LogMsg("TPData2016SR1.UpdateCalcDataInProject - Failed to set value for calculator: " + kvp.Key + " on cost objects: " + string.Join(", ", kvp.Value.Distinct()));
             }
         }
 

@@ -2695,6 +2695,10 @@ namespace TPDomain
                 }
                 coOrder++;
             }
+            foreach (KeyValuePair<string, List<int>> kvp in failCalcList)
+            {
+                LogMsg("TPData2016SR2.UpdateCalcDataInProject - Failed to set value for calculator: " + kvp.Key + " on cost objects: " + string.Join(", ", kvp.Value.Distinct()));
+            }
         }
         public SortedDictionary<string, SortedDictionary<string, List<string>>> ListCalculators()
         {
