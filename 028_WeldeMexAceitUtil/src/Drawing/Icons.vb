@@ -325,10 +325,12 @@ Public Class Icons
 				Exit For
 			End If
 		Next
+		' Copied before UnlockBits, which releases the buffer that bm wraps.
+		If bTransparency Then bm = New Bitmap(bm)
 		colorBitmap.UnlockBits(info)
 
 		If bTransparency Then
-            Return New Bitmap(bm)
+            Return bm
 		Else
             Return New Bitmap(icon.ToBitmap())
 		End If
