@@ -57,11 +57,20 @@ Namespace Events
 #Region "Modification Methods"
 
         Protected Sub OnModified()
-            RaiseEvent Modified(Me, New ModifiedEventArgs(Runtime.GetCallingMethod))
+            ' During an update the event waits in the queue for EndUpdate.
+            If mIsUpdating Then
+                mPendingModificationsQueue.Enqueue(New ModifiedEventInfo(Me, New ModifiedEventArgs(Runtime.GetCallingMethod)))
+            Else
+                RaiseEvent Modified(Me, New ModifiedEventArgs(Runtime.GetCallingMethod))
+            End If
         End Sub
 
         Protected Overridable Sub OnModified(ByVal sender As Object, ByVal e As ModifiedEventArgs)
-            RaiseEvent Modified(sender, e)
+            If mIsUpdating Then
+                mPendingModificationsQueue.Enqueue(New ModifiedEventInfo(sender, e))
+            Else
+                RaiseEvent Modified(sender, e)
+            End If
         End Sub
 
 #End Region
@@ -88,6 +97,7 @@ Namespace Events
                 End While
                 mIsUpdating = False
             ElseIf mIsUpdating Then
+                mPendingModificationsQueue.Clear()
                 mIsUpdating = False
             End If
         End Sub

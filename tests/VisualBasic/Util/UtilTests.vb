@@ -239,6 +239,38 @@ Namespace UtilSuite
             Assert.Equal(0, relayed)
         End Sub
 
+        Private Class Estimate
+            Inherits Events.ModifiedObjectBase
+            Public Overrides ReadOnly Property IsModified() As Boolean
+                Get
+                    Return False
+                End Get
+            End Property
+            Public Sub Change()
+                OnModified()
+            End Sub
+        End Class
+
+        <Fact>
+        Public Sub AnUpdateHoldsItsModifiedEventsUntilItEndsOrDiscardsThem()
+            Dim estimate As New Estimate()
+            Dim heard As Integer = 0
+            AddHandler estimate.Modified, Sub(sender, e) heard += 1
+            estimate.BeginUpdate()
+            estimate.Change()
+            estimate.Change()
+            Assert.Equal(0, heard)
+            estimate.EndUpdate()
+            Assert.Equal(2, heard)
+
+            estimate.BeginUpdate()
+            estimate.Change()
+            estimate.EndUpdate(True)
+            estimate.BeginUpdate()
+            estimate.EndUpdate()
+            Assert.Equal(2, heard)
+        End Sub
+
         Private Class Node
             Inherits HierarchicalObjectBase
             Public Overrides ReadOnly Property Key() As String
