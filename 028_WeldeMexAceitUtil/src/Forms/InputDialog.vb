@@ -53,6 +53,12 @@ Public Class InputDialog
             defaultLocation.Y = yPosition
         End If
         dialog.Location = defaultLocation
+        ' Built here, so that a given coordinate can replace the start position it sets (centred on
+        ' the parent); ShowDialog then reuses the controls.
+        dialog.InitializeComponent()
+        If xPosition <> -1 OrElse yPosition <> -1 Then
+            dialog.StartPosition = FormStartPosition.Manual
+        End If
         ' Cancel, Escape or the close box return Nothing. This lets callers tell a cancel from an
         ' accepted empty entry, which comes back as an empty string.
         If dialog.ShowDialog(prompt, title, defaultResponse, characterLimit, passwordCharacter) <> DialogResult.Cancel Then
@@ -89,7 +95,8 @@ Public Class InputDialog
     End Function
     Public Shadows Function ShowDialog(ByVal prompt As String, ByVal title As String, ByVal defaultResponse As String, ByVal characterLimit As Integer, ByVal passwordCharacter As String) As DialogResult
 
-        ' Controls are built on the first ShowDialog, marked by PromptLabel still being Nothing.
+        ' Controls are built on the first ShowDialog (InputBox builds them before), marked by
+        ' PromptLabel still being Nothing.
         ' Later calls reuse them, and every field below is reset each time.
         If PromptLabel Is Nothing Then
             InitializeComponent()

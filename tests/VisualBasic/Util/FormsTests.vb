@@ -3,7 +3,7 @@ Imports WeldeMex.Aceit.Util.Forms
 
 Namespace UtilSuite
 
-    ' Controls of Util.Forms used without showing a window.
+    ' Controls of Util.Forms, most used without showing a window.
     Public Class FormsTests
 
         Private Class Estimate
@@ -65,6 +65,23 @@ Namespace UtilSuite
             Assert.Equal(0, comparer.Compare(b, a))
             Assert.Equal(-1, comparer.Compare(a, c))
             Assert.Equal(1, comparer.Compare(c, a))
+        End Sub
+
+        <Fact>
+        Public Sub AnInputBoxOpensWhereItIsPlaced()
+            Dim shown As System.Drawing.Point
+            Using closer As New Timer() With {.Interval = 200}
+                AddHandler closer.Tick, Sub()
+                                            Dim forms = Application.OpenForms
+                                            If forms.Count > 0 Then
+                                                shown = forms(forms.Count - 1).Location
+                                                forms(forms.Count - 1).Close()
+                                            End If
+                                        End Sub
+                closer.Start()
+                InputDialog.InputBox("Name of the estimate:", "Input", "Radar", New System.Drawing.Point(123, 234))
+            End Using
+            Assert.Equal(New System.Drawing.Point(123, 234), shown)
         End Sub
 
     End Class
