@@ -90,9 +90,16 @@ Namespace LibrarianSuite
         End Sub
 
         <Fact>
-        Public Sub ABatchEditWhoseEventsAreDiscardedStillInflatesByTheNewEscalation()
+        Public Sub ABatchEditInflatesByTheNewEscalationInItsModifiedEventAndWhenItsEventsAreDiscarded()
             Dim procurement As Appropriation = MakeCache().FindAppropriation(3010)
             Assert.Equal(100 * 1.061208 * 1.02, procurement.Inflate(100, 2020, 2024, InflationMethodEnum.ByToBy), 6)
+            Dim seen As Double
+            AddHandler procurement.Modified, Sub(sender, e) seen = procurement.Inflate(100, 2020, 2024, InflationMethodEnum.ByToBy)
+            procurement.BeginUpdate()
+            procurement.AnnualEscalation = 1.03
+            procurement.EndUpdate()
+            Assert.Equal(100 * 1.061208 * 1.03, seen, 6)
+
             procurement.BeginUpdate()
             procurement.AnnualEscalation = 1.05
             procurement.EndUpdate(True)
