@@ -373,6 +373,18 @@ namespace CalmeBexApiBL
                 string header = "\"ID\",\"Outline Level\",\"Name\",\"Start\",\"Finish\",\"Resource_Names\",\"Task_Mode\"";
                 file.WriteLine(header);
 
+                // Writes the current activity's line with the resources joined under it.
+                void WriteActivity()
+                {
+                    string fancyActName = string.Format("{0} {1} {2}", seqID, actCO, currentAct);
+                    // Double quotes would end the quoted CSV field early, so they are
+                    // replaced with '-'.
+                    fancyActName = fancyActName.Replace('"', '-');
+                    string res = string.Format("\"{0}\",\"{1}\",\"{2}\",\"{3}\",\"{4}\",\"{5}\",\"Manually Scheduled\"", seqID, actOutline, fancyActName, actStart, actEnd, currentRes);
+                    file.WriteLine(res);
+                    file.Flush();
+                }
+
                 //now iterate through the data
                 int curRow = 0;
                 while (curRow < rowCnt)
@@ -400,13 +412,7 @@ namespace CalmeBexApiBL
                             // joined into currentRes by then.
                             if (!string.IsNullOrEmpty(currentAct))
                             {
-                                string fancyActName = string.Format("{0} {1} {2}", seqID, actCO, currentAct);
-                                // Double quotes would end the quoted CSV field early, so they are
-                                // replaced with '-'.
-                                fancyActName = fancyActName.Replace('"', '-');
-                                string res = string.Format("\"{0}\",\"{1}\",\"{2}\",\"{3}\",\"{4}\",\"{5}\",\"Manually Scheduled\"", seqID, actOutline, fancyActName, actStart, actEnd, currentRes);
-                                file.WriteLine(res);
-                                file.Flush();
+                                WriteActivity();
                             }
                             currentAct = val;
                             currentRes = string.Empty;
@@ -436,8 +442,7 @@ namespace CalmeBexApiBL
                 if (!string.IsNullOrEmpty(currentAct))
                 {
                     seqID++;
-                    string fancyActName = string.Format("{0} {1} {2}", seqID, actCO, currentAct).Replace('"', '-');
-                    file.WriteLine(string.Format("\"{0}\",\"{1}\",\"{2}\",\"{3}\",\"{4}\",\"{5}\",\"Manually Scheduled\"", seqID, actOutline, fancyActName, actStart, actEnd, currentRes));
+                    WriteActivity();
                 }
                 file.Flush();
                 file.Close();
