@@ -198,28 +198,35 @@ namespace TrueConverter.ViewModels
                 CurrentMessage = "Would you like to process all files in the selected directory?";
                 AskYesNoEvent(this, new MainViewModel_AskYesNo(this));
             }
-            ISrrData srrData = new SrrDataBridge();
-
-            if (YesNo)
+            try
             {
-                // get all xlsx files in "TargetExcelFile
-                String[] fileNames = Directory.GetFiles(Path.GetDirectoryName(TargetExcelFile));
-                // The search is not recursive, so files in subfolders are not visited.
-                foreach (var file in fileNames)
-                {
-                    // The comparison is case-sensitive, so "a.XLSX" and "a.xlsm" are skipped.
-                    if (Path.GetExtension(file) != ".xlsx") continue;
+                ISrrData srrData = new SrrDataBridge();
 
-                    // Only the folder of OutputExcelFile is used. Example: OutputExcelFile
-                    // "C:\out\r.xlsx" and file "C:\in\a.xlsx" give "C:\out\Output_a.xlsx".
-                    var outfile = Path.GetDirectoryName(OutputExcelFile) + "\\Output_" + Path.GetFileName(file);
-                    //process each one - append "Output_" to front of file name
-                    srrData.GetSrrData(myMsgGen, file, outfile, TPVersion);
+                if (YesNo)
+                {
+                    // get all xlsx files in "TargetExcelFile
+                    String[] fileNames = Directory.GetFiles(Path.GetDirectoryName(TargetExcelFile));
+                    // The search is not recursive, so files in subfolders are not visited.
+                    foreach (var file in fileNames)
+                    {
+                        // The comparison is case-sensitive, so "a.XLSX" and "a.xlsm" are skipped.
+                        if (Path.GetExtension(file) != ".xlsx") continue;
+
+                        // Only the folder of OutputExcelFile is used. Example: OutputExcelFile
+                        // "C:\out\r.xlsx" and file "C:\in\a.xlsx" give "C:\out\Output_a.xlsx".
+                        var outfile = Path.GetDirectoryName(OutputExcelFile) + "\\Output_" + Path.GetFileName(file);
+                        //process each one - append "Output_" to front of file name
+                        srrData.GetSrrData(myMsgGen, file, outfile, TPVersion);
+                    }
+                }
+                else
+                {
+                    srrData.GetSrrData(myMsgGen, TargetExcelFile, OutputExcelFile, TPVersion);
                 }
             }
-            else
+            catch (Exception ex)
             {
-                srrData.GetSrrData(myMsgGen, TargetExcelFile, OutputExcelFile, TPVersion);
+                myMsgGen.DisplayMessage(ex.ToString());
             }
             SetCursorArrow();
         }

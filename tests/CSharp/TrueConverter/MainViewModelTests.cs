@@ -117,6 +117,21 @@ namespace Program.Tests.TrueConverter
             Assert.Empty(messages);
         }
 
+        [Fact]
+        public void ExportToExcelShowsAFailureAndPutsTheArrowBack()
+        {
+            string dir = ConverterEngineTests.TempDir();
+            string srr = Path.Combine(dir, "SRR.xlsx");
+            File.WriteAllText(srr, "not a workbook");
+            mv.GetTargetExcelFileEvent += (s, e) => mv.TargetExcelFile = srr;
+            outputFiles.Enqueue(Path.Combine(dir, "Summary.xlsx"));
+
+            mv.ProcessSRRData(TPBridgeIds.TP2016SR2Name);
+
+            Assert.Single(messages);
+            Assert.Equal(new[] { "Wait", "Arrow" }, cursors);
+        }
+
         /// <summary>
         /// Closing the project dialog (its Close button clears the view model's project) makes no
         /// report.
