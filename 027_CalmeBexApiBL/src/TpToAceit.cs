@@ -2199,7 +2199,8 @@ namespace CalmeBexApiBL
                 file.WriteLine("<Resources>");
                 foreach (KeyValuePair<string, string> item in resources)
                 {
-                    string line = "<Resource Name=\"" + item.Key + "\"><GeneralInfo Description=\"" + item.Key + "\" ResType=\"" + item.Value + "\"/></Resource>";
+                    string name = System.Security.SecurityElement.Escape(item.Key);
+                    string line = "<Resource Name=\"" + name + "\"><GeneralInfo Description=\"" + name + "\" ResType=\"" + item.Value + "\"/></Resource>";
                     file.WriteLine(line);
                 }
 

@@ -141,6 +141,21 @@ namespace Program.Tests.TrueConverter
             Assert.Contains("<Resource Name=\"A_Material\"><GeneralInfo Description=\"A_Material\" ResType=\"Material\"/></Resource>", File.ReadAllLines(Path.Combine(dir, "resList.xml")));
         }
 
+        /// <summary>A worksheet set named with an ampersand and angle brackets reads back from the resource list.</summary>
+        [Fact]
+        public void ProPricerResourceListKeepsNamesWithXmlMarkup()
+        {
+            string file = MakeRover();
+            Project p = new StandInApplication().OpenProject(file);
+            p.WorksheetSets.Default.Name = "R&D <A>";
+            p.SaveAs(file);
+            string xml = Path.Combine(dir, "resList.xml");
+
+            ConverterJobs.Call(Converter(), "BuildResourceXMLForPP", ConverterJobs.Loaded(file), xml);
+
+            Assert.Equal("R&D <A>_Engineer", System.Xml.Linq.XDocument.Load(xml).Descendants("Resource").First().Attribute("Name").Value);
+        }
+
         [Fact]
         public void AddAttributeGivesEveryCostObjectOfTheFileTheAttribute()
         {
