@@ -670,13 +670,17 @@ Partial Public Class FileSource
                 End If
                 ' MyBase.Children does not expand the children from the file system, so only
                 ' children already loaded are committed. A failing child is skipped so the
-                ' rest still commit and the batches still unwind.
+                ' rest still commit; the first error is thrown after them, and the batches
+                ' still unwind.
+                Dim failure As Exception = Nothing
                 For Each child As SourceBase In MyBase.Children
                     Try
                         child.Commit(force, Me)
                     Catch ex As Exception
+                        If failure Is Nothing Then failure = ex
                     End Try
                 Next
+                If failure IsNot Nothing Then Throw failure
             End If
         Finally
             'Unwind the batch update pipeline.

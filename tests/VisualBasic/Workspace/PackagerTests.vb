@@ -122,6 +122,14 @@ Namespace WorkspaceSuite
         End Sub
 
         <Fact>
+        Public Sub AFolderCommitFailsWhenAnArchiveInItCannotBeSavedWithoutItsPassword()
+            MakeZip("locked.zip", "open sesame")
+            Dim folder As FileSource = mPackager.Open(mFolder, SourceTypeEnum.Folder)
+            Child(Child(Child(folder, "locked.zip"), "data"), "rates.xml").SetData("<rates year=""2025"" />", TextEncodingEnum.UTF8)
+            Assert.ThrowsAny(Of Exception)(Sub() folder.Commit(False))
+        End Sub
+
+        <Fact>
         Public Sub CreatesANewFile()
             Dim fullName As String = Path.Combine(mFolder, "estimate.txt")
             Dim created As FileSource = mPackager.Open(fullName)
