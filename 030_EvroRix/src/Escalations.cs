@@ -64,11 +64,12 @@ namespace EvroRix
             }
             catch
             {
-                // Any failure leaves the dictionary empty with ProjectId set back to Empty.
-                // Because the dictionary is empty, the next ProjectId assignment tries the load
-                // again.
+                // Any failure leaves the dictionary empty with ProjectId set back to Empty, and
+                // the error goes on to the caller, so no lookup takes 0 for a rate that could not
+                // be read. The next ProjectId assignment tries the load again.
                 m_escaltionDict.Clear();
                 m_projectId = Guid.Empty;
+                throw;
             }
         }
 

@@ -98,6 +98,19 @@ namespace Program.Tests.EvroRix
         }
 
         [Fact]
+        public void UnreadableEscalationsAreReportedNotTakenAsZero()
+        {
+            using (SQLiteCommand command = new SQLiteCommand("INSERT INTO GlobalEscalations SELECT * FROM GlobalEscalations LIMIT 1", m_connection))
+            {
+                command.ExecuteNonQuery();
+            }
+            Connections connections = (Connections)FormatterServices.GetUninitializedObject(typeof(Connections));
+            typeof(Connections).GetField("m_sqliteConnection", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(connections, m_connection);
+
+            Assert.Throws<ArgumentException>(() => new Escalations(connections) { ProjectId = Guid.Empty });
+        }
+
+        [Fact]
         public void CurrencyWithoutADestinationYearIsRefused()
         {
             Assert.Throws<Exception>(() => m_engine.ConvertUnits(Unc("Currency", "$", 100.0, "USA", 2000), Unc("Currency", "$", null, "GBR")));
