@@ -126,10 +126,14 @@ namespace EvroRix
                     DataRow[] drs = dt.Select(expression);
 
                     // CopyToDataTable throws on an empty row set, so when no row passes the
-                    // filter, dt keeps the unfiltered two-column projection.
+                    // filter, the pair is skipped and its entries keep the 0 the matrix starts with.
                     if ((drs != null) && (drs.Count() > 0))
                     {
                         dt = drs.CopyToDataTable();
+                    }
+                    else
+                    {
+                        continue;
                     }
 
                     string[] selectedColumnNames;
