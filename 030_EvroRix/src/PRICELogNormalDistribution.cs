@@ -41,6 +41,7 @@ namespace EvroRix
 
             m_mean = m_lognormalDistribution.Mean;
             m_stdDeviation = m_lognormalDistribution.StandardDeviation;
+            m_support = m_lognormalDistribution.Support;
             // Mode is e^(μ−σ²) and median is e^μ. For the example above, μ = 2 gives a mode of 1
             // and a median of about 7.39.
             double expValue = m_locationParam - Math.Pow(m_scaleParam, 2);

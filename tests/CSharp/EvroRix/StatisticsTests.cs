@@ -26,5 +26,13 @@ namespace Program.Tests.EvroRix
 
             Assert.Equal(0, analysis.CorrelationMatrix[0, 1]);
         }
+
+        [Fact]
+        public void LogNormalLivesOnThePositiveNumbers()
+        {
+            PRICELogNormalDistribution logNormal = new PRICELogNormalDistribution(new[] { Math.E, Math.Pow(Math.E, 3) });
+
+            Assert.Equal(new Accord.DoubleRange(0, double.PositiveInfinity), logNormal.Support);
+        }
     }
 }
