@@ -998,9 +998,14 @@ namespace EvroRix
                 if (messageEnum == GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndOpenFileDialogProject)
                     OpenProjectFile(ApplicationSpace.EvroRixOpenFileDialog.FileName);
                 else if (messageEnum == GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndOpenRecentProject)
+                {
+                    ApplicationSpace.EvroRixOpenFileDialog.OpenFileDialogActionEnum = GlobalDefinitions.OpenFileDialogActionEnum.OpenProject;
                     OpenProjectFile(m_recentDocumentPath);
+                }
                 else if (messageEnum == GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndOpenNewProject)
                     OpenProject();
+                else if (messageEnum == GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndNewProject)
+                    NewProject();
             }
             // The current finding content is dropped on every path, including when the close waits
             // on the prompt.
@@ -1324,7 +1329,12 @@ namespace EvroRix
                 else if (ApplicationSpace.Workspace.Project.IsOpen)
                     ApplicationSpace.Workspace.CloseProject(GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndOpenRecentProject);
                 else
+                {
+                    // Set first so the import started by opening the file is handled as a project
+                    // open by the validation handler.
+                    ApplicationSpace.EvroRixOpenFileDialog.OpenFileDialogActionEnum = GlobalDefinitions.OpenFileDialogActionEnum.OpenProject;
                     OpenProjectFile(m_recentDocumentPath);
+                }
             }
             catch (Exception exception)
             {
