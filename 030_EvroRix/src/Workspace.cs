@@ -2860,7 +2860,7 @@ namespace EvroRix
                                                     // The cell already holds the total here when it was
                                                     // a temporal string.
                                                     double newValue = Convert.ToDouble(dr[dc].ToString());
-                                                    double oldValue = Convert.ToDouble(originalCOInput.UserValue.Total, CultureInfo.InvariantCulture);
+                                                    double oldValue = Convert.ToDouble(originalCOInput.UserValue.Total);
                                                     double multiplyFactor = newValue / oldValue;
                                                     for (int i = 0; i < originalCOInput.UserValue.TemporalDataValues.Count; i++)
                                                         originalCOInput.UserValue.TemporalDataValues[i] =
@@ -2884,7 +2884,7 @@ namespace EvroRix
                                                 if (originalCOInput.UserValue.TemporalDataValues.Count > 0)
                                                 {
                                                     double newValue = Convert.ToDouble(dr[dc].ToString());
-                                                    double oldValue = Convert.ToDouble(originalCOInput.UserValue.Total, CultureInfo.InvariantCulture);
+                                                    double oldValue = Convert.ToDouble(originalCOInput.UserValue.Total);
                                                     double multiplyFactor = newValue / oldValue;
                                                     for (int i = 0; i < originalCOInput.UserValue.TemporalDataValues.Count; i++)
                                                         originalCOInput.UserValue.TemporalDataValues[i] =
@@ -2942,7 +2942,7 @@ namespace EvroRix
                                                 if (originalCOOutput.CalculatedValue.TemporalDataValues.Count > 0)
                                                 {
                                                     double newValue = Convert.ToDouble(dr[dc].ToString());
-                                                    double oldValue = Convert.ToDouble(originalCOOutput.CalculatedValue.Total, CultureInfo.InvariantCulture);
+                                                    double oldValue = Convert.ToDouble(originalCOOutput.CalculatedValue.Total);
                                                     double multiplyFactor = newValue / oldValue;
                                                     for (int i = 0; i < originalCOOutput.CalculatedValue.TemporalDataValues.Count; i++)
                                                         originalCOOutput.CalculatedValue.TemporalDataValues[i] =
@@ -2966,7 +2966,7 @@ namespace EvroRix
                                                 if (originalCOOutput.CalculatedValue.TemporalDataValues.Count > 0)
                                                 {
                                                     double newValue = Convert.ToDouble(dr[dc].ToString());
-                                                    double oldValue = Convert.ToDouble(originalCOOutput.CalculatedValue.Total, CultureInfo.InvariantCulture);
+                                                    double oldValue = Convert.ToDouble(originalCOOutput.CalculatedValue.Total);
                                                     double multiplyFactor = newValue / oldValue;
                                                     for (int i = 0; i < originalCOOutput.CalculatedValue.TemporalDataValues.Count; i++)
                                                         originalCOOutput.CalculatedValue.TemporalDataValues[i] =
