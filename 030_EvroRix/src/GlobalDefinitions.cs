@@ -570,7 +570,7 @@ namespace EvroRix
                             childItem = new ChildItem();
                         }
 
-                        childItem.Min = Convert.ToDouble(obj);
+                        childItem.Min = Convert.ToDouble(obj, CultureInfo.InvariantCulture);
                     }
                     else if (name == "Condition.Max")
                     {
@@ -579,7 +579,7 @@ namespace EvroRix
                             childItem = new ChildItem();
                         }
 
-                        childItem.Max = Convert.ToDouble(obj);
+                        childItem.Max = Convert.ToDouble(obj, CultureInfo.InvariantCulture);
                     }
                     else if (name == "Condition.StartDate")
                     {
@@ -588,7 +588,7 @@ namespace EvroRix
                             childItem = new ChildItem();
                         }
 
-                        childItem.StartDate = Convert.ToDateTime(obj);
+                        childItem.StartDate = Convert.ToDateTime(obj, CultureInfo.InvariantCulture);
                     }
                     else if (name == "Condition.EndDate")
                     {
@@ -597,7 +597,7 @@ namespace EvroRix
                             childItem = new ChildItem();
                         }
 
-                        childItem.EndDate = Convert.ToDateTime(obj);
+                        childItem.EndDate = Convert.ToDateTime(obj, CultureInfo.InvariantCulture);
                     }
                 }
 
@@ -1140,7 +1140,7 @@ namespace EvroRix
                     }
                     else if (name == "Coefficient")
                     {
-                        Double d = Convert.ToDouble(obj);
+                        Double d = Convert.ToDouble(obj, CultureInfo.InvariantCulture);
                         Coefficients.Add(d);
                     }
                     else if (name == "Form")

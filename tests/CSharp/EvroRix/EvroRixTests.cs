@@ -147,6 +147,29 @@ namespace Program.Tests.EvroRix
         }
 
         [Fact]
+        public void EquationCoefficientsSavedInAFindingReadBackUnderACommaDecimalCulture()
+        {
+            GlobalDefinitions.Equation saved = new GlobalDefinitions.Equation { Dependent = "Cost", Type = "Linear", Form = "{coef0} + {coef1}*Weight" };
+            saved.Coefficients.AddRange(new[] { 1.5, -0.25 });
+            System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            try
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+                SpreadsheetGear.IWorksheet sheet = SpreadsheetGear.Factory.GetWorkbook().Worksheets["Sheet1"];
+                saved.ToExcelWorksheet(sheet.Cells["A1"]);
+
+                GlobalDefinitions.Equation opened = new GlobalDefinitions.Equation();
+                opened.FromExcelWorksheet(sheet.UsedRange);
+
+                Assert.Equal(new[] { 1.5, -0.25 }, opened.Coefficients);
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+            }
+        }
+
+        [Fact]
         public void GridStylesReachTheToolkitGridsAndPassOverPlainOnes()
         {
             using (Panel control = new Panel())
