@@ -3459,7 +3459,7 @@ namespace EvroRix
 
             foreach (DataGridViewRow dgvr in kdgv.Rows)
             {
-                if (dgvr.Cells[columnName].Value.ToString() == rowName)
+                if (Convert.ToString(dgvr.Cells[columnName].Value) == rowName)
                 {
                     return dgvr;
                 }

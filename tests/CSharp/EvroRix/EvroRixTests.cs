@@ -170,6 +170,20 @@ namespace Program.Tests.EvroRix
         }
 
         [Fact]
+        public void GetRowPassesEmptyCellsAndTheNewRow()
+        {
+            using (DataGridView grid = new DataGridView())
+            {
+                grid.Columns.Add("Statistics", "Statistics");
+                grid.Rows.Add(new object[] { null });
+                grid.Rows.Add("Mean");
+
+                Assert.Same(grid.Rows[1], GlobalDefinitions.GetRow(grid, "Statistics", "Mean"));
+                Assert.Null(GlobalDefinitions.GetRow(grid, "Statistics", "Median"));
+            }
+        }
+
+        [Fact]
         public void GridStylesReachTheToolkitGridsAndPassOverPlainOnes()
         {
             using (Panel control = new Panel())
