@@ -529,8 +529,12 @@ namespace EvroRix
                         {
                             if (parentItem.Name != obj.ToString())
                             {
-                                // new parent starts, save current parent and child as condition
-                                m_conditions.Add(parentItem.Copy(), childItem.Copy());
+                                // new parent starts, save current parent and child as condition;
+                                // as at the end, a parent without child rows is dropped
+                                if (childItem != null)
+                                {
+                                    m_conditions.Add(parentItem.Copy(), childItem.Copy());
+                                }
 
                                 parentItem = null;
                                 childItem = null;
