@@ -906,9 +906,10 @@ namespace EvroRix
                              intrinsicType == GlobalDefinitions.IntrinsicTypeEnum.Date)
                     {
                         // Number, integer and date conditions always give two entries, "<=" Max
-                        // followed by ">=" Min. A bound that is not set is written as a JSON null.
+                        // followed by ">=" Min (EndDate and StartDate for a date). A bound that is
+                        // not set is written as a JSON null.
                         JProperty lessThanOperatorProperty = new JProperty("operator", "<=");
-                        JProperty maxValueProperty = new JProperty("value", c.Max);
+                        JProperty maxValueProperty = new JProperty("value", intrinsicType == GlobalDefinitions.IntrinsicTypeEnum.Date ? (object)c.EndDate : c.Max);
                         JProperty lessThanLogicProperty = new JProperty("logic", "AND");
                         JObject lessThanContainer = new JObject();
                         lessThanContainer.Add(nameProperty);
@@ -918,7 +919,7 @@ namespace EvroRix
                         lessThanContainer.Add(lessThanLogicProperty);
 
                         JProperty EqualOperatorProperty = new JProperty("operator", ">=");
-                        JProperty minValueProperty = new JProperty("value", c.Min);
+                        JProperty minValueProperty = new JProperty("value", intrinsicType == GlobalDefinitions.IntrinsicTypeEnum.Date ? (object)c.StartDate : c.Min);
                         JProperty EqualLogicProperty = new JProperty("logic", "AND");
                         JObject EqualContainer = new JObject();
                         EqualContainer.Add(nameProperty);
