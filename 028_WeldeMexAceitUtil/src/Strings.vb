@@ -1040,7 +1040,7 @@ Public Class Strings
         ElseIf Not item.EndsWith("y") Then
             Return String.Format(countFormatString & "{1}s", count, item)
         Else
-            Return String.Format(countFormatString & "{1}ies", count, item)
+            Return String.Format(countFormatString & "{1}ies", count, TrimSuffix(item, "y"))
         End If
     End Function
 

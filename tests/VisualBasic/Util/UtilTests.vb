@@ -303,6 +303,11 @@ Namespace UtilSuite
             Assert.Equal(CShort(-1), WeldeMex.Aceit.Util.Convert.GetLoWord(&H2FFFF))
             Assert.Equal("WeldeMex.Aceit.Util", ComComponent.GetNamespace(GetType(ComComponent), "WeldeMex.Aceit.Util"))
         End Sub
+
+        <Fact>
+        Public Sub APluralOfAWordEndingInYEndsInIes()
+            Assert.Equal("2 cities", WeldeMex.Aceit.Util.Strings.AutoPlural("city", 2, True))
+        End Sub
     End Class
 
 End Namespace
