@@ -847,7 +847,7 @@ Public Class Strings
                     IIf(ordinalNotation, "teenth", "teen")
             Case Is < 100
                 Dim tens As Integer = number \ 10
-                Dim tensString As String = InlineSelect(tens - 2, "Twen", "Thir", "Four", "Fif", "Six", "Seven", "Eigh", "Nine")
+                Dim tensString As String = InlineSelect(tens - 2, "Twen", "Thir", "For", "Fif", "Six", "Seven", "Eigh", "Nine")
                 Dim onesString As String = GetEnglishNumber(number - tens * 10, ordinalNotation, False, True)
 
                 If onesString IsNot Nothing AndAlso onesString.Length > 0 Then

@@ -308,6 +308,12 @@ Namespace UtilSuite
         Public Sub APluralOfAWordEndingInYEndsInIes()
             Assert.Equal("2 cities", WeldeMex.Aceit.Util.Strings.AutoPlural("city", 2, True))
         End Sub
+
+        <Fact>
+        Public Sub FortiesAreSpelledForty()
+            Assert.Equal("Forty Two", WeldeMex.Aceit.Util.Strings.GetEnglishNumber(42, False))
+            Assert.Equal("Fortieth", WeldeMex.Aceit.Util.Strings.GetEnglishNumber(40, True))
+        End Sub
     End Class
 
 End Namespace
