@@ -1029,15 +1029,16 @@ Public Class Strings
     End Function
 
     ''' <summary>
-    ''' Count 1 keeps the singular; every other count, including 0, gets the plural. The "y" test
-    ''' uses String.EndsWith, which is case-sensitive. Example: ("file", 3, True) gives "3 files".
+    ''' Count 1 keeps the singular; every other count, including 0, gets the plural. A "y" after a
+    ''' consonant becomes "ies"; the "y" test uses String.EndsWith, which is case-sensitive.
+    ''' Example: ("file", 3, True) gives "3 files".
     ''' </summary>
     Public Shared Function AutoPlural(ByVal item As String, ByVal count As Integer,
                                       ByVal showCount As Boolean) As String
         Dim countFormatString As String = IIf(showCount, "{0} ", String.Empty)
         If count = 1 Then
             Return String.Format(countFormatString & "{1}", count, item)
-        ElseIf Not item.EndsWith("y") Then
+        ElseIf Not item.EndsWith("y") OrElse item.Length > 1 AndAlso "aeiou".IndexOf(item(item.Length - 2)) >= 0 Then
             Return String.Format(countFormatString & "{1}s", count, item)
         Else
             Return String.Format(countFormatString & "{1}ies", count, TrimSuffix(item, "y"))

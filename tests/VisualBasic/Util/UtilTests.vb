@@ -305,8 +305,9 @@ Namespace UtilSuite
         End Sub
 
         <Fact>
-        Public Sub APluralOfAWordEndingInYEndsInIes()
+        Public Sub APluralOfAWordEndingInAConsonantAndYEndsInIes()
             Assert.Equal("2 cities", WeldeMex.Aceit.Util.Strings.AutoPlural("city", 2, True))
+            Assert.Equal("2 days", WeldeMex.Aceit.Util.Strings.AutoPlural("day", 2, True))
         End Sub
 
         <Fact>
