@@ -20,6 +20,7 @@ namespace Program.Tests.EvroRix
         private readonly string m_folder = Path.Combine(Path.GetTempPath(), "cache-" + Guid.NewGuid().ToString("N"));
         private readonly string m_keyPath;
         private readonly SQLiteConnection m_connection;
+        private readonly Connections m_connections;
         private readonly DataUnitConversionEngine m_engine;
         private readonly Countries m_countries;
 
@@ -34,14 +35,14 @@ namespace Program.Tests.EvroRix
             Assert.Equal("", new TPSupport.TPSupport().ConfigureEnvironment("EvroRix"));
             m_connection = new SQLiteConnection("DataSource = " + Path.Combine(m_folder, info.GetTruePlanningName(), "Cache", "Cache"));
             m_connection.Open();
-            Connections connections = (Connections)FormatterServices.GetUninitializedObject(typeof(Connections));
-            typeof(Connections).GetField("m_sqliteConnection", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(connections, m_connection);
+            m_connections = (Connections)FormatterServices.GetUninitializedObject(typeof(Connections));
+            typeof(Connections).GetField("m_sqliteConnection", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(m_connections, m_connection);
 
-            CVFactors cvFactors = new CVFactors(connections) { ProjectId = Guid.Empty };
-            Escalations escalations = new Escalations(connections) { ProjectId = Guid.Empty };
-            m_countries = new Countries(connections);
-            m_engine = new DataUnitConversionEngine(new DataTypes(connections), new DataUnitConversions(connections), m_countries,
-                cvFactors, new ExchangeRates(connections), escalations);
+            CVFactors cvFactors = new CVFactors(m_connections) { ProjectId = Guid.Empty };
+            Escalations escalations = new Escalations(m_connections) { ProjectId = Guid.Empty };
+            m_countries = new Countries(m_connections);
+            m_engine = new DataUnitConversionEngine(new DataTypes(m_connections), new DataUnitConversions(m_connections), m_countries,
+                cvFactors, new ExchangeRates(m_connections), escalations);
         }
 
         public void Dispose()
@@ -91,10 +92,8 @@ namespace Program.Tests.EvroRix
             {
                 command.ExecuteNonQuery();
             }
-            Connections connections = (Connections)FormatterServices.GetUninitializedObject(typeof(Connections));
-            typeof(Connections).GetField("m_sqliteConnection", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(connections, m_connection);
 
-            Assert.ThrowsAny<InvalidCastException>(() => new CVFactors(connections) { ProjectId = Guid.Empty });
+            Assert.ThrowsAny<InvalidCastException>(() => new CVFactors(m_connections) { ProjectId = Guid.Empty });
         }
 
         [Fact]
@@ -104,10 +103,8 @@ namespace Program.Tests.EvroRix
             {
                 command.ExecuteNonQuery();
             }
-            Connections connections = (Connections)FormatterServices.GetUninitializedObject(typeof(Connections));
-            typeof(Connections).GetField("m_sqliteConnection", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(connections, m_connection);
 
-            Assert.Throws<ArgumentException>(() => new Escalations(connections) { ProjectId = Guid.Empty });
+            Assert.Throws<ArgumentException>(() => new Escalations(m_connections) { ProjectId = Guid.Empty });
         }
 
         [Fact]
