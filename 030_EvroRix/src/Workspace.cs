@@ -3,7 +3,6 @@ using System.Data;
 using System.Collections;
 using System.Collections.Generic;
 using System.Collections.Specialized;
-using System.Globalization;
 using System.IO;
 using System.Windows.Forms;
 using SpreadsheetGear;
@@ -998,10 +997,7 @@ namespace EvroRix
                 if (messageEnum == GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndOpenFileDialogProject)
                     OpenProjectFile(ApplicationSpace.EvroRixOpenFileDialog.FileName);
                 else if (messageEnum == GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndOpenRecentProject)
-                {
-                    ApplicationSpace.EvroRixOpenFileDialog.OpenFileDialogActionEnum = GlobalDefinitions.OpenFileDialogActionEnum.OpenProject;
                     OpenProjectFile(m_recentDocumentPath);
-                }
                 else if (messageEnum == GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndOpenNewProject)
                     OpenProject();
                 else if (messageEnum == GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndNewProject)
@@ -1329,12 +1325,7 @@ namespace EvroRix
                 else if (ApplicationSpace.Workspace.Project.IsOpen)
                     ApplicationSpace.Workspace.CloseProject(GlobalDefinitions.MessageBoxActionEnum.SaveCloseAndOpenRecentProject);
                 else
-                {
-                    // Set first so the import started by opening the file is handled as a project
-                    // open by the validation handler.
-                    ApplicationSpace.EvroRixOpenFileDialog.OpenFileDialogActionEnum = GlobalDefinitions.OpenFileDialogActionEnum.OpenProject;
                     OpenProjectFile(m_recentDocumentPath);
-                }
             }
             catch (Exception exception)
             {
@@ -1379,6 +1370,9 @@ namespace EvroRix
                         throw new Exception("Unlicensed EvroRix can not open knowledgebase file!");
                     m_project.MainDataSourceEnum = GlobalDefinitions.MainDataSourceEnum.MainData;
                     ApplicationSpace.Workspace.ImportOptions.ExcelFileName = xls_sourceDataFileName;
+                    // Set here so the validation handler finishes the import as a project open,
+                    // whatever an earlier dialog left in the action.
+                    ApplicationSpace.EvroRixOpenFileDialog.OpenFileDialogActionEnum = GlobalDefinitions.OpenFileDialogActionEnum.OpenProject;
                     ApplicationSpace.ImportEngine.Import();
                 }
                 else
